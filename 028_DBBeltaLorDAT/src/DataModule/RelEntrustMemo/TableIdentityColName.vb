@@ -1,0 +1,30 @@
+Namespace DataModule.RelEntrustMemo
+    ''' <summary>
+    ''' Lists the same three names as TablePKColName. A rename has to be made here, there and in
+    ''' TableColName.
+    ''' </summary>
+    Public Class TableIdentityColName
+
+        '活動序號
+        Public Shared ReadOnly Property ActKeys() As String
+            Get
+                Return "ActKeys"
+            End Get
+        End Property
+
+        '呼叫計畫個案主鍵
+        Public Shared ReadOnly Property PrjCaseKeys() As String
+            Get
+                Return "PrjCaseKeys"
+            End Get
+        End Property
+
+        'Key識別碼
+        Public Shared ReadOnly Property MemoKeys() As String
+            Get
+                Return "MemoKeys"
+            End Get
+        End Property
+
+    End Class
+End Namespace

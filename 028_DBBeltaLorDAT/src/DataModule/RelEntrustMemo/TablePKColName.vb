@@ -1,0 +1,29 @@
+Namespace DataModule.RelEntrustMemo
+    ''' <summary>
+    ''' The key spans all three columns together: ActKeys, PrjCaseKeys and MemoKeys.
+    ''' </summary>
+    Public Class TablePKColName
+
+        '活動序號
+        Public Shared ReadOnly Property ActKeys() As String
+            Get
+                Return "ActKeys"
+            End Get
+        End Property
+
+        '呼叫計畫個案主鍵
+        Public Shared ReadOnly Property PrjCaseKeys() As String
+            Get
+                Return "PrjCaseKeys"
+            End Get
+        End Property
+
+        'Key識別碼
+        Public Shared ReadOnly Property MemoKeys() As String
+            Get
+                Return "MemoKeys"
+            End Get
+        End Property
+
+    End Class
+End Namespace

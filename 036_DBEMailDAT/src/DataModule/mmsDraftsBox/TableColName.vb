@@ -1,0 +1,175 @@
+Namespace DataModule.mmsDraftsBox
+    ''' <summary>
+    ''' Column names of the drafts table. TableDBParameter uses each string as a parameter name, so
+    ''' it must match the database column exactly. Renaming one here without the table breaks every
+    ''' command built from it.
+    ''' </summary>
+    Public Class TableColName
+        ''' <summary>
+        ''' This is the same name as TablePKColName.draftsNo and TableIdentityColName.draftsNo, so
+        ''' all three must change together.
+        ''' </summary>
+        Public Shared ReadOnly Property draftsNo() As String
+            Get
+                Return "draftsNo"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailFrom() As String
+            Get
+                Return "mailFrom"
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' mailTo, mailCC and mailBCC are single text columns. Several addresses for one field are
+        ''' therefore held in one string.
+        ''' </summary>
+        Public Shared ReadOnly Property mailTo() As String
+            Get
+                Return "mailTo"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailCC() As String
+            Get
+                Return "mailCC"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailBCC() As String
+            Get
+                Return "mailBCC"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailSubject() As String
+            Get
+                Return "mailSubject"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailContent() As String
+            Get
+                Return "mailContent"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailAddrReply() As String
+            Get
+                Return "mailAddrReply"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailContentFormat() As String
+            Get
+                Return "mailContentFormat"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailContentEncoding() As String
+            Get
+                Return "mailContentEncoding"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailSubjectEncoding() As String
+            Get
+                Return "mailSubjectEncoding"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailReadNotification() As String
+            Get
+                Return "mailReadNotification"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailAttachmentCode() As String
+            Get
+                Return "mailAttachmentCode"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailPriority() As String
+            Get
+                Return "mailPriority"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailDeliveryNotification() As String
+            Get
+                Return "mailDeliveryNotification"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailGroupCode() As String
+            Get
+                Return "mailGroupCode"
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The string is spelled as the database column is. Changing the spelling here alone would
+        ''' stop it matching the table.
+        ''' </summary>
+        Public Shared ReadOnly Property mailDataSourCode() As String
+            Get
+                Return "mailDataSourCode"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailSentIP() As String
+            Get
+                Return "mailSentIP"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailSentUser() As String
+            Get
+                Return "mailSentUser"
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' TableDataType types the four DTime columns as DateTime, yet TableDBParameter takes their
+        ''' values as String.
+        ''' </summary>
+        Public Shared ReadOnly Property mailSentDTime() As String
+            Get
+                Return "mailSentDTime"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailCreateUser() As String
+            Get
+                Return "mailCreateUser"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailCreateDTime() As String
+            Get
+                Return "mailCreateDTime"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailModifyUser() As String
+            Get
+                Return "mailModifyUser"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailModifyDTime() As String
+            Get
+                Return "mailModifyDTime"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property mailAppointmentDTime() As String
+            Get
+                Return "mailAppointmentDTime"
+            End Get
+        End Property
+
+    End Class
+End Namespace

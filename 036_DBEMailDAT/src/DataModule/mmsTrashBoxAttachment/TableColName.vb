@@ -1,0 +1,69 @@
+Namespace DataModule.mmsTrashBoxAttachment
+    ''' <summary>
+    ''' Column names of mmsTrashBoxAttachment. They are the same strings as mmsSentBoxAttachment,
+    ''' except that trashNo replaces mailSentNo.
+    ''' </summary>
+    Public Class TableColName
+        Public Shared ReadOnly Property trashNo() As String
+            Get
+                Return "trashNo"
+            End Get
+        End Property
+        ''' <summary>
+        ''' Together with trashNo, forms the key listed in TablePKColName.
+        ''' </summary>
+        Public Shared ReadOnly Property attNo() As String
+            Get
+                Return "attNo"
+            End Get
+        End Property
+        Public Shared ReadOnly Property mailYear() As String
+            Get
+                Return "mailYear"
+            End Get
+        End Property
+        Public Shared ReadOnly Property mailNo() As String
+            Get
+                Return "mailNo"
+            End Get
+        End Property
+        Public Shared ReadOnly Property attFileName() As String
+            Get
+                Return "attFileName"
+            End Get
+        End Property
+        Public Shared ReadOnly Property attExtension() As String
+            Get
+                Return "attExtension"
+            End Get
+        End Property
+        ''' <summary>
+        ''' Each string must match the table's column exactly.
+        ''' </summary>
+        Public Shared ReadOnly Property attContent() As String
+            Get
+                Return "attContent"
+            End Get
+        End Property
+        Public Shared ReadOnly Property attContentType() As String
+            Get
+                Return "attContentType"
+            End Get
+        End Property
+        Public Shared ReadOnly Property attLength() As String
+            Get
+                Return "attLength"
+            End Get
+        End Property
+        Public Shared ReadOnly Property attMemo() As String
+            Get
+                Return "attMemo"
+            End Get
+        End Property
+        Public Shared ReadOnly Property attDesc() As String
+            Get
+                Return "attDesc"
+            End Get
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,120 @@
+Imports System.EventArgs
+Imports System.Data.SqlClient
+Imports MyToolFun.SQLDBTool
+Imports ToolsFun.MsDbFun
+
+Public Class BLLSubOul
+    Dim objCn As SqlConnection = NewConn()
+
+
+    Public Function GetSelectData(Optional ByVal parCodCodeVer As Integer = Nothing, _
+                        Optional ByVal parSubCatCode As String = Nothing, _
+                        Optional ByVal parOutlayCode As String = Nothing, _
+                               Optional ByVal parSelectTxt As String = Nothing, _
+                               Optional ByVal parWhereTxt As String = Nothing, _
+                               Optional ByVal parOrderTxt As String = Nothing, _
+                               Optional ByRef parSqlCm As SqlCommand = Nothing, _
+                               Optional ByRef parCn As SqlConnection = Nothing, _
+                               Optional ByRef parTrans As SqlTransaction = Nothing) As DataTable
+        Try
+            Dim pc As New ParameterCollection
+            Dim sp As SqlParameter
+            If parCodCodeVer > 0 Then
+                sp = New SqlParameter("@parCodCodeVer", SqlDbType.SmallInt, 0)
+                sp.Value = parCodCodeVer
+                pc.Add(sp)
+            End If
+            If parSubCatCode <> Nothing Then
+                sp = New SqlParameter("@parSubCatCode", SqlDbType.VarChar, 0)
+                sp.Value = parSubCatCode
+                pc.Add(sp)
+            End If
+            If parOutlayCode <> Nothing Then
+                sp = New SqlParameter("@parOutlayCode", SqlDbType.NVarChar, 0)
+                sp.Value = parOutlayCode
+                pc.Add(sp)
+            End If
+            Dim cm As SqlCommand = CreateSqlCommand(DALSubOul.GetSelectSql(parCodCodeVer, parSubCatCode, parOutlayCode, parSelectTxt, parWhereTxt, parOrderTxt), pc)
+            Return GetDbTable(cm)
+        Catch ex As System.Exception
+            Throw ex
+        Finally
+            CloseConn(objCn)
+        End Try
+    End Function
+
+
+    Public Function LoadSelecteOutlayData(Optional ByVal parCodCodeVer As Integer = Nothing, _
+                        Optional ByVal parSubCatCode As String = Nothing, _
+                        Optional ByVal parOutlayCode As String = Nothing, _
+                               Optional ByVal parSelectTxt As String = Nothing, _
+                               Optional ByVal parWhereTxt As String = Nothing, _
+                               Optional ByVal parOrderTxt As String = Nothing, _
+                               Optional ByRef parSqlCm As SqlCommand = Nothing, _
+                               Optional ByRef parCn As SqlConnection = Nothing, _
+                               Optional ByRef parTrans As SqlTransaction = Nothing) As DataTable
+        Try
+            Dim pc As New ParameterCollection
+            Dim sp As SqlParameter
+            If parCodCodeVer > 0 Then
+                sp = New SqlParameter("@parCodCodeVer", SqlDbType.SmallInt, 0)
+                sp.Value = parCodCodeVer
+                pc.Add(sp)
+            End If
+            If parSubCatCode <> Nothing Then
+                sp = New SqlParameter("@parSubCatCode", SqlDbType.VarChar, 0)
+                sp.Value = parSubCatCode
+                pc.Add(sp)
+            End If
+            If parOutlayCode <> Nothing Then
+                sp = New SqlParameter("@parOutlayCode", SqlDbType.NVarChar, 0)
+                sp.Value = parOutlayCode
+                pc.Add(sp)
+            End If
+            Dim cm As SqlCommand = CreateSqlCommand(DALSubOul.LoadSelecteOutlaySql(parCodCodeVer, parSubCatCode, parOutlayCode, parSelectTxt, parWhereTxt, parOrderTxt), pc)
+            Return GetDbTable(cm)
+        Catch ex As System.Exception
+            Throw ex
+        Finally
+            CloseConn(objCn)
+        End Try
+    End Function
+
+
+    Public Function LoadUnSelectOutlayData(Optional ByVal parCodCodeVer As Integer = Nothing, _
+                        Optional ByVal parSubCatCode As String = Nothing, _
+                        Optional ByVal parOutlayCode As String = Nothing, _
+                               Optional ByVal parSelectTxt As String = Nothing, _
+                               Optional ByVal parWhereTxt As String = Nothing, _
+                               Optional ByVal parOrderTxt As String = Nothing, _
+                               Optional ByRef parSqlCm As SqlCommand = Nothing, _
+                               Optional ByRef parCn As SqlConnection = Nothing, _
+                               Optional ByRef parTrans As SqlTransaction = Nothing) As DataTable
+        Try
+            Dim pc As New ParameterCollection
+            Dim sp As SqlParameter
+            If parCodCodeVer > 0 Then
+                sp = New SqlParameter("@parCodCodeVer", SqlDbType.SmallInt, 0)
+                sp.Value = parCodCodeVer
+                pc.Add(sp)
+            End If
+            If parSubCatCode <> Nothing Then
+                sp = New SqlParameter("@parSubCatCode", SqlDbType.VarChar, 0)
+                sp.Value = parSubCatCode
+                pc.Add(sp)
+            End If
+            If parOutlayCode <> Nothing Then
+                sp = New SqlParameter("@parOutlayCode", SqlDbType.NVarChar, 0)
+                sp.Value = parOutlayCode
+                pc.Add(sp)
+            End If
+            Dim cm As SqlCommand = CreateSqlCommand(DALSubOul.LoadUnSelectOutlaySql(parCodCodeVer, parSubCatCode, parOutlayCode, parSelectTxt, parWhereTxt, parOrderTxt), pc)
+            Return GetDbTable(cm)
+        Catch ex As System.Exception
+            Throw ex
+        Finally
+            CloseConn(objCn)
+        End Try
+    End Function
+
+End Class

@@ -1,0 +1,7 @@
+Imports System.Windows.Forms
+Imports ToolsFun.StrFun
+Imports ToolsFun.MsDbFun
+
+Public Class codPlanCodeDDL
+
+End Class

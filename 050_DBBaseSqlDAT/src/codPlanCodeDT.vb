@@ -1,0 +1,12 @@
+Imports ToolsFun.StrFun
+Imports ToolsFun.MsDbFun
+Imports System.Data.SqlClient
+Imports MyDBTools.DBSQLTool
+
+Public Class codPlanCodeDT
+    Public Shared Function GetProviesPlanDT() As DataTable
+        Dim tmpSQL As String = codPlanCodeSQL.GetPreviousPlanCodeSQL(JoinCodeFlag:=":")
+        Return GetDbTable(tmpSQL)
+    End Function
+
+End Class

@@ -1,0 +1,354 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+using System.Data;
+using System.Data.SqlClient;
+
+using MyLibrary;
+
+namespace DB.cysalinReports.DAT
+{
+    /// <summary>
+    /// Holds no state. Each call builds the query text and parameter list again from its arguments.
+    /// </summary>
+    public class cysalinReport08
+    {
+        #region 景點建設-主管機關-受委辦業務-年度撥款明細_委託科目彙總表
+        protected string SelectAnySQL(string pSELECT, string pWHERE, string pORDER)
+        {
+            // Approved rows (X) are left-joined to spending rows (Y) on the five decision keys, so
+            // an approval with no spending still appears and its spent amount becomes 0 through
+            // isnull. Spent amount is paid money minus refunds from both refund parts. For
+            // example, 1000 paid less 150 and 50 refunded gives 800. The outer group drops the
+            // decision keys, so every decision item sharing branch, unit, summary, role and city
+            // is summed into one row.
+            string sql = @"
+select G.科目分支, G.分支計畫代碼, G.受委辦單位, G.摘要, G.briraViaRoleNo, G.cysalinCityName, sum(G.核定數) as 核定數, sum(G.執行數) as 執行數
+from
+(
+	SELECT  X.cysalinApplyWordNum, X.cysalinYear,X.cysalinApplyNo,X.cysalinApplySeq,X.cysalinDecideNo,X.cysalinDecideSeq,
+		X.工作計畫名稱+SUBSTRING(X.分支計畫代碼,len(X.分支計畫代碼)-2+1,2) as 科目分支,
+		X.分支計畫代碼,
+		X.briraViaName as 受委辦單位,X.cysalinTrustSubsidyName as 摘要,   
+		convert(int,X.cysalinMoney) as 核定數,convert(int,isnull(Y.cysalinExecuteMoney,0)) as 執行數,
+		X.briraViaRoleNo , X.cysalinCityName
+	from
+	(
+		--核定資料Start
+		SELECT DISTINCT 
+                cysalinApply.cysalinApplyWordNum, cysalinDecideDtl.cysalinYear, cysalinDecideDtl.cysalinApplyNo, 
+                cysalinDecideDtl.cysalinApplySeq, cysalinDecideDtl.cysalinDecideNo, cysalinDecideDtl.cysalinDecideSeq,
+				(SELECT  plnPlanName
+					FROM codPlanCode
+					WHERE (codCodeVer = cysalinApplyDtl.cysalinBgtYear) AND (cysalinApplyDtl.cysalinPlanCode LIKE plnPlanCode + '%') 
+					AND (plnLevel = 3) --AND (plnPlanCode like '3%')
+				) 
+				AS 工作計畫名稱,  
+				(SELECT  plnPlanCode
+					FROM codPlanCode
+					WHERE (codCodeVer = cysalinApplyDtl.cysalinBgtYear) AND (cysalinApplyDtl.cysalinPlanCode LIKE plnPlanCode + '%') 
+					AND (plnLevel = 4) --AND (plnPlanCode like '3%')
+				) 
+				AS 分支計畫代碼, 
+				(SELECT  plnPlanName
+					FROM codPlanCode
+					WHERE (codCodeVer = cysalinApplyDtl.cysalinBgtYear) AND (cysalinApplyDtl.cysalinPlanCode LIKE plnPlanCode + '%') 
+					AND (plnLevel = 4) --AND (plnPlanCode like '3%')
+				) 
+				AS 分支計畫名稱,
+				codPlanCode.plnPlanCode, codPlanCode.plnPlanName, 
+                codOutlayCode.oulOutlayCode, codOutlayCode.oulOutlayName, cysalinApply.cysalinTrustSubsidyName, 
+                cysalinDecide.cysalinWorkUserNo, briraVia.briraViaNo, briraVia.briraViaName, 
+                cysalinDecideDtl.cysalinMoney, briraViaRole.briraViaRoleNo, cysalinCityArea.cysalinCityAreaName, 
+                cysalinCity.cysalinCityName
+		FROM    codOutlayCode INNER JOIN
+                cysalinApplyDtl INNER JOIN
+                cysalinApply ON cysalinApplyDtl.cysalinYear = cysalinApply.cysalinYear AND 
+                cysalinApplyDtl.cysalinApplyNo = cysalinApply.cysalinApplyNo INNER JOIN
+                codPlanCode AS codPlanCode ON cysalinApplyDtl.cysalinOutlayYear = codPlanCode.codCodeVer AND 
+                cysalinApplyDtl.cysalinPlanCode = codPlanCode.plnPlanCode INNER JOIN
+                briraVia INNER JOIN
+                cysalinDecide INNER JOIN
+                cysalinDecideDtl ON cysalinDecide.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+                cysalinDecide.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+                cysalinDecide.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo ON 
+                briraVia.briraViaNo = cysalinDecideDtl.briraViaNo INNER JOIN
+                briraViaRole ON briraVia.briraViaRoleNo = briraViaRole.briraViaRoleNo INNER JOIN
+                cysalinCityArea ON briraVia.cysalinCityID = cysalinCityArea.cysalinCityID AND 
+                briraVia.cysalinCityAreaNo = cysalinCityArea.cysalinCityAreaNo INNER JOIN
+                cysalinCity ON cysalinCityArea.cysalinCityID = cysalinCity.cysalinCityID ON 
+                cysalinApplyDtl.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+                cysalinApplyDtl.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+                cysalinApplyDtl.cysalinApplySeq = cysalinDecideDtl.cysalinApplySeq ON 
+                codOutlayCode.codCodeVer = cysalinDecideDtl.cysalinOutlayYear AND 
+                codOutlayCode.oulOutlayCode = cysalinDecideDtl.cysalinOutlayCode
+				--where (cysalinApplyDtl.cysalinPlanCode like N'3%')				
+				where ((codOutlayCode.oulOutlayCode like N'28%' or codOutlayCode.oulOutlayCode like N'0251%') and cysalinDecideDtl.cysalinOutlayYear=cysalinDecideDtl.cysalinBgtYear)
+		and cysalinDecideDtl.cysalinYear=@cysalinYear and cysalinDecideDtl.cysalinBgtYear=cysalinDecideDtl.cysalinOutlayYear
+		and (month(cysalinDecideDtl.cysalinContractDTime)>=@cysalinSMonth and month(cysalinDecideDtl.cysalinContractDTime)<=@cysalinEMonth)
+		--核定資料End
+	) X
+	left join
+	(
+		SELECT  C.cysalinYear, C.cysalinApplyNo, C.cysalinApplySeq, C.cysalinDecideNo, C.cysalinDecideSeq, 
+				C.cysalinOutlayYear, C.oulOutlayCode, C.oulOutlayName, 
+				C.cysalinPlanCode,--C.briraViaNo,C.briraViaName,
+				sum(C.cysalinMoney)-sum(C.cysalinReceiveMoney) as cysalinExecuteMoney, 
+				sum(C.cysalinPreMoney) as cysalinPreMoney, sum(C.cysalinCash) as cysalinCash ,  
+				max(C.cysalinReceiveDate) as cysalinReceiveDate
+		from
+		(
+			--核銷資料Start
+			select M.cysalinYear, M.cysalinApplyNo, M.cysalinApplySeq, M.cysalinDecideNo, M.cysalinDecideSeq, 
+					M.cysalinOutlayYear, M.oulOutlayCode, M.oulOutlayName, 
+					M.cysalinPlanCode, --M.briraViaNo,M.briraViaName,
+					sum(M.cysalinMoney) as cysalinMoney,sum(M.cysalinPreMoney) as cysalinPreMoney, 
+					sum(M.cysalinCash) as cysalinCash , sum(M.cysalinReceiveMoney) as cysalinReceiveMoney,null as cysalinReceiveDate
+			from
+			(
+				SELECT  cysalinDecideDtl.cysalinYear, cysalinDecideDtl.cysalinApplyNo, cysalinDecideDtl.cysalinApplySeq, 
+                        cysalinDecideDtl.cysalinDecideNo, cysalinDecideDtl.cysalinDecideSeq, cysalinDecideDtl.cysalinOutlayYear, 
+                        codOutlayCode.oulOutlayCode, codOutlayCode.oulOutlayName, cysalinApplyDtl.cysalinPlanCode, 
+						--briraVia.briraViaNo,briraVia.briraViaName,
+                        cysalinPayDtl.cysalinMoney, cysalinPayDtl.cysalinPreMoney, cysalinPayDtl.cysalinCash, 0 AS cysalinReceiveMoney
+				FROM    briraVia INNER JOIN
+						cysalinPayDtl INNER JOIN
+						cysalinPay ON cysalinPayDtl.cysalinYear = cysalinPay.cysalinYear AND 
+						cysalinPayDtl.cysalinApplyNo = cysalinPay.cysalinApplyNo AND cysalinPayDtl.cysalinDecideNo = cysalinPay.cysalinDecideNo AND 
+						cysalinPayDtl.cysalinPayYear = cysalinPay.cysalinPayYear AND 
+						cysalinPayDtl.cysalinPayNo = cysalinPay.cysalinPayNo INNER JOIN
+						cysalinDecide INNER JOIN
+						cysalinDecideDtl ON cysalinDecide.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinDecide.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinDecide.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo ON 
+						cysalinPayDtl.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinPayDtl.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinPayDtl.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo AND 
+						cysalinPayDtl.cysalinApplySeq = cysalinDecideDtl.cysalinApplySeq AND 
+						cysalinPayDtl.cysalinDecideSeq = cysalinDecideDtl.cysalinDecideSeq ON 
+						briraVia.briraViaNo = cysalinDecideDtl.briraViaNo INNER JOIN
+						cysalinApplyDtl INNER JOIN
+						cysalinApply ON cysalinApplyDtl.cysalinYear = cysalinApply.cysalinYear AND 
+						cysalinApplyDtl.cysalinApplyNo = cysalinApply.cysalinApplyNo ON cysalinDecideDtl.cysalinYear = cysalinApplyDtl.cysalinYear AND 
+						cysalinDecideDtl.cysalinApplyNo = cysalinApplyDtl.cysalinApplyNo AND 
+						cysalinDecideDtl.cysalinApplySeq = cysalinApplyDtl.cysalinApplySeq INNER JOIN
+						codOutlayCode ON cysalinDecideDtl.cysalinOutlayYear = codOutlayCode.codCodeVer AND 
+						cysalinDecideDtl.cysalinOutlayCode = codOutlayCode.oulOutlayCode
+				--where (cysalinApplyDtl.cysalinPlanCode like N'3%')				
+				where ((codOutlayCode.oulOutlayCode like N'28%' or codOutlayCode.oulOutlayCode like N'0251%') and cysalinDecideDtl.cysalinOutlayYear=cysalinDecideDtl.cysalinBgtYear)
+				and cysalinPayDtl.cysalinYear=@cysalinYear and cysalinDecideDtl.cysalinBgtYear=cysalinDecideDtl.cysalinOutlayYear
+				and (month(cysalinDecideDtl.cysalinContractDTime)>=@cysalinSMonth and month(cysalinDecideDtl.cysalinContractDTime)<=@cysalinEMonth)
+			) M
+			group by M.cysalinYear, M.cysalinApplyNo, M.cysalinApplySeq, M.cysalinDecideNo, M.cysalinDecideSeq, 
+					M.cysalinOutlayYear, M.oulOutlayCode, M.oulOutlayName, 
+					M.cysalinPlanCode--, M.briraViaNo,M.briraViaName
+			--核銷資料End
+			union all
+			--預撥繳回資料Start
+			select M.cysalinYear, M.cysalinApplyNo, M.cysalinApplySeq, M.cysalinDecideNo, M.cysalinDecideSeq, 
+					M.cysalinOutlayYear, M.oulOutlayCode, M.oulOutlayName, 
+					M.cysalinPlanCode, --M.briraViaNo,M.briraViaName, 
+					sum(M.cysalinMoney) as cysalinMoney, sum(M.cysalinPreMoney) as cysalinPreMoney, sum(M.cysalinCash) as cysalinCash , 
+					sum(M.cysalinReceiveMoney) as cysalinReceiveMoney,max(cysalinReceiveDate) as cysalinReceiveDate
+			from
+			(
+				SELECT DISTINCT 
+                        cysalinReceipt.cysalinYear, cysalinReceipt.cysalinApplyNo, cysalinReceipt.cysalinApplySeq, cysalinReceipt.cysalinDecideNo, 
+                        cysalinReceipt.cysalinDecideSeq, cysalinDecideDtl.cysalinOutlayYear, codOutlayCode.oulOutlayCode, 
+                        codOutlayCode.oulOutlayName, cysalinApplyDtl.cysalinPlanCode, 
+						--briraVia.briraViaNo, briraVia.briraViaName, 
+						0 AS cysalinMoney, 0 AS cysalinPreMoney, 0 AS cysalinCash, 
+                        cysalinReceipt.cysalinReceiveMoney , CONVERT(varchar(10), 
+						cysalinReceipt.cysalinReceiveDate, 111) AS cysalinReceiveDate
+				FROM    cysalinApplyDtl INNER JOIN
+						cysalinApply ON cysalinApplyDtl.cysalinYear = cysalinApply.cysalinYear AND 
+						cysalinApplyDtl.cysalinApplyNo = cysalinApply.cysalinApplyNo INNER JOIN
+						cysalinPrePayDtl INNER JOIN
+						cysalinPrePay ON cysalinPrePayDtl.cysalinYear = cysalinPrePay.cysalinYear AND 
+						cysalinPrePayDtl.cysalinApplyNo = cysalinPrePay.cysalinApplyNo AND 
+						cysalinPrePayDtl.cysalinDecideNo = cysalinPrePay.cysalinDecideNo AND 
+						cysalinPrePayDtl.cysalinPrePayYear = cysalinPrePay.cysalinPrePayYear AND 
+						cysalinPrePayDtl.cysalinPrePayNo = cysalinPrePay.cysalinPrePayNo INNER JOIN
+						cysalinDecide INNER JOIN
+						cysalinDecideDtl ON cysalinDecide.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinDecide.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinDecide.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo ON 
+						cysalinPrePayDtl.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinPrePayDtl.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinPrePayDtl.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo AND 
+						cysalinPrePayDtl.cysalinApplySeq = cysalinDecideDtl.cysalinApplySeq AND 
+						cysalinPrePayDtl.cysalinDecideSeq = cysalinDecideDtl.cysalinDecideSeq INNER JOIN
+						briraVia ON cysalinDecideDtl.briraViaNo = briraVia.briraViaNo ON 
+						cysalinApplyDtl.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinApplyDtl.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinApplyDtl.cysalinApplySeq = cysalinDecideDtl.cysalinApplySeq INNER JOIN
+						cysalinReceipt ON cysalinPrePayDtl.cysalinYear = cysalinReceipt.cysalinYear AND 
+						cysalinPrePayDtl.cysalinApplyNo = cysalinReceipt.cysalinApplyNo AND 
+						cysalinPrePayDtl.cysalinApplySeq = cysalinReceipt.cysalinApplySeq AND 
+						cysalinPrePayDtl.cysalinDecideNo = cysalinReceipt.cysalinDecideNo AND 
+						cysalinPrePayDtl.cysalinDecideSeq = cysalinReceipt.cysalinDecideSeq AND 
+						cysalinPrePayDtl.cysalinPrePayYear = cysalinReceipt.cysalinPrePayYear AND 
+						cysalinPrePayDtl.cysalinPrePayNo = cysalinReceipt.cysalinPrePayNo INNER JOIN
+						codOutlayCode ON cysalinDecideDtl.cysalinOutlayYear = codOutlayCode.codCodeVer AND 
+						cysalinDecideDtl.cysalinOutlayCode = codOutlayCode.oulOutlayCode
+				--where (cysalinApplyDtl.cysalinPlanCode like N'3%')				
+				where ((codOutlayCode.oulOutlayCode like N'28%' or codOutlayCode.oulOutlayCode like N'0251%') and cysalinDecideDtl.cysalinOutlayYear=cysalinDecideDtl.cysalinBgtYear)
+				and cysalinReceipt.cysalinYear=@cysalinYear and cysalinDecideDtl.cysalinBgtYear=cysalinDecideDtl.cysalinOutlayYear
+				and (month(cysalinDecideDtl.cysalinContractDTime)>=@cysalinSMonth and month(cysalinDecideDtl.cysalinContractDTime)<=@cysalinEMonth)
+			) M
+			group by M.cysalinYear, M.cysalinApplyNo, M.cysalinApplySeq, M.cysalinDecideNo, M.cysalinDecideSeq, 
+					M.cysalinOutlayYear, M.oulOutlayCode, M.oulOutlayName, 
+					M.cysalinPlanCode--, M.briraViaNo,M.briraViaName
+			--預撥繳回資料End
+			union all
+			--實支繳回資料Start
+			select M.cysalinYear, M.cysalinApplyNo, M.cysalinApplySeq, M.cysalinDecideNo, M.cysalinDecideSeq, 
+					M.cysalinOutlayYear, M.oulOutlayCode, M.oulOutlayName, 
+					M.cysalinPlanCode, --M.briraViaNo,M.briraViaName,
+					sum(M.cysalinMoney) as cysalinMoney, sum(M.cysalinPreMoney) as cysalinPreMoney, 
+					sum(M.cysalinCash) as cysalinCash , sum(M.cysalinReceiveMoney) as cysalinReceiveMoney,
+					max(cysalinReceiveDate) as cysalinReceiveDate
+			from
+			(
+				SELECT DISTINCT 
+                        cysalinReceipt.cysalinYear, cysalinReceipt.cysalinApplyNo, cysalinReceipt.cysalinApplySeq, cysalinReceipt.cysalinDecideNo, 
+                        cysalinReceipt.cysalinDecideSeq, cysalinDecideDtl.cysalinOutlayYear, codOutlayCode.oulOutlayCode, 
+                        codOutlayCode.oulOutlayName, cysalinApplyDtl.cysalinPlanCode, 
+						--briraVia.briraViaNo, briraVia.briraViaName, 
+						0 AS cysalinMoney, 0 AS cysalinPreMoney, 0 AS cysalinCash, cysalinReceipt.cysalinReceiveMoney, 
+                        CONVERT(varchar(10), cysalinReceipt.cysalinReceiveDate, 111) AS cysalinReceiveDate
+				FROM    briraVia INNER JOIN
+						cysalinPayDtl INNER JOIN
+						cysalinPay ON cysalinPayDtl.cysalinYear = cysalinPay.cysalinYear AND 
+						cysalinPayDtl.cysalinApplyNo = cysalinPay.cysalinApplyNo AND cysalinPayDtl.cysalinDecideNo = cysalinPay.cysalinDecideNo AND 
+						cysalinPayDtl.cysalinPayYear = cysalinPay.cysalinPayYear AND 
+						cysalinPayDtl.cysalinPayNo = cysalinPay.cysalinPayNo INNER JOIN
+						cysalinDecide INNER JOIN
+						cysalinDecideDtl ON cysalinDecide.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinDecide.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinDecide.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo ON 
+						cysalinPayDtl.cysalinYear = cysalinDecideDtl.cysalinYear AND 
+						cysalinPayDtl.cysalinApplyNo = cysalinDecideDtl.cysalinApplyNo AND 
+						cysalinPayDtl.cysalinDecideNo = cysalinDecideDtl.cysalinDecideNo AND 
+						cysalinPayDtl.cysalinApplySeq = cysalinDecideDtl.cysalinApplySeq AND 
+						cysalinPayDtl.cysalinDecideSeq = cysalinDecideDtl.cysalinDecideSeq ON 
+						briraVia.briraViaNo = cysalinDecideDtl.briraViaNo INNER JOIN
+						cysalinReceipt ON cysalinPayDtl.cysalinYear = cysalinReceipt.cysalinYear AND 
+						cysalinPayDtl.cysalinApplyNo = cysalinReceipt.cysalinApplyNo AND 
+						cysalinPayDtl.cysalinApplySeq = cysalinReceipt.cysalinApplySeq AND 
+						cysalinPayDtl.cysalinDecideNo = cysalinReceipt.cysalinDecideNo AND 
+						cysalinPayDtl.cysalinDecideSeq = cysalinReceipt.cysalinDecideSeq AND 
+						cysalinPayDtl.cysalinPayYear = cysalinReceipt.cysalinPayYear AND 
+						cysalinPayDtl.cysalinPayNo = cysalinReceipt.cysalinPayNo INNER JOIN
+						cysalinApplyDtl INNER JOIN
+						cysalinApply ON cysalinApplyDtl.cysalinYear = cysalinApply.cysalinYear AND 
+						cysalinApplyDtl.cysalinApplyNo = cysalinApply.cysalinApplyNo ON cysalinDecideDtl.cysalinYear = cysalinApplyDtl.cysalinYear AND 
+						cysalinDecideDtl.cysalinApplyNo = cysalinApplyDtl.cysalinApplyNo AND 
+						cysalinDecideDtl.cysalinApplySeq = cysalinApplyDtl.cysalinApplySeq INNER JOIN
+						codOutlayCode ON cysalinDecideDtl.cysalinOutlayYear = codOutlayCode.codCodeVer AND 
+						cysalinDecideDtl.cysalinOutlayCode = codOutlayCode.oulOutlayCode
+				--where (cysalinApplyDtl.cysalinPlanCode like N'3%')				
+				where ((codOutlayCode.oulOutlayCode like N'28%' or codOutlayCode.oulOutlayCode like N'0251%') and cysalinApplyDtl.cysalinOutlayYear=cysalinApplyDtl.cysalinBgtYear)
+				and cysalinReceipt.cysalinYear=@cysalinYear and cysalinDecideDtl.cysalinBgtYear=cysalinDecideDtl.cysalinOutlayYear
+				and (month(cysalinDecideDtl.cysalinContractDTime)>=@cysalinSMonth and month(cysalinDecideDtl.cysalinContractDTime)<=@cysalinEMonth)
+			) M
+			group by M.cysalinYear, M.cysalinApplyNo, M.cysalinApplySeq, M.cysalinDecideNo, M.cysalinDecideSeq, 
+					M.cysalinOutlayYear, M.oulOutlayCode, M.oulOutlayName, 
+					M.cysalinPlanCode--, M.briraViaNo,M.briraViaName
+			--實支繳回資料End
+		) C
+		group by C.cysalinYear, C.cysalinApplyNo, C.cysalinApplySeq, C.cysalinDecideNo, C.cysalinDecideSeq, 
+				C.cysalinOutlayYear, C.oulOutlayCode, C.oulOutlayName, 
+				C.cysalinPlanCode--,C.briraViaNo,C.briraViaName
+	) Y
+	on X.cysalinYear=Y.cysalinYear and  X.cysalinApplyNo=Y.cysalinApplyNo  and X.cysalinApplySeq=Y.cysalinApplySeq
+			and X.cysalinDecideNo=Y.cysalinDecideNo and X.cysalinDecideSeq=Y.cysalinDecideSeq
+) G
+group by G.科目分支, G.分支計畫代碼, G.受委辦單位, G.摘要, G.briraViaRoleNo, G.cysalinCityName
+
+--order by G.科目分支, G.受委辦單位
+";
+
+            // No ordering is written into the query text, so row order depends on pORDER.
+            return DataBaseExt.SelectExtension(sql, pSELECT, pWHERE, pORDER);
+
+        }
+        #endregion
+
+        /// <summary>
+        /// 組合搜尋條件
+        /// </summary>
+        private string GetSearchFilterSQL(Dictionary<string, string> pSearchValue, List<SqlParameter> pParameters)
+        {
+            // Every condition starts with "AND ", so the result has to be appended to an existing
+            // where clause and cannot stand alone.
+            string strFilter = "";
+            string lit = "";
+            // A null or empty dictionary, or a key that is missing or holds an empty string, adds
+            // no condition and no parameter. In that case the result is an empty string.
+            if (pSearchValue != null && pSearchValue.Count > 0)
+            {
+                // lit holds the dictionary key being checked and is reused for each filter below.
+                lit = "briraViaRoleType";
+                if (pSearchValue.ContainsKey(lit) && !string.IsNullOrEmpty(pSearchValue[lit]))
+                {
+                    // The value is sent as a parameter rather than spliced into the SQL text. It
+                    // is wrapped in % on both sides, so it matches anywhere in the column, and any
+                    // % or _ typed by the user also acts as a wildcard.
+                    strFilter += "AND A.briraViaRoleNo LIKE '%' + @briraViaRoleType + '%' " + Environment.NewLine;
+                    pParameters.Add(new SqlParameter("@briraViaRoleType", pSearchValue[lit]));
+                }
+
+                // Same pattern as the role filter, with a substring match on the city name.
+                lit = "cysalinCityName";
+                if (pSearchValue.ContainsKey(lit) && !string.IsNullOrEmpty(pSearchValue[lit]))
+                {
+                    strFilter += "AND A.cysalinCityName LIKE '%' + @cysalinCityName + '%' " + Environment.NewLine;
+                    pParameters.Add(new SqlParameter("@cysalinCityName", pSearchValue[lit]));
+                }
+
+                // The key is cysalinPlanCode and the parameter keeps that name, but the condition is
+                // written against a different column name.
+                lit = "cysalinPlanCode";
+                if (pSearchValue.ContainsKey(lit) && !string.IsNullOrEmpty(pSearchValue[lit]))
+                {
+                    strFilter += "AND A.分項計畫代碼 LIKE '%' + @cysalinPlanCode + '%' " + Environment.NewLine;
+                    pParameters.Add(new SqlParameter("@cysalinPlanCode", pSearchValue[lit]));
+                }
+            }
+
+            return strFilter;
+        }
+
+        /// <summary>
+        /// 查詢資料
+        /// </summary>
+        public DataTable SelectData(Dictionary<string, string> pSearchValue, int tmptsbYear, int tmpstartMonth, int tmpendMonth)
+        {
+            // These names must match @cysalinYear, @cysalinSMonth and @cysalinEMonth in the query text. The
+            // months are compared with month() results, so they are meant to be 1 to 12.
+            List<SqlParameter> sqlList = new List<SqlParameter> {
+				new SqlParameter ("@cysalinYear",tmptsbYear)
+				,new SqlParameter ("@cysalinSMonth",tmpstartMonth)
+				,new SqlParameter ("@cysalinEMonth",tmpendMonth)
+			};
+
+            // Search values may add parameters to sqlList here, besides returning the filter text.
+            string strFilter = GetSearchFilterSQL(pSearchValue, sqlList);
+            // The order columns must be names from the outer select of the query. Ordering is
+            // applied here and not inside the query text.
+            string sql = SelectAnySQL("", strFilter, "科目分支, 受委辦單位");
+
+            // This must run after GetSearchFilterSQL, because the filter builder appends its own
+            // parameters to sqlList. An earlier copy would leave those placeholders without
+            // values.
+            SqlParameter[] sqlArray = sqlList.ToArray();
+
+            // The array passed here must hold every parameter the final text references, including
+            // the ones added by the filter builder.
+            DataTable dt = DataBaseExt.SelectQueryData(sql, sqlArray);
+            return dt;
+        }
+    }
+}
