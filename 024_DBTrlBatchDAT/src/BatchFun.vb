@@ -153,7 +153,7 @@ Public Class BatchFun
         Params.Add(DataModule.cashMain2.TableDBParameter.csmPassMemo(parCsmPassMemo))
 
         Try
-            Call GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
+            Call DBSQLTool.GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
@@ -180,7 +180,7 @@ Public Class BatchFun
         Params.Add(GetSqlParameter("@parCsmRejectCause", parCsmRejectCause, SqlDbType.NVarChar))
 
         Try
-            Call GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
+            Call DBSQLTool.GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
@@ -212,7 +212,7 @@ Public Class BatchFun
                 Params.Add(GetSqlParameter("@parCsmPassFlag", dr!csmPassFlag, SqlDbType.VarChar))
                 Params.Add(GetSqlParameter("@parCsmRejectFlag", dr!csmRejectFlag, SqlDbType.VarChar))
                 Params.Add(GetSqlParameter("@parCsmRejectCause", dr!csmRejectCause, SqlDbType.NVarChar))
-                Call GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
+                Call DBSQLTool.GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
             Next
         Catch ex As Exception
             Throw ex
@@ -231,7 +231,7 @@ Public Class BatchFun
         Params.Add(GetSqlParameter("@parCsmYear", parCsmYear, SqlDbType.SmallInt))
         Params.Add(GetSqlParameter("@parCsmNo", parCsmNo, SqlDbType.Int))
 
-        Call GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
+        Call DBSQLTool.GetDBExec(CmdText, Params, parSqlCn, parSqlTrans)
     End Sub
     ''' <summary>
     ''' Resyncs a batch's lines with its approved payment vouchers. Changed amounts are updated, and

@@ -69,7 +69,7 @@ Public Class mmsOutBoxFun
         mParam.Add(TableDBParameter.mailModifyDTime(mOperDTime))
 
         ' The insert goes through GetDBVal and its return value is not used.
-        GetDBVal(DAL.MmsOutBox.GetInsertSql, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBVal(DAL.MmsOutBox.GetInsertSql, mParam, parSqlCn, parSqlTrans)
 
     End Sub
 
@@ -135,7 +135,7 @@ Public Class mmsOutBoxFun
 
         ' The last statement of the batch is the IDENT_CURRENT select, so its value is what
         ' GetDBVal returns.
-        mSentNo = CInt(GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
+        mSentNo = CInt(MyDBTools.DBSQLTool.GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
 
         ' The builder is cleared and reused for each statement. Parameters are rebuilt because
         ' each batch only names @parmailYear and @parmailNo.
@@ -159,7 +159,7 @@ Public Class mmsOutBoxFun
         mParam.Add(TableDBParameter.mailNo(parMailNo))
         ' The attachment copy has no row limit. A message with no attachments inserts nothing,
         ' which is not an error.
-        GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
 
         ' The outbox rows are deleted only after both copies have run; moving this step
         ' earlier would leave nothing to copy. Attachments go before their parent row.
@@ -179,7 +179,7 @@ Public Class mmsOutBoxFun
         mParam = New ParameterCollection
         mParam.Add(TableDBParameter.mailYear(parMailYear))
         mParam.Add(TableDBParameter.mailNo(parMailNo))
-        GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
 
     End Sub
 
@@ -233,7 +233,7 @@ Public Class mmsOutBoxFun
         mParam.Add(TableDBParameter.mailSentDTime(parSentDTime))
 
 
-        mSentNo = CInt(GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
+        mSentNo = CInt(MyDBTools.DBSQLTool.GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
 
         mSql.Length = 0
         mSql.Append(vbCrLf)
@@ -252,7 +252,7 @@ Public Class mmsOutBoxFun
         mParam = New ParameterCollection
         mParam.Add(TableDBParameter.mailYear(parMailYear))
         mParam.Add(TableDBParameter.mailNo(parMailNo))
-        GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
 
         With mSql
             .Length = 0
@@ -270,7 +270,7 @@ Public Class mmsOutBoxFun
         mParam = New ParameterCollection
         mParam.Add(TableDBParameter.mailYear(parMailYear))
         mParam.Add(TableDBParameter.mailNo(parMailNo))
-        GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
 
     End Sub
 
@@ -329,7 +329,7 @@ Public Class mmsOutBoxFun
 
         ' mTrashNo is the trash row's identity, read the same way as in the sent-box move, and
         ' keys the attachment copy below.
-        mTrashNo = CInt(GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
+        mTrashNo = CInt(MyDBTools.DBSQLTool.GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
 
         mSql.Length = 0
         mSql.Append(vbCrLf)
@@ -348,7 +348,7 @@ Public Class mmsOutBoxFun
         mParam = New ParameterCollection
         mParam.Add(TableDBParameter.mailYear(parMailYear))
         mParam.Add(TableDBParameter.mailNo(parMailNo))
-        GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
 
         With mSql
             .Length = 0
@@ -366,7 +366,7 @@ Public Class mmsOutBoxFun
         mParam = New ParameterCollection
         mParam.Add(TableDBParameter.mailYear(parMailYear))
         mParam.Add(TableDBParameter.mailNo(parMailNo))
-        GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
+        MyDBTools.DBSQLTool.GetDBExec(mSql.ToString, mParam, parSqlCn, parSqlTrans)
 
     End Sub
 

@@ -65,12 +65,10 @@ Public Class ActPayAssDepData
             Dim parSQL As String
             parSQL = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, paracpAssDepCode, paracpAssUserID, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            With DBSQLTool
-                Dim cm As SqlClient.SqlCommand = .CreateSqlCommand(parSQL, paraCollection, Nothing, Nothing, Nothing)
-                Dim dt As DataTable = .GetDBTable(cm)
+                Dim cm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(parSQL, paraCollection, Nothing, Nothing, Nothing)
+                Dim dt As DataTable = DBSQLTool.GetDBTable(cm)
 
                 Return dt
-            End With
 
         Catch ex As Exception
             Throw ex
@@ -142,10 +140,9 @@ Public Class ActPayAssDepData
         parameter.Value = IIf(parAcpAssModifyUser <> Nothing, parAcpAssModifyUser, DBNull.Value)
         paraCollection.Add(parameter)
 
-        With DBSQLTool
-            fgNewTrans = .CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetInsertSql())
+            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetInsertSql())
             Try
-                .GetDBVal(parSqlCm)
+                DBSQLTool.GetDBVal(parSqlCm)
 
                 If fgNewTrans Then
                     parSqlTrans.Commit()
@@ -166,7 +163,6 @@ Public Class ActPayAssDepData
                     parSqlCn.Dispose()
                 End If
             End Try
-        End With
     End Function
 
     Public Shared Function UpdateData(ByVal parAcmYear As Integer,
@@ -261,10 +257,9 @@ Public Class ActPayAssDepData
         parameter.Value = IIf(parAcpAssModifyUser <> Nothing, parAcpAssModifyUser, DBNull.Value)
         paraCollection.Add(parameter)
 
-        With DBSQLTool
-            fgNewTrans = .CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetEditSql())
+            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetEditSql())
             Try
-                .GetDBVal(parSqlCm)
+                DBSQLTool.GetDBVal(parSqlCm)
 
                 If fgNewTrans Then
                     parSqlTrans.Commit()
@@ -285,7 +280,6 @@ Public Class ActPayAssDepData
                     parSqlCn.Dispose()
                 End If
             End Try
-        End With
     End Function
 
     Public Shared Function DeleteData(ByVal parAcmYear As Integer,
@@ -334,10 +328,9 @@ Public Class ActPayAssDepData
         paraCollection.Add(parameter)
 
 
-        With DBSQLTool
-            fgNewTrans = .CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetDeleteSql())
+            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetDeleteSql())
             Try
-                .GetDBVal(parSqlCm)
+                DBSQLTool.GetDBVal(parSqlCm)
 
                 If fgNewTrans Then
                     parSqlTrans.Commit()
@@ -358,7 +351,6 @@ Public Class ActPayAssDepData
                     parSqlCn.Dispose()
                 End If
             End Try
-        End With
     End Function
 
 

@@ -5,6 +5,7 @@ using System.Data.SqlClient;
 using System.Data.SqlTypes;
 
 using MyDBTools;
+using DBBaseTool = MyDBTools.DBBaseTool;
 using DataModule.codLocalAuditName;
 using MyDataTableTool;
 

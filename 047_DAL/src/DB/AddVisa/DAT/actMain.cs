@@ -4,6 +4,7 @@ using System.Data;
 using System.Text;
 //----------------------
 using MyDBTools;
+using DBBaseTool = MyDBTools.DBBaseTool;
 using MyDataPager;
 using MyExtensionsTools;
 
