@@ -88,7 +88,7 @@ Public Class codPaymentMethod
             Dim scm As SqlClient.SqlCommand
             scm = CreateSqlCommand(GetSelectSql(parPmmCode, parPmmStopDate, _
                                     parSelectTxt, parWhereTxt, parOrderTxt), tmpPc, parSqlCm, parSqlCn, parSqlTrans)
-            Return GetDbTable(scm)
+            Return MyDBTools.DBSQLTool.GetDBTable(scm)
         Catch ex As Exception
             Throw ex
         Finally

@@ -128,7 +128,7 @@ Public Class BaseFun
         ' Any exception, from a name clash to an SQL error, is swallowed and reported only as
         ' Nothing. Callers must test the result before using it as a table name.
         Try
-            GetDbVal(SQLstr, Params, Conn, Nothing, -1)
+            MsDbFun.GetDbVal(SQLstr, Params, Conn, Nothing, -1)
             Return GetCurTableName
         Catch ex As Exception
             Return Nothing
@@ -1473,7 +1473,7 @@ Public Class BaseFun
         End With
         ' As in CreatePayDetailTmpDTV1, every failure comes back as Nothing.
         Try
-            GetDbVal(SQLBuilder.ToString, Params, Conn, Nothing, -1)
+            MsDbFun.GetDbVal(SQLBuilder.ToString, Params, Conn, Nothing, -1)
             Return NewTableName
         Catch ex As Exception
             Return Nothing

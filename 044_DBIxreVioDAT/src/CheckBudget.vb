@@ -1678,7 +1678,7 @@ Public Class CheckBudget
         End If
         ' The timeout comes from the CommandTimeOut app setting. A missing key converts to 0,
         ' and a non-numeric value throws.
-        Dim acvControlBudgetTimeOut% = Configuration.ConfigurationSettings.AppSettings("CommandTimeOut")
+        Dim acvControlBudgetTimeOut% = System.Configuration.ConfigurationSettings.AppSettings("CommandTimeOut")
         Return GetDbTable(SQL, Params, Conn, parTrans, acvControlBudgetTimeOut)
     End Function
 

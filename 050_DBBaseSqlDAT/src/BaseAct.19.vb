@@ -1059,9 +1059,4 @@ Partial Public Class BaseAct
         End If
         Return strSQL
     End Function
-
-    Private Shared Function SqlLiteral(ByVal value As String) As String
-        If value Is Nothing Then Return Nothing
-        Return value.Replace("'", "''")
-    End Function
 End Class

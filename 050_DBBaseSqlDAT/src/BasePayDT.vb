@@ -110,7 +110,7 @@ Public Class BasePayDT
 
         ' The number is only read, not reserved; keeping it unique is left to the caller's
         ' insert.
-        Return ToolsFun.MsDbFun.GetDbTable(tmpSql, parCn:=parCn, parTrans:=parTrans)
+        Return ToolsFun.MsDbFun.GetDbTable(tmpSql, Conn:=parCn, Transaction:=parTrans)
 
     End Function
 
@@ -128,7 +128,7 @@ Public Class BasePayDT
 
         Dim tmpSql As String = "SELECT (ISNULL(MAX(acpPayNo),0)+1 ) As acpPayNo, (Count(acpPayNo) +1 ) As PCounter FROM actPay1 WHERE  acmYear = " & parAcmYear & " And acmNo= " & parAcmNo & " And acpPayYear= " & parAcpPayYear & " And acpPayNo =" & parAcpPayNo
 
-        Return ToolsFun.MsDbFun.GetDbTable(tmpSql, parCn:=parCn, parTrans:=parTrans)
+        Return ToolsFun.MsDbFun.GetDbTable(tmpSql, Conn:=parCn, Transaction:=parTrans)
 
     End Function
 

@@ -107,7 +107,7 @@ Partial Public Class BasePayMDL
         ' True when this call opened its own connection and transaction. In that case it must
         ' commit or roll back, and close them in Finally. When false, the caller's transaction
         ' decides.
-        Pro_Open = ChecMSDbCon(parSqlCm, parTrans, parCn)
+        Pro_Open = BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
 
         With parSqlCm
             .CommandText = sql

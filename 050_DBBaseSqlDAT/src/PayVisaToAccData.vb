@@ -308,7 +308,7 @@ Public Class PayVisaToAccData
 
                         ' This runs on accCn with no transaction, not on parSqlCn and
                         ' parSqlTrans, so a later rollback does not undo the table creation.
-                        ToolsFun.MsDbFun.GetDbExec(strSql_CR, accCn, Nothing, Nothing, -1)
+                        ToolsFun.MsDbFun.GetDbExec(strSql_CR, Nothing, accCn, Nothing, -1)
                     End If
                 End Try
 

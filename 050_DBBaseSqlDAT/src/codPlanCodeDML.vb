@@ -9,7 +9,7 @@ Public Class codPlanCodeDML
         Str += "   WHERE(ISNULL(Z.codCodeVer, codPlanCode.codCodeVer) = ISNULL(codPlanCode.codCodeVer, Z.codCodeVer)) " & vbCrLf
         Str += "       AND  ISNULL(Z.plnPlanCode,'') LIKE ISNULL(codPlanCode.plnPlanCode,'')+'%'" & vbCrLf
         Str += "   ),1)-1 "
-        GetDbExec(Str)
+        ToolsFun.MsDbFun.GetDbExec(Str)
     End Sub
 
 End Class

@@ -6,7 +6,7 @@ Imports MyDBTools.DBSQLTool
 Public Class codPlanCodeDT
     Public Shared Function GetProviesPlanDT() As DataTable
         Dim tmpSQL As String = codPlanCodeSQL.GetPreviousPlanCodeSQL(JoinCodeFlag:=":")
-        Return GetDbTable(tmpSQL)
+        Return ToolsFun.MsDbFun.GetDbTable(tmpSQL)
     End Function
 
 End Class

@@ -104,16 +104,14 @@ Public Class CodLocalAuditName
         Dim _Parameters As New MyDBTools.DBBaseTool.ParameterCollection
 
         ' 資料欄位參數
-        With DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter
-            _Parameters.Add(.laCode(parLaCode))
-            _Parameters.Add(.OldlaCode(IIf(parOldLaCode <> Nothing, parOldLaCode, parLaCode)))
-            _Parameters.Add(.laName(parLaName))
-            _Parameters.Add(.laCreateDate(parLaCreateDate))
-            _Parameters.Add(.laStopFlag(parLaStopFlag))
-            _Parameters.Add(.laSoptDate(parLaSoptDate))
-            _Parameters.Add(.laMemo(parLaMemo))
-            _Parameters.Add(.laDesc(parLaDesc))
-        End With
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laCode(parLaCode))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.OldlaCode(IIf(parOldLaCode <> Nothing, parOldLaCode, parLaCode)))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laName(parLaName))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laCreateDate(parLaCreateDate))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laStopFlag(parLaStopFlag))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laSoptDate(parLaSoptDate))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laMemo(parLaMemo))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laDesc(parLaDesc))
 
         tmpBoolean = MyDBTools.DBSQLTool.CheckConnection( _
                  parSqlCn, _
@@ -162,15 +160,13 @@ Public Class CodLocalAuditName
         Dim _Parameters As New MyDBTools.DBBaseTool.ParameterCollection
 
         ' 資料欄位參數
-        With DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter
-            _Parameters.Add(.laCode(parLaCode))
-            _Parameters.Add(.laName(parLaName))
-            _Parameters.Add(.laCreateDate(parLaCreateDate))
-            _Parameters.Add(.laStopFlag(parLaStopFlag))
-            _Parameters.Add(.laSoptDate(parLaSoptDate))
-            _Parameters.Add(.laMemo(parLaMemo))
-            _Parameters.Add(.laDesc(parLaDesc))
-        End With
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laCode(parLaCode))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laName(parLaName))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laCreateDate(parLaCreateDate))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laStopFlag(parLaStopFlag))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laSoptDate(parLaSoptDate))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laMemo(parLaMemo))
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laDesc(parLaDesc))
 
         tmpBoolean = MyDBTools.DBSQLTool.CheckConnection( _
                  parSqlCn, _
@@ -212,9 +208,7 @@ Public Class CodLocalAuditName
         Dim _Parameters As New MyDBTools.DBBaseTool.ParameterCollection
 
         ' Primary Key 欄位參數
-        With DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter
-            _Parameters.Add(.laCode(parLaCode))
-        End With
+        _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laCode(parLaCode))
 
 
         tmpBoolean = MyDBTools.DBSQLTool.CheckConnection( _

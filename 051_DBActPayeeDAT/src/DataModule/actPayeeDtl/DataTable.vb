@@ -2,286 +2,6 @@ Imports MyDBTools.DBSQLTool
 
 Namespace DataModule.actPayeeDtl
 	''' <summary>
-	''' In the detail table these properties return the current key names "aceYear" and "aceNo", not
-	''' prefixed names as in the header table. A parameter built from them has the same name as the
-	''' current-key parameter.
-	''' </summary>
-	Public Class TablePKColNameOld
-		Public Shared ReadOnly Property OldaceYear() As String
-			Get
-				Return TablePKColName.aceYear
-			End Get
-		End Property
-
-		Public Shared ReadOnly Property OldaceNo() As String
-			Get
-				Return TablePKColName.aceNo
-			End Get
-		End Property
-	End Class
-
-	''' <summary>
-	''' Lists the same three columns as TablePKColName, both resolving through TableColName, so a
-	''' renamed column changes in one place.
-	''' </summary>
-	Public Class TableIdentityColName
-		Public Shared ReadOnly Property aceYear() As String
-			Get
-				Return TableColName.aceYear
-			End Get
-		End Property
-		Public Shared ReadOnly Property aceNo() As String
-			Get
-				Return TableColName.aceNo
-			End Get
-		End Property
-		Public Shared ReadOnly Property acdNo() As String
-			Get
-				Return TableColName.acdNo
-			End Get
-		End Property
-	End Class
-
-	''' <summary>
-	''' The detail key extends the header key (aceYear, aceNo) with acdNo. The first two names, and
-	''' their types in TableDataType, match the header table's.
-	''' </summary>
-	Public Class TablePKColName
-		Public Shared ReadOnly Property aceYear() As String
-			Get
-				Return TableColName.aceYear
-			End Get
-		End Property
-		Public Shared ReadOnly Property aceNo() As String
-			Get
-				Return TableColName.aceNo
-			End Get
-		End Property
-		Public Shared ReadOnly Property acdNo() As String
-			Get
-				Return TableColName.acdNo
-			End Get
-		End Property
-	End Class
-
-	''' <summary>
-	''' Each string must equal the database column name exactly. TableDataType uses the same
-	''' property names, so a new column needs an entry in both classes.
-	''' </summary>
-	Public Class TableColName
-		Public Shared ReadOnly Property aceYear() As String
-			Get
-				Return "aceYear"
-			End Get
-		End Property
-		Public Shared ReadOnly Property aceNo() As String
-			Get
-				Return "aceNo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acdNo() As String
-			Get
-				Return "acdNo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnDepositor() As String
-			Get
-				Return "acnDepositor"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnDepositorNo() As String
-			Get
-				Return "acnDepositorNo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnBankName() As String
-			Get
-				Return "acnBankName"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnBankCode() As String
-			Get
-				Return "acnBankCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnBranchCode() As String
-			Get
-				Return "acnBranchCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayName() As String
-			Get
-				Return "acnPayName"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnMoney() As String
-			Get
-				Return "acnMoney"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnTransferMoney() As String
-			Get
-				Return "acnTransferMoney"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayFeeFlag() As String
-			Get
-				Return "acnPayFeeFlag"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayFeeMoney() As String
-			Get
-				Return "acnPayFeeMoney"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayTaxMoney() As String
-			Get
-				Return "acnPayTaxMoney"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnDepositorType() As String
-			Get
-				Return "acnDepositorType"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayCode() As String
-			Get
-				Return "acnPayCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayMethod() As String
-			Get
-				Return "acnPayMethod"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayID() As String
-			Get
-				Return "acnPayID"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnPayKind() As String
-			Get
-				Return "acnPayKind"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnInvoiceNo() As String
-			Get
-				Return "acnInvoiceNo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnEMail() As String
-			Get
-				Return "acnEMail"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnAddress() As String
-			Get
-				Return "acnAddress"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnAreaCode() As String
-			Get
-				Return "acnAreaCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnTel() As String
-			Get
-				Return "acnTel"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnDepCode() As String
-			Get
-				Return "acnDepCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnDepName() As String
-			Get
-				Return "acnDepName"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnEmpCode() As String
-			Get
-				Return "acnEmpCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnEmpName() As String
-			Get
-				Return "acnEmpName"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnMemo() As String
-			Get
-				Return "acnMemo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnDesc() As String
-			Get
-				Return "acnDesc"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acvPlanCode() As String
-			Get
-				Return "acvPlanCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acvOutlayCode() As String
-			Get
-				Return "acvOutlayCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acvPlanCodePN() As String
-			Get
-				Return "acvPlanCodePN"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acvOutlayCodePN() As String
-			Get
-				Return "acvOutlayCodePN"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acvOutlayYear() As String
-			Get
-				Return "acvOutlayYear"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnCateCode() As String
-			Get
-				Return "acnCateCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property mmsMailCode() As String
-			Get
-				Return "mmsMailCode"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnSourKeys() As String
-			Get
-				Return "acnSourKeys"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnSortNo() As String
-			Get
-				Return "acnSortNo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnRejectFlag() As String
-			Get
-				Return "acnRejectFlag"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnRejectMemo() As String
-			Get
-				Return "acnRejectMemo"
-			End Get
-		End Property
-		Public Shared ReadOnly Property acnSubKind() As String
-			Get
-				Return "acnSubKind"
-			End Get
-		End Property
-	End Class
-
-	''' <summary>
 	''' Each property returns the SqlDbType for the TableColName entry of the same name. NVarChar
 	''' columns take Unicode text; VarChar columns take text in the database's code page.
 	''' </summary>
@@ -1298,6 +1018,193 @@ Namespace DataModule.codActPayeeKind
 		Public Shared ReadOnly Property pekModifyDTime() As String
 			Get
 				Return "pekModifyDTime"
+			End Get
+		End Property
+	End Class
+
+	''' <summary>
+	''' Builds one SqlParameter per payee-kind column, named from TableColName (or TablePKColNameOld)
+	''' and typed from TableDataType. The key parameters pass their value as given; every other
+	''' column is sent as database null when its value equals the default of its Visual Basic type.
+	''' </summary>
+	Public Class TableDBParameter
+		Public Shared ReadOnly Property OldpekCode(parValue As String) As SqlClient.SqlParameter
+			Get
+				Return GetSqlParameter(TablePKColNameOld.OldpekCode, parValue, TableDataType.pekCode)
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekCode(parValue As String) As SqlClient.SqlParameter
+			Get
+				Return GetSqlParameter(TableColName.pekCode, parValue, TableDataType.pekCode)
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekName(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekName, parValue, TableDataType.pekName)
+				Else
+					Return GetSqlParameter(TableColName.pekName, SqlTypes.SqlString.Null, TableDataType.pekName)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekLevel(parValue As Integer) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekLevel, parValue, TableDataType.pekLevel)
+				Else
+					Return GetSqlParameter(TableColName.pekLevel, SqlTypes.SqlInt16.Null, TableDataType.pekLevel)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekAliasNo(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekAliasNo, parValue, TableDataType.pekAliasNo)
+				Else
+					Return GetSqlParameter(TableColName.pekAliasNo, SqlTypes.SqlString.Null, TableDataType.pekAliasNo)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekAliasName(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekAliasName, parValue, TableDataType.pekAliasName)
+				Else
+					Return GetSqlParameter(TableColName.pekAliasName, SqlTypes.SqlString.Null, TableDataType.pekAliasName)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekStopFlag(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekStopFlag, parValue, TableDataType.pekStopFlag)
+				Else
+					Return GetSqlParameter(TableColName.pekStopFlag, SqlTypes.SqlString.Null, TableDataType.pekStopFlag)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekStopDate(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekStopDate, parValue, TableDataType.pekStopDate)
+				Else
+					Return GetSqlParameter(TableColName.pekStopDate, SqlTypes.SqlString.Null, TableDataType.pekStopDate)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekCreateUser(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekCreateUser, parValue, TableDataType.pekCreateUser)
+				Else
+					Return GetSqlParameter(TableColName.pekCreateUser, SqlTypes.SqlString.Null, TableDataType.pekCreateUser)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekCreateDTime(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekCreateDTime, parValue, TableDataType.pekCreateDTime)
+				Else
+					Return GetSqlParameter(TableColName.pekCreateDTime, SqlTypes.SqlString.Null, TableDataType.pekCreateDTime)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekModifyUser(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekModifyUser, parValue, TableDataType.pekModifyUser)
+				Else
+					Return GetSqlParameter(TableColName.pekModifyUser, SqlTypes.SqlString.Null, TableDataType.pekModifyUser)
+				End If
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekModifyDTime(parValue As String) As SqlClient.SqlParameter
+			Get
+				If parValue <> Nothing Then
+					Return GetSqlParameter(TableColName.pekModifyDTime, parValue, TableDataType.pekModifyDTime)
+				Else
+					Return GetSqlParameter(TableColName.pekModifyDTime, SqlTypes.SqlString.Null, TableDataType.pekModifyDTime)
+				End If
+			End Get
+		End Property
+	End Class
+
+	Public Class TableDataType
+		Public Shared ReadOnly Property pekCode() As SqlDbType
+			Get
+				Return SqlDbType.VarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekName() As SqlDbType
+			Get
+				Return SqlDbType.NVarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekLevel() As SqlDbType
+			Get
+				Return SqlDbType.SmallInt
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekAliasNo() As SqlDbType
+			Get
+				Return SqlDbType.VarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekAliasName() As SqlDbType
+			Get
+				Return SqlDbType.NVarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekStopFlag() As SqlDbType
+			Get
+				Return SqlDbType.VarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekStopDate() As SqlDbType
+			Get
+				Return SqlDbType.DateTime
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekCreateUser() As SqlDbType
+			Get
+				Return SqlDbType.NVarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekCreateDTime() As SqlDbType
+			Get
+				Return SqlDbType.DateTime
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekModifyUser() As SqlDbType
+			Get
+				Return SqlDbType.NVarChar
+			End Get
+		End Property
+
+		Public Shared ReadOnly Property pekModifyDTime() As SqlDbType
+			Get
+				Return SqlDbType.DateTime
 			End Get
 		End Property
 	End Class

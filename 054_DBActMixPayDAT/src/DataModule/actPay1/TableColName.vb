@@ -4,7 +4,7 @@ Namespace DataModule.actPay1
     ''' must equal the database column name exactly. Renaming a property leaves the query text
     ''' unchanged, but changing a string changes which column a query refers to.
     ''' </summary>
-    Public Class TableColName
+    Public Class TableDBColName
 
         ''' <summary>
         ''' The first five entries repeat the key columns of TablePKColName. A change here must also
