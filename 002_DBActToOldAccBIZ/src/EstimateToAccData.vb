@@ -93,8 +93,6 @@ Public Class EstimateToAccData
                 Else
                     Throw ex
                 End If
-            Catch ex As Exception
-
             End Try
 
             ' Any matching voucher blocks the change. The message carries the estimate number,
@@ -241,6 +239,13 @@ Public Class EstimateToAccData
             End Try
         End If
 
+        ' No estimate row, so nothing was deleted. A transaction opened here is still finished
+        ' and closed.
+        If blnNewTrans Then
+            parSqlTrans.Commit()
+            MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlCm, parSqlTrans)
+        End If
+        Return ""
     End Function
 
     ''' <summary>
@@ -312,13 +317,14 @@ Public Class EstimateToAccData
                 Catch ex As SqlException
                     ' Error 208 means the yearly counter table does not exist yet. After it is
                     ' created intNewNo is still 0, so the seeding branch below fills the new
-                    ' table. The create is sent without parSqlTrans.
+                    ' table. The create is sent without parSqlTrans, on its own connection to the
+                    ' accounting database, where the four-part name above points.
                     If ex.Number = 208 Then
                         Dim ssql As String
-                        ssql = "  CREATE TABLE [" & aTMAcc & "_VisaNewMainNo]( " & vbCrLf
+                        ssql = "  CREATE TABLE [dbo].[Y" & Right("0" & parCysalinYear, 3) & "_VisaNewMainNo]( " & vbCrLf
                         ssql &= " 	[F_CurNewNo] [int] NOT NULL  " & vbCrLf
                         ssql &= " ) ON [PRIMARY]  " & vbCrLf
-                        MyDBTools.DBSQLTool.GetDBExec(strMyXact & vbCrLf & ssql, parSqlCn, Nothing)
+                        MyDBTools.DBSQLTool.GetDBExec(strMyXact & vbCrLf & ssql, MyDBTools.DBSQLTool.NewCn("AccSysDbCn"), Nothing)
                     End If
                 End Try
 

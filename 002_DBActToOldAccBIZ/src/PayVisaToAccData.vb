@@ -86,7 +86,6 @@ Public Class PayVisaToAccData
             Else
                 Throw ex
             End If
-        Catch ex As Exception
         End Try
 
         If dtVisa.Rows.Count > 0 Then
@@ -237,7 +236,6 @@ Public Class PayVisaToAccData
             Else
                 Throw ex
             End If
-        Catch ex As Exception
         End Try
 
         If dtVisa.Rows.Count > 0 Then
@@ -373,11 +371,14 @@ Public Class PayVisaToAccData
         dtR.DefaultView.RowFilter = " DataKind =1 "
         dt = dtR.DefaultView.ToTable()
         ' When there is nothing to send, the method exits before any header is reserved. It
-        ' commits the caller's transaction only when this method owns it.
+        ' commits the caller's transaction only when this method owns it, and rolls back and
+        ' closes the accounting connection whenever CheckConnection set it up here.
         If dt.Rows.Count = 0 Then
             If blnChkConnect = True Then
                 parSqlTrans.Commit()
                 MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlCm, parSqlTrans)
+            End If
+            If blnChecMSDbCon = True Then
                 If cnSysTrans IsNot Nothing Then cnSysTrans.Rollback()
                 MyDBTools.DBSQLTool.CloseCn(cnSys, cnSysTrans)
             End If
@@ -427,14 +428,14 @@ Public Class PayVisaToAccData
                     intNewMaxVisaMainNo = Val(MyDBTools.DBSQLTool.GetDBVal(strExec & vbCrLf & " Select Max(ISNULL(F_CurNewNo,0)) From " & strAccYear & "_VisaNewMainNo ", Nothing, cnSys, cnSysTrans) & "")
                 Catch ex As SqlClient.SqlException
                     ' Error 208 here means the counter table does not exist yet. It is created
-                    ' without cnSysTrans, and the zero result then falls through to seeding
-                    ' from _VisaDetail.
+                    ' without cnSysTrans, on its own accounting connection, and the zero result
+                    ' then falls through to seeding from _VisaDetail.
                     If ex.Number = 208 Then
                         Dim strCreateTable As String
                         strCreateTable = "  CREATE TABLE [dbo].[" & strAccYear & "_VisaNewMainNo]( " & vbCrLf &
                        "           " & vbTab & "[F_CurNewNo] [int] NOT NULL  " & vbCrLf &
                       "         ) ON [PRIMARY]  " & vbCrLf
-                        MyDBTools.DBSQLTool.GetDBExec(strExec & vbCrLf & strCreateTable, cnSys, Nothing)
+                        MyDBTools.DBSQLTool.GetDBExec(strExec & vbCrLf & strCreateTable, MyDBTools.DBSQLTool.NewCn("AccSysDbCn"), Nothing)
                     End If
                 End Try
                 If intNewMaxVisaMainNo < 1 Then
@@ -461,7 +462,7 @@ Public Class PayVisaToAccData
                         strSQLVisaMain = strSQLVisaMain & "      , 'U-'+ IsNull(NullIF(BD.dptAliasNo,''), IsNull(M.acmBgtUnitNo,M.acmWorkUnitNo)) as F_ApplyUnit  
 "
                     Else
-                        strSQLVisaMain = strSQLVisaMain & "      , '' 
+                        strSQLVisaMain = strSQLVisaMain & "      , '' as F_ApplyUnit 
 "
                     End If
                     strSQLVisaMain = strSQLVisaMain & "      , Left(IsNull(CM1.csmMemo,IsNull(P.acpMemo,M.acmMemo)),60) as F_MainMemo  

@@ -58,7 +58,7 @@ Public Class ActApplyData
         mySqlParameters.Add(GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
         mySqlParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
         mySqlParameters.Add(GetSqlParameter("@parAcmNo1", parAcmNo1, SqlDbType.SmallInt))
-        mySqlParameters.Add(GetSqlParameter("@parAcmKidNum", parAcmKidNum.ToString(), SqlDbType.VarChar))
+        mySqlParameters.Add(GetSqlParameter("@parAcmKidNum", parAcmKidNum, SqlDbType.VarChar))
         Return GetDBTable(mySQL, mySqlParameters)
     End Function
 

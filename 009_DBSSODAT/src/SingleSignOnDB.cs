@@ -146,11 +146,10 @@ FROM    codDepartName
                 }
                 else
                 {
-                    // dptCode is parsed as an integer and written back without padding: a maximum
-                    // of "09" gives "10", and "05" gives "6". A non-numeric maximum makes
-                    // Int32.Parse throw. Because max() on a text column compares as strings, "9"
-                    // outranks "10", so the next code would be "10" again.
-                    rtn = (Int32.Parse(dt.Rows[0]["dptCode"].ToString()) + 1).ToString();
+                    // dptCode is parsed as an integer and written back zero-padded to the width it
+                    // was read with: "05" gives "06", "09" gives "10". Keeping one width keeps
+                    // max() on the text column numeric. A non-numeric maximum makes Int32.Parse throw.
+                    rtn = (Int32.Parse(dt.Rows[0]["dptCode"].ToString()) + 1).ToString().PadLeft(dt.Rows[0]["dptCode"].ToString().Length, '0');
                 }
             }
 

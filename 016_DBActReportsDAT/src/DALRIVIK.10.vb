@@ -17,9 +17,11 @@ Partial Public Class DALRIVIK
                                       Optional parAcpPayNo1 As Integer = 0, Optional parAcmNo1 As Integer = 0, Optional parVisaStage As String = Nothing, Optional parPrintAddVisaFlag As String = "0") As DataSet
         ' Only the first row of print data is used. It fills the header fields shared by every
         ' trip row.
-        Dim dt_Print As DataTable = BLRptGen01Common.GetPrintData(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNoPrv, parAcmNo1, parAcpPayNo1)
-        Dim dt_actPayAttPaidFrom As DataTable = CRUD.actPayAttPaidFrom.SelectData(parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv)
-        Dim dt_actTaxi As DataTable = CRUD.actTaxi.SelectExtDataByActKey(parAcmYear, parAcmNo)
+        Dim dt_Print As DataTable = GetGen01DT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcmWordNum, parAcpPayNo1, parAcmNo1, Nothing, parVisaStage, parPrintAddVisaFlag)
+        Dim dt_actPayAttPaidFrom As DataTable = DB.Act.DAT.SQL.actPayAttPaidFrom.SelectData(Nothing, Nothing, Nothing, parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv, Nothing, "")
+        Dim cm_actTaxi As SqlCommand = DB.Act.DAT.SQL.actTaxi.SelectExtCmd(Nothing, " AND A.acmNo = @acmNo", Nothing, parAcmYear, Nothing, Nothing)
+        cm_actTaxi.Parameters.AddWithValue("@acmNo", parAcmNo)
+        Dim dt_actTaxi As DataTable = ToolsFun.MsDbFun.GetDbTable(cm_actTaxi)
         Dim ds_Result As New DataSet
         Dim dt_Result As New DataTable
         Dim dt_Money As New DataTable
@@ -162,9 +164,11 @@ Partial Public Class DALRIVIK
                                       parAcpPayYear As Integer, parAcpPayNo As Integer, parAcpPayNoPrv As Integer, Optional parAcmWordNum As String = Nothing,
                                       Optional parAcpPayNo1 As Integer = 0, Optional parAcmNo1 As Integer = 0, Optional parVisaStage As String = Nothing,
                                       Optional parPrintAddVisaFlag As String = "0", Optional parType As String = "2") As DataSet
-        Dim dt_Print As DataTable = BLRptGen01Common.GetPrintData(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNoPrv, parAcmNo1, parAcpPayNo1)
-        Dim dt_actPayAttPaidFrom As DataTable = CRUD.actPayAttPaidFrom.SelectData(parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv)
-        Dim dt_actTaxi As DataTable = CRUD.actFee.SelectExtDataByActKey(parAcmYear, parAcmNo)
+        Dim dt_Print As DataTable = GetGen01DT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcmWordNum, parAcpPayNo1, parAcmNo1, Nothing, parVisaStage, parPrintAddVisaFlag)
+        Dim dt_actPayAttPaidFrom As DataTable = DB.Act.DAT.SQL.actPayAttPaidFrom.SelectData(Nothing, Nothing, Nothing, parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv, Nothing, "")
+        Dim cm_actFee As SqlCommand = DB.Act.DAT.SQL.actFee.SelectExtCmd(Nothing, " AND A.acmNo = @acmNo", Nothing, parAcmYear, Nothing, "")
+        cm_actFee.Parameters.AddWithValue("@acmNo", parAcmNo)
+        Dim dt_actTaxi As DataTable = ToolsFun.MsDbFun.GetDbTable(cm_actFee)
         Dim ds_Result As New DataSet
         Dim dt_Result As New DataTable
         With dt_Result

@@ -118,7 +118,7 @@ Partial Public Class DALRIVIK
     End If
 
     ''會議/餐敘簽呈
-    Dim acm_dtMeet As DataTable = BL.Act.WS.CRUD.actMeetingMeal.SelectData(parAcmYear, parAcmNo, parAcmNo1)
+    Dim acm_dtMeet As DataTable = DB.Act.DAT.SQL.actMeetingMeal.SelectData(Nothing, Nothing, Nothing, parAcmYear, parAcmNo, parAcmNo1, "")
     Dim strMeetTime As String = String.Empty
     Dim strMealTime As String = String.Empty
     Dim strMealPlace As String = String.Empty

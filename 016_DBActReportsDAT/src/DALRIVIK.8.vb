@@ -50,7 +50,7 @@ Partial Public Class DALRIVIK
                     newRow("事由") = .Rows(rowNo)("acmSubMemo") & ""
                     newRow("業務計畫") = .Rows(rowNo)("acvPlanCode") & "" & .Rows(rowNo)("plnPlanName") & ""
                     If parOulLevel <> 99 Then
-                        Dim oulDT As DataTable = BL.Act.WS.CRUD.codOutlayCode.SelectAllLevelData(parAcmYear, .Rows(rowNo)("acvOutlayCode").ToString)
+                        Dim oulDT As DataTable = DB.Act.DAT.SQL.codOutlayCode.SelectAllLevelData(Nothing, Nothing, Nothing, parAcmYear, .Rows(rowNo)("acvOutlayCode").ToString, "")
                         Dim acvOulView As DataView = oulDT.DefaultView
                         acvOulView.RowFilter = "oulLevel='" & parOulLevel.ToString & "'"
                         If acvOulView IsNot Nothing AndAlso acvOulView.Count > 0 Then

@@ -293,9 +293,11 @@ Partial Public Class DALRIVIK
 
     ''' <summary>檢機關檔撥繳款書 - 資料查詢, 資料匯出</summary>
     Public Shared Function GetGen08DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNoPrv As Integer, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parVisaStage As String = Nothing, Optional ByVal parPrintAddVisaFlag As String = "0") As Object
-        Dim dtPrint As DataTable = BL.Act.WS.BLRptGen01Common.GetPrintData(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNoPrv, parAcmNo1, parAcpPayNo1)
-        Dim dtFrom As DataTable = BL.Act.WS.CRUD.actPayAttPaidFrom.SelectData(parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv)
-        Dim dtStudy As DataTable = BL.Act.WS.CRUD.actStudy.SelectExtDataByActKey(parAcmYear, parAcmNo)
+        Dim dtPrint As DataTable = GetGen01DT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcmWordNum, parAcpPayNo1, parAcmNo1, Nothing, parVisaStage, parPrintAddVisaFlag)
+        Dim dtFrom As DataTable = DB.Act.DAT.SQL.actPayAttPaidFrom.SelectData(Nothing, Nothing, Nothing, parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv, Nothing, "")
+        Dim cmStudy As SqlCommand = DB.Act.DAT.SQL.actStudy.SelectExtCmd(Nothing, " AND A.acmNo = @acmNo", Nothing, parAcmYear, Nothing)
+        cmStudy.Parameters.AddWithValue("@acmNo", parAcmNo)
+        Dim dtStudy As DataTable = getDbTable(cmStudy)
         Dim dt As New DataTable, dr As DataRow
         With dt
             .Columns.Add("計畫科目")

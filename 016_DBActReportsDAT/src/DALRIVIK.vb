@@ -306,7 +306,7 @@ Partial Public Class DALRIVIK
                 ' From the second group on, DefaultView(0) is the row with the lowest
                 ' acvOutlayCode, because GetAllLevelOulName below sets Sort on this same view
                 ' and the sort stays in place after the filter changes.
-                vDR("acpMarkDate") = WDateToCDate(vOldDT.DefaultView(0)("acpMarkDate") & "")
+                vDR("acpMarkDate") = BaseBiz.WDateToCDate(vOldDT.DefaultView(0)("acpMarkDate") & "")
                 ' Gives word-acmNo1-payNo, for example "X-3-15"; an empty acmNo1 becomes 0
                 ' through Val.
                 vDR("acmWordNum") = vOldDT.DefaultView(0)("acmWordNum") & "-" & Val(vOldDT.DefaultView(0)("acmNo1") & "") & "-" & vOldDT.DefaultView(0)("acpPayNo")
@@ -318,8 +318,8 @@ Partial Public Class DALRIVIK
                 ' The group total built in the loop above.
                 vDR("acpMoney") = vHT.GetByIndex(vHT.IndexOfKey(vDR("GroupNo")))
                 ' Val turns an empty total into 0 before it is converted to Chinese numerals.
-                vDR("CMoney") = WNumToChtNum(Val(vDR("acpMoney") & ""))
-                vDR("acpReturnDate") = WDateToCDate(vOldDT.DefaultView(0)("acpReturnDate") & "")
+                vDR("CMoney") = BaseBiz.WNumToChtNum(Val(vDR("acpMoney") & ""))
+                vDR("acpReturnDate") = BaseBiz.WDateToCDate(vOldDT.DefaultView(0)("acpReturnDate") & "")
                 ' The extra condition is added after "Having 1=1", so it must begin with And.
                 vDR("PlanName2") = GetGen06PlanData(parAcmYear, parAcmNo, parAcmWordNum, parAcpPayYear, parAcpPayNo, , " And acvPlanCode Like '" & vHT.GetKey(vI) & "%'", Nothing)
                 ' Returns an empty string whenever the group has more than one row.
@@ -331,7 +331,7 @@ Partial Public Class DALRIVIK
                     ' Format(…, "00") turns 1, 2, 3 into "01", "02", "03" to match the column
                     ' names.
                     vDR("附記名稱" & Format((vK0 + 1), "00")) = vAttDT_atk.Rows(vK0)("atkName") '附記名稱
-                    vHtml2TxtStr = HtmlToTxt(vAttDT_atk.Rows(vK0)("atkCode"), vAttDT_atm, vAttDT_atd) '先取以取明細內容第一行  '取 Html 附記文字
+                    vHtml2TxtStr = HtmlToTxt(vAttDT_atk.Rows(vK0)("atkCode"), vAttDT_atm, vAttDT_atd, "0") '先取以取明細內容第一行  '取 Html 附記文字
                     vDR("附記內容" & Format((vK0 + 1), "00")) = vHtml2TxtStr '附記內容
                 Next
 

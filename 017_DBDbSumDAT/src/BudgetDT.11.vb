@@ -128,5 +128,35 @@ Partial Public Class BudgetDT
         PayByUnit = 16
         PayByPass = 17
         PayByAll = 18
+        出納 = 19
+        稅別轉帳_明細維護 = 20
+        稅別轉帳_昭儀 = 21
+        一般轉帳 = 22
+        內部轉帳 = 23
+        會計作業 = 24
+        經費整批入帳 = 25
+        匯入銀行扣繳資料 = 26
+        傳送銀行扣繳資料 = 27
+        扣押 = 28
+        挪借 = 29
+        籌備處結報 = 30
+        採購單 = 31
+        扣繳 = 32
+        資產管理 = 33
+        退還押金處理 = 34
+        退還押金處理_轉帳 = 35
+        退還押金簽收 = 36
+        扣押匯入公庫 = 37
+        User = 38
+        UserRank = 39
+        UserCheck = 40
+        UserPass = 41
+        UserAll = 42
+        Unit = 43
+        UnitRank = 44
+        Team = 45
+        TeamAll = 46
+        TeamRank = 47
+        TeamRankAll = 48
     End Enum
 End Class

@@ -108,6 +108,16 @@ Namespace MyDBTools
             Return n
         End Function
 
+        ''' <summary>Runs the command on the given connection and transaction (its own when they are Nothing); timeOut >= 0 sets its time-out.</summary>
+        Public Function GetDBExec(ByRef sqlCm As SqlCommand, ByVal sqlCn As SqlConnection, ByVal sqlTrans As SqlTransaction, ByVal timeOut As Integer) As Integer
+            If sqlCn IsNot Nothing OrElse sqlTrans IsNot Nothing Then
+                sqlCm.Connection = If(sqlCn, sqlTrans.Connection)
+                sqlCm.Transaction = sqlTrans
+            End If
+            If timeOut >= 0 Then sqlCm.CommandTimeout = timeOut
+            Return GetDBExec(sqlCm)
+        End Function
+
         Public Function GetDBExec(ByVal sqlTxt As String, ByVal sqlCn As SqlConnection, ByVal sqlTrans As SqlTransaction) As Integer
             Return GetDBExec(NewCommand(sqlTxt, Nothing, sqlCn, sqlTrans))
         End Function

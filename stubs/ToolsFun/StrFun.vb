@@ -77,5 +77,33 @@ Namespace ToolsFun
                 Return Convert.ToBase64String(sha.ComputeHash(Encoding.UTF8.GetBytes(Text & "")))
             End Using
         End Function
+
+        ''' <summary>
+        ''' The names of a code and of each shorter code it starts with, from the first table of the DataSet (column 0 the code,
+        ''' column 1 its name), shortest first, joined by Sep. Value is "year:code" or "code".
+        ''' </summary>
+        Public Function getNameRowsAry(ByVal Data As DataSet, ByVal Sep As String, ByVal Value As String) As String
+            Dim code As String = (Value & "").Substring((Value & "").IndexOf(":"c) + 1).Trim()
+            If code = "" OrElse Data Is Nothing OrElse Data.Tables.Count = 0 Then Return ""
+            Dim names As New List(Of String)
+            For Each r As DataRow In Data.Tables(0).Select("", Data.Tables(0).Columns(0).ColumnName)
+                Dim c As String = (r(0) & "").Trim()
+                If c <> "" AndAlso code.StartsWith(c, StringComparison.OrdinalIgnoreCase) Then names.Add(r(1) & "")
+            Next
+            Return String.Join(Sep, names)
+        End Function
+
+        ''' <summary>The parts From~To (counted from 1) of a "|"-separated list, joined by Sep; a part past the end is left out.</summary>
+        Public Function getNameRanks(ByVal Names As String, ByVal Ranks As String, ByVal Sep As String) As String
+            Dim parts As String() = (Names & "").Split("|"c)
+            Dim bounds As String() = (Ranks & "").Split("~"c)
+            Dim first As Integer = atoi(bounds(0))
+            Dim last As Integer = If(bounds.Length > 1, atoi(bounds(1)), first)
+            Dim picked As New List(Of String)
+            For i As Integer = Math.Max(first, 1) To Math.Min(last, parts.Length)
+                If parts(i - 1) <> "" Then picked.Add(parts(i - 1))
+            Next
+            Return String.Join(Sep, picked)
+        End Function
     End Module
 End Namespace

@@ -374,11 +374,11 @@ Public Class RelEntrustMemo
         Dim DT As New DataTable
 
         DT.Columns.Add(GetNewDataColumnObj(TableColName.ActKeys, DataColumnDataType.TypeString))
-        DT.Columns.Add(GetNewDataColumnObj(TableColName.OldActKeys, DataColumnDataType.TypeString))
+        DT.Columns.Add(GetNewDataColumnObj(TablePKColNameOld.OldActKeys, DataColumnDataType.TypeString))
         DT.Columns.Add(GetNewDataColumnObj(TableColName.PrjCaseKeys, DataColumnDataType.TypeString))
-        DT.Columns.Add(GetNewDataColumnObj(TableColName.OldPrjCaseKeys, DataColumnDataType.TypeString))
+        DT.Columns.Add(GetNewDataColumnObj(TablePKColNameOld.OldPrjCaseKeys, DataColumnDataType.TypeString))
         DT.Columns.Add(GetNewDataColumnObj(TableColName.MemoKeys, DataColumnDataType.TypeString))
-        DT.Columns.Add(GetNewDataColumnObj(TableColName.OldMemoKeys, DataColumnDataType.TypeString))
+        DT.Columns.Add(GetNewDataColumnObj(TablePKColNameOld.OldMemoKeys, DataColumnDataType.TypeString))
 
 
         DT.TableName = TableName

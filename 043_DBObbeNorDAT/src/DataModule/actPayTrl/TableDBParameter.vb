@@ -460,9 +460,9 @@ Namespace DataModule.actPayTrl
         Public Shared ReadOnly Property acpTrlRankLevelName(ByVal parValue As String) As SqlClient.SqlParameter
             Get
                 If parValue <> vbNullString Then
-                    Return GetSqlParameter(TableColName.acpTrlRankLevelCode, parValue, TableDataType.acpTrlRankLevelName)
+                    Return GetSqlParameter(TableColName.acpTrlRankLevelName, parValue, TableDataType.acpTrlRankLevelName)
                 Else
-                    Return GetSqlParameter(TableColName.acpTrlRankLevelCode, SqlString.Null, TableDataType.acpTrlRankLevelName)
+                    Return GetSqlParameter(TableColName.acpTrlRankLevelName, SqlString.Null, TableDataType.acpTrlRankLevelName)
                 End If
             End Get
         End Property
