@@ -162,7 +162,7 @@ namespace  DB.TrlPlan.DAT
                     // Rows are deleted by sequence 1..N, where N is the current member count. Rows
                     // numbered above N are not touched by this loop.
                     for (int i = 0; i <= dt.Rows.Count - 1; i++)
-                        DB.VelvaVio.DAT.DAL.ActMain1Ass.DeleteData(parAcmYear, parAcmNo, 0, i + 1,
+                        DB.VelvaVio.DAT.DAL.ActMain1Ass.DeleteData(parAcmYear, parAcmNo, parAcmNo1, i + 1,
                                                                 System.DateTime.Now.ToShortTimeString(), parAssModifyUser,
                                                                 ref parSqlCm, ref parCn, ref parTrans);
                 }

@@ -144,7 +144,7 @@ Public Class cashPayNameList1
             cmdTemp.Parameters.AddWithValue("@csmNo", csmNo)
             cmdTemp.Parameters.AddWithValue("@csmMainNo", csmMainNo)
             cmdTemp.Parameters.AddWithValue("@csmPayNameKind", csmPayNameKind)
-            GetDbExec(cmdTemp, conn, tran, -1)
+            MsDbFun.GetDbExec(cmdTemp, conn, tran, -1)
         Catch ex As Exception
             Throw
         End Try
@@ -168,7 +168,7 @@ Public Class cashPayNameList1
         Try
             cmdTemp.Parameters.AddWithValue("@csmYear", csmYear)
             cmdTemp.Parameters.AddWithValue("@csmNo", csmNo)
-            GetDbExec(cmdTemp, conn, tran, -1)
+            MsDbFun.GetDbExec(cmdTemp, conn, tran, -1)
         Catch ex As Exception
             Throw
         End Try
@@ -189,7 +189,7 @@ Public Class cashPayNameList1
         Dim cmdTemp As New SqlCommand
         cmdTemp.CommandText = SelectCashPayNameList1Sql(strWhereTxt)
         Try
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             Return dtReturn
         Catch ex As Exception
             Throw
@@ -209,7 +209,7 @@ Public Class cashPayNameList1
         Try
             cmdTemp.Parameters.AddWithValue("@csmYear", csmYear)
             cmdTemp.Parameters.AddWithValue("@csmNo", csmNo)
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             ' Returns the csmMainNo of a row already listed for this batch. It returns 0 when the
             ' batch has no rows or the value is not an integer. There is no ORDER BY, so if rows
             ' differ, any row's value may come back.
@@ -242,7 +242,7 @@ Public Class cashPayNameList1
             cmdTemp.Parameters.AddWithValue("@csmYear", csmYear)
             cmdTemp.Parameters.AddWithValue("@csmMainNo", csmMainNo)
             cmdTemp.Parameters.AddWithValue("@csmDNo", csmDNo)
-            GetDBExec(cmdTemp)
+            MyDBTools.DBSQLTool.GetDBExec(cmdTemp)
         Catch ex As Exception
             Throw
         End Try
@@ -274,7 +274,7 @@ Public Class cashPayNameList1
         Try
             cmdTemp.Parameters.AddWithValue("@csmYear", csmYear)
             cmdTemp.Parameters.AddWithValue("@csmMainNo", csmMainNo)
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             Return dtReturn
         Catch ex As Exception
             Throw

@@ -37,7 +37,7 @@ Public Class cashRePay
         Dim cmdTemp As New SqlCommand
         cmdTemp.CommandText = SelectCashRePaySql(strWhereTxt)
         Try
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             Return dtReturn
         Catch ex As Exception
             Throw
@@ -84,7 +84,7 @@ Public Class cashRePay
             cmdTemp.Parameters.AddWithValue("@csCode", csCode)
             cmdTemp.Parameters.AddWithValue("@CreateDate", CreateDate)
 
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             Return dtReturn
         Catch ex As Exception
             Throw
@@ -112,7 +112,7 @@ Public Class cashRePay
             cmdTemp.Parameters.AddWithValue("@csmNo", csmNo)
             cmdTemp.Parameters.AddWithValue("@csCode", csCode)
 
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             Return dtReturn
         Catch ex As Exception
             Throw
@@ -170,7 +170,7 @@ Public Class cashRePay
             cmdTemp.Parameters.AddWithValue("@BfEDate", BfEDate)
             cmdTemp.Parameters.AddWithValue("@csCode", csCode)
 
-            dtReturn = GetDBTable(cmdTemp)
+            dtReturn = MyDBTools.DBSQLTool.GetDBTable(cmdTemp)
             Return dtReturn
         Catch ex As Exception
             Throw

@@ -104,7 +104,7 @@ Public Class sysMenuBZ
         ' fall through to the next source. The session sources are read here, before
         ' ClearLogin(True) empties the session.
         If LoginUrl = Nothing Then LoginUrl = HttpContext.Current.Session("login_Url")
-        If LoginUrl = Nothing Then LoginUrl = Configuration.ConfigurationSettings.AppSettings("LoginUrl")
+        If LoginUrl = Nothing Then LoginUrl = System.Configuration.ConfigurationSettings.AppSettings("LoginUrl")
         If LoginUrl = Nothing Then LoginUrl = HttpContext.Current.Session("Work_LoginUrl")
         If LoginUrl = Nothing Then LoginUrl = "Login.aspx"
         ClearLogin(True)
@@ -181,9 +181,9 @@ Public Class sysMenuBZ
         ' Config values replace the passed check kinds only when the key exists.
         If UseDefSetFlag Then
             Dim Val As String
-            Val = Configuration.ConfigurationSettings.AppSettings("ChkIDType")
+            Val = System.Configuration.ConfigurationSettings.AppSettings("ChkIDType")
             If Not Val Is Nothing Then CheckIDKind = atoi(Val)
-            Val = Configuration.ConfigurationSettings.AppSettings("ChkPwdType")
+            Val = System.Configuration.ConfigurationSettings.AppSettings("ChkPwdType")
             If Not Val Is Nothing Then CheckPwdFlag = atoi(Val)
         End If
         ' False here because the config override was already applied above.
@@ -403,7 +403,7 @@ Public Class sysMenuBZ
         ' redirect below is skipped.
         ReWork() '可能有 Regwork 
         If [DefaultUrl] Is Nothing Then
-            [DefaultUrl] = Configuration.ConfigurationSettings.AppSettings("DefaultUrl")
+            [DefaultUrl] = System.Configuration.ConfigurationSettings.AppSettings("DefaultUrl")
             If [DefaultUrl] = Nothing Then [DefaultUrl] = "~/Default.aspx"
         End If
         HttpContext.Current.Response.Redirect([DefaultUrl])
@@ -710,7 +710,7 @@ Public Class sysMenuBZ
                 ' A different acting user is accepted only when the agent table links it to the
                 ' signed-in user.
                 If KeepSess("default_UserSysNo") IsNot Nothing AndAlso HttpContext.Current.Session("default_UserSysNo") <> KeepSess("default_UserSysNo") Then
-                    Dim Ad As DataTable = sysMenuDT.GetAgentDT(HttpContext.Current.Session("login_UserSysNo"), "", KeepSess("default_UserSysNo"), sysMenuDT.ChkIDType.UserSysNo, sysMenuDT.ChkIDType.UserSysNo, , , False)
+                    Dim Ad As DataTable = sysMenuDT.GetAgentDT(HttpContext.Current.Session("login_UserSysNo"), "", KeepSess("default_UserSysNo"), sysMenuDT.ChkIDType.ChkUserID, sysMenuDT.ChkIDType.ChkUserID, , , False)
                     If Ad.Rows.Count <= 0 Then Return False '欲回復的default_user 不在登入者的代理人內
                 End If
                 ' With no marker, the snapshot replaces the session: everything is cleared, then

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports MyDBTools.DBBaseTool
 Imports MyDBTools.DBSQLTool
 Imports MyDataTableTool
-Imports DB.SelteZa.DAT.DataModule
+Imports DB.SelteZa.DAT.DataModule.ficEntrustDataFinal
 Namespace DAL
     Public Class FicEntrustDataFinal
         Public Shared Function GetDeleteSql() As String

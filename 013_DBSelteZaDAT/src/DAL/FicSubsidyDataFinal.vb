@@ -3,7 +3,7 @@ Imports MyDBTools.DBSQLTool
 Imports MyDataTableTool
 Imports MyAutoUpdateDBData
 
-Imports DB.SelteZa.DAT.DataModule.ficSubsidyDataFinal.TablePKColName
+Imports DB.SelteZa.DAT.DataModule.ficSubsidyDataFinal
 Imports DB.SelteZa.DAT.DataModule.ficSubsidyDataFinal.TableDBParameter
 
 
@@ -753,12 +753,12 @@ Namespace DAL
             tmpDT = New DataTable
 
             tmpDC = New DataColumn
-            tmpDC.ColumnName = prjYear
+            tmpDC.ColumnName = TablePKColName.prjYear
             tmpDC.DataType = System.Type.GetType("System.Int32")
             tmpDT.Columns.Add(tmpDC)
 
             tmpDC = New DataColumn
-            tmpDC.ColumnName = prjCaseNo
+            tmpDC.ColumnName = TablePKColName.prjCaseNo
             tmpDC.DataType = System.Type.GetType("System.Int32")
             tmpDT.Columns.Add(tmpDC)
 

@@ -1,4 +1,4 @@
-Imports DB.SelteZa.DAT.DataModule
+Imports DB.SelteZa.DAT.DataModule.RelSubSidyMemoFinal
 Namespace DAL
 Public Class RelSubSidyMemoFinal
 
@@ -257,10 +257,10 @@ Public Class RelSubSidyMemoFinal
     Public Shared Function GetEmptyDTByStringType() As DataTable
         Dim dt As New DataTable
 
-        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TableColName.PrjCaseKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
-        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TableColName.OldPrjCaseKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
-        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TableColName.MemoKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
-        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TableColName.OldMemoKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
+        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TableDBColName.PrjCaseKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
+        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TablePKColNameOld.OldPrjCaseKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
+        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TableDBColName.MemoKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
+        dt.Columns.Add(MyDataTableTool.DataColumnTool.GetNewDataColumnObj(TablePKColNameOld.OldMemoKeys, MyDataTableTool.DataColumnTool.DataColumnDataType.TypeString))
         dt.TableName = TableName()
 
         Return dt

@@ -41,7 +41,7 @@ Namespace DataModule.RelSubSidyMemoFinal
         End Property
     End Class
 
-    Public Class TableColName
+    Public Class TableDBColName
         Public Shared ReadOnly Property PrjCaseKeys() As String
             Get
                 Return "PrjCaseKeys"
@@ -70,7 +70,7 @@ Namespace DataModule.RelSubSidyMemoFinal
 
         Public Shared ReadOnly Property PrjCaseKeys(ByVal parValue As String) As SqlClient.SqlParameter
             Get
-                Return MyDBTools.DBSQLTool.GetSqlParameter(TableColName.PrjCaseKeys, parValue, _
+                Return MyDBTools.DBSQLTool.GetSqlParameter(TableDBColName.PrjCaseKeys, parValue, _
                                TableDataType.PrjCaseKeys)
             End Get
         End Property
@@ -84,11 +84,49 @@ Namespace DataModule.RelSubSidyMemoFinal
 
         Public Shared ReadOnly Property MemoKeys(ByVal parValue As String) As SqlClient.SqlParameter
             Get
-                Return MyDBTools.DBSQLTool.GetSqlParameter(TableColName.MemoKeys, parValue, _
+                Return MyDBTools.DBSQLTool.GetSqlParameter(TableDBColName.MemoKeys, parValue, _
                                TableDataType.MemoKeys)
             End Get
         End Property
 
+    End Class
+
+    Public Class TableDBName
+        Public Shared ReadOnly Property RelSubSidyMemoFinal() As String
+            Get
+                Return "RelSubSidyMemoFinal"
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' Placeholders as they appear in the SQL text; they match the names TableDBParameter gives its
+    ''' parameters ("@par" before the column name).
+    ''' </summary>
+    Public Class TableDBPara
+        Public Shared ReadOnly Property PrjCaseKeys() As String
+            Get
+                Return "@parPrjCaseKeys"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property MemoKeys() As String
+            Get
+                Return "@parMemoKeys"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property OldPrjCaseKeys() As String
+            Get
+                Return "@parOldPrjCaseKeys"
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property OldMemoKeys() As String
+            Get
+                Return "@parOldMemoKeys"
+            End Get
+        End Property
     End Class
 
     ''' <summary>
