@@ -1,0 +1,721 @@
+// Stands in for SQL Server: turns the T-SQL that ScriptDom parsed into SQLite SQL. Tables are named
+// with their catalog ("catalog"."table"; temporary tables live in "temp"), T-SQL built-ins that
+// SQLite lacks become calls of the tsql_* functions, TOP becomes LIMIT, and '+' becomes tsql_add
+// unless both sides are numbers. It also works out the T-SQL type of each output column where it can.
+using System.Globalization;
+using System.Text;
+using Microsoft.SqlServer.TransactSql.ScriptDom;
+
+namespace SqlServerStandIn;
+
+/// <summary>One table source visible in a query: a table with its columns, or a derived table.</summary>
+sealed class Source
+{
+    public string Alias;                 // name the query uses for it
+    public List<(string Name, SqlType Type)> Columns = new();
+    public string Catalog, Table;        // for base tables
+    public SqlType ColumnType(string name) => Columns.FirstOrDefault(c => c.Name.Equals(name, StringComparison.OrdinalIgnoreCase)).Type;
+    public bool Has(string name) => Columns.Any(c => c.Name.Equals(name, StringComparison.OrdinalIgnoreCase));
+}
+
+/// <summary>The output columns of a translated query.</summary>
+sealed class OutColumn
+{
+    public string Name;
+    public SqlType Type;
+}
+
+sealed class Translator
+{
+    readonly Engine _engine;
+    readonly Session _session;
+    readonly Dictionary<string, string> _tableVariables;      // @t -> temp table name
+    readonly Stack<List<Source>> _scopes = new();
+    readonly HashSet<string> _ctes = new(StringComparer.OrdinalIgnoreCase);
+    public Dictionary<string, string> Substitutions;           // inline function parameters -> SQL text
+    public Func<string, object> GlobalValue;                   // @@ROWCOUNT etc.
+
+    public Translator(Engine engine, Session session, Dictionary<string, string> tableVariables)
+    {
+        _engine = engine; _session = session; _tableVariables = tableVariables;
+    }
+
+    static string Q(string id) => "\"" + id.Replace("\"", "\"\"") + "\"";
+    static string Lit(string s) => "'" + s.Replace("'", "''") + "'";
+
+    // ---------- names ----------
+
+    /// <summary>The SQLite name of a table as T-SQL names it: catalog and table, temp tables in temp, synonyms and views resolved.</summary>
+    public (string Sql, string Catalog, string Table) TableName(SchemaObjectName n)
+    {
+        string table = n.BaseIdentifier.Value;
+        string db = n.DatabaseIdentifier?.Value;
+        if (table.StartsWith("#")) return ("temp." + Q(table), "temp", table);
+        if (db == null && _ctes.Contains(table)) return (Q(table), null, table);
+        db ??= _session.Database;
+        var syn = _engine.Synonym(db, table);
+        if (syn != null) return TableName(syn);
+        db = _engine.CatalogName(db);
+        return (Q(db) + "." + Q(table), db, table);
+    }
+
+    public string TableVariable(string name)
+    {
+        if (!_tableVariables.TryGetValue(name.ToLowerInvariant(), out var t)) throw new SqlError(1087, $"Must declare the table variable \"{name}\".");
+        return t;
+    }
+
+    // ---------- queries ----------
+
+    public string Query(QueryExpression q, out List<OutColumn> cols, bool outer = false)
+    {
+        switch (q)
+        {
+            case QuerySpecification s:
+                return QuerySpec(s, out cols, outer);
+            case QueryParenthesisExpression p:
+            {
+                string inner = Query(p.QueryExpression, out cols, outer);
+                string sql = inner;
+                if (p.OrderByClause != null || p.OffsetClause != null)
+                    sql = "SELECT * FROM (" + inner + ")" + OrderBy(p.OrderByClause, true) + Offset(p.OffsetClause);
+                return sql;
+            }
+            case BinaryQueryExpression b:
+            {
+                string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
+                string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
+                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type ??= rc[i].Type;
+                string op = b.BinaryQueryExpressionType switch
+                {
+                    BinaryQueryExpressionType.Union => b.All ? " UNION ALL " : " UNION ",
+                    BinaryQueryExpressionType.Except => " EXCEPT ",
+                    _ => " INTERSECT "
+                };
+                return l + op + r + OrderBy(b.OrderByClause, true) + Offset(b.OffsetClause);
+            }
+            default:
+                throw new SqlError(102, "Unsupported query form " + q.GetType().Name);
+        }
+    }
+
+    string CompoundMember(QueryExpression q, out List<OutColumn> cols, bool outer)
+    {
+        string sql = Query(q, out cols, outer);
+        bool plain = q is QuerySpecification s && s.OrderByClause == null && s.TopRowFilter == null && s.OffsetClause == null
+                     || q is BinaryQueryExpression;
+        return plain ? sql : "SELECT * FROM (" + sql + ")";
+    }
+
+    string QuerySpec(QuerySpecification s, out List<OutColumn> cols, bool outer)
+    {
+        if (s.GroupByClause != null && (s.GroupByClause.GroupByOption == GroupByOption.Rollup || s.GroupByClause.GroupingSpecifications.Any(g => g is RollupGroupingSpecification)))
+            return Rollup(s, out cols);
+        var scope = new List<Source>();
+        _scopes.Push(scope);
+        try
+        {
+            var sb = new StringBuilder("SELECT ");
+            if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Append("DISTINCT ");
+            string from = "";
+            if (s.FromClause != null) from = " FROM " + string.Join(", ", s.FromClause.TableReferences.Select(TableRef));
+            cols = new List<OutColumn>();
+            var elems = new List<string>();
+            int n = 0;
+            foreach (var e in s.SelectElements)
+            {
+                switch (e)
+                {
+                    case SelectScalarExpression se:
+                    {
+                        string name = se.ColumnName?.Value ?? (se.Expression is ColumnReferenceExpression cr && cr.ColumnType == ColumnType.Regular ? cr.MultiPartIdentifier.Identifiers.Last().Value : "");
+                        elems.Add(Expr(se.Expression) + " AS " + Q(name.Length == 0 ? "__c" + n : name));
+                        cols.Add(new OutColumn { Name = name, Type = TypeOf(se.Expression) });
+                        break;
+                    }
+                    case SelectStarExpression star:
+                    {
+                        string q = star.Qualifier == null ? null : star.Qualifier.Identifiers.Last().Value;
+                        elems.Add(q == null ? "*" : Q(q) + ".*");
+                        foreach (var src in scope.Where(x => q == null || x.Alias.Equals(q, StringComparison.OrdinalIgnoreCase)))
+                            foreach (var c in src.Columns) cols.Add(new OutColumn { Name = c.Name, Type = c.Type });
+                        break;
+                    }
+                    case SelectSetVariable sv:
+                        throw new SqlError(141, "A SELECT statement that assigns a value to a variable must not be combined with data-retrieval operations.");
+                    default:
+                        throw new SqlError(102, "Unsupported select element " + e.GetType().Name);
+                }
+                n++;
+            }
+            sb.Append(string.Join(", ", elems)).Append(from);
+            if (s.WhereClause != null) sb.Append(" WHERE ").Append(Bool(s.WhereClause.SearchCondition));
+            if (s.GroupByClause != null)
+                sb.Append(" GROUP BY ").Append(string.Join(", ", s.GroupByClause.GroupingSpecifications.Select(g => g switch
+                {
+                    ExpressionGroupingSpecification eg => Expr(eg.Expression),
+                    _ => throw new SqlError(102, "Unsupported GROUP BY form " + g.GetType().Name)
+                })));
+            if (s.HavingClause != null) sb.Append(" HAVING ").Append(Bool(s.HavingClause.SearchCondition));
+            sb.Append(OrderBy(s.OrderByClause, false));
+            sb.Append(Top(s.TopRowFilter));
+            sb.Append(Offset(s.OffsetClause));
+            return sb.ToString();
+        }
+        finally { _scopes.Pop(); }
+    }
+
+    string Top(TopRowFilter top)
+    {
+        if (top == null) return "";
+        if (top.Percent)
+        {
+            if (top.Expression is IntegerLiteral il && il.Value == "100" || top.Expression is ParenthesisExpression { Expression: IntegerLiteral { Value: "100" } }) return "";
+            throw new SqlError(102, "TOP ... PERCENT is not supported.");
+        }
+        return " LIMIT " + Expr(top.Expression);
+    }
+
+    string Offset(OffsetClause o) => o == null ? "" : " LIMIT " + Expr(o.FetchExpression) + " OFFSET " + Expr(o.OffsetExpression);
+
+    string OrderBy(OrderByClause o, bool compound)
+    {
+        if (o == null) return "";
+        return " ORDER BY " + string.Join(", ", o.OrderByElements.Select(e =>
+        {
+            string x = compound && e.Expression is ColumnReferenceExpression c ? Q(c.MultiPartIdentifier.Identifiers.Last().Value) : Expr(e.Expression);
+            // T-SQL sorts NULL first ascending and last descending, as SQLite does.
+            return x + (e.SortOrder == SortOrder.Descending ? " DESC" : "");
+        }));
+    }
+
+    /// <summary>GROUP BY ... WITH ROLLUP as the union of its grouping levels; GROUPING(col) is 1 on rows where col is rolled up.</summary>
+    string Rollup(QuerySpecification s, out List<OutColumn> cols)
+    {
+        var groups = new List<ScalarExpression>();
+        foreach (var g in s.GroupByClause.GroupingSpecifications)
+        {
+            if (g is ExpressionGroupingSpecification eg) groups.Add(eg.Expression);
+            else if (g is RollupGroupingSpecification rg) groups.AddRange(rg.Arguments.Select(a => ((ExpressionGroupingSpecification)a).Expression));
+        }
+        var parts = new List<string>();
+        cols = null;
+        for (int level = groups.Count; level >= 0; level--)
+        {
+            var rolled = new HashSet<string>(groups.Skip(level).Select(ExprKey));
+            _rolledUp = rolled;
+            var copy = new QuerySpecification { UniqueRowFilter = s.UniqueRowFilter, FromClause = s.FromClause, WhereClause = s.WhereClause, HavingClause = s.HavingClause };
+            foreach (var e in s.SelectElements) copy.SelectElements.Add(e);
+            if (level > 0)
+            {
+                copy.GroupByClause = new GroupByClause();
+                foreach (var g in groups.Take(level)) copy.GroupByClause.GroupingSpecifications.Add(new ExpressionGroupingSpecification { Expression = g });
+            }
+            try { parts.Add(QuerySpec(copy, out var c, false)); cols ??= c; }
+            finally { _rolledUp = null; }
+        }
+        string sql = string.Join(" UNION ALL ", parts);
+        if (s.OrderByClause != null) sql = "SELECT * FROM (" + sql + ")" + OrderBy(s.OrderByClause, true);
+        return sql;
+    }
+
+    HashSet<string> _rolledUp;
+    static string ExprKey(ScalarExpression e) => e is ColumnReferenceExpression c ? c.MultiPartIdentifier.Identifiers.Last().Value.ToLowerInvariant() : e.ToString();
+
+    // ---------- FROM ----------
+
+    public string TableRef(TableReference t)
+    {
+        var scope = _scopes.Peek();
+        switch (t)
+        {
+            case NamedTableReference nt:
+            {
+                string alias = nt.Alias?.Value;
+                var view = nt.SchemaObject.DatabaseIdentifier == null && nt.SchemaObject.BaseIdentifier.Value.StartsWith("#") == false ? _engine.View(nt.SchemaObject.DatabaseIdentifier?.Value ?? _session.Database, nt.SchemaObject.BaseIdentifier.Value) : null;
+                if (view != null)
+                {
+                    string inner = Query(view.QueryExpression, out var vc);
+                    string a = alias ?? nt.SchemaObject.BaseIdentifier.Value;
+                    scope.Add(new Source { Alias = a, Columns = vc.Select(c => (c.Name, c.Type)).ToList() });
+                    return "(" + inner + ") AS " + Q(a);
+                }
+                var (sql, cat, table) = TableName(nt.SchemaObject);
+                var src = new Source { Alias = alias ?? table, Catalog = cat, Table = table };
+                var def = cat == null ? null : _engine.TableDef(cat, table);
+                if (def != null) src.Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList();
+                scope.Add(src);
+                return sql + (alias != null ? " AS " + Q(alias) : "");
+            }
+            case VariableTableReference vt:
+            {
+                string table = TableVariable(vt.Variable.Name);
+                string alias = vt.Alias?.Value ?? vt.Variable.Name;
+                var def = _engine.TableDef("temp", table);
+                scope.Add(new Source { Alias = alias, Catalog = "temp", Table = table, Columns = def?.Columns.Select(c => (c.Name, c.Type)).ToList() ?? new() });
+                return "temp." + Q(table) + " AS " + Q(alias);
+            }
+            case QueryDerivedTable dt:
+            {
+                string inner = Query(dt.QueryExpression, out var cols);
+                var src = new Source { Alias = dt.Alias?.Value ?? "" };
+                if (dt.Columns.Count > 0)
+                {
+                    for (int i = 0; i < dt.Columns.Count; i++) cols[i].Name = dt.Columns[i].Value;
+                    inner = "SELECT * FROM (" + inner + ") AS __d(" + string.Join(", ", dt.Columns.Select(c => Q(c.Value))) + ")";
+                }
+                src.Columns = cols.Select(c => (c.Name, c.Type)).ToList();
+                scope.Add(src);
+                return "(" + inner + ")" + (dt.Alias != null ? " AS " + Q(dt.Alias.Value) : "");
+            }
+            case QualifiedJoin qj:
+            {
+                string l = TableRef(qj.FirstTableReference), r = TableRef(qj.SecondTableReference);
+                string kind = qj.QualifiedJoinType switch
+                {
+                    QualifiedJoinType.LeftOuter => " LEFT JOIN ",
+                    QualifiedJoinType.RightOuter => " RIGHT JOIN ",
+                    QualifiedJoinType.FullOuter => " FULL JOIN ",
+                    _ => " JOIN "
+                };
+                return l + kind + r + " ON " + Bool(qj.SearchCondition);
+            }
+            case UnqualifiedJoin uj when uj.UnqualifiedJoinType == UnqualifiedJoinType.CrossJoin:
+                return TableRef(uj.FirstTableReference) + " CROSS JOIN " + TableRef(uj.SecondTableReference);
+            case JoinParenthesisTableReference jp:
+                return "(" + TableRef(jp.Join) + ")";
+            case SchemaObjectFunctionTableReference ft:
+                return InlineFunction(ft);
+            default:
+                throw new SqlError(102, "Unsupported FROM form " + t.GetType().Name);
+        }
+    }
+
+    string InlineFunction(SchemaObjectFunctionTableReference ft)
+    {
+        var f = _engine.Function(ft.SchemaObject.BaseIdentifier.Value) ?? throw new SqlError(208, $"Invalid object name '{ft.SchemaObject.BaseIdentifier.Value}'.");
+        if (f.InlineQuery == null) throw new SqlError(102, $"Function {f.Name} is not an inline table-valued function.");
+        var subs = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        for (int i = 0; i < f.Parameters.Count; i++)
+            subs[f.Parameters[i].Name] = i < ft.Parameters.Count ? "(" + Expr(ft.Parameters[i]) + ")" : "NULL";
+        var saved = Substitutions;
+        Substitutions = subs;
+        string inner;
+        List<OutColumn> cols;
+        try { inner = Query(f.InlineQuery, out cols); }
+        finally { Substitutions = saved; }
+        string alias = ft.Alias?.Value ?? f.Name;
+        _scopes.Peek().Add(new Source { Alias = alias, Columns = cols.Select(c => (c.Name, c.Type)).ToList() });
+        return "(" + inner + ") AS " + Q(alias);
+    }
+
+    public void RegisterCtes(WithCtesAndXmlNamespaces with, StringBuilder sb)
+    {
+        if (with == null) return;
+        var parts = new List<string>();
+        foreach (var cte in with.CommonTableExpressions)
+        {
+            _scopes.Push(new List<Source>());
+            string inner;
+            try { inner = Query(cte.QueryExpression, out _); }
+            finally { _scopes.Pop(); }
+            _ctes.Add(cte.ExpressionName.Value);
+            string cols = cte.Columns.Count > 0 ? "(" + string.Join(", ", cte.Columns.Select(c => Q(c.Value))) + ")" : "";
+            parts.Add(Q(cte.ExpressionName.Value) + cols + " AS (" + inner + ")");
+        }
+        sb.Append("WITH ").Append(string.Join(", ", parts)).Append(' ');
+    }
+
+    // ---------- expressions ----------
+
+    public string Expr(ScalarExpression e)
+    {
+        switch (e)
+        {
+            case null: return "NULL";
+            case ColumnReferenceExpression c: return Column(c);
+            case IntegerLiteral il: return il.Value;
+            case NumericLiteral nl: return nl.Value;
+            case RealLiteral rl: return rl.Value;
+            case MoneyLiteral ml: return ml.Value.TrimStart('$');
+            case StringLiteral sl: return Lit(sl.Value);
+            case NullLiteral: return "NULL";
+            case BinaryLiteral bl: return "X'" + bl.Value.Substring(2) + "'";
+            case VariableReference v:
+                if (Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub)) return sub;
+                return v.Name.ToLowerInvariant();
+            case GlobalVariableExpression g: return Global(g.Name);
+            case ParenthesisExpression p: return "(" + Expr(p.Expression) + ")";
+            case UnaryExpression u:
+                return u.UnaryExpressionType switch
+                {
+                    UnaryExpressionType.Negative => "-" + Expr(u.Expression),
+                    UnaryExpressionType.BitwiseNot => "~" + Expr(u.Expression),
+                    _ => Expr(u.Expression)
+                };
+            case BinaryExpression b: return Binary(b);
+            case FunctionCall f: return Function(f);
+            case LeftFunctionCall lf: return "tsql_left(" + Expr(lf.Parameters[0]) + ", " + Expr(lf.Parameters[1]) + ")";
+            case RightFunctionCall rf: return "tsql_right(" + Expr(rf.Parameters[0]) + ", " + Expr(rf.Parameters[1]) + ")";
+            case ConvertCall cc: return Convert(cc.DataType, cc.Parameter, cc.Style);
+            case TryConvertCall tc: return Convert(tc.DataType, tc.Parameter, tc.Style);
+            case CastCall ca: return Convert(ca.DataType, ca.Parameter, null);
+            case TryCastCall tca: return Convert(tca.DataType, tca.Parameter, null);
+            case SearchedCaseExpression sc:
+                return "CASE" + string.Concat(sc.WhenClauses.Select(w => " WHEN " + Bool(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
+                       + (sc.ElseExpression != null ? " ELSE " + Expr(sc.ElseExpression) : "") + " END";
+            case SimpleCaseExpression sc2:
+                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
+                       + (sc2.ElseExpression != null ? " ELSE " + Expr(sc2.ElseExpression) : "") + " END";
+            case CoalesceExpression co: return "COALESCE(" + string.Join(", ", co.Expressions.Select(Expr)) + ")";
+            case NullIfExpression ni: return "NULLIF(" + Expr(ni.FirstExpression) + ", " + Expr(ni.SecondExpression) + ")";
+            case IIfCall iif: return "CASE WHEN " + Bool(iif.Predicate) + " THEN " + Expr(iif.ThenExpression) + " ELSE " + Expr(iif.ElseExpression) + " END";
+            case ScalarSubquery sq:
+                if (sq.QueryExpression is QuerySpecification { ForClause: XmlForClause } xq) return ForXmlPath(xq);
+                _scopes.Push(new List<Source>(_scopes.Count > 0 ? _scopes.Peek() : new List<Source>()));
+                try { return "(" + Query(sq.QueryExpression, out _) + ")"; }
+                finally { _scopes.Pop(); }
+            case ParameterlessCall pc:
+                return pc.ParameterlessCallType switch
+                {
+                    ParameterlessCallType.CurrentTimestamp => "tsql_getdate()",
+                    _ => Lit(_session.User)
+                };
+            case DefaultLiteral: return "DEFAULT";
+            default:
+                throw new SqlError(102, "Unsupported expression " + e.GetType().Name);
+        }
+    }
+
+    string Column(ColumnReferenceExpression c)
+    {
+        if (c.ColumnType == ColumnType.Wildcard) return "*";
+        var ids = c.MultiPartIdentifier.Identifiers;
+        if (_rolledUp != null && _rolledUp.Contains(ids.Last().Value.ToLowerInvariant())) return "NULL";
+        if (ids.Count == 1)
+        {
+            string name = ids[0].Value;
+            // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
+            return Q(name);
+        }
+        return Q(ids[ids.Count - 2].Value) + "." + Q(ids.Last().Value);
+    }
+
+    string Global(string name) => name.ToUpperInvariant() switch
+    {
+        "@@IDENTITY" => "tsql_scope_identity()",
+        _ => Literal(GlobalValue?.Invoke(name.ToUpperInvariant()))
+    };
+
+    public static string Literal(object v) => v switch
+    {
+        null => "NULL",
+        string s => Lit(s),
+        long or int or short => System.Convert.ToString(v, CultureInfo.InvariantCulture),
+        double d => d.ToString("R", CultureInfo.InvariantCulture),
+        _ => Lit(System.Convert.ToString(v, CultureInfo.InvariantCulture))
+    };
+
+    string Binary(BinaryExpression b)
+    {
+        string l = Expr(b.FirstExpression), r = Expr(b.SecondExpression);
+        switch (b.BinaryExpressionType)
+        {
+            case BinaryExpressionType.Add:
+                var tl = TypeOf(b.FirstExpression); var tr = TypeOf(b.SecondExpression);
+                if (tl != null && tr != null && tl.IsNumeric && tr.IsNumeric) return "(" + l + " + " + r + ")";
+                return "tsql_add(" + l + ", " + r + ")";
+            case BinaryExpressionType.Subtract: return "(" + l + " - " + r + ")";
+            case BinaryExpressionType.Multiply: return "(" + l + " * " + r + ")";
+            case BinaryExpressionType.Divide: return "(" + l + " / " + r + ")";
+            case BinaryExpressionType.Modulo: return "(" + l + " % " + r + ")";
+            case BinaryExpressionType.BitwiseAnd: return "(" + l + " & " + r + ")";
+            case BinaryExpressionType.BitwiseOr: return "(" + l + " | " + r + ")";
+            default: return "((" + l + " | " + r + ") - (" + l + " & " + r + "))";
+        }
+    }
+
+    string Convert(DataTypeReference dt, ScalarExpression v, ScalarExpression style)
+    {
+        var t = TypeRef(dt);
+        var from = TypeOf(v);
+        return "tsql_convert(" + Lit(t.ToString()) + ", " + Expr(v) + ", " + (style == null ? "NULL" : Expr(style)) + ", " + (from != null && from.IsDate ? "1" : "0") + ")";
+    }
+
+    public static SqlType TypeRef(DataTypeReference dt)
+    {
+        string name = dt.Name.BaseIdentifier.Value;
+        var ps = dt is ParameterizedDataTypeReference p ? p.Parameters : null;
+        string text = name;
+        if (ps != null && ps.Count > 0) text += "(" + string.Join(",", ps.Select(x => x is MaxLiteral ? "max" : x.Value)) + ")";
+        return SqlType.Parse(text) ?? throw new SqlError(2715, $"Column, parameter, or variable: Cannot find data type {name}.");
+    }
+
+    string Function(FunctionCall f)
+    {
+        string name = f.FunctionName.Value.ToUpperInvariant();
+        var a = f.Parameters;
+        string A(int i) => i < a.Count ? Expr(a[i]) : "NULL";
+        string Part(int i) => Lit(a[i] is ColumnReferenceExpression c ? c.MultiPartIdentifier.Identifiers.Last().Value : ((Literal)a[i]).Value);
+        if (f.CallTarget is MultiPartIdentifierCallTarget || _engine.Function(f.FunctionName.Value) != null && !BuiltIns.Contains(name))
+            return "tsql_udf(" + Lit(f.FunctionName.Value) + (a.Count > 0 ? ", " : "") + string.Join(", ", a.Select(Expr)) + ")";
+        string over = f.OverClause != null ? Over(f.OverClause) : "";
+        switch (name)
+        {
+            case "ISNULL": return "IFNULL(" + A(0) + ", " + A(1) + ")";
+            case "LEN": return "tsql_len(" + A(0) + ")";
+            case "DATALENGTH": return "tsql_datalength(" + A(0) + ")";
+            case "SUBSTRING": return "substr(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
+            case "CHARINDEX": return "tsql_charindex(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
+            case "PATINDEX": return "tsql_patindex(" + A(0) + ", " + A(1) + ")";
+            case "LTRIM": return "ltrim(tsql_text(" + A(0) + "), ' ')";
+            case "RTRIM": return "rtrim(tsql_text(" + A(0) + "), ' ')";
+            case "TRIM": return "trim(tsql_text(" + A(0) + "), ' ')";
+            case "UPPER": case "LOWER": return name.ToLowerInvariant() + "(" + A(0) + ")";
+            case "REPLACE": return "replace(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
+            case "REPLICATE": return "tsql_replicate(" + A(0) + ", " + A(1) + ")";
+            case "SPACE": return "tsql_space(" + A(0) + ")";
+            case "REVERSE": return "tsql_reverse(" + A(0) + ")";
+            case "STR": return "tsql_str(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
+            case "STUFF": return "(substr(tsql_text(" + A(0) + "), 1, " + A(1) + " - 1) || " + A(3) + " || substr(tsql_text(" + A(0) + "), " + A(1) + " + " + A(2) + "))";
+            case "CONCAT": return "(" + string.Join(" || ", a.Select(x => "IFNULL(tsql_text(" + Expr(x) + "), '')")) + ")";
+            case "GETDATE": case "SYSDATETIME": case "GETUTCDATE": case "CURRENT_TIMESTAMP": return "tsql_getdate()";
+            case "YEAR": case "MONTH": case "DAY": return "tsql_datepart(" + Lit(name) + ", " + A(0) + ")";
+            case "DATEPART": return "tsql_datepart(" + Part(0) + ", " + A(1) + ")";
+            case "DATENAME": return "tsql_datename(" + Part(0) + ", " + A(1) + ")";
+            case "DATEADD": return "tsql_dateadd(" + Part(0) + ", " + A(1) + ", " + A(2) + ")";
+            case "DATEDIFF": return "tsql_datediff(" + Part(0) + ", " + A(1) + ", " + A(2) + ")";
+            case "EOMONTH": return "tsql_eomonth(" + A(0) + ")";
+            case "ISDATE": return "tsql_isdate(" + A(0) + ")";
+            case "ISNUMERIC": return "tsql_isnumeric(" + A(0) + ")";
+            case "FLOOR": return "tsql_floor(" + A(0) + ")";
+            case "CEILING": return "tsql_ceiling(" + A(0) + ")";
+            case "ROUND": return "tsql_round(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
+            case "POWER": return "tsql_power(" + A(0) + ", " + A(1) + ")";
+            case "SQRT": return "tsql_sqrt(" + A(0) + ")";
+            case "SIGN": return "tsql_sign(" + A(0) + ")";
+            case "ABS": return "abs(" + A(0) + ")";
+            case "NEWID": return "tsql_newid()";
+            case "SCOPE_IDENTITY": return "tsql_scope_identity()";
+            case "IDENT_CURRENT": return "tsql_ident_current(" + A(0) + ")";
+            case "OBJECT_ID": return "tsql_object_id(" + A(0) + ")";
+            case "DB_NAME": return Lit(_session.Database);
+            case "USER_NAME": case "SUSER_SNAME": case "SUSER_NAME": case "CURRENT_USER": return Lit(_session.User);
+            case "GROUPING": return _rolledUp != null && _rolledUp.Contains(ExprKey(a[0])) ? "1" : "0";
+            case "COUNT":
+                if (a.Count == 1 && a[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard }) return "count(*)" + over;
+                return "count(" + (f.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + A(0) + ")" + over;
+            case "SUM": case "AVG": case "MAX": case "MIN":
+                return name.ToLowerInvariant() + "(" + (f.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + A(0) + ")" + over;
+            case "ROW_NUMBER": case "RANK": case "DENSE_RANK": return name.ToLowerInvariant() + "()" + over;
+            case "COALESCE": return "COALESCE(" + string.Join(", ", a.Select(Expr)) + ")";
+            default:
+                throw new SqlError(195, $"'{f.FunctionName.Value}' is not a recognized built-in function name.");
+        }
+    }
+
+    static readonly HashSet<string> BuiltIns = new() { "ISNULL", "LEN", "LEFT", "RIGHT", "SUBSTRING", "CONVERT", "CAST", "GETDATE", "COUNT", "SUM", "MAX", "MIN", "AVG" };
+
+    string Over(OverClause o)
+    {
+        var parts = new List<string>();
+        if (o.Partitions.Count > 0) parts.Add("PARTITION BY " + string.Join(", ", o.Partitions.Select(Expr)));
+        if (o.OrderByClause != null) parts.Add(OrderBy(o.OrderByClause, false).Trim());
+        return " OVER (" + string.Join(" ", parts) + ")";
+    }
+
+    /// <summary>(SELECT expr ... FOR XML PATH('')) as the concatenation of expr over the rows, in the query's order.</summary>
+    string ForXmlPath(QuerySpecification q)
+    {
+        if (q.SelectElements.Count != 1 || q.SelectElements[0] is not SelectScalarExpression se)
+            throw new SqlError(102, "Only FOR XML PATH('') over one expression is supported.");
+        var copy = new QuerySpecification { FromClause = q.FromClause, WhereClause = q.WhereClause, GroupByClause = q.GroupByClause, HavingClause = q.HavingClause, OrderByClause = q.OrderByClause, TopRowFilter = q.TopRowFilter, UniqueRowFilter = q.UniqueRowFilter };
+        copy.SelectElements.Add(new SelectScalarExpression { Expression = se.Expression, ColumnName = new IdentifierOrValueExpression { Identifier = new Identifier { Value = "__x" } } });
+        _scopes.Push(new List<Source>(_scopes.Count > 0 ? _scopes.Peek() : new List<Source>()));
+        try { return "(SELECT group_concat(IFNULL(tsql_text(\"__x\"), ''), '') FROM (" + Query(copy, out _) + "))"; }
+        finally { _scopes.Pop(); }
+    }
+
+    // ---------- predicates ----------
+
+    public string Bool(BooleanExpression b)
+    {
+        switch (b)
+        {
+            case BooleanComparisonExpression c:
+            {
+                string op = c.ComparisonType switch
+                {
+                    BooleanComparisonType.Equals => " = ",
+                    BooleanComparisonType.GreaterThan => " > ",
+                    BooleanComparisonType.LessThan => " < ",
+                    BooleanComparisonType.GreaterThanOrEqualTo => " >= ",
+                    BooleanComparisonType.LessThanOrEqualTo => " <= ",
+                    BooleanComparisonType.NotEqualToBrackets or BooleanComparisonType.NotEqualToExclamation => " <> ",
+                    BooleanComparisonType.NotLessThan => " >= ",
+                    BooleanComparisonType.NotGreaterThan => " <= ",
+                    _ => throw new SqlError(102, "Unsupported comparison " + c.ComparisonType)
+                };
+                return Compare(c.FirstExpression, c.SecondExpression, op);
+            }
+            case BooleanBinaryExpression bb:
+                return "(" + Bool(bb.FirstExpression) + (bb.BinaryExpressionType == BooleanBinaryExpressionType.And ? " AND " : " OR ") + Bool(bb.SecondExpression) + ")";
+            case BooleanNotExpression n: return "NOT (" + Bool(n.Expression) + ")";
+            case BooleanParenthesisExpression p: return "(" + Bool(p.Expression) + ")";
+            case BooleanIsNullExpression isn: return Expr(isn.Expression) + (isn.IsNot ? " IS NOT NULL" : " IS NULL");
+            case InPredicate ip:
+            {
+                string list;
+                if (ip.Subquery != null)
+                {
+                    _scopes.Push(new List<Source>(_scopes.Count > 0 ? _scopes.Peek() : new List<Source>()));
+                    try { list = Query(ip.Subquery.QueryExpression, out _); }
+                    finally { _scopes.Pop(); }
+                }
+                else list = string.Join(", ", ip.Values.Select(v => DateSide(ip.Expression, v)));
+                return Expr(ip.Expression) + (ip.NotDefined ? " NOT IN (" : " IN (") + list + ")";
+            }
+            case LikePredicate lp:
+            {
+                string s = Expr(lp.FirstExpression), p = Expr(lp.SecondExpression);
+                string esc = lp.EscapeExpression != null ? Expr(lp.EscapeExpression) : "NULL";
+                return (lp.NotDefined ? "NOT " : "") + "tsql_like(" + s + ", " + p + ", " + esc + ")";
+            }
+            case ExistsPredicate ep:
+            {
+                _scopes.Push(new List<Source>(_scopes.Count > 0 ? _scopes.Peek() : new List<Source>()));
+                try { return "EXISTS (" + Query(ep.Subquery.QueryExpression, out _) + ")"; }
+                finally { _scopes.Pop(); }
+            }
+            case BooleanTernaryExpression t:
+            {
+                string x = Expr(t.FirstExpression);
+                return "(" + x + (t.TernaryExpressionType == BooleanTernaryExpressionType.NotBetween ? " NOT BETWEEN " : " BETWEEN ")
+                       + DateSide(t.FirstExpression, t.SecondExpression) + " AND " + DateSide(t.FirstExpression, t.ThirdExpression) + ")";
+            }
+            default:
+                throw new SqlError(102, "Unsupported condition " + b.GetType().Name);
+        }
+    }
+
+    /// <summary>A comparison; when one side is a date and the other is text, the text is read as a date first.</summary>
+    string Compare(ScalarExpression a, ScalarExpression b, string op)
+    {
+        var ta = TypeOf(a); var tb = TypeOf(b);
+        string l = Expr(a), r = Expr(b);
+        if (ta != null && ta.IsDate && (tb == null || !tb.IsDate)) r = "tsql_convert('datetime', " + r + ", NULL, 0)";
+        else if (tb != null && tb.IsDate && (ta == null || !ta.IsDate)) l = "tsql_convert('datetime', " + l + ", NULL, 0)";
+        return l + op + r;
+    }
+
+    string DateSide(ScalarExpression target, ScalarExpression v)
+    {
+        var t = TypeOf(target);
+        return t != null && t.IsDate && (TypeOf(v) is not { IsDate: true }) ? "tsql_convert('datetime', " + Expr(v) + ", NULL, 0)" : Expr(v);
+    }
+
+    // ---------- UPDATE / DELETE helpers ----------
+
+    /// <summary>Renders a FROM clause and keeps its sources in scope for the SET and WHERE parts that follow.</summary>
+    public string FromClause(FromClause f)
+    {
+        _scopes.Push(new List<Source>());
+        return string.Join(", ", f.TableReferences.Select(TableRef));
+    }
+
+    /// <summary>Puts the UPDATE/DELETE target table in scope, so its columns' types are known.</summary>
+    public void PushTarget(TableDef def)
+    {
+        _scopes.Push(new List<Source> { new Source { Alias = def.Name, Catalog = def.Catalog, Table = def.Name, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() } });
+    }
+
+    // ---------- types ----------
+
+    /// <summary>The T-SQL type of an expression where it can be told from the query; null when not known.</summary>
+    public SqlType TypeOf(ScalarExpression e)
+    {
+        switch (e)
+        {
+            case ColumnReferenceExpression c when c.ColumnType == ColumnType.Regular:
+            {
+                var ids = c.MultiPartIdentifier.Identifiers;
+                string col = ids.Last().Value, q = ids.Count > 1 ? ids[ids.Count - 2].Value : null;
+                foreach (var scope in _scopes)
+                    foreach (var s in scope)
+                        if ((q == null || s.Alias.Equals(q, StringComparison.OrdinalIgnoreCase) || (s.Table ?? "").Equals(q, StringComparison.OrdinalIgnoreCase)) && s.Has(col))
+                            return s.ColumnType(col);
+                return null;
+            }
+            case IntegerLiteral: return SqlType.Int;
+            case NumericLiteral n: return new SqlType("decimal", 0, 18, n.Value.Contains('.') ? n.Value.Length - n.Value.IndexOf('.') - 1 : 0);
+            case RealLiteral: return SqlType.Float;
+            case MoneyLiteral: return SqlType.Money;
+            case StringLiteral: return SqlType.VarChar;
+            case VariableReference v: return _session.VariableType?.Invoke(v.Name);
+            case ParenthesisExpression p: return TypeOf(p.Expression);
+            case UnaryExpression u: return TypeOf(u.Expression);
+            case BinaryExpression b:
+            {
+                var l = TypeOf(b.FirstExpression); var r = TypeOf(b.SecondExpression);
+                if (l == null || r == null) return null;
+                if (b.BinaryExpressionType == BinaryExpressionType.Add && (l.IsString || r.IsString) && !(l.IsNumeric || r.IsNumeric)) return SqlType.NVarChar;
+                if (l.IsDate || r.IsDate) return SqlType.DateTime;
+                if (l.IsNumeric && r.IsNumeric) return l.IsFloat || r.IsFloat ? SqlType.Float : l.IsExact || r.IsExact ? (l.Name == "money" || r.Name == "money" ? SqlType.Money : new SqlType("decimal", 0, 38, Math.Max(l.Scale, r.Scale))) : (l.Name == "bigint" || r.Name == "bigint" ? SqlType.BigInt : SqlType.Int);
+                return null;
+            }
+            case ConvertCall cc: return TypeRef(cc.DataType);
+            case CastCall ca: return TypeRef(ca.DataType);
+            case TryConvertCall tc: return TypeRef(tc.DataType);
+            case LeftFunctionCall or RightFunctionCall: return SqlType.NVarChar;
+            case SearchedCaseExpression sc: return sc.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc.ElseExpression)).FirstOrDefault(t => t != null);
+            case SimpleCaseExpression sc2: return sc2.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc2.ElseExpression)).FirstOrDefault(t => t != null);
+            case CoalesceExpression co: return co.Expressions.Select(TypeOf).FirstOrDefault(t => t != null);
+            case NullIfExpression ni: return TypeOf(ni.FirstExpression);
+            case IIfCall iif: return TypeOf(iif.ThenExpression) ?? TypeOf(iif.ElseExpression);
+            case ScalarSubquery sq when sq.QueryExpression is QuerySpecification qs && qs.SelectElements.Count == 1 && qs.SelectElements[0] is SelectScalarExpression se:
+            {
+                if (qs.ForClause != null) return SqlType.NVarChar;
+                var scope = new List<Source>();
+                _scopes.Push(scope);
+                try
+                {
+                    if (qs.FromClause != null) foreach (var t in qs.FromClause.TableReferences) TableRef(t);
+                    return TypeOf(se.Expression);
+                }
+                catch (SqlError) { return null; }
+                finally { _scopes.Pop(); }
+            }
+            case ParameterlessCall pc when pc.ParameterlessCallType == ParameterlessCallType.CurrentTimestamp: return SqlType.DateTime;
+            case FunctionCall f:
+            {
+                string n = f.FunctionName.Value.ToUpperInvariant();
+                var udf = _engine.Function(f.FunctionName.Value);
+                if (udf != null && !BuiltIns.Contains(n)) return udf.ReturnType;
+                switch (n)
+                {
+                    case "ISNULL": return TypeOf(f.Parameters[0]) ?? TypeOf(f.Parameters[1]);
+                    case "COALESCE": return f.Parameters.Select(TypeOf).FirstOrDefault(t => t != null);
+                    case "COUNT": case "LEN": case "DATALENGTH": case "CHARINDEX": case "PATINDEX": case "YEAR": case "MONTH": case "DAY": case "DATEPART": case "DATEDIFF":
+                    case "ROW_NUMBER": case "RANK": case "DENSE_RANK": case "ISDATE": case "ISNUMERIC": case "GROUPING": case "SIGN":
+                        return SqlType.Int;
+                    case "SUM": case "MAX": case "MIN": case "ABS": case "ROUND": case "FLOOR": case "CEILING":
+                    {
+                        var t = f.Parameters.Count > 0 ? TypeOf(f.Parameters[0]) : null;
+                        if (n == "SUM" && t != null && (t.Name is "tinyint" or "smallint" or "bit")) return SqlType.Int;
+                        return t;
+                    }
+                    case "AVG": return TypeOf(f.Parameters[0]) is { IsInteger: false } at ? at : SqlType.Int;
+                    case "GETDATE": case "SYSDATETIME": case "GETUTCDATE": case "DATEADD": case "EOMONTH": return SqlType.DateTime;
+                    case "SUBSTRING": case "LTRIM": case "RTRIM": case "TRIM": case "UPPER": case "LOWER": case "REPLACE": case "REPLICATE": case "SPACE":
+                    case "REVERSE": case "STR": case "STUFF": case "CONCAT": case "DATENAME": case "NEWID": case "DB_NAME": case "USER_NAME": case "SUSER_SNAME":
+                        return SqlType.NVarChar;
+                    case "POWER": case "SQRT": return SqlType.Float;
+                    case "SCOPE_IDENTITY": case "IDENT_CURRENT": return new SqlType("numeric", 0, 38, 0);
+                    case "OBJECT_ID": return SqlType.Int;
+                }
+                return null;
+            }
+            default: return null;
+        }
+    }
+}

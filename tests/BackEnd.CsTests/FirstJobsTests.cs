@@ -1,0 +1,74 @@
+using System.Data;
+using System.Linq;
+using Xunit;
+
+namespace BackEnd.CsTests
+{
+    [Collection("Database")]
+    public class LorveRelTests
+    {
+        [Fact]
+        public void FieldEntriesAreAddedReadForTheirKeyAndTypeAndDeleted()
+        {
+            var rel = new DB.lorveRel.DAT.lorveRel();
+            rel.InsertPayAttPaidFrom("113:501", 1, "受款人", "王小明");
+            rel.InsertPayAttPaidFrom("113:501", 1, "金額", "1,200");
+            rel.InsertPayAttPaidFrom("113:501", 2, "受款人", "另一報表");
+
+            DataTable dt = rel.GetlorveRelDT("113:501", 1);
+            Assert.Equal(new[] { "受款人=王小明", "金額=1,200" }, dt.Rows.Cast<DataRow>().Select(r => r["cysalinFieldName"] + "=" + r["cysalinContent"]).OrderBy(x => x).ToArray());
+
+            rel.DeletePayAttPaidFrom("113:501", 1);
+            Assert.Empty(rel.GetlorveRelDT("113:501", 1).Rows.Cast<DataRow>());
+            Assert.Single(rel.GetlorveRelDT("113:501", 2).Rows.Cast<DataRow>());
+        }
+    }
+
+    [Collection("Database")]
+    public class SingleSignOnTests
+    {
+        [Fact]
+        public void ASignedOnEmployeeIsFoundOnlyOnceAdded()
+        {
+            var sso = new DB.SSO.DAT.SingleSignOnDB();
+            Assert.False(sso.Check_sysBaseUser_Exists_SSOUser("E9001"));
+            int next = sso.GetMaxUsrNo_From_sysBaseUser();
+
+            sso.Insert_sysBaseUser(Db.Connection().ConnectionString, "sso-9001", "E9001", "陳小華", "A01");
+
+            Assert.True(sso.Check_sysBaseUser_Exists_SSOUser("E9001"));
+            Assert.Equal(next + 1, sso.GetMaxUsrNo_From_sysBaseUser());
+            Assert.Equal("陳小華", Db.Value("SELECT usrName FROM sysBaseUser WHERE PK_usrNo = @p0", next));
+        }
+    }
+
+    [Collection("Database")]
+    public class SignTests
+    {
+        [Fact]
+        public void TheCaseOfAWordNumberIsFoundWithItsVisaLineCount()
+        {
+            // Case 8001 was signed under word number 11380001; case 8002 is its follow-up, which
+            // names 8001's word number as its top word number and has two actVisa1 lines.
+            Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmWordNum) VALUES (113, 8001, 'A1', '11380001')");
+            Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmWordNum, acmTopWordNum) VALUES (113, 8002, 'A2', '11380002', '11380001')");
+            Db.Exec("INSERT INTO actVisa1 (acmYear, acmNo, acvNo, acmNo1, acvNo1) VALUES (113, 8002, 1, 0, 1), (113, 8002, 2, 0, 1)");
+
+            DataTable dt = new DB.Sign.DAT.Sign().SelectActMainData(113, "11380002", 0);
+
+            Assert.Single(dt.Rows.Cast<DataRow>());
+            DataRow r = dt.Rows[0];
+            Assert.Equal("A1", r["acmKidNum"]);
+            Assert.Equal(8001, System.Convert.ToInt32(r["acmNoPrv"]));
+            Assert.Equal(8002, System.Convert.ToInt32(r["acmNo"]));
+            Assert.Equal("11380001", r["acmWordNumPrv"]);
+            Assert.Equal(2, System.Convert.ToInt32(r["actVisa1Count"]));
+        }
+
+        [Fact]
+        public void AnUnknownWordNumberGivesAnEmptyTable()
+        {
+            Assert.Empty(new DB.Sign.DAT.Sign().SelectActMainData(113, "no-such-number", 0).Rows.Cast<DataRow>());
+        }
+    }
+}
