@@ -944,7 +944,8 @@ sealed class Engine
     public void LoadScripts(string folder)
     {
         var s = new Session { Id = 0, Database = CatalogName("master"), LoginDatabase = "master" };
-        foreach (var f in Directory.GetFiles(folder, "*.sql").OrderBy(x => x, StringComparer.Ordinal))
+        // schema.sql creates the catalogs first; the other scripts (functions, further catalogs) follow.
+        foreach (var f in Directory.GetFiles(folder, "*.sql").OrderBy(x => Path.GetFileName(x) != "schema.sql").ThenBy(x => x, StringComparer.Ordinal))
         {
             try { Execute(s, File.ReadAllText(f), null, new List<ExecResult>()); }
             catch (SqlError e) { throw new InvalidOperationException($"{Path.GetFileName(f)}: {e.Message}", e); }
