@@ -2220,6 +2220,11 @@ CREATE TABLE [codTeamName] (
     [teaName] nvarchar(400) NULL
 )
 GO
+CREATE TABLE [codTrlKind] (
+    [codTrlKindCode] varchar(200) NULL,
+    [codTrlKindName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [codTrlMember] (
     [acmYear] smallint NULL,
     [ctmDelegateFlag] varchar(200) NULL,
