@@ -834,6 +834,10 @@ End Function
                .Add(New SqlParameter("@paracvExchNo", SqlDbType.VarChar))
                .Add(New SqlParameter("@paracvTranID1", SqlDbType.VarChar))
                .Add(New SqlParameter("@paracvExchNo1", SqlDbType.VarChar))
+               .Add(New SqlParameter("@paracvVisaMoney", SqlDbType.Money))
+               .Add(New SqlParameter("@paracvDateMemo", SqlDbType.NVarChar))
+               .Add(New SqlParameter("@paracvPassMoney", SqlDbType.Money))
+               .Add(New SqlParameter("@paracvPassAdjustMoney", SqlDbType.Money))
            End With
            .Parameters("@paracmYear").Value = parAcmYear
            .Parameters("@paracmNo").Value = parAcmNo
@@ -870,6 +874,11 @@ End Function
            .Parameters("@paracvExchNo").Value = IIf((parAcvExchNo & "") = "", System.DBNull.Value, parAcvExchNo)
            .Parameters("@paracvTranID1").Value = IIf((parAcvTranID1 & "") = "", System.DBNull.Value, parAcvTranID1)
            .Parameters("@paracvExchNo1").Value = IIf((parAcvExchNo1 & "") = "", System.DBNull.Value, parAcvExchNo1)
+           .Parameters("@paracvVisaMoney").Value = IIf(Val(parAcvVisaMoney & "") = 0, SqlTypes.SqlMoney.Null, parAcvVisaMoney)
+           ' No argument carries acvDateMemo; the inserts leave it NULL, and so does the edit.
+           .Parameters("@paracvDateMemo").Value = System.DBNull.Value
+           .Parameters("@paracvPassMoney").Value = IIf(Val(parAcvPassMoney & "") = 0, SqlTypes.SqlMoney.Null, parAcvPassMoney)
+           .Parameters("@paracvPassAdjustMoney").Value = IIf(Val(parAcvPassAdjustMoney & "") = 0, SqlTypes.SqlMoney.Null, parAcvPassAdjustMoney)
 
 
            Try

@@ -67,7 +67,7 @@ Public Class DQL
         If parWorkDepCode <> Nothing Then strSQL = strSQL & " And IsNull(M1.acmWorkUnitNo, M.acmWorkUnitNo)='" & Replace(parWorkDepCode, "'", "''") & "'" & vbCrLf
         If parBgtDepCode <> Nothing Then strSQL = strSQL & " And IsNull(IsNull(M1.acmBgtUnitNo, M1.acmWorkUnitNo), IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo))='" & Replace(parBgtDepCode, "'", "''") & "'" & vbCrLf
 
-        strSQL = strSQL & " And IsNull(M1.acmKidNum, M.acmKidNum) ='" & Replace(parAcmKidNum, "'", "''") & "'"
+        If parAcmKidNum <> Nothing Then strSQL = strSQL & " And IsNull(M1.acmKidNum, M.acmKidNum) ='" & Replace(parAcmKidNum, "'", "''") & "'"
 
         If parWhereTxt <> Nothing Then strSQL = strSQL & parWhereTxt
 
