@@ -60,19 +60,19 @@ Public Class DMLTests
         ' The carry-over insert adds the budget-kind amount.
         Assert.Equal("Y", DML.InsertActPayVisa1DataForCarryOver(114, 5102, 114, 1, 2, 0, 0, 0, 0, 1, 5102, 1, 1, parAcvPrePayFlag:="Y", parAcvMoney:=800,
                                                                 parAcvBgtKindMoney:=700))
-        Dim line1 As String = "SELECT * FROM actPayVisa1 WHERE acmYear = 114 AND acmNo = 5102 AND acvNo = "
-        Dim line As DataRow = Row(line1 & "1")
+        Dim lineSql As String = "SELECT * FROM actPayVisa1 WHERE acmYear = 114 AND acmNo = 5102 AND acvNo = "
+        Dim line As DataRow = Row(lineSql & "1")
         Assert.Equal(3000D, CDec(line("acvMoney")))
         Assert.Equal({"第一筆", "1", "預付沖銷", "A", "D5102"}, {line("acvMemo"), line("acvPrePayFlag"), line("acvDesc"), line("acvBgtKindSet"), line("acvBgtDepCode")})
         Assert.Equal(114, CInt(line("acvOutlayYear")))
         Assert.True(IsDBNull(line("acvAdjustMoney")))
-        line = Row(line1 & "2")
+        line = Row(lineSql & "2")
         Assert.Equal(700D, CDec(line("acvBgtKindMoney")))
         Assert.Equal("0", line("acvPrePayFlag"))
 
         DML.EditActPayVisa1Data(114, 5102, 114, 1, 1, 0, 0, 0, 0, 1, 5102, 1, 1, parAcvPlanCode:="P5102", parAcvOutlayYear:=114, parAcvPrePayFlag:="1",
                                 parAcvVisaMoney:=3000, parAcvMoney:=2500, parAcvMemo:="改為二千五", parAcvAdjustMoney:=-100, parAcvPassMoney:=2400)
-        line = Row(line1 & "1")
+        line = Row(lineSql & "1")
         Assert.Equal({2500D, 3000D, -100D, 2400D}, {CDec(line("acvMoney")), CDec(line("acvVisaMoney")), CDec(line("acvAdjustMoney")), CDec(line("acvPassMoney"))})
         Assert.Equal("改為二千五", line("acvMemo"))
 
