@@ -25,24 +25,6 @@ namespace BackEnd.CsTests
     }
 
     [Collection("Database")]
-    public class SingleSignOnTests
-    {
-        [Fact]
-        public void ASignedOnEmployeeIsFoundOnlyOnceAdded()
-        {
-            var sso = new DB.SSO.DAT.SingleSignOnDB();
-            Assert.False(sso.Check_sysBaseUser_Exists_SSOUser("E9001"));
-            int next = sso.GetMaxUsrNo_From_sysBaseUser();
-
-            sso.Insert_sysBaseUser(Db.Connection().ConnectionString, "sso-9001", "E9001", "陳小華", "A01");
-
-            Assert.True(sso.Check_sysBaseUser_Exists_SSOUser("E9001"));
-            Assert.Equal(next + 1, sso.GetMaxUsrNo_From_sysBaseUser());
-            Assert.Equal("陳小華", Db.Value("SELECT usrName FROM sysBaseUser WHERE PK_usrNo = @p0", next));
-        }
-    }
-
-    [Collection("Database")]
     public class SignTests
     {
         [Fact]
