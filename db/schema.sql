@@ -1404,6 +1404,23 @@ CREATE TABLE [basBankDFTop] (
     [UseFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [basBaseData] (
+    [sysDefMonth] smallint NULL,
+    [sysDefPath] varchar(200) NULL,
+    [sysDefYear] smallint NULL,
+    [sysInBank] varchar(200) NULL,
+    [sysName] nvarchar(400) NULL,
+    [sysOrgAddr] nvarchar(400) NULL,
+    [sysOrgID] varchar(200) NULL,
+    [sysOrgMaster] nvarchar(400) NULL,
+    [sysOrgName] nvarchar(400) NULL,
+    [sysOrgNo] varchar(200) NULL,
+    [sysOrgTel] varchar(200) NULL,
+    [sysTaxBaseMoney] money NULL,
+    [sysTaxRate] float NULL,
+    [teaCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [basEmployee] (
     [empBirthday] smallint NULL,
     [empEMail] varchar(200) NULL,
@@ -1605,6 +1622,14 @@ GO
 CREATE TABLE [briraViaRole] (
     [briraViaRoleName] nvarchar(400) NULL,
     [briraViaRoleNo] int NULL
+)
+GO
+CREATE TABLE [BWKM] (
+    [BWDPT] varchar(200) NULL,
+    [BWEDT] varchar(200) NULL,
+    [BWEND] varchar(200) NULL,
+    [BWENO] varchar(200) NULL,
+    [BWSDT] varchar(200) NULL
 )
 GO
 CREATE TABLE [cashAccNo] (
@@ -3151,7 +3176,7 @@ CREATE TABLE [sysBaseUser] (
 )
 GO
 CREATE TABLE [sysGroupData] (
-    [PK_MnuNo] int NULL,
+    [PK_MnuNo] varchar(200) NULL,
     [PK_grpNo] int NULL
 )
 GO
@@ -3163,10 +3188,15 @@ CREATE TABLE [sysGroupName] (
 )
 GO
 CREATE TABLE [sysMenuBase] (
-    [PK_MnuNo] int NOT NULL,
+    [PK_MnuNo] varchar(200) NOT NULL,
     [mnuMode] varchar(200) NULL,
     [mnuAlias] nvarchar(400) NULL,
+    [mnuGroup] varchar(200) NULL,
+    [mnuHelp] nvarchar(400) NULL,
+    [mnuHint] nvarchar(400) NULL,
+    [mnuLevel] smallint NULL,
     [mnuName] nvarchar(400) NULL,
+    [mnuTarget] varchar(200) NULL,
     [mnuUrl] varchar(200) NULL,
     PRIMARY KEY ([PK_MnuNo])
 )
@@ -3282,6 +3312,16 @@ CREATE TABLE [ZEmpCd] (
     [empID] varchar(200) NULL,
     [empName] nvarchar(400) NULL,
     [hireno] int NULL
+)
+GO
+CREATE TABLE [員工基本資料] (
+    [員工代碼] varchar(200) NULL,
+    [員工姓名] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [部門名稱] (
+    [部門代碼] varchar(200) NULL,
+    [部門名稱] nvarchar(400) NULL
 )
 
 GO

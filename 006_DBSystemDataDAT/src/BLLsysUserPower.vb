@@ -71,6 +71,7 @@ Public Class BLLsysUserPower
 			myCmMd.Add(parPowEditDTimeMD)
 
 		RetuenChk = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, myCmMd, DALsysUserPower.GetEditSql)
+		objDataCm = parSqlCm : objDataTrans = parSqlTrans : objDataCn = parSqlCn
 		Try
 			Call DBSQLTool.GetDBVal(objDataCm)
 			If RetuenChk Then
@@ -125,6 +126,7 @@ Public Class BLLsysUserPower
 			myCmMd.Add(parPowEditDTimeMD)
 
 		RetuenChk = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, myCmMd, DALsysUserPower.GetInsertSql)
+		objDataCm = parSqlCm : objDataTrans = parSqlTrans : objDataCn = parSqlCn
 		Try
 			Call DBSQLTool.GetDBVal(objDataCm)
 			If RetuenChk Then
@@ -171,6 +173,7 @@ Public Class BLLsysUserPower
 			myCmMd.Add(parPK_grpNoMD)
 
 		RetuenChk = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, myCmMd, DALsysUserPower.GetDeleteSql)
+		objDataCm = parSqlCm : objDataTrans = parSqlTrans : objDataCn = parSqlCn
 		Try
 			Call DBSQLTool.GetDBVal(objDataCm)
 			If RetuenChk Then

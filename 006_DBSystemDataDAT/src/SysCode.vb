@@ -122,7 +122,7 @@ Public Class SysCode
                     " Left Join sysMenuBase B ON A.PK_mnuNo = B.PK_MnuNo " & _
                     " Where 1=1 "
         If parGroupID <> Nothing Then strSelect &= " And A.PK_grpNo ='" & parGroupID.Replace("'", "''") & "' "
-        If parUnitID <> Nothing Then strSelect &= " And A.PK_mnuNo = '" & parUnitID.Replace("'", "''") & "%' "
+        If parUnitID <> Nothing Then strSelect &= " And A.PK_mnuNo Like '" & parUnitID.Replace("'", "''") & "%' "
 
         If parWhereTxt <> Nothing Then strSelect &= parWhereTxt
 
@@ -174,7 +174,7 @@ Public Class SysCode
     ''' <summary> 選單產生程式 </summary>
     Public Shared Function GetMenuSql(Optional ByVal parField As String = Nothing, Optional ByVal parStaffID As String = Nothing, Optional ByVal parLoginID As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As String
         Dim strSql As String
-        strSql += "  Select DISTINCT UP.PK_usrNo, GD.PK_mnuNo, MB.mnuName , (CASE WHEN ISNULL(MB.mnuUrl, '') <> '' AND isnull(MB.mnuMode, '') <> '' Then  ISNULL(MB.mnuUrl,'') + '?mnuID' + MB.PK_mnuNo + '&' + isnull(MB.mnuMode, '')   When ISNULL(MB.mnuUrl, '')<>'' Then  ISNULL(MB.mnuUrl, '') + '?mnuID' + MB.PK_mnuNo  ELSE '' END) AS mnuUrl  " & _
+        strSql += "  Select DISTINCT UP.PK_usrNo, GD.PK_mnuNo, MB.mnuName , (CASE WHEN ISNULL(MB.mnuUrl, '') <> '' AND isnull(MB.mnuMode, '') <> '' Then  ISNULL(MB.mnuUrl,'') + '?mnuID=' + MB.PK_mnuNo + '&' + isnull(MB.mnuMode, '')   When ISNULL(MB.mnuUrl, '')<>'' Then  ISNULL(MB.mnuUrl, '') + '?mnuID=' + MB.PK_mnuNo  ELSE '' END) AS mnuUrl  " & _
                     " FROM sysUserPower UP " & _
                     " INNER JOIN sysGroupName GN ON UP.PK_grpNo = GN.PK_grpNo " & _
                     " INNER JOIN sysGroupData GD ON GN.PK_grpNo = GD.PK_grpNo " & _
