@@ -60,7 +60,7 @@ Namespace ToolsFun
             Return n
         End Function
 
-        ''' <summary>The first row as a column-name to value list; Nothing when the query returns no row.</summary>
+        ''' <summary>The first row as a column-name to value list; an empty list when the query returns no row, so row("col") gives Nothing.</summary>
         Public Function GetDbRow(ByVal SQL As String, Optional ByVal Params As IEnumerable = Nothing, Optional ByRef Conn As SqlConnection = Nothing,
                                  Optional ByRef Transaction As SqlTransaction = Nothing, Optional ByVal TimeOut As Integer = -1) As SortedList
             Return GetDbRow(NewCommand(SQL, Params), Conn, Transaction, TimeOut)
@@ -69,8 +69,8 @@ Namespace ToolsFun
         Public Function GetDbRow(ByVal Cmd As SqlCommand, Optional ByRef Conn As SqlConnection = Nothing,
                                  Optional ByRef Transaction As SqlTransaction = Nothing, Optional ByVal TimeOut As Integer = -1) As SortedList
             Dim dt As DataTable = GetDbTable(Cmd, Conn, Transaction, TimeOut)
-            If dt.Rows.Count = 0 Then Return Nothing
             Dim row As New SortedList(StringComparer.OrdinalIgnoreCase)
+            If dt.Rows.Count = 0 Then Return row
             For Each col As DataColumn In dt.Columns
                 row(col.ColumnName) = dt.Rows(0)(col)
             Next
