@@ -1908,6 +1908,8 @@ CREATE TABLE [codBaseItems] (
 GO
 CREATE TABLE [codBgtGroup] (
     [codCodeVer] varchar(200) NULL,
+    [grpAliasName] nvarchar(400) NULL,
+    [grpAliasNo] int NULL,
     [grpCode] varchar(200) NULL,
     [grpCreateDate] datetime NULL,
     [grpName] nvarchar(400) NULL,
@@ -1917,11 +1919,33 @@ CREATE TABLE [codBgtGroup] (
 GO
 CREATE TABLE [codBgtOrigin] (
     [codCodeVer] varchar(200) NULL,
+    [orgAliasName] nvarchar(400) NULL,
+    [orgAliasNo] int NULL,
     [orgCode] varchar(200) NULL,
     [orgCreateDate] datetime NULL,
     [orgName] nvarchar(400) NULL,
     [orgStopDate] datetime NULL,
     [orgStopFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [codBgtPlanCode] (
+    [codCodeVer] varchar(200) NULL,
+    [plnAccKind] varchar(200) NULL,
+    [plnAliasName] nvarchar(400) NULL,
+    [plnAliasNo] int NULL,
+    [plnAliasNo1] int NULL,
+    [plnCheckNo] int NULL,
+    [plnCodeFinal] varchar(200) NULL,
+    [plnCodeKind] varchar(200) NULL,
+    [plnCodeSide] varchar(200) NULL,
+    [plnCodeType] varchar(200) NULL,
+    [plnCreateDate] datetime NULL,
+    [plnLevel] smallint NULL,
+    [plnLevelEnd] varchar(200) NULL,
+    [plnPlanCode] varchar(200) NULL,
+    [plnPlanName] nvarchar(400) NULL,
+    [plnStopDate] datetime NULL,
+    [plnStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codBizName] (
@@ -1942,14 +1966,20 @@ CREATE TABLE [codCostKind] (
 GO
 CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
+    [depCtrlAllFlag] varchar(200) NULL,
+    [dptAliasName] nvarchar(400) NULL,
     [dptAliasNo] int NULL,
+    [dptBgtFlag] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
     [dptLevel] smallint NULL,
     [dptName] nvarchar(400) NULL,
     [dptStopDate] datetime NULL,
     [dptStopFlag] varchar(200) NULL,
-    [dptYear] smallint NULL
+    [dptTeamFlag] varchar(200) NULL,
+    [dptWorkFlag] varchar(200) NULL,
+    [dptYear] smallint NULL,
+    [teaCode] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepBiz] (
@@ -2215,6 +2245,25 @@ CREATE TABLE [codSubsidyOutlay] (
     [codCodeVer] varchar(200) NULL
 )
 GO
+CREATE TABLE [codSumCode] (
+    [codCodeVer] varchar(200) NULL,
+    [cscCreateDate] datetime NULL,
+    [cscGroupCode] varchar(200) NULL,
+    [cscOutlayCode] varchar(200) NULL,
+    [cscPlanCode] varchar(200) NULL,
+    [cscPlanSubCode] varchar(200) NULL,
+    [cscStopDate] datetime NULL,
+    [cscStopFlag] varchar(200) NULL,
+    [cscValOutlayCode] varchar(200) NULL,
+    [cscValPlanCode] varchar(200) NULL,
+    [cscValPlanSubCode] varchar(200) NULL,
+    [cscValRangeKind] varchar(200) NULL,
+    [cscValSideKind] varchar(200) NULL,
+    [cscValSign] varchar(200) NULL,
+    [cscValWorkCode] varchar(200) NULL,
+    [cscWorkCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [codTeamName] (
     [teaCode] varchar(200) NULL,
     [teaName] nvarchar(400) NULL
@@ -2441,23 +2490,79 @@ CREATE TABLE [cysalinRptInputDataM] (
 )
 GO
 CREATE TABLE [ebsAgent] (
+    [ageAccAdmName] nvarchar(400) NULL,
+    [ageAccDBIP] varchar(200) NULL,
+    [ageAccDBName] varchar(200) NULL,
+    [ageAccDBPass] varchar(200) NULL,
+    [ageAccDBUserID] varchar(200) NULL,
+    [ageAgentAddr] nvarchar(400) NULL,
+    [ageAgentAdm] nvarchar(400) NULL,
     [ageAgentName] nvarchar(400) NULL,
     [ageAgentNo] int NULL,
-    [ageSysName] nvarchar(400) NULL
+    [ageAgentOrderNo] int NULL,
+    [ageAgentTel] varchar(200) NULL,
+    [ageAgentType] varchar(200) NULL,
+    [ageCityName] nvarchar(400) NULL,
+    [ageCreateDate] datetime NULL,
+    [ageMarkName] nvarchar(400) NULL,
+    [ageStopDate] datetime NULL,
+    [ageStopFlag] varchar(200) NULL,
+    [ageSysKind] varchar(200) NULL,
+    [ageSysName] nvarchar(400) NULL,
+    [ageUserEmail] varchar(200) NULL,
+    [ageUserName] nvarchar(400) NULL,
+    [ageUserTel] varchar(200) NULL
 )
 GO
 CREATE TABLE [ebsDataSour] (
     [dtsCreateDate] datetime NULL,
+    [dtsDataAloneFlag] varchar(200) NULL,
+    [dtsDataApDTime] datetime NULL,
+    [dtsDataApName] varchar(200) NULL,
+    [dtsDataApVer] varchar(200) NULL,
+    [dtsDataDesc] nvarchar(400) NULL,
+    [dtsDataDir] varchar(200) NULL,
+    [dtsDataName] nvarchar(400) NULL,
+    [dtsDataParam] varchar(200) NULL,
+    [dtsDataSourNo] varchar(200) NULL,
     [dtsStopDate] datetime NULL,
     [dtsStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [estAccCode] (
+    [accAccKind] varchar(200) NULL,
+    [accAliasName] nvarchar(400) NULL,
+    [accAliasNo] int NULL,
+    [accCheckNo] int NULL,
+    [accCodeKind] varchar(200) NULL,
+    [accCodeType] varchar(200) NULL,
     [accCodeVer] varchar(200) NULL,
+    [accCreateDate] datetime NULL,
+    [accMainCode] varchar(200) NULL,
+    [accMapMainCode] varchar(200) NULL,
+    [accMapPlanCode] varchar(200) NULL,
+    [accMapWorkCode] varchar(200) NULL,
     [accOutlayCode] varchar(200) NULL,
     [accPlanCode] varchar(200) NULL,
+    [accStopDate] datetime NULL,
+    [accStopFlag] varchar(200) NULL,
     [accTeaCode] varchar(200) NULL,
+    [accWorkCode] varchar(200) NULL,
+    [ageAgentNo] int NULL,
     [polTeamKind] varchar(200) NULL
+)
+GO
+CREATE TABLE [estBgtMenu] (
+    [ageAgentNo] int NULL,
+    [pmuDataSourNo] varchar(200) NULL,
+    [pmuPageCnt] int NULL,
+    [pmuPageKind] varchar(200) NULL,
+    [pmuPageLevel] smallint NULL,
+    [pmuPageName] nvarchar(400) NULL,
+    [pmuPageNo] varchar(200) NULL,
+    [pmuPageOrdNo] int NULL,
+    [pmuPageStart] int NULL,
+    [pmuPageYear] smallint NULL
 )
 GO
 CREATE TABLE [ficEntrustData] (
