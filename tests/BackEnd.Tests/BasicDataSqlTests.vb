@@ -6,6 +6,11 @@ Public Class BasicDataSqlTests
         Return String.Join("|", dt.Rows.Cast(Of DataRow)().Select(Function(r) r(name) & ""))
     End Function
 
+    ''' <summary>The Code=Name pairs of a code list, in Code order.</summary>
+    Private Shared Function Pairs(ByVal dt As DataTable) As String
+        Return String.Join("|", dt.Select("", "Code").Select(Function(r) r("Code") & "=" & r("Name")))
+    End Function
+
     <Fact>
     Public Sub LooksUpTheBudgetBasicCodes()
         Db.Exec("INSERT INTO codBgtOrigin (codCodeVer, orgCode, orgName) VALUES (7011, '71', N'中央'), (7011, '72', N'地方')")
@@ -86,10 +91,8 @@ Public Class BasicDataSqlTests
     <Fact>
     Public Sub ListsThePlanAndOutlayCodesOfADepartment()
         AddDepartmentCodes(7041)
-        Dim plans As DataTable = AccCodeData.GetDepPlanDT(parOulYear:=7041, parDepCode:="7101", parJoinFlag:=":", parAgentNo:="7004")
-        Assert.Equal("7041:71=71 一般行政|7041:7101=7101 一般行政－行政管理", String.Join("|", plans.Rows.Cast(Of DataRow)().Select(Function(r) r("Code") & "=" & r("Name"))))
-        Dim outlays As DataTable = AccCodeData.GetAccOutlayCodeDT("7101", oulYear:=7041)
-        Assert.Equal("7041:71=業務費|7041:7101=業務費－旅費", String.Join("|", outlays.Select("", "Code").Select(Function(r) r("Code") & "=" & r("Name"))))
+        Assert.Equal("7041:71=71 一般行政|7041:7101=7101 一般行政－行政管理", Pairs(AccCodeData.GetDepPlanDT(parOulYear:=7041, parDepCode:="7101", parJoinFlag:=":", parAgentNo:="7004")))
+        Assert.Equal("7041:71=業務費|7041:7101=業務費－旅費", Pairs(AccCodeData.GetAccOutlayCodeDT("7101", oulYear:=7041)))
     End Sub
 
     <Fact>
@@ -98,5 +101,15 @@ Public Class BasicDataSqlTests
         Assert.Equal("7042:71|7042:7101|7042:7102", Col(AccCodeData.GetDepPlanDT(parOulYear:=7042, parDepCode:="7199", parJoinFlag:=":", parAgentNo:="7004"), "Code"))
         Assert.Equal("7042:71|7042:7101|7042:7102", Col(AccCodeData.GetAccOutlayCodeDT("7199", oulYear:=7042), "Code"))
         Assert.Equal(0, AccCodeData.GetDepPlanDT(parOulYear:=7042, parDepCode:="7199", parAgentNo:="7004", OnlyAccPlanFlag:=True).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub WithoutAYearTheLatestCodeVersionUpToTheWorkYearIsUsed()
+        Dim year As Integer = ToolsFun.WebDateFun.GetWorkCYear()
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName, oulLevel) VALUES (@p0, '7051', N'新版', 1), (@p1, '7051', N'舊版', 1)", year, year - 1)
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES (@p0, '7051', N'新計畫', 1), (@p1, '7051', N'舊計畫', 1)", year, year - 1)
+        Db.Exec("INSERT INTO estAccCode (ageAgentNo, accTeaCode, accCodeVer, accPlanCode, accOutlayCode) VALUES (7005, '7151', @p0, '7051', '7051'), (7005, '7151', @p1, '7051', '7051')", year, year - 1)
+        Assert.Equal(year & ":7051=新版", Pairs(AccCodeData.GetAccOutlayCodeDT("7151")))
+        Assert.Equal(year & ":7051=7051 新計畫", Pairs(AccCodeData.GetDepPlanDT(parDepCode:="7151", parJoinFlag:=":", parAgentNo:="7005")))
     End Sub
 End Class
