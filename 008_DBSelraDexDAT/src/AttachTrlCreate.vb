@@ -82,7 +82,7 @@ Public Class AttachTrlCreate
             Dim i As Integer = 0,
                     j As Integer = 0
             strDetailContent = ""
-            Dim dataDisplayMaxRow As Integer = parDT.Rows.Count / 2
+            Dim dataDisplayMaxRow As Integer = parDT.Rows.Count \ 2
             If parDT.Rows.Count Mod 2 > 0 Then dataDisplayMaxRow += 1
             ' Each column holds at least seven rows, so up to seven items stay in the left column;
             ' ten items give seven left and three right.

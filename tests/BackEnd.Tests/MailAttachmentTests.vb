@@ -1,6 +1,7 @@
 Imports System.IO
 Imports DB.SelraDex.DAT
 
+<Collection("Database")>
 Public Class MailAttachmentTests
     Shared Sub New()
         Directory.CreateDirectory(Path.Combine(WebContext.Site, "Report"))
@@ -40,6 +41,48 @@ Public Class MailAttachmentTests
         Dim xml As String = AttachTrlCreate.GetMailAttachmentFile(Items(3))
 
         Assert.Equal(8, System.Text.RegularExpressions.Regex.Matches(xml, "<Row>").Count)
+        Assert.Contains("ss:ExpandedRowCount=""16""", xml)
+    End Sub
+
+    <Fact>
+    Public Sub MoreThanFourteenItemsSplitHalfAndHalf()
+        WebContext.Open()
+        Dim xml As String = AttachTrlCreate.GetMailAttachmentFile(Items(15)).Replace(vbLf, " ")
+
+        ' Fifteen items: eight rows, item 9 beside item 1 and nothing beside item 8.
+        Assert.Equal(8, System.Text.RegularExpressions.Regex.Matches(xml, "<Row>").Count)
+        Assert.Matches("項目1</Data>.*?100</Data>.*?項目9</Data>.*?900</Data>", xml)
+        Assert.Matches("項目8</Data>.*?800</Data></Cell>\s*<Cell ss:StyleID=""s54""><Data ss:Type=""String""></Data>", xml)
+        Assert.Contains("ss:ExpandedRowCount=""24""", xml)
+    End Sub
+
+    <Fact>
+    Public Sub GroupRowGivesTheTotalAndASingleRowMakesAOneItemNotice()
+        WebContext.Open()
+        Dim dt As DataTable = Items(2)
+        Dim groupTable As New DataTable
+        groupTable.Columns.Add("匯款金額")
+        Dim xml As String = AttachTrlCreate.GetMailAttachmentFile(dt, groupTable.Rows.Add("1500"))
+        Assert.Contains("<Total>1500</Total>", xml)
+        Assert.Contains("項目2</Data>", xml)
+
+        xml = AttachTrlCreate.GetMailAttachmentFile(dt.Rows(1))
+        Assert.Contains("<Emp>E001 陳小明 會計室</Emp><Paid>113/06/03</Paid><Total>200</Total>", xml)
+        Assert.Contains("> 項目2</Data></Cell>", xml)
+        Assert.DoesNotContain("項目1", xml)
+        Assert.Equal(8, System.Text.RegularExpressions.Regex.Matches(xml, "<Row>").Count)
+        Assert.Contains("ss:ExpandedRowCount=""16""", xml)
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyTableGivesABlankNotice()
+        WebContext.Open()
+        Dim dt As DataTable = Items(0)
+        Dim xml As String = AttachTrlCreate.GetMailAttachmentFile(dt)
+
+        ' The code adds a blank row to the caller's table and fills the notice from it.
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Contains("<Agent></Agent><When>0年0月</When><Emp>  </Emp><Paid></Paid><Total>0</Total><Memo></Memo>", xml)
         Assert.Contains("ss:ExpandedRowCount=""16""", xml)
     End Sub
 End Class
