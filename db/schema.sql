@@ -1404,6 +1404,11 @@ CREATE TABLE [basBankDFTop] (
     [UseFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [basBaseData] (
+    [sysName] nvarchar(400) NULL,
+    [sysOrgName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [basEmployee] (
     [empBirthday] smallint NULL,
     [empEMail] varchar(200) NULL,
@@ -2065,9 +2070,9 @@ CREATE TABLE [codPlanCode] (
     [plnAbatedKind] varchar(200) NULL,
     [plnAccKind] varchar(200) NULL,
     [plnAliasName] nvarchar(400) NULL,
-    [plnAliasNo] int NULL,
-    [plnAliasNo1] int NULL,
-    [plnAliasNo2] int NULL,
+    [plnAliasNo] varchar(200) NULL,
+    [plnAliasNo1] varchar(200) NULL,
+    [plnAliasNo2] varchar(200) NULL,
     [plnAliasNo3] varchar(200) NULL,
     [plnCategory] varchar(200) NULL,
     [plnCheckNo] int NULL,
