@@ -33,6 +33,7 @@ static class Functions
         cn.CreateFunction("tsql_replicate", (object s, object n) => s == null || n == null ? null : string.Concat(Enumerable.Repeat(Text(s), Math.Max(0, System.Convert.ToInt32(n, Inv)))), isDeterministic: true);
         cn.CreateFunction("tsql_space", (object n) => n == null ? null : new string(' ', Math.Max(0, System.Convert.ToInt32(n, Inv))), isDeterministic: true);
         cn.CreateFunction("tsql_str", (object v, object len, object dec) => Str(v, len, dec), isDeterministic: true);
+        cn.CreateFunction("tsql_num", (object v) => v is string s ? (s.Trim().Length == 0 ? 0L : double.TryParse(s.Trim(), NumberStyles.Float, Inv, out _) ? Number(v) : v) : v, isDeterministic: true);
         cn.CreateFunction("tsql_text", (object v) => Convert2.ToText(v), isDeterministic: true);
         cn.CreateFunction("tsql_floor", (object v) => v switch { null => null, long l => l, _ => (object)Math.Floor(System.Convert.ToDouble(v, Inv)) }, isDeterministic: true);
         cn.CreateFunction("tsql_ceiling", (object v) => v switch { null => null, long l => l, _ => (object)Math.Ceiling(System.Convert.ToDouble(v, Inv)) }, isDeterministic: true);
@@ -48,7 +49,8 @@ static class Functions
         cn.CreateFunction("tsql_ident_current", (string table) => engine.IdentCurrent(table), isDeterministic: false);
         cn.CreateFunction("tsql_nextid", (string table) => engine.NextIdentity(table), isDeterministic: false);
         cn.CreateFunction("tsql_object_id", (string name) => engine.ObjectId(name), isDeterministic: false);
-        cn.CreateFunction("tsql_udf", (string name, object[] args) => engine.CallFunction(name, args), isDeterministic: false);
+        // Variadic (only a Func of object[] is): the function's name, then its arguments.
+        cn.CreateFunction("tsql_udf", (object[] args) => engine.CallFunction((string)args[0], args.Skip(1).ToArray()), isDeterministic: false);
     }
 
     static string Text(object v) => Convert2.ToText(v);

@@ -118,7 +118,11 @@ sealed class Translator
             var sb = new StringBuilder("SELECT ");
             if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Append("DISTINCT ");
             string from = "";
-            if (s.FromClause != null) from = " FROM " + string.Join(", ", s.FromClause.TableReferences.Select(TableRef));
+            // FROM, WHERE and GROUP BY see the rows' own values; rolled-up columns are NULL only in the select list, HAVING and ORDER BY.
+            var rolled = _rolledUp;
+            _rolledUp = null;
+            try { if (s.FromClause != null) from = " FROM " + string.Join(", ", s.FromClause.TableReferences.Select(TableRef)); }
+            finally { _rolledUp = rolled; }
             cols = new List<OutColumn>();
             var elems = new List<string>();
             int n = 0;
@@ -149,13 +153,18 @@ sealed class Translator
                 n++;
             }
             sb.Append(string.Join(", ", elems)).Append(from);
-            if (s.WhereClause != null) sb.Append(" WHERE ").Append(Bool(s.WhereClause.SearchCondition));
-            if (s.GroupByClause != null)
-                sb.Append(" GROUP BY ").Append(string.Join(", ", s.GroupByClause.GroupingSpecifications.Select(g => g switch
-                {
-                    ExpressionGroupingSpecification eg => Expr(eg.Expression),
-                    _ => throw new SqlError(102, "Unsupported GROUP BY form " + g.GetType().Name)
-                })));
+            _rolledUp = null;
+            try
+            {
+                if (s.WhereClause != null) sb.Append(" WHERE ").Append(Bool(s.WhereClause.SearchCondition));
+                if (s.GroupByClause != null)
+                    sb.Append(" GROUP BY ").Append(string.Join(", ", s.GroupByClause.GroupingSpecifications.Select(g => g switch
+                    {
+                        ExpressionGroupingSpecification eg => Expr(eg.Expression),
+                        _ => throw new SqlError(102, "Unsupported GROUP BY form " + g.GetType().Name)
+                    })));
+            }
+            finally { _rolledUp = rolled; }
             if (s.HavingClause != null) sb.Append(" HAVING ").Append(Bool(s.HavingClause.SearchCondition));
             sb.Append(OrderBy(s.OrderByClause, false));
             sb.Append(Top(s.TopRowFilter));
@@ -189,7 +198,11 @@ sealed class Translator
         }));
     }
 
-    /// <summary>GROUP BY ... WITH ROLLUP as the union of its grouping levels; GROUPING(col) is 1 on rows where col is rolled up.</summary>
+    /// <summary>
+    /// GROUP BY ... WITH ROLLUP as the union of its grouping levels; GROUPING(col) is 1 on rows where col is rolled up.
+    /// With ORDER BY, each level also carries every grouped expression (__g#) and its GROUPING flag (__r#) as hidden
+    /// columns, so the outer query can order by them; the visible columns are __v# inside.
+    /// </summary>
     string Rollup(QuerySpecification s, out List<OutColumn> cols)
     {
         var groups = new List<ScalarExpression>();
@@ -198,29 +211,60 @@ sealed class Translator
             if (g is ExpressionGroupingSpecification eg) groups.Add(eg.Expression);
             else if (g is RollupGroupingSpecification rg) groups.AddRange(rg.Arguments.Select(a => ((ExpressionGroupingSpecification)a).Expression));
         }
+        bool ordered = s.OrderByClause != null;
+        var names = s.SelectElements.Select(e => e is SelectScalarExpression se ? se.ColumnName?.Value ?? (se.Expression is ColumnReferenceExpression cr && cr.ColumnType == ColumnType.Regular ? cr.MultiPartIdentifier.Identifiers.Last().Value : "") : null).ToList();
+        static IdentifierOrValueExpression Name(string n) => new() { Identifier = new Identifier { Value = n } };
         var parts = new List<string>();
         cols = null;
+        var saved = _rolledUp;
         for (int level = groups.Count; level >= 0; level--)
         {
             var rolled = new HashSet<string>(groups.Skip(level).Select(ExprKey));
             _rolledUp = rolled;
             var copy = new QuerySpecification { UniqueRowFilter = s.UniqueRowFilter, FromClause = s.FromClause, WhereClause = s.WhereClause, HavingClause = s.HavingClause };
-            foreach (var e in s.SelectElements) copy.SelectElements.Add(e);
+            for (int i = 0; i < s.SelectElements.Count; i++)
+                copy.SelectElements.Add(ordered && s.SelectElements[i] is SelectScalarExpression se ? new SelectScalarExpression { Expression = se.Expression, ColumnName = Name("__v" + i) } : s.SelectElements[i]);
+            if (ordered)
+                for (int j = 0; j < groups.Count; j++)
+                {
+                    copy.SelectElements.Add(new SelectScalarExpression { Expression = j < level ? groups[j] : new NullLiteral(), ColumnName = Name("__g" + j) });
+                    copy.SelectElements.Add(new SelectScalarExpression { Expression = new IntegerLiteral { Value = j < level ? "0" : "1" }, ColumnName = Name("__r" + j) });
+                }
             if (level > 0)
             {
                 copy.GroupByClause = new GroupByClause();
                 foreach (var g in groups.Take(level)) copy.GroupByClause.GroupingSpecifications.Add(new ExpressionGroupingSpecification { Expression = g });
             }
             try { parts.Add(QuerySpec(copy, out var c, false)); cols ??= c; }
-            finally { _rolledUp = null; }
+            finally { _rolledUp = saved; }
         }
         string sql = string.Join(" UNION ALL ", parts);
-        if (s.OrderByClause != null) sql = "SELECT * FROM (" + sql + ")" + OrderBy(s.OrderByClause, true);
-        return sql;
+        if (!ordered) return sql;
+        cols = cols.Take(s.SelectElements.Count).ToList();
+        for (int i = 0; i < cols.Count; i++) if (names[i] != null) cols[i].Name = names[i];
+        var outer = cols.Select((c, i) => names[i] == null ? Q(c.Name) : Q("__v" + i) + " AS " + Q(names[i].Length == 0 ? "__c" + i : names[i]));
+        _rollupOrder = groups.Select((g, j) => (Key: ExprKey(g), j)).GroupBy(x => x.Key).ToDictionary(x => x.Key, x => x.First().j);
+        try
+        {
+            return "SELECT " + string.Join(", ", outer) + " FROM (" + sql + ") ORDER BY " + string.Join(", ", s.OrderByClause.OrderByElements.Select(e =>
+                (_rollupOrder.TryGetValue(ExprKey(e.Expression), out int j) ? Q("__g" + j) : Expr(e.Expression)) + (e.SortOrder == SortOrder.Descending ? " DESC" : "")));
+        }
+        finally { _rollupOrder = null; }
     }
 
     HashSet<string> _rolledUp;
-    static string ExprKey(ScalarExpression e) => e is ColumnReferenceExpression c ? c.MultiPartIdentifier.Identifiers.Last().Value.ToLowerInvariant() : e.ToString();
+    Dictionary<string, int> _rollupOrder;     // the ORDER BY of a rollup: grouped expression -> its hidden columns' number
+
+    /// <summary>How a grouped expression is known: a column by its name, anything else by its text.</summary>
+    static string ExprKey(ScalarExpression e)
+    {
+        if (e is ColumnReferenceExpression c) return c.MultiPartIdentifier.Identifiers.Last().Value.ToLowerInvariant();
+        if (e.ScriptTokenStream == null || e.FirstTokenIndex < 0) return e.ToString();
+        var sb = new StringBuilder();
+        for (int i = e.FirstTokenIndex; i <= e.LastTokenIndex; i++)
+            if (e.ScriptTokenStream[i].TokenType != TSqlTokenType.WhiteSpace) sb.Append(e.ScriptTokenStream[i].Text);
+        return sb.ToString().ToLowerInvariant();
+    }
 
     // ---------- FROM ----------
 
@@ -392,6 +436,7 @@ sealed class Translator
         if (c.ColumnType == ColumnType.Wildcard) return "*";
         var ids = c.MultiPartIdentifier.Identifiers;
         if (_rolledUp != null && _rolledUp.Contains(ids.Last().Value.ToLowerInvariant())) return "NULL";
+        if (_rollupOrder != null) return _rollupOrder.TryGetValue(ids.Last().Value.ToLowerInvariant(), out int g) ? Q("__g" + g) : Q(ids.Last().Value);
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
@@ -460,6 +505,14 @@ sealed class Translator
         if (f.CallTarget is MultiPartIdentifierCallTarget || _engine.Function(f.FunctionName.Value) != null && !BuiltIns.Contains(name))
             return "tsql_udf(" + Lit(f.FunctionName.Value) + (a.Count > 0 ? ", " : "") + string.Join(", ", a.Select(Expr)) + ")";
         string over = f.OverClause != null ? Over(f.OverClause) : "";
+        // An aggregate reads the rows' own values, also of a rolled-up column.
+        if (name is "COUNT" or "SUM" or "AVG" or "MAX" or "MIN" && _rolledUp != null)
+        {
+            var rolled = _rolledUp;
+            _rolledUp = null;
+            try { return Function(f); }
+            finally { _rolledUp = rolled; }
+        }
         switch (name)
         {
             case "ISNULL": return "IFNULL(" + A(0) + ", " + A(1) + ")";
@@ -501,7 +554,9 @@ sealed class Translator
             case "OBJECT_ID": return "tsql_object_id(" + A(0) + ")";
             case "DB_NAME": return Lit(_session.Database);
             case "USER_NAME": case "SUSER_SNAME": case "SUSER_NAME": case "CURRENT_USER": return Lit(_session.User);
-            case "GROUPING": return _rolledUp != null && _rolledUp.Contains(ExprKey(a[0])) ? "1" : "0";
+            case "GROUPING":
+                if (_rollupOrder != null) return _rollupOrder.TryGetValue(ExprKey(a[0]), out int g) ? Q("__r" + g) : "0";
+                return _rolledUp != null && _rolledUp.Contains(ExprKey(a[0])) ? "1" : "0";
             case "COUNT":
                 if (a.Count == 1 && a[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard }) return "count(*)" + over;
                 return "count(" + (f.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + A(0) + ")" + over;
@@ -598,13 +653,16 @@ sealed class Translator
         }
     }
 
-    /// <summary>A comparison; when one side is a date and the other is text, the text is read as a date first.</summary>
+    /// <summary>A comparison; when one side is a date or a number and the other is text, the text is read as a date or number first.</summary>
     string Compare(ScalarExpression a, ScalarExpression b, string op)
     {
         var ta = TypeOf(a); var tb = TypeOf(b);
         string l = Expr(a), r = Expr(b);
         if (ta != null && ta.IsDate && (tb == null || !tb.IsDate)) r = "tsql_convert('datetime', " + r + ", NULL, 0)";
         else if (tb != null && tb.IsDate && (ta == null || !ta.IsDate)) l = "tsql_convert('datetime', " + l + ", NULL, 0)";
+        // Text against a number: the text side is read as a number (data type precedence).
+        else if (ta is { IsNumeric: true } && tb is { IsString: true }) r = "tsql_num(" + r + ")";
+        else if (tb is { IsNumeric: true } && ta is { IsString: true }) l = "tsql_num(" + l + ")";
         return l + op + r;
     }
 
