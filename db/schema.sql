@@ -2225,6 +2225,11 @@ CREATE TABLE [codTeamName] (
     [teaName] nvarchar(400) NULL
 )
 GO
+CREATE TABLE [codTrlKind] (
+    [codTrlKindCode] varchar(200) NULL,
+    [codTrlKindName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [codTrlMember] (
     [acmYear] smallint NULL,
     [ctmDelegateFlag] varchar(200) NULL,
