@@ -14,7 +14,8 @@ CREATE TABLE [actAccCode] (
     [accOutlayCode] varchar(200) NULL,
     [accPlanCode] varchar(200) NULL,
     [accStopDate] datetime NULL,
-    [accStopFlag] varchar(200) NULL
+    [accStopFlag] varchar(200) NULL,
+    [polTeamKind] varchar(200) NULL
 )
 GO
 CREATE TABLE [actDtlExtra] (
