@@ -482,7 +482,6 @@ CREATE TABLE [actPay] (
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
     [acvOutlayYear] smallint NULL,
-    [acvPlanCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -530,6 +529,7 @@ CREATE TABLE [actPay1] (
     [acpPayName] nvarchar(400) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmNo1] int NULL,
+    [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
@@ -1042,6 +1042,7 @@ CREATE TABLE [actPayVisa1] (
     [acvExchPassDate1] varchar(200) NULL,
     [acvExchPassNo] int NULL,
     [acvExchPassNo1] int NULL,
+    [FK_DetailNo] int NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo], [acpPayNo1], [acvSubNo1])
 )
 GO
@@ -1942,7 +1943,7 @@ CREATE TABLE [codCostKind] (
 GO
 CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
-    [dptAliasNo] int NULL,
+    [dptAliasNo] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
     [dptLevel] smallint NULL,
@@ -2350,6 +2351,12 @@ CREATE TABLE [cysalinEstimate] (
     [cysalinYear] smallint NULL
 )
 GO
+CREATE TABLE [cysalinFeePlanCode] (
+    [PK_AllSubject] varchar(200) NULL,
+    [codCodeVer] varchar(200) NULL,
+    [plnPlanCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [cysalinInspect] (
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
@@ -2360,6 +2367,7 @@ CREATE TABLE [cysalinInspect] (
 )
 GO
 CREATE TABLE [cysalinPay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
@@ -2386,6 +2394,7 @@ CREATE TABLE [cysalinPayDtl] (
 )
 GO
 CREATE TABLE [cysalinPrePay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinDecideNo] int NULL,
     [cysalinPassFlag] varchar(200) NULL,
@@ -2438,6 +2447,21 @@ CREATE TABLE [cysalinRptInputDataM] (
     [cysalinOtherNumTot] varchar(200) NULL,
     [cysalinSelfNum] varchar(200) NULL,
     [cysalinYear] smallint NULL
+)
+GO
+CREATE TABLE [cysalinTransfer] (
+    [cysalinNewApplyNo] int NULL,
+    [cysalinNewApplySeq] smallint NULL,
+    [cysalinNewApplyWordNum] varchar(200) NULL,
+    [cysalinNewDecideNo] int NULL,
+    [cysalinNewDecideSeq] smallint NULL,
+    [cysalinNewYear] smallint NULL,
+    [cysalinOldApplyNo] int NULL,
+    [cysalinOldApplySeq] smallint NULL,
+    [cysalinOldApplyWordNum] varchar(200) NULL,
+    [cysalinOldDecideNo] int NULL,
+    [cysalinOldDecideSeq] smallint NULL,
+    [cysalinOldYear] smallint NULL
 )
 GO
 CREATE TABLE [ebsAgent] (

@@ -912,13 +912,14 @@ Public Class PayVisaToAccData
                 Using cmDetail As New SqlClient.SqlCommand(strSQL, parSqlCn, parSqlTrans)
                     AddVarCharParameters(cmDetail, dt.Rows(i), "F_DetailSubject", "F_OtherSubject", "F_MakeDate", "F_IsPass", "F_PassDate",
                                          "F_Memo", "F_Payee", "F_PaySource", "F_AdjustMoney", "F_Worker", "F_OrderNo", "F_PayStyle", "F_APaySubject", "acmWordNum")
-                    cmDetail.Parameters.Add("@F_TopSubject", SqlDbType.VarChar).Value = IIf(parSendBgtDepFlag = "1", IIf(dt.Rows(i)("acmBgtUnitNo") & "" = "", dt.Rows(i)("acmWorkUnitNo"), dt.Rows(i)("acmBgtUnitNo")), "") & ""
+                    cmDetail.Parameters.Add("@F_TopSubject", SqlDbType.VarChar).Value = IIf(parSendBgtDepFlag = "1", "U-" & IIf(dt.Rows(i)("acmBgtUnitNo") & "" = "", dt.Rows(i)("acmWorkUnitNo"), dt.Rows(i)("acmBgtUnitNo")), "") & ""
                     cmDetail.ExecuteNonQuery()
                 End Using
             Next
             If blnChkConnect = True Then
                 parSqlTrans.Commit()
             End If
+            Return ""
 
         Catch ex As Exception
             If blnChkConnect = True Then
