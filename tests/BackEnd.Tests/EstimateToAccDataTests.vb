@@ -154,6 +154,26 @@ Public Class EstimateToAccDataTests
     End Sub
 
     <Fact>
+    Public Sub ACashBatchIsSentAndTakenBackUnderItsBatchNumber()
+        SeedPayment(2011)
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmBatchNo, csmMemo) VALUES (113, 2011, '2011', N'第十一批付款')")
+        Db.Exec("INSERT INTO cashDtl1 (csmYear, csmNo, acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo) VALUES (113, 2011, 113, 2011, 1, 0, 0, 0, 0, 113, 1, 1)")
+        AccSysDB.CheckTMAccTable(113)
+        Dim visaNo As Integer
+
+        PayVisaToAccData.ChkAccExchNo(113, parCsmNo:=2011, parNewVisaNo:=visaNo)
+
+        Assert.Equal("2011|第十一批付款|U-A21", Db.Value("SELECT F_DepanNo + '|' + F_MainMemo + '|' + F_ApplyUnit FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
+        Assert.Equal("2011|3000", Db.Value("SELECT F_MakeNo + '|' + CAST(CAST(F_Money AS int) AS varchar(10)) FROM " & Acc & "_AccExch WHERE PFK_MainNo = @p0 AND PK_DetailNo = 101", visaNo))
+        Assert.Equal(visaNo, CInt(Db.Value("SELECT FK_VisaNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 2011")))
+
+        Assert.Equal("", PayVisaToAccData.DeleteAccVisaData(113, parCsmNo:=2011))
+        Assert.Equal(0, Count("_VisaDetail", "PFK_VisaNo = @p0", visaNo))
+        Assert.Equal(0, Count("_VisaMain", "PK_VisaNo = @p0", visaNo))
+        Assert.Equal(DBNull.Value, Db.Value("SELECT FK_VisaNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 2011"))
+    End Sub
+
+    <Fact>
     Public Sub ThePaymentLinesComeAsPaymentLinesConvertedMoneyAndAdjustments()
         SeedPayment(2006)
         Db.Exec("UPDATE actPayVisa SET acvPrePayFlag = '1' WHERE acmYear = 113 AND acmNo = 2006")
