@@ -315,6 +315,8 @@ sealed class Translator
             case QualifiedJoin qj:
             {
                 string l = TableRef(qj.FirstTableReference), r = TableRef(qj.SecondTableReference);
+                // A JOIN B JOIN C ON b-c ON a-b: the inner join is nested in the outer one.
+                if (qj.SecondTableReference is QualifiedJoin or UnqualifiedJoin) r = "(" + r + ")";
                 string kind = qj.QualifiedJoinType switch
                 {
                     QualifiedJoinType.LeftOuter => " LEFT JOIN ",
