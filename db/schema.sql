@@ -1993,10 +1993,9 @@ CREATE TABLE [codCostKind] (
 GO
 CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
-    [dptAliasNo] varchar(200) NULL,
     [depCtrlAllFlag] varchar(200) NULL,
     [dptAliasName] nvarchar(400) NULL,
-    [dptAliasNo] int NULL,
+    [dptAliasNo] varchar(200) NULL,
     [dptBgtFlag] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
