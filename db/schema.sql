@@ -44,6 +44,7 @@ CREATE TABLE [actDtlProd] (
     [acdProdUnit] varchar(200) NULL,
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
     [acmYear] smallint NULL
 )
 GO
@@ -781,6 +782,17 @@ CREATE TABLE [actPayeeMain] (
     [acePassDTime] datetime NULL,
     [acePassMemo] nvarchar(400) NULL,
     PRIMARY KEY ([aceYear], [aceNo])
+)
+GO
+CREATE TABLE [actPayInfor] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpInforData] nvarchar(400) NULL,
+    [acpInforFlag] varchar(200) NULL,
+    [acpInforNo] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayYear] smallint NULL
 )
 GO
 CREATE TABLE [actPayProd] (
@@ -2231,7 +2243,8 @@ CREATE TABLE [codPlanCodePN] (
 )
 GO
 CREATE TABLE [codProdCause] (
-    [prcCode] varchar(200) NULL
+    [prcCode] varchar(200) NULL,
+    [prcName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (

@@ -185,7 +185,7 @@ Public Class ProdSql
            "               On V2.acmYear=IsNull(V1.acmYear,V.acmYear) And V2.acmNo=IsNull(V1.acmNo,V.acmNo) And V2.acvNo=IsNull(V1.acvNo,V.acvNo ) " & vbCrLf &
            "                                                          And V2.acmNo1=IsNull(V1.acmNo1,0) And V2.acvNo1=IsNull(V1.acvNo1,0 )   " & vbCrLf
 
-        If strSQL.IndexOf("MA.") > 0 AndAlso parVisaStageFlag = "1" Then
+        If (strSQL.IndexOf("MA.") > 0 OrElse parWorkUnitNo <> Nothing) AndAlso parVisaStageFlag = "1" Then
             strSQL &= "Left Join actMainAss MA On MA.acmYear=M.acmYear And MA.acmNo=M.acmNo"
         End If
 
