@@ -2256,6 +2256,13 @@ CREATE TABLE [codRankName] (
     [ranName] nvarchar(400) NULL
 )
 GO
+CREATE TABLE [codReportMemo] (
+    [RptYear] smallint NULL,
+    [RptCode] varchar(200) NULL,
+    [rptMemoNo] int NULL,
+    [RptMemo] nvarchar(max) NULL
+)
+GO
 CREATE TABLE [codSubsidyCatName] (
     [SubCatCode] varchar(200) NULL,
     [SubCatLevel] smallint NULL,
@@ -2760,7 +2767,7 @@ CREATE TABLE [ficSubsidyData] (
 )
 GO
 CREATE TABLE [ficSubsidyDataFinal] (
-    [prjYear] money NOT NULL,
+    [prjYear] smallint NOT NULL,
     [prjCaseNo] int NOT NULL,
     [prjCaseNum] varchar(200) NULL,
     [OulName] varchar(200) NULL,
@@ -2815,6 +2822,18 @@ CREATE TABLE [ficSubsidyDataFinal] (
     [SubCatName] nvarchar(400) NULL,
     [acmSubsidyCode] varchar(200) NULL,
     PRIMARY KEY ([prjYear], [prjCaseNo])
+)
+GO
+CREATE TABLE [ficSubsidyMemo] (
+    [memoYear] smallint NOT NULL,
+    [memoNo] int NOT NULL,
+    [Memo] varchar(200) NULL,
+    [memoAliasNo] smallint NULL,
+    [memoShareFlag] varchar(200) NULL,
+    [memoDelFlag] varchar(200) NULL,
+    [memoEditFlag] varchar(200) NULL,
+    [memoShowFlag] varchar(200) NULL,
+    PRIMARY KEY ([memoYear], [memoNo])
 )
 GO
 CREATE TABLE [fileDetail] (
@@ -3148,6 +3167,12 @@ CREATE TABLE [RelSubSidyMemo] (
     [PrjCaseKeys] varchar(200) NOT NULL,
     [MemoKeys] varchar(200) NOT NULL,
     PRIMARY KEY ([ActKeys], [PrjCaseKeys], [MemoKeys])
+)
+GO
+CREATE TABLE [RelSubSidyMemoFinal] (
+    [PrjCaseKeys] varchar(200) NOT NULL,
+    [MemoKeys] varchar(200) NOT NULL,
+    PRIMARY KEY ([PrjCaseKeys], [MemoKeys])
 )
 GO
 CREATE TABLE [rmtCodeRemitKindName] (
