@@ -776,7 +776,7 @@ Public Class Report7
 
             '支用部門名稱
             If parPayName <> vbNullString Then
-                .Append(" And acmPayName LIke @parPayName  " & vbCrLf)
+                .Append(" And EV.PayName LIke @parPayName  " & vbCrLf)
             End If
 
             '流程編號
@@ -788,9 +788,9 @@ Public Class Report7
             If parMoneyKind <> vbNullString Then
                 Select Case parMoneyKind
                     Case "0"
-                        .Append(" And IsNull(Sum(AcpRealPayMoney),0) > 0 " & vbCrLf)
+                        .Append(" And IsNull(AcpRealPayMoney,0) > 0 " & vbCrLf)
                     Case "1"
-                        .Append(" And IsNull(Sum(AcpTempPayMoney),0) > 0 " & vbCrLf)
+                        .Append(" And IsNull(AcpTempPayMoney,0) > 0 " & vbCrLf)
                 End Select
             End If
             .Append(" Order by acvOutlayCode Desc, acmPayName" & vbCrLf)

@@ -86,4 +86,133 @@ Public Class FicEntrustDataFinalTests
         Assert.Equal("Y", DAL.RelSubSidyMemoFinal.DeleteData("113:13033", "113:13032"))
         Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM RelSubSidyMemoFinal WHERE PrjCaseKeys LIKE '113:1303%'")))
     End Sub
+
+    <Fact>
+    Public Sub Report06And07FootnotesFoldTheYearsMemosInAliasOrder()
+        Db.Exec("INSERT INTO ficEntrustMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13062, N'尚未結案', 132), (113, 13061, N'分年付款', 131)")
+        Db.Exec("INSERT INTO ficSubsidyMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13063, N'已繳回結餘', 133)")
+
+        Dim dt As DataTable = Report6.GetAllMemoDT(113)
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(1, CInt(dt.Rows(0)("memoNo")))
+        Dim entrustText As String = CStr(dt.Rows(0)("Memo"))
+        Assert.Contains("註131：分年付款" & vbCrLf & "註132：尚未結案" & vbCrLf, entrustText)
+        Assert.Contains("註133：已繳回結餘" & vbCrLf, CStr(Report7.GetAllMemoDT(113).Rows(0)("Memo")))
+
+        ' Stored twice: the year keeps one footnote row per report.
+        Report6.UpdateCodReportMemo(113)
+        Report6.UpdateCodReportMemo(113)
+        Report7.UpdateCodReportMemo(113)
+        Assert.Equal(1, CInt(Db.Value("SELECT COUNT(*) FROM codReportMemo WHERE RptYear = 113 AND RptCode = '06'")))
+        Assert.Equal(entrustText, Db.Value("SELECT RptMemo FROM codReportMemo WHERE RptYear = 113 AND RptCode = '06'"))
+        Assert.Contains("註133：已繳回結餘", CStr(Db.Value("SELECT RptMemo FROM codReportMemo WHERE RptYear = 113 AND RptCode = '07'")))
+    End Sub
+
+    <Fact>
+    Public Sub Report06ListsEntrustedCasesWithPlanSubtotalsYearTotalsAndBudget()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('113', '13A01', N'委辦計畫甲', 3), ('112', '13A01', N'委辦計畫甲', 3)")
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtMoney, bgtDate) VALUES (113, 13071, 113, '13A01', '0251', 5000000, @p0)", #1/2/2024#)
+        DAL.FicEntrustDataFinal.InsertData(113, 13071, parPayName:="A顧問社", parAcmMemo:="研究案A", parV2Money:=1000000, parContractDate:="2024/03/01",
+                                           parAcpPayMoney:=400000, parAcpTempPayMoney:=100000, parReserveMoney:=500000,
+                                           parAcmWordNum:="13-R6", parAcvOutlayYear:=113, parAcvPlanCode:="13A0101", parAcmBgtYear:=113)
+        DAL.FicEntrustDataFinal.InsertData(113, 13072, parPayName:="B顧問社", parAcmMemo:="研究案B", parV2Money:=600000, parNoV2MoneyFlag:="1",
+                                           parAcpPayMoney:=600000, parAcmWordNum:="13-R6", parAcvOutlayYear:=113, parAcvPlanCode:="13A0102", parAcmBgtYear:=113)
+        DAL.FicEntrustDataFinal.InsertData(113, 13073, parPayName:="C顧問社", parAcmMemo:="研究案C", parAcpPayMoney:=50000,
+                                           parAcmWordNum:="13-R6", parAcvOutlayYear:=112, parAcvPlanCode:="13A0101", parAcmBgtYear:=112)
+
+        Dim dt As DataTable = Report6.ShowRpt06(EDateStr:="113/12/31", SDateStr:="113/01/01", acmYear:=113, acmWordNum:="13-R6")
+
+        Assert.Equal({"研究案A", "研究案B", "小計", "113年度總計", "研究案C", "小計", "112年度總計", "總計"},
+                     dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("AcmMemo"))).ToArray())
+        Dim a As DataRow = dt.Rows(0)
+        Assert.Equal("00001", a("DataNo"))
+        Assert.Equal("A顧問社", a("PayName"))
+        Assert.Equal(1000000.0, Val(a("Visa2Money")))
+        Assert.Equal(1000000.0, Val(a("TotalMoney")))
+        Assert.Equal("113年03月01日", a("ContractDate"))
+        Assert.Equal("13A01", a("acvPlanCode"))
+        Assert.Equal("委辦計畫甲", a("PlanName"))
+        Assert.Equal(Db.Value("SELECT RptMemo FROM codReportMemo WHERE RptYear = 113 AND RptCode = '06'") & "", a("FootMemo"))
+        Assert.Equal("無簽約", dt.Rows(1)("Visa2Money"))
+        ' The plan subtotal still adds the unsigned case's amount, and shows the plan's budget in thousands.
+        Assert.Equal(1600000.0, Val(dt.Rows(2)("Visa2Money")))
+        Assert.Equal(1000000.0, Val(dt.Rows(2)("AcpPayMoney")))
+        Assert.Equal("委辦計畫甲(預算總數 5,000千元)", dt.Rows(2)("PlanName"))
+        Assert.Equal(1600000.0, Val(dt.Rows(3)("TotalMoney")))
+        Dim total As DataRow = dt.Rows(7)
+        Assert.Equal(1600000.0, Val(total("Visa2Money")))
+        Assert.Equal(1050000.0, Val(total("AcpPayMoney")))
+        Assert.Equal(1650000.0, Val(total("TotalMoney")))
+        Assert.Equal("預算總數 5,000千元", total("MyField1"))
+    End Sub
+
+    <Fact>
+    Public Sub Report06WithNoMatchingCaseGivesOneZeroSubtotal()
+        Dim dt As DataTable = Report6.ShowRpt06(acmYear:=113, acmWordNum:="13-NONE")
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal("小計", dt.Rows(0)("AcmMemo"))
+        Assert.Equal(0.0, Val(dt.Rows(0)("TotalMoney")))
+    End Sub
+
+    Private Shared Sub InsertSubsidyCase(ByVal caseNo As Integer, ByVal payName As String, ByVal memo As String, ByVal catCode As String,
+                                         ByVal pay As Double, Optional ByVal keep As Double = 0, Optional ByVal realPay As Double = 0,
+                                         Optional ByVal returnMoney As Double = 0)
+        DAL.FicSubsidyDataFinal.InsertData(113, caseNo, parPayName:=payName, parAcmMemo:=memo, parPayMoney:=pay, parKeepMoney:=keep,
+                                           parAcpRealPayMoney:=realPay, parReturnMoney:=returnMoney, parAcmWordNum:="13-R7",
+                                           parAcvOutlayYear:=113, parAcvOutlayCode:="0401")
+        Db.Exec("UPDATE ficSubsidyDataFinal SET acmSubsidyCode = @p0 WHERE prjYear = 113 AND prjCaseNo = @p1", catCode, caseNo)
+    End Sub
+
+    Private Shared Function Report07Rows(ByVal dt As DataTable) As Dictionary(Of String, DataRow)
+        Return dt.Rows.Cast(Of DataRow).ToDictionary(Function(r) CStr(r("DataNo")))
+    End Function
+
+    Private Shared Sub AddReport07Cases()
+        If CInt(Db.Value("SELECT COUNT(*) FROM codSubsidyCatName WHERE codCodeVer = '113' AND SubCatCode = '13'")) > 0 Then Exit Sub
+        Db.Exec("INSERT INTO codSubsidyCatName (codCodeVer, SubCatCode, SubCatName, SubCatLevel) VALUES " &
+                "('113', '13', N'十三類補助', 1), ('113', '1301', N'社區補助', 2), ('113', '1302', N'學術補助', 2)")
+        InsertSubsidyCase(13081, "甲協會", "社區活動", "1301", 100000, keep:=20000, realPay:=90000, returnMoney:=500)
+        InsertSubsidyCase(13082, "甲協會", "社區講座", "1301", 50000)
+        InsertSubsidyCase(13083, "乙學會", "學術研討", "1302", 70000)
+    End Sub
+
+    <Fact>
+    Public Sub Report07SumsSubsidiesByPayeeCategoryAndYear()
+        AddReport07Cases()
+
+        Dim rows = Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-R7"))
+
+        Dim leaf As DataRow = rows("000130100000")
+        Assert.Equal("社區補助", leaf("OulName"))
+        Assert.Equal(150000.0, Val(leaf("Pay")))
+        Assert.Equal(20000.0, Val(leaf("KeepMoney")))
+        Assert.Equal(90000.0, Val(leaf("RealPay")))
+        Assert.Equal(170000.0, Val(leaf("TotalMoney")))
+        Assert.Equal({"社區活動", "社區講座"}, {rows("000130100002")("Memo"), rows("000130100003")("Memo")}.OrderBy(Function(m) m).ToArray())
+        Assert.Equal("甲協會", rows("000130100002")("OulName"))
+        Assert.Equal("V", rows("000130100002")("subsidy_y"))
+        Assert.Equal("小計", rows("000130100004")("OulName"))
+        Assert.Equal(150000.0, Val(rows("000130100004")("Pay")))
+        Assert.Equal(70000.0, Val(rows("000130200000")("Pay")))
+        ' The level-1 category adds its two children; the year and grand totals take level 1 once.
+        Dim top As DataRow = rows("000130000000")
+        Assert.Equal("十三類補助", top("OulName"))
+        Assert.Equal(220000.0, Val(top("Pay")))
+        Assert.Equal(240000.0, Val(top("TotalMoney")))
+        Assert.Equal("113年總計", rows("000zzzzzzzzzz")("OulName"))
+        Assert.Equal(220000.0, Val(rows("000zzzzzzzzzz")("Pay")))
+        Assert.Equal(500.0, Val(rows("zzzzzzzzzzzz")("ReturnMoney")))
+        Assert.Equal(Db.Value("SELECT RptMemo FROM codReportMemo WHERE RptYear = 113 AND RptCode = '07'") & "", rows("zzzzzzzzzzzz")("FootMemo") & "")
+    End Sub
+
+    <Fact>
+    Public Sub Report07PayeeAndMoneyKindFiltersNarrowTheCases()
+        AddReport07Cases()
+        Dim rows = Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-R7", parPayName:="學會"))
+        Assert.Equal(70000.0, Val(rows("zzzzzzzzzzzz")("Pay")))
+        Assert.False(rows.ContainsKey("000130100002"))
+        ' Money kind 0: only cases with an actual payment.
+        rows = Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-R7", parMoneyKind:="0"))
+        Assert.Equal(100000.0, Val(rows("zzzzzzzzzzzz")("Pay")))
+    End Sub
 End Class
