@@ -168,7 +168,7 @@ Public Class FicEntrustDataFinalTests
     End Function
 
     Private Shared Sub AddReport07Cases()
-        If CInt(Db.Value("SELECT COUNT(*) FROM codSubsidyCatName WHERE codCodeVer = '113' AND SubCatCode = '13'")) > 0 Then Exit Sub
+        If DAL.FicSubsidyDataFinal.GetSelectDT(113, 13081).Rows.Count > 0 Then Exit Sub
         Db.Exec("INSERT INTO codSubsidyCatName (codCodeVer, SubCatCode, SubCatName, SubCatLevel) VALUES " &
                 "('113', '13', N'十三類補助', 1), ('113', '1301', N'社區補助', 2), ('113', '1302', N'學術補助', 2)")
         InsertSubsidyCase(13081, "甲協會", "社區活動", "1301", 100000, keep:=20000, realPay:=90000, returnMoney:=500)
