@@ -2,3 +2,23 @@
 -- Loaded by the SQL Server stand-in after schema.sql.
 USE Budget
 GO
+-- The payment lines (actPay with its actPayVisa lines) of the case whose word number is
+-- @acmWordNum, narrowed by sub-case numbers and pay year and number where they are given (a
+-- parameter left at its default, NULL, keeps every value).
+CREATE FUNCTION dbo.fn_GetActSourPayDT (@acmWordNum varchar(200), @acmNo1 int = NULL, @acmNo2 int = NULL, @acpPayYear int = NULL, @acpPayNo int = NULL)
+RETURNS TABLE
+AS
+RETURN
+SELECT M.acmYear, M.acmNo, M.acmWordNum, PV.acmNo1, PV.acmNo2, P.acpPayYear, P.acpPayNo, P.acpPayNoPrv
+    , PV.acvNo, PV.acvSubNo, PV.acvPlanCode, PV.acvOutlayYear, PV.acvOutlayCode, PV.acvPrePayFlag, PV.acvMoney
+    , P.acpMoney, P.acpPayName, P.acpMemo
+  FROM actMain M
+  JOIN actPay P ON P.acmYear = M.acmYear AND P.acmNo = M.acmNo
+  JOIN actPayVisa PV ON PV.acmYear = P.acmYear AND ISNULL(PV.acmNoPrv, PV.acmNo) = P.acmNo
+       AND PV.acpPayYear = P.acpPayYear AND PV.acpPayNo = P.acpPayNo
+ WHERE M.acmWordNum = @acmWordNum
+   AND (PV.acmNo1 = @acmNo1 OR @acmNo1 IS NULL)
+   AND (PV.acmNo2 = @acmNo2 OR @acmNo2 IS NULL)
+   AND (P.acpPayYear = @acpPayYear OR @acpPayYear IS NULL)
+   AND (P.acpPayNo = @acpPayNo OR @acpPayNo IS NULL)
+GO

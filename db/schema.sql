@@ -254,6 +254,12 @@ CREATE TABLE [actMain1] (
     [acmYear] smallint NOT NULL,
     [inspect] varchar(200) NULL,
     [acmUnitPassDate] datetime NULL,
+    [acmBgtKindSet] varchar(200) NULL,
+    [acmDtlMoney] money NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1])
 )
 GO
@@ -321,6 +327,13 @@ CREATE TABLE [actmain2] (
     [acmReadyFlag] varchar(200) NULL,
     [acmSubMemo] nvarchar(400) NULL,
     [acmTeaCode] varchar(200) NULL,
+    [acmProdCaseMoney] money NULL,
+    [acmUnitPassDate] datetime NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassFlag] varchar(200) NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1], [acmNo2])
 )
 GO
@@ -530,6 +543,9 @@ CREATE TABLE [actPay1] (
     [acpPayName] nvarchar(400) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmNo1] int NULL,
+    [acpEtcPayment] varchar(200) NULL,
+    [acpEtcPayWordNum] varchar(200) NULL,
+    [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
@@ -973,6 +989,7 @@ CREATE TABLE [actPayVisa] (
     [acvExchPassDate] datetime NULL,
     [acvExchPassNo] int NULL,
     [acvShouldPayFlag] varchar(200) NULL,
+    [acvShareRate] decimal(18,4) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo])
 )
 GO
@@ -1239,6 +1256,8 @@ CREATE TABLE [actVisa1] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
+    [acvBgtKindSet] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1])
 )
 GO
@@ -1308,6 +1327,7 @@ CREATE TABLE [actVisa2] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2])
 )
 GO

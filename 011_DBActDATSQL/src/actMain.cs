@@ -292,7 +292,7 @@ SELECT
     , MAX(A.acmKidNum) AS acmKidNum, MAX(A.acmMonth) AS acmMonth, MAX(A.acmDay) AS acmDay
     , /*MAX(A.acmBgtKind) AS acmBgtKind, MAX(A.acmBgtYear) AS acmBgtYear
     , MAX(A.acmBgtMonth) AS acmBgtMonth, MAX(A.acmBgtAcmNo) AS acmBgtAcmNo
-    ,*/ MAX(A.acmBgtUnitNo) AS acmBgtUnitNo, MAX(A.acmBgtUnitSubNo) AS acmBgtUnitNo
+    ,*/ MAX(A.acmBgtUnitNo) AS acmBgtUnitNo, MAX(A.acmBgtUnitSubNo) AS acmBgtUnitSubNo
     , /*MAX(A.acmWord) AS acmWord,*/ MAX(A.acmMarkDate) AS acmMarkDate
     , MAX(A.acmTeaCode) AS acmTeaCode, MAX(A.acmMarkUnitNo) AS acmMarkUnitNo
     , MAX(A.acmMarkUnitSubNo) AS acmMarkUnitSubNo, MAX(A.acmMarkUserNo) AS acmMarkUserNo
