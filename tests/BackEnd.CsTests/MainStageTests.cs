@@ -99,5 +99,175 @@ namespace BackEnd.CsTests
             Assert.Equal(650m, Convert.ToDecimal(dt.Rows[0]["acpMoney"]));
             Assert.Empty(ServerFuncs.fn_GetActSourPayDTData(null, null, null, "11311001", null, null, 113, 2).Rows.Cast<DataRow>());
         }
+    
+        /// <summary>Sets the named columns of the row (name, value, name, value, ...) and returns it.</summary>
+        static DataRow Fill(DataRow row, params object[] nameValues)
+        {
+            for (int i = 0; i < nameValues.Length; i += 2) row[(string)nameValues[i]] = nameValues[i + 1] ?? DBNull.Value;
+            return row;
+        }
+
+        /// <summary>
+        /// A request of the web program with the signed-in user in its session (null ends it). Inside a
+        /// request the settings come from the site's web.config, which holds the test run's App.config.
+        /// </summary>
+        static void SignIn(string userName)
+        {
+            if (userName == null) { HttpContext.Current = null; return; }
+            lock (Lock)
+            {
+                if (_site == null)
+                {
+                    _site = Path.Combine(Path.GetTempPath(), "backend-cs-site-" + System.Diagnostics.Process.GetCurrentProcess().Id) + Path.DirectorySeparatorChar;
+                    Directory.CreateDirectory(_site);
+                    File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, Path.Combine(_site, "web.config"), true);
+                    AppDomain.CurrentDomain.SetData(".appPath", _site);
+                    AppDomain.CurrentDomain.SetData(".appVPath", "/");
+                    AppDomain.CurrentDomain.SetData(".:!MonoAspNetHostedApp!:.", "yes");
+                }
+            }
+            var context = new HttpContext(new SiteRequest());
+            var items = new SessionStateItemCollection();
+            items["login_UserName"] = userName;
+            SessionStateUtility.AddHttpSessionStateToContext(context, new HttpSessionStateContainer("test", items, new HttpStaticObjectsCollection(), 20, true, HttpCookieMode.UseCookies, SessionStateMode.InProc, false));
+            HttpContext.Current = context;
+        }
+        static string _site;
+
+        sealed class SiteRequest : System.Web.Hosting.SimpleWorkerRequest
+        {
+            public SiteRequest() : base("/", _site, "default.aspx", "", new StringWriter()) { }
+            public override string MapPath(string virtualPath) => Path.Combine(_site, virtualPath.TrimStart('/'));
+        }
+
+        [Fact]
+        public void AFeeClaimIsAddedShownWithItsPaywayAndEmployeeChangedAndDeleted()
+        {
+            Db.Exec("INSERT INTO Commoncode (codekind, code, codename) VALUES ('1', '11001', '匯款')");
+            Db.Exec("INSERT INTO basEmployee (empNum, empID, empEMail) VALUES ('11001', 'A100011001', 'e11001@example.gov.tw')");
+
+            Assert.Equal(1, actFee.InsertData(Fill(actFee.SelectData(null, null, null, 113, 11001, Cs).NewRow(),
+                "acmYear", 113, "acpFeeNo", 11001, "acmNo", 11001, "sPersonalNo", 11001, "empName", "王小明", "Payway", "11001", "sReason", "研習", "totamount", 1200m), Cs));
+
+            DataRow ext = Assert.Single(actFee.SelectExtData(null, null, null, 113, 11001, Cs).Rows.Cast<DataRow>());
+            Assert.Equal("匯款|A100011001|王小明|1200", ext["PaywayName"] + "|" + ext["empID"] + "|" + ext["empName"] + "|" + Convert.ToDecimal(ext["totamount"]).ToString("0"));
+
+            DataRow row = actFee.SelectData(null, null, null, 113, 11001, Cs).Rows[0];
+            Assert.Equal(1, actFee.UpdateData(null, null, null, null, Fill(row, "totamount", 1500m, "sReason", "出差"), Cs));
+            row = actFee.SelectData(null, null, null, 113, 11001, Cs).Rows[0];
+            Assert.Equal("出差 1500", row["sReason"] + " " + Convert.ToDecimal(row["totamount"]).ToString("0"));
+
+            Assert.Equal(1, actFee.DeleteData(null, null, null, 113, 11001, Cs));
+            Assert.Empty(actFee.SelectData(null, null, null, 113, 11001, Cs).Rows.Cast<DataRow>());
+            // A key that is no longer there: nothing is deleted.
+            Assert.Equal(0, actFee.DeleteData(null, null, null, 113, 11001, Cs));
+        }
+
+        [Fact]
+        public void AMeetingMealIsAddedReadChangedAndDeleted()
+        {
+            Assert.Equal(1, actMeetingMeal.InsertData(Fill(actMeetingMeal.SelectData(null, null, null, 113, 11002, 0, Cs).NewRow(),
+                "acmYear", 113, "acmNo", 11002, "acmNo1", 0, "acmNo2", 0, "acmMeetSTime", "09:00", "acmMeetETime", "12:00", "acmMealDTime", new DateTime(2024, 5, 20, 12, 0, 0), "acmMealPlace", "第一會議室", "acmAtt1", "王小明"), Cs));
+
+            DataRow row = Assert.Single(actMeetingMeal.SelectData(null, null, null, 113, 11002, 0, Cs).Rows.Cast<DataRow>());
+            Assert.Equal("第一會議室 09:00-12:00 2024-05-20 12:00", row["acmMealPlace"] + " " + row["acmMeetSTime"] + "-" + row["acmMeetETime"] + " " + ((DateTime)row["acmMealDTime"]).ToString("yyyy-MM-dd HH:mm"));
+
+            Assert.Equal(1, actMeetingMeal.UpdateData(null, null, null, null, Fill(row, "acmMealPlace", "第二會議室", "acmAtt2", "李小華"), Cs));
+            row = actMeetingMeal.SelectData(null, null, null, 113, 11002, 0, Cs).Rows[0];
+            Assert.Equal("第二會議室 王小明 李小華", row["acmMealPlace"] + " " + row["acmAtt1"] + " " + row["acmAtt2"]);
+
+            Assert.Equal(1, actMeetingMeal.DeleteData(null, null, null, 113, 11002, 0, Cs));
+            Assert.Empty(actMeetingMeal.SelectData(null, null, null, 113, 11002, 0, Cs).Rows.Cast<DataRow>());
+        }
+
+        [Fact]
+        public void AStudyGrantIsAddedShownWithItsStudyTypeAndPaywayChangedAndDeleted()
+        {
+            Db.Exec("INSERT INTO Commoncode (codekind, code, codename) VALUES ('1', '11003', '支票'), ('2', '11003', '學分班')");
+
+            Assert.Equal(1, actStudy.InsertData(Fill(actStudy.SelectData(null, null, null, 113, 11003, Cs).NewRow(),
+                "acmYear", 113, "acpStdNo", 11003, "acmNo", 11003, "empName", "陳一", "studytype", "11003", "studyschool", "空中大學", "Payway", "11003", "totamount", 8000m), Cs));
+
+            DataRow ext = Assert.Single(actStudy.SelectExtData(null, null, null, 113, 11003).Rows.Cast<DataRow>());
+            Assert.Equal("學分班 支票 空中大學 8000", ext["studytypeName"] + " " + ext["PaywayName"] + " " + ext["studyschool"] + " " + Convert.ToDecimal(ext["totamount"]).ToString("0"));
+
+            DataRow row = actStudy.SelectData(null, null, null, 113, 11003, Cs).Rows[0];
+            Assert.Equal(1, actStudy.UpdateData(null, null, null, null, Fill(row, "studytype", "99", "totamount", 6000m), Cs));
+            ext = actStudy.SelectExtData(null, null, null, 113, 11003).Rows[0];
+            // A study type with no code row is shown as its code.
+            Assert.Equal("99 6000", ext["studytypeName"] + " " + Convert.ToDecimal(ext["totamount"]).ToString("0"));
+
+            Assert.Equal(1, actStudy.DeleteData(null, null, null, 113, 11003, Cs));
+            Assert.Empty(actStudy.SelectData(null, null, null, 113, 11003, Cs).Rows.Cast<DataRow>());
+        }
+
+        [Fact]
+        public void ATaxiClaimIsAddedShownWithItsPaywayChangedAndDeleted()
+        {
+            Db.Exec("INSERT INTO Commoncode (codekind, code, codename) VALUES ('1', '11004', '現金')");
+
+            Assert.Equal(1, actTaxi.InsertData(Fill(actTaxi.SelectData(null, null, null, 113, 11004, 1, Cs).NewRow(),
+                "acmYear", 113, "acpTaxiNo", 11004, "acpTaxiDNo", 1, "acmNo", 11004, "empName", "林志明", "destinationS", "本部", "destinationE", "車站", "Payway", "11004", "amount", 250m, "totamount", 250m), Cs));
+
+            DataRow ext = Assert.Single(actTaxi.SelectExtData(null, null, null, 113, 11004, null).Rows.Cast<DataRow>());
+            Assert.Equal("現金 本部-車站 250", ext["PaywayName"] + " " + ext["destinationS"] + "-" + ext["destinationE"] + " " + Convert.ToDecimal(ext["amount"]).ToString("0"));
+
+            DataRow row = actTaxi.SelectData(null, null, null, 113, 11004, 1, Cs).Rows[0];
+            Assert.Equal(1, actTaxi.UpdateData(null, null, null, null, Fill(row, "amount", 300m, "totamount", 300m, "destinationE", "機場"), Cs));
+            row = actTaxi.SelectData(null, null, null, 113, 11004, 1, Cs).Rows[0];
+            Assert.Equal("機場 300", row["destinationE"] + " " + Convert.ToDecimal(row["totamount"]).ToString("0"));
+
+            Assert.Equal(1, actTaxi.DeleteData(null, null, null, 113, 11004, 1, Cs));
+            Assert.Empty(actTaxi.SelectData(null, null, null, 113, 11004, null, Cs).Rows.Cast<DataRow>());
+        }
+
+        [Fact]
+        public void APaidFromNoteIsAddedReadChangedAndDeletedAndANoteWithoutMergedPayNumberFitsAnyMergedPay()
+        {
+            Assert.Equal(1, actPayAttPaidFrom.InsertData(Fill(actPayAttPaidFrom.SelectData("*", "", "", 113, 11005).NewRow(),
+                "acmYear", 113, "acmNo", 11005, "acmNo1", 0, "acpPayYear", 113, "acpPayNo", 1, "acpPayNo1", 0, "acpOption", "1", "acpWho", "王小明", "acpFullTxt", "由王小明代墊"), Cs));
+
+            DataRow row = Assert.Single(actPayAttPaidFrom.SelectData("*", "", "", 113, 11005, 0, 113, 1, 0, null, "1", Cs).Rows.Cast<DataRow>());
+            Assert.Equal("王小明 由王小明代墊", row["acpWho"] + " " + row["acpFullTxt"]);
+            // The note was saved without acpPayNoPrv, so it is found for a merged pay number too.
+            Assert.Single(actPayAttPaidFrom.SelectData("*", "", "", 113, 11005, 0, 113, 1, 0, 7, "1", Cs).Rows.Cast<DataRow>());
+            Assert.Single(actPayAttPaidFrom.SelectMixData("*", "", "", 113, 11005, 0, 113, 1, 0, "1", 7).Rows.Cast<DataRow>());
+            Assert.Empty(actPayAttPaidFrom.SelectData("*", "", "", 113, 11005, 0, 113, 1, 0, null, "2", Cs).Rows.Cast<DataRow>());
+
+            Assert.Equal(1, actPayAttPaidFrom.UpdateData(null, null, null, null, Fill(row, "acpWho2", "李小華", "acpFullTxt", "由王小明、李小華代墊"), Cs));
+            row = actPayAttPaidFrom.SelectData("*", "", "", 113, 11005, 0, 113, 1, 0, null, "1", Cs).Rows[0];
+            Assert.Equal("李小華 由王小明、李小華代墊", row["acpWho2"] + " " + row["acpFullTxt"]);
+
+            Assert.Equal(1, actPayAttPaidFrom.DeleteData(null, null, null, 113, 11005, 0, 113, 1, 0, null, "1", Cs));
+            Assert.Empty(actPayAttPaidFrom.SelectData("*", "", "", 113, 11005).Rows.Cast<DataRow>());
+        }
+
+        [Fact]
+        public void APayFactoryIsStampedWithTheSignedInUserUnlessTheRowNamesOne()
+        {
+            try
+            {
+                SignIn("王小明");
+                Assert.Equal(1, codPayFactory.InsertData(Fill(codPayFactory.SelectData(null, null, null, 11006, Cs).NewRow(),
+                    "cpfNo", 11006, "cpfCode", "F11006", "cpfName", "大華印刷", "cpfStopFlag", "0"), Cs));
+                DataRow row = Assert.Single(codPayFactory.SelectExtData(null, null, null, 11006, Cs).Rows.Cast<DataRow>());
+                Assert.Equal("大華印刷 否 王小明 王小明", row["cpfName"] + " " + row["cpfStopName"] + " " + row["sysCreateUser"] + " " + row["sysModifyUser"]);
+                Assert.True(Math.Abs((DateTime.Now - (DateTime)row["sysCreateDTime"]).TotalMinutes) < 5);
+
+                SignIn("李小華");
+                row = codPayFactory.SelectData(null, null, null, 11006, Cs).Rows[0];
+                Assert.Equal(1, codPayFactory.UpdateData(null, null, null, null, Fill(row, "cpfStopFlag", "1", "sysModifyUser", null), Cs));
+                row = codPayFactory.SelectExtData(null, null, null, 11006, Cs).Rows[0];
+                Assert.Equal("是 王小明 李小華", row["cpfStopName"] + " " + row["sysCreateUser"] + " " + row["sysModifyUser"]);
+
+                // A row that names its modifier keeps it.
+                Assert.Equal(1, codPayFactory.UpdateData(null, null, null, null, Fill(row, "cpfMemo", "停用", "sysModifyUser", "系統轉檔"), Cs));
+                Assert.Equal("系統轉檔", codPayFactory.SelectData(null, null, null, 11006, Cs).Rows[0]["sysModifyUser"]);
+
+                codPayFactory.DeleteData(null, null, null, 11006, Cs);
+                Assert.Empty(codPayFactory.SelectData(null, null, null, 11006, Cs).Rows.Cast<DataRow>());
+            }
+            finally { SignIn(null); }
+        }
     }
 }
