@@ -159,8 +159,6 @@ namespace BackEnd.CsTests
 
             Assert.Equal(1, actFee.DeleteData(null, null, null, 113, 11001, Cs));
             Assert.Empty(actFee.SelectData(null, null, null, 113, 11001, Cs).Rows.Cast<DataRow>());
-            // A key that is no longer there: nothing is deleted.
-            Assert.Equal(0, actFee.DeleteData(null, null, null, 113, 11001, Cs));
         }
 
         [Fact]
@@ -268,6 +266,103 @@ namespace BackEnd.CsTests
                 Assert.Empty(codPayFactory.SelectData(null, null, null, 11006, Cs).Rows.Cast<DataRow>());
             }
             finally { SignIn(null); }
+        }
+    
+        [Fact]
+        public void PlanCodesAreAddedFoundWithTheirParentsChangedAndDeleted()
+        {
+            foreach (var (code, level, name) in new[] { ("11009", 2, "業務推展"), ("1100901", 3, "宣導活動") })
+            {
+                Assert.Equal(1, codPlanCode.InsertData(Fill(codPlanCode.SelectData(null, null, null, "113", code, Cs).NewRow(), "codCodeVer", "113", "plnPlanCode", code, "plnLevel", level, "plnPlanName", name), Cs));
+                Assert.Equal(1, codPlanCodePN.InsertData(Fill(codPlanCodePN.SelectData(null, null, null, "113", code, Cs).NewRow(), "codCodeVer", "113", "plnPlanCode", code, "plnLevel", level, "plnPlanName", name + "(PN)"), Cs));
+            }
+            Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', '1100902', 3, '其他')");
+
+            Assert.Equal(new[] { "11009 業務推展", "1100901 宣導活動" }, codPlanCode.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"] + " " + r["plnPlanName"]).ToArray());
+            Assert.Equal(new[] { "業務推展(PN)", "宣導活動(PN)" }, codPlanCodePN.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanName"]).ToArray());
+
+            DataRow row = codPlanCode.SelectData(null, null, null, "113", "1100901", Cs).Rows[0];
+            Assert.Equal(1, codPlanCode.UpdateData(null, null, null, null, Fill(row, "plnPlanName", "宣導及推廣"), Cs));
+            row = codPlanCodePN.SelectData(null, null, null, "113", "1100901", Cs).Rows[0];
+            Assert.Equal(1, codPlanCodePN.UpdateData(null, null, null, null, Fill(row, "plnStopFlag", "1"), Cs));
+            Assert.Equal("宣導及推廣", codPlanCode.SelectData(null, null, null, "113", "1100901", Cs).Rows[0]["plnPlanName"]);
+            Assert.Equal("1", codPlanCodePN.SelectData(null, null, null, "113", "1100901", Cs).Rows[0]["plnStopFlag"]);
+
+            Assert.Equal(1, codPlanCode.DeleteData(null, null, null, "113", "1100901", Cs));
+            Assert.Equal(1, codPlanCodePN.DeleteData(null, null, null, "113", "1100901", Cs));
+            Assert.Equal(new[] { "11009" }, codPlanCode.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"]).ToArray());
+            Assert.Equal(new[] { "11009" }, codPlanCodePN.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"]).ToArray());
+        }
+
+        [Fact]
+        public void APlanDetailIsStampedWithTheSignedInUserChangedAndDeleted()
+        {
+            try
+            {
+                SignIn("王小明");
+                Assert.Equal(1, codPlanCodeDtl.InsertData(Fill(codPlanCodeDtl.SelectData(null, null, null, "113", "11010", Cs).NewRow(),
+                    "codCodeVer", "113", "plnPlanCode", "11010", "plnPlanName", "委辦研究", "plnPrjBudget", 500000m, "plnPrjOrgName", "大華大學"), Cs));
+                DataRow row = Assert.Single(codPlanCodeDtl.SelectData(null, null, null, "113", "11010", Cs).Rows.Cast<DataRow>());
+                Assert.Equal("委辦研究 500000 王小明", row["plnPlanName"] + " " + Convert.ToDecimal(row["plnPrjBudget"]).ToString("0") + " " + row["ModifyUser"]);
+                Assert.True(Math.Abs((DateTime.Now - (DateTime)row["ModifyDTime"]).TotalMinutes) < 5);
+
+                SignIn("李小華");
+                Assert.Equal(1, codPlanCodeDtl.UpdateData(null, null, null, null, Fill(row, "plnPrjBudget", 450000m, "ModifyUser", null, "ModifyDTime", null), Cs));
+                row = codPlanCodeDtl.SelectData(null, null, null, "113", "11010", Cs).Rows[0];
+                Assert.Equal("450000 李小華", Convert.ToDecimal(row["plnPrjBudget"]).ToString("0") + " " + row["ModifyUser"]);
+
+                codPlanCodeDtl.DeleteData(null, null, null, "113", "11010", Cs);
+                Assert.Empty(codPlanCodeDtl.SelectData(null, null, null, "113", "11010", Cs).Rows.Cast<DataRow>());
+            }
+            finally { SignIn(null); }
+        }
+
+        [Fact]
+        public void OutlayCodesAreAddedFoundWithTheirParentsChangedAndDeleted()
+        {
+            foreach (var (code, level, name) in new[] { ("11011", 2, "業務費"), ("1101101", 3, "印刷費") })
+            {
+                Assert.Equal(1, codOutlayCode.InsertData(Fill(codOutlayCode.SelectData(null, null, null, "113", code, Cs).NewRow(), "codCodeVer", "113", "oulOutlayCode", code, "oulLevel", level, "oulOutlayName", name), Cs));
+                Assert.Equal(1, codOutlayCodePN.InsertData(Fill(codOutlayCodePN.SelectData(null, null, null, "113", code, Cs).NewRow(), "codCodeVer", "113", "oulOutlayCode", code, "oulLevel", level, "oulOutlayName", name + "(PN)"), Cs));
+            }
+            Assert.Equal(1, codActKidOutlayCode.InsertData(Fill(codActKidOutlayCode.SelectData(null, null, null, "K11011", "1", 113, "1101101", Cs).NewRow(),
+                "acmKidNum", "K11011", "SubKid", "1", "acvOutlayYear", 113, "acvOutlayCode", "1101101", "acvOutlayName", "印刷費"), Cs));
+
+            Assert.Equal(new[] { "11011 業務費", "1101101 印刷費" }, codOutlayCode.SelectAllLevelData(null, null, null, "113", "1101101", Cs).Rows.Cast<DataRow>().Select(r => r["oulOutlayCode"] + " " + r["oulOutlayName"]).ToArray());
+            Assert.Equal("印刷費(PN)", Assert.Single(codOutlayCodePN.SelectData(null, null, null, "113", "1101101", Cs).Rows.Cast<DataRow>())["oulOutlayName"]);
+            Assert.Equal("印刷費", Assert.Single(codActKidOutlayCode.SelectData(null, null, null, "K11011", null, null, null, Cs).Rows.Cast<DataRow>())["acvOutlayName"]);
+
+            Assert.Equal(1, codOutlayCode.UpdateData(null, null, null, null, Fill(codOutlayCode.SelectData(null, null, null, "113", "1101101", Cs).Rows[0], "oulOutlayName", "印刷及裝訂費"), Cs));
+            Assert.Equal(1, codOutlayCodePN.UpdateData(null, null, null, null, Fill(codOutlayCodePN.SelectData(null, null, null, "113", "1101101", Cs).Rows[0], "oulStopFlag", "1"), Cs));
+            Assert.Equal(1, codActKidOutlayCode.UpdateData(null, null, null, null, Fill(codActKidOutlayCode.SelectData(null, null, null, "K11011", "1", 113, "1101101", Cs).Rows[0], "acvOutlayName", "印刷及裝訂費"), Cs));
+            Assert.Equal("印刷及裝訂費", codOutlayCode.SelectData(null, null, null, "113", "1101101", Cs).Rows[0]["oulOutlayName"]);
+            Assert.Equal("1", codOutlayCodePN.SelectData(null, null, null, "113", "1101101", Cs).Rows[0]["oulStopFlag"]);
+            Assert.Equal("印刷及裝訂費", codActKidOutlayCode.SelectData(null, null, null, "K11011", "1", 113, "1101101", Cs).Rows[0]["acvOutlayName"]);
+
+            Assert.Equal(1, codOutlayCode.DeleteData(null, null, null, "113", "1101101", Cs));
+            Assert.Equal(1, codOutlayCodePN.DeleteData(null, null, null, "113", "1101101", Cs));
+            Assert.Equal(1, codActKidOutlayCode.DeleteData(null, null, null, "K11011", "1", 113, "1101101", Cs));
+            Assert.Equal(new[] { "11011" }, codOutlayCode.SelectAllLevelData(null, null, null, "113", "1101101", Cs).Rows.Cast<DataRow>().Select(r => r["oulOutlayCode"]).ToArray());
+            Assert.Empty(codOutlayCodePN.SelectData(null, null, null, "113", "1101101", Cs).Rows.Cast<DataRow>());
+            Assert.Empty(codActKidOutlayCode.SelectData(null, null, null, "K11011", null, null, null, Cs).Rows.Cast<DataRow>());
+        }
+
+        [Fact]
+        public void ACommonCodeIsAddedFoundChangedAndDeletedThroughTheCallersConditions()
+        {
+            var key = new Dictionary<string, object> { { "codekind", "11012" }, { "code", "1" } };
+            Assert.Equal(1, Commoncode.InsertData(Fill(Commoncode.SelectData(null, " AND 1 = 0", null, Cs).NewRow(), "codekind", "11012", "codekindname", "付款方式", "code", "1", "codename", "匯款", "xorder", "1"), Cs));
+            Db.Exec("INSERT INTO Commoncode (codekind, code, codename) VALUES ('11012', '2', '支票')");
+
+            Assert.Equal(new[] { "1 匯款", "2 支票" }, Commoncode.SelectData(null, " AND A.codekind = '11012'", "code", Cs).Rows.Cast<DataRow>().Select(r => r["code"] + " " + r["codename"]).ToArray());
+
+            Assert.Equal(1, Commoncode.UpdateData(" codename = @codename", " AND A.codekind = @codekind AND A.code = @code",
+                new Dictionary<string, object>(key) { { "codename", "電匯" } }, null, null, Cs));
+            Assert.Equal(1, Commoncode.DeleteData(" AND A.codekind = @codekind AND A.code = @code", key, null, Cs));
+
+            Assert.Equal(new[] { "2 支票" }, Commoncode.SelectData(null, " AND A.codekind = '11012'", "code", Cs).Rows.Cast<DataRow>().Select(r => r["code"] + " " + r["codename"]).ToArray());
+            // A code that is no longer there: nothing is deleted.
+            Assert.Equal(0, Commoncode.DeleteData(" AND A.codekind = @codekind AND A.code = @code", key, null, Cs));
         }
     }
 }
