@@ -22,7 +22,8 @@ namespace BackEnd.CsTests
         /// 1 (plan 11001A 行政業務, outlay 110011 辦公費, 1000) and 2 (plan 11001B with no name, outlay
         /// 110012, 500); its re-sign 1 with line 1/1 (300, plan and outlay taken from request line 1);
         /// its award 1/1 with line 1/1/1 (200). Paid under pay 113/1: line 1 an advance of 400, line 2
-        /// a payment of 250 (description 電費), and in actPay1 a conversion 1/1 of 150.
+        /// a payment of 250 (plan A1101, description 電費), and in actPay1 a conversion 1/1 of 150; pay
+        /// 113/2, merged under 5, pays 90 on line 1. Plan 1100 (level 1) heads plan 11001 (level 3).
         /// </summary>
         static void MakeCase()
         {
@@ -32,7 +33,7 @@ namespace BackEnd.CsTests
                 _caseMade = true;
                 Db.Exec("INSERT INTO basBaseData (sysOrgName) SELECT '範例署' WHERE NOT EXISTS (SELECT * FROM basBaseData)");
                 Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D11', '資訊室')");
-                Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', '11001', 3, '一般行政'), ('113', '11001A', 4, '行政業務')");
+                Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', '1100', 1, '總計畫'), ('113', '11001', 3, '一般行政'), ('113', '11001A', 4, '行政業務')");
                 Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('113', '110011', '辦公費')");
                 Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmMarkUnitNo, acmWorkUnitNo, acmBgtUnitNo, acmBgtUnitSubNo) VALUES (113, 11001, '11311001', 'K1', 'D11', 'D11', 'B1', 'B1-2')");
                 Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 11001, 1, '11001A', 113, '110011', 1000), (113, 11001, 2, '11001B', 113, '110012', 500)");
@@ -42,8 +43,11 @@ namespace BackEnd.CsTests
                 Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, acvNo, acvNo1, acvNo2, acvMoney) VALUES (113, 11001, 1, 1, 1, 1, 1, 200)");
                 Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpMoney, acpPayMonth, acpPayDay) VALUES (113, 11001, 0, 113, 1, 650, 5, 20)");
                 Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPrePayFlag, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvDesc) VALUES " +
-                        "(113, 11001, 113, 1, 1, 0, 0, 0, 0, 0, '1', '11001A', 113, '110011', 400, NULL), (113, 11001, 113, 1, 2, 0, 0, 0, 0, 0, '0', '11001B', 113, '110012', 250, '電費')");
-                Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acpMoney) VALUES (113, 11001, 0, 113, 1, 1, 150)");
+                        "(113, 11001, 113, 1, 1, 0, 0, 0, 0, 0, '1', '11001A', 113, '110011', 400, NULL), (113, 11001, 113, 1, 2, 0, 0, 0, 0, 0, '0', 'A1101', 113, '110012', 250, '電費')");
+                Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNoPrv, acpMoney) VALUES (113, 11001, 0, 113, 2, 5, 90)");
+                Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPrePayFlag, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES " +
+                        "(113, 11001, 113, 2, 1, 0, 0, 0, 0, 0, '0', '11001A', 113, '110011', 90)");
+                Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acpMoney, acpPayMonth, acpPayDay) VALUES (113, 11001, 0, 113, 1, 1, 150, 5, 20)");
                 Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvSubNo1, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES " +
                         "(113, 11001, 113, 1, 1, 1, 0, 0, 0, 0, 0, 0, '11001A', 113, '110011', 150)");
             }
@@ -75,7 +79,7 @@ namespace BackEnd.CsTests
 
             DataRow r = Assert.Single(dt.Rows.Cast<DataRow>());
             Assert.Equal(1500m, Convert.ToDecimal(r["acvMoney"]));
-            Assert.Equal("範例署", r["AgentName"]);
+            Assert.Equal(Db.Value("SELECT TOP 1 sysOrgName FROM basBaseData"), r["AgentName"]);
             Assert.Equal("11311001-0", r["BarCode"]);
             Assert.Equal(2, Convert.ToInt32(r["計畫個數"]));
             Assert.Equal(2, Convert.ToInt32(r["用途別個數"]));
@@ -88,6 +92,64 @@ namespace BackEnd.CsTests
             Assert.Equal("11311001-1", reSign["BarCode"]);
         }
     
+        [Fact]
+        public void ThePayStageListsAdvanceActualAndConvertedLinesWithTheirPlanHierarchy()
+        {
+            MakeCase();
+
+            DataTable dt = PayStage.SelectBaseData(null, null, null, 113, 11001, 113, 1, null, null, Cs);
+
+            Assert.Equal(new[] { "1 預支 1 400 行政業務 110011 辦公費", "3 轉正 1 150 行政業務 110011 辦公費", "2 實支 2 250 A1101 110012 110012" },
+                dt.Rows.Cast<DataRow>().Select(r => r["Type"] + " " + r["TypeName"] + " " + r["acvNo"] + " " + Convert.ToDecimal(r["acvMoney"]).ToString("0") + " " + r["plnPlanName"] + " " + r["oulOutlayName"]).ToArray());
+            DataRow first = dt.Rows[0];
+            Assert.Equal("11001##11001A##", first["業務計畫代碼"]);
+            Assert.Equal("一般行政##行政業務##", first["業務計畫名稱"]);
+            Assert.Equal("D11", first["acmWorkUnitNo"]);
+            Assert.Equal(DBNull.Value, dt.Rows[2]["業務計畫代碼"]);
+        }
+
+        [Fact]
+        public void ThePayStageKeepsTheChosenKindsAndAMergedPayByItsMergedNumber()
+        {
+            MakeCase();
+            Func<object, object, object, string[]> lines = (payNo, payNoPrv, kinds) => PayStage.SelectBaseData(null, null, null, 113, 11001, 113, payNo, payNoPrv, kinds, Cs)
+                .Rows.Cast<DataRow>().Select(r => r["acpPayNo"] + ":" + r["Type"] + ":" + Convert.ToDecimal(r["acvMoney"]).ToString("0")).ToArray();
+
+            Assert.Equal(new[] { "1:1:400", "1:2:250" }, lines(1, null, "1,2"));
+            Assert.Equal(new[] { "1:3:150" }, lines(1, null, "3,"));
+            // A merged number picks the pay merged under it, whatever pay number comes with it.
+            Assert.Equal(new[] { "2:2:90" }, lines(1, 5, null));
+            Assert.Equal(new[] { "1:1:400", "1:3:150", "1:2:250", "2:2:90" }, lines(0, null, null));
+        }
+
+        [Fact]
+        public void TheVoucherReportsGroupThePayLinesAndPrintTheBarCodeOfThePay()
+        {
+            MakeCase();
+            Func<DataTable, string[]> groups = t => t.Rows.Cast<DataRow>().Select(r => r["GroupField"] + "=" + Convert.ToDecimal(r["acvMoney"]).ToString("0")).ToArray();
+
+            DataRow one = Assert.Single(RptGen.SelectGen01_4Data(null, null, null, 113, 11001, 113, 1, null, null, Cs).Rows.Cast<DataRow>());
+            Assert.Equal("3-A 800 11311001-0-1 2 2", one["GroupField"] + " " + Convert.ToDecimal(one["acvMoney"]).ToString("0") + " " + one["BarCode"] + " " + one["計畫個數"] + " " + one["用途別個數"]);
+            Assert.Equal(Db.Value("SELECT TOP 1 sysOrgName FROM basBaseData"), one["AgentName"]);
+
+            Assert.Equal(new[] { "=250", "11001=550" }, groups(RptGen.SelectGen01_1Data(null, null, null, 113, 11001, 113, 1, null, null, Cs)));
+            Assert.Equal(new[] { "1=550", "A=250" }, groups(RptGen.SelectGen01_2Data(null, null, null, 113, 11001, 113, 1, null, null, Cs)));
+            Assert.Equal(new[] { "=550", "電費=250" }, groups(RptGen.SelectGen031Data(null, null, null, 113, 11001, 113, 1, null, null, Cs)));
+
+            DataRow actual = Assert.Single(RptGen.SelectGen01_3Data(null, null, null, 113, 11001, 113, 1, null, "2", Cs).Rows.Cast<DataRow>());
+            Assert.Equal("11001=250 資訊室", actual["GroupField"] + "=" + Convert.ToDecimal(actual["acvMoney"]).ToString("0") + " " + actual["dptName"]);
+
+            DataTable lines = RptGen.SelectGen03Data(null, null, null, 113, 11001, 113, 1, null, null, Cs);
+            Assert.Equal(new[] { "11001A 400 11311001-0-1", "11001A 150 11311001-0-1", "A1101 250 11311001-0-1" },
+                lines.Rows.Cast<DataRow>().Select(r => r["acvPlanCode"] + " " + Convert.ToDecimal(r["acvMoney"]).ToString("0") + " " + r["BarCode"]).ToArray());
+
+            Assert.Equal(new[] { "1 110011 辦公費 550 5/20", "2 110012 110012 250 5/20" }, RptGen.SelectGen11Data(null, null, null, 113, 11001, 113, 1, null, null, Cs).Rows.Cast<DataRow>()
+                .OrderBy(r => Convert.ToInt32(r["Sn"])).Select(r => r["Sn"] + " " + r["oulOutlayName"] + " " + Convert.ToDecimal(r["acvMoney"]).ToString("0") + " " + r["acpPayMonth"] + "/" + r["acpPayDay"]).ToArray());
+
+            // A merged pay prints the number of the pay merged under it.
+            Assert.Equal("11311001-0-2", Assert.Single(RptGen.SelectGen03Data(null, null, null, 113, 11001, 113, 0, 5, null, Cs).Rows.Cast<DataRow>())["BarCode"]);
+        }
+
         [Fact]
         public void ThePaymentsOfACaseAreFoundByItsWordNumber()
         {
@@ -271,27 +333,27 @@ namespace BackEnd.CsTests
         [Fact]
         public void PlanCodesAreAddedFoundWithTheirParentsChangedAndDeleted()
         {
-            foreach (var (code, level, name) in new[] { ("11009", 2, "業務推展"), ("1100901", 3, "宣導活動") })
+            foreach (var (code, level, name) in new[] { ("11109", 2, "業務推展"), ("1110901", 3, "宣導活動") })
             {
                 Assert.Equal(1, codPlanCode.InsertData(Fill(codPlanCode.SelectData(null, null, null, "113", code, Cs).NewRow(), "codCodeVer", "113", "plnPlanCode", code, "plnLevel", level, "plnPlanName", name), Cs));
                 Assert.Equal(1, codPlanCodePN.InsertData(Fill(codPlanCodePN.SelectData(null, null, null, "113", code, Cs).NewRow(), "codCodeVer", "113", "plnPlanCode", code, "plnLevel", level, "plnPlanName", name + "(PN)"), Cs));
             }
-            Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', '1100902', 3, '其他')");
+            Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', '1110902', 3, '其他')");
 
-            Assert.Equal(new[] { "11009 業務推展", "1100901 宣導活動" }, codPlanCode.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"] + " " + r["plnPlanName"]).ToArray());
-            Assert.Equal(new[] { "業務推展(PN)", "宣導活動(PN)" }, codPlanCodePN.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanName"]).ToArray());
+            Assert.Equal(new[] { "11109 業務推展", "1110901 宣導活動" }, codPlanCode.SelectAllLevelData(null, null, null, "113", "1110901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"] + " " + r["plnPlanName"]).ToArray());
+            Assert.Equal(new[] { "業務推展(PN)", "宣導活動(PN)" }, codPlanCodePN.SelectAllLevelData(null, null, null, "113", "1110901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanName"]).ToArray());
 
-            DataRow row = codPlanCode.SelectData(null, null, null, "113", "1100901", Cs).Rows[0];
+            DataRow row = codPlanCode.SelectData(null, null, null, "113", "1110901", Cs).Rows[0];
             Assert.Equal(1, codPlanCode.UpdateData(null, null, null, null, Fill(row, "plnPlanName", "宣導及推廣"), Cs));
-            row = codPlanCodePN.SelectData(null, null, null, "113", "1100901", Cs).Rows[0];
+            row = codPlanCodePN.SelectData(null, null, null, "113", "1110901", Cs).Rows[0];
             Assert.Equal(1, codPlanCodePN.UpdateData(null, null, null, null, Fill(row, "plnStopFlag", "1"), Cs));
-            Assert.Equal("宣導及推廣", codPlanCode.SelectData(null, null, null, "113", "1100901", Cs).Rows[0]["plnPlanName"]);
-            Assert.Equal("1", codPlanCodePN.SelectData(null, null, null, "113", "1100901", Cs).Rows[0]["plnStopFlag"]);
+            Assert.Equal("宣導及推廣", codPlanCode.SelectData(null, null, null, "113", "1110901", Cs).Rows[0]["plnPlanName"]);
+            Assert.Equal("1", codPlanCodePN.SelectData(null, null, null, "113", "1110901", Cs).Rows[0]["plnStopFlag"]);
 
-            Assert.Equal(1, codPlanCode.DeleteData(null, null, null, "113", "1100901", Cs));
-            Assert.Equal(1, codPlanCodePN.DeleteData(null, null, null, "113", "1100901", Cs));
-            Assert.Equal(new[] { "11009" }, codPlanCode.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"]).ToArray());
-            Assert.Equal(new[] { "11009" }, codPlanCodePN.SelectAllLevelData(null, null, null, "113", "1100901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"]).ToArray());
+            Assert.Equal(1, codPlanCode.DeleteData(null, null, null, "113", "1110901", Cs));
+            Assert.Equal(1, codPlanCodePN.DeleteData(null, null, null, "113", "1110901", Cs));
+            Assert.Equal(new[] { "11109" }, codPlanCode.SelectAllLevelData(null, null, null, "113", "1110901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"]).ToArray());
+            Assert.Equal(new[] { "11109" }, codPlanCodePN.SelectAllLevelData(null, null, null, "113", "1110901", Cs).Rows.Cast<DataRow>().Select(r => r["plnPlanCode"]).ToArray());
         }
 
         [Fact]
