@@ -113,6 +113,8 @@ sealed class Translator
             return Rollup(s, out cols);
         var scope = new List<Source>();
         _scopes.Push(scope);
+        var outerAliases = _selectAliases;
+        _selectAliases = null;
         try
         {
             var sb = new StringBuilder("SELECT ");
@@ -154,6 +156,8 @@ sealed class Translator
             }
             sb.Append(string.Join(", ", elems)).Append(from);
             _rolledUp = null;
+            // WHERE, GROUP BY and HAVING are read before the select list: its aliases are no names there (SQLite would take them).
+            _selectAliases = new HashSet<string>(s.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value), StringComparer.OrdinalIgnoreCase);
             try
             {
                 if (s.WhereClause != null) sb.Append(" WHERE ").Append(Bool(s.WhereClause.SearchCondition));
@@ -166,12 +170,13 @@ sealed class Translator
             }
             finally { _rolledUp = rolled; }
             if (s.HavingClause != null) sb.Append(" HAVING ").Append(Bool(s.HavingClause.SearchCondition));
+            _selectAliases = null;
             sb.Append(OrderBy(s.OrderByClause, false));
             sb.Append(Top(s.TopRowFilter));
             sb.Append(Offset(s.OffsetClause));
             return sb.ToString();
         }
-        finally { _scopes.Pop(); }
+        finally { _scopes.Pop(); _selectAliases = outerAliases; }
     }
 
     string Top(TopRowFilter top)
@@ -253,6 +258,7 @@ sealed class Translator
     }
 
     HashSet<string> _rolledUp;
+    HashSet<string> _selectAliases;           // while in WHERE / GROUP BY / HAVING: the select list's aliases
     Dictionary<string, int> _rollupOrder;     // the ORDER BY of a rollup: grouped expression -> its hidden columns' number
 
     /// <summary>How a grouped expression is known: a column by its name, anything else by its text.</summary>
@@ -442,6 +448,8 @@ sealed class Translator
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
+            if (_selectAliases != null && _selectAliases.Contains(name) && _scopes.All(sc => sc.All(x => x.Columns.Count > 0 && !x.Has(name))))
+                throw new SqlError(207, $"Invalid column name '{name}'.");
             // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
             return Q(name);
         }
