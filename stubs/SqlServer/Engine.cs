@@ -25,10 +25,11 @@ sealed class TableDef
 sealed class FunctionDef
 {
     public string Name;
-    public List<(string Name, SqlType Type)> Parameters = new();
+    public List<(string Name, SqlType Type, ScalarExpression Default)> Parameters = new();
     public SqlType ReturnType;
     public StatementList Body;
     public QueryExpression InlineQuery;
+    public DeclareTableVariableBody ReturnTable;     // a multi-statement table-valued function's RETURNS @t TABLE (...)
 }
 
 sealed class ProcedureDef
@@ -95,6 +96,9 @@ sealed class Engine
     {
         Db = new SqliteConnection("Data Source=:memory:");
         Db.Open();
+        // A double-quoted name is always a name (SQLite would take an unknown one for a string): unknown columns fail.
+        SQLitePCL.raw.sqlite3_db_config(Db.Handle, SQLitePCL.raw.SQLITE_DBCONFIG_DQS_DML, 0, out _);
+        SQLitePCL.raw.sqlite3_db_config(Db.Handle, SQLitePCL.raw.SQLITE_DBCONFIG_DQS_DDL, 0, out _);
         Functions.Register(Db, this);
         Exec("PRAGMA case_sensitive_like = OFF");
     }
@@ -375,6 +379,7 @@ sealed class Engine
 
     Translator NewTranslator(Context c) => new(this, c.S, c.TableVars)
     {
+        TableFunction = (f, args, defaults) => RunTableFunction(f, args, defaults, c),
         GlobalValue = name => name switch
         {
             "@@ROWCOUNT" => c.RowCount,
@@ -817,12 +822,13 @@ sealed class Engine
     void DefineFunction(SchemaObjectName name, IList<ProcedureParameter> ps, FunctionReturnType ret, StatementList body)
     {
         var f = new FunctionDef { Name = name.BaseIdentifier.Value, Body = body };
-        foreach (var p in ps) f.Parameters.Add((p.VariableName.Value, Translator.TypeRef(p.DataType)));
+        foreach (var p in ps) f.Parameters.Add((p.VariableName.Value, Translator.TypeRef(p.DataType), p.Value));
         switch (ret)
         {
             case ScalarFunctionReturnType s: f.ReturnType = Translator.TypeRef(s.DataType); break;
             case SelectFunctionReturnType sel: f.InlineQuery = sel.SelectStatement.QueryExpression; break;
-            default: throw new SqlError(102, "Only scalar and inline table-valued functions are supported.");
+            case TableValuedFunctionReturnType tv: f.ReturnTable = tv.DeclareTableVariableBody; break;
+            default: throw new SqlError(102, "Only scalar and table-valued functions are supported.");
         }
         _functions[f.Name] = f;
     }
@@ -832,6 +838,36 @@ sealed class Engine
         var p = new ProcedureDef { Name = name.Name.BaseIdentifier.Value, Body = body };
         foreach (var x in ps) p.Parameters.Add((x.VariableName.Value, Translator.TypeRef(x.DataType), x.Value, x.Modifier == ParameterModifier.Output));
         _procedures[p.Name] = p;
+    }
+
+    /// <summary>
+    /// Runs a multi-statement table-valued function with its arguments' values (taken when the query is read) into a
+    /// temporary table, dropped when the batch ends; the table's name.
+    /// </summary>
+    string RunTableFunction(FunctionDef f, IList<ScalarExpression> args, Func<int, ScalarExpression> defaults, Context outer)
+    {
+        var c = new Context { S = outer.S, Results = new List<ExecResult>() };
+        for (int i = 0; i < f.Parameters.Count; i++)
+        {
+            var arg = i < args.Count && args[i] is not DefaultLiteral ? args[i] : defaults(i);
+            c.Vars[f.Parameters[i].Name] = new Variable { Type = f.Parameters[i].Type, Value = Assignable(arg == null ? null : Scalar(arg, outer), f.Parameters[i].Type) };
+        }
+        string table = "__tv" + Interlocked.Increment(ref _tempSeq);
+        CreateTable(f.ReturnTable.Definition, "temp", table, c);
+        outer.TableVars["#" + table] = table;
+        c.TableVars[f.ReturnTable.VariableName.Value] = table;
+        var saved = c.S.VariableType;
+        c.S.VariableType = n => c.Vars.TryGetValue(n, out var v) ? v.Type : null;
+        try
+        {
+            foreach (var st in f.Body.Statements) { Run(st, c); if (c.Returned) break; }
+        }
+        finally
+        {
+            c.S.VariableType = saved;
+            foreach (var t in c.TableVars.Values) if (t != table) DropTemp(t);
+        }
+        return table;
     }
 
     /// <summary>Runs a scalar T-SQL function called from a query.</summary>

@@ -32,7 +32,8 @@ sealed class Translator
     readonly Dictionary<string, string> _tableVariables;      // @t -> temp table name
     readonly Stack<List<Source>> _scopes = new();
     readonly HashSet<string> _ctes = new(StringComparer.OrdinalIgnoreCase);
-    public Dictionary<string, string> Substitutions;           // inline function parameters -> SQL text
+    public Dictionary<string, (string Sql, SqlType Type)> Substitutions;   // inline function parameters -> SQL text and type
+    public Func<FunctionDef, IList<ScalarExpression>, Func<int, ScalarExpression>, string> TableFunction;   // runs a multi-statement function: its table
     public Func<string, object> GlobalValue;                   // @@ROWCOUNT etc.
 
     public Translator(Engine engine, Session session, Dictionary<string, string> tableVariables)
@@ -346,17 +347,30 @@ sealed class Translator
     string InlineFunction(SchemaObjectFunctionTableReference ft)
     {
         var f = _engine.Function(ft.SchemaObject.BaseIdentifier.Value) ?? throw new SqlError(208, $"Invalid object name '{ft.SchemaObject.BaseIdentifier.Value}'.");
+        string alias = ft.Alias?.Value ?? f.Name;
+        if (f.ReturnTable != null && TableFunction != null)
+        {
+            // A multi-statement function runs now, with the values of its arguments (variables, parameters, literals).
+            string table = TableFunction(f, ft.Parameters, i => f.Parameters[i].Default);
+            var def = _engine.TableDef("temp", table);
+            _scopes.Peek().Add(new Source { Alias = alias, Catalog = "temp", Table = table, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
+            return "temp." + Q(table) + " AS " + Q(alias);
+        }
         if (f.InlineQuery == null) throw new SqlError(102, $"Function {f.Name} is not an inline table-valued function.");
-        var subs = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        // Each argument as the parameter's type; `default` takes the declared default.
+        var subs = new Dictionary<string, (string, SqlType)>(StringComparer.OrdinalIgnoreCase);
         for (int i = 0; i < f.Parameters.Count; i++)
-            subs[f.Parameters[i].Name] = i < ft.Parameters.Count ? "(" + Expr(ft.Parameters[i]) + ")" : "NULL";
+        {
+            var (pname, ptype, pdefault) = f.Parameters[i];
+            var arg = i < ft.Parameters.Count && ft.Parameters[i] is not DefaultLiteral ? ft.Parameters[i] : pdefault;
+            subs[pname] = (arg == null ? "NULL" : ConvertSql(ptype, arg, null), ptype);
+        }
         var saved = Substitutions;
         Substitutions = subs;
         string inner;
         List<OutColumn> cols;
         try { inner = Query(f.InlineQuery, out cols); }
         finally { Substitutions = saved; }
-        string alias = ft.Alias?.Value ?? f.Name;
         _scopes.Peek().Add(new Source { Alias = alias, Columns = cols.Select(c => (c.Name, c.Type)).ToList() });
         return "(" + inner + ") AS " + Q(alias);
     }
@@ -394,7 +408,7 @@ sealed class Translator
             case NullLiteral: return "NULL";
             case BinaryLiteral bl: return "X'" + bl.Value.Substring(2) + "'";
             case VariableReference v:
-                if (Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub)) return sub;
+                if (Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub)) return sub.Sql;
                 return v.Name.ToLowerInvariant();
             case GlobalVariableExpression g: return Global(g.Name);
             case ParenthesisExpression p: return "(" + Expr(p.Expression) + ")";
@@ -490,9 +504,10 @@ sealed class Translator
         }
     }
 
-    string Convert(DataTypeReference dt, ScalarExpression v, ScalarExpression style)
+    string Convert(DataTypeReference dt, ScalarExpression v, ScalarExpression style) => ConvertSql(TypeRef(dt), v, style);
+
+    string ConvertSql(SqlType t, ScalarExpression v, ScalarExpression style)
     {
-        var t = TypeRef(dt);
         var from = TypeOf(v);
         return "tsql_convert(" + Lit(t.ToString()) + ", " + Expr(v) + ", " + (style == null ? "NULL" : Expr(style)) + ", " + (from != null && from.IsDate ? "1" : "0") + ")";
     }
@@ -513,7 +528,12 @@ sealed class Translator
         string A(int i) => i < a.Count ? Expr(a[i]) : "NULL";
         string Part(int i) => Lit(a[i] is ColumnReferenceExpression c ? c.MultiPartIdentifier.Identifiers.Last().Value : ((Literal)a[i]).Value);
         if (f.CallTarget is MultiPartIdentifierCallTarget || _engine.Function(f.FunctionName.Value) != null && !BuiltIns.Contains(name))
-            return "tsql_udf(" + Lit(f.FunctionName.Value) + (a.Count > 0 ? ", " : "") + string.Join(", ", a.Select(Expr)) + ")";
+        {
+            // `default` takes the parameter's declared default.
+            var udf = _engine.Function(f.FunctionName.Value);
+            string Arg(ScalarExpression x, int i) => x is DefaultLiteral ? Expr(udf != null && i < udf.Parameters.Count ? udf.Parameters[i].Default : null) : Expr(x);
+            return "tsql_udf(" + Lit(f.FunctionName.Value) + (a.Count > 0 ? ", " : "") + string.Join(", ", a.Select(Arg)) + ")";
+        }
         string over = f.OverClause != null ? Over(f.OverClause) : "";
         // An aggregate reads the rows' own values, also of a rolled-up column.
         if (name is "COUNT" or "SUM" or "AVG" or "MAX" or "MIN" && _rolledUp != null)
@@ -719,7 +739,7 @@ sealed class Translator
             case RealLiteral: return SqlType.Float;
             case MoneyLiteral: return SqlType.Money;
             case StringLiteral: return SqlType.VarChar;
-            case VariableReference v: return _session.VariableType?.Invoke(v.Name);
+            case VariableReference v: return Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub) ? sub.Type : _session.VariableType?.Invoke(v.Name);
             case ParenthesisExpression p: return TypeOf(p.Expression);
             case UnaryExpression u: return TypeOf(u.Expression);
             case BinaryExpression b:
