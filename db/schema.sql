@@ -14,7 +14,8 @@ CREATE TABLE [actAccCode] (
     [accOutlayCode] varchar(200) NULL,
     [accPlanCode] varchar(200) NULL,
     [accStopDate] datetime NULL,
-    [accStopFlag] varchar(200) NULL
+    [accStopFlag] varchar(200) NULL,
+    [polTeamKind] varchar(200) NULL
 )
 GO
 CREATE TABLE [actDtlExtra] (
@@ -44,6 +45,7 @@ CREATE TABLE [actDtlProd] (
     [acdProdUnit] varchar(200) NULL,
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
     [acmYear] smallint NULL
 )
 GO
@@ -494,6 +496,7 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
+    [acvOutlayYear] smallint NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -797,6 +800,17 @@ CREATE TABLE [actPayeeMain] (
     PRIMARY KEY ([aceYear], [aceNo])
 )
 GO
+CREATE TABLE [actPayInfor] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpInforData] nvarchar(400) NULL,
+    [acpInforFlag] varchar(200) NULL,
+    [acpInforNo] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayYear] smallint NULL
+)
+GO
 CREATE TABLE [actPayProd] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -1057,6 +1071,7 @@ CREATE TABLE [actPayVisa1] (
     [acvExchPassDate1] varchar(200) NULL,
     [acvExchPassNo] int NULL,
     [acvExchPassNo1] int NULL,
+    [FK_DetailNo] int NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo], [acpPayNo1], [acvSubNo1])
 )
 GO
@@ -1737,6 +1752,7 @@ CREATE TABLE [cashMain] (
 GO
 CREATE TABLE [cashMain1] (
     [csmBatchNo] varchar(200) NULL,
+    [csmMemo] nvarchar(400) NULL,
     [csmNo] smallint NULL,
     [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
@@ -2011,7 +2027,7 @@ CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
     [depCtrlAllFlag] varchar(200) NULL,
     [dptAliasName] nvarchar(400) NULL,
-    [dptAliasNo] int NULL,
+    [dptAliasNo] varchar(200) NULL,
     [dptBgtFlag] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
@@ -2138,9 +2154,9 @@ CREATE TABLE [codPlanCode] (
     [plnAbatedKind] varchar(200) NULL,
     [plnAccKind] varchar(200) NULL,
     [plnAliasName] nvarchar(400) NULL,
-    [plnAliasNo] int NULL,
-    [plnAliasNo1] int NULL,
-    [plnAliasNo2] int NULL,
+    [plnAliasNo] varchar(200) NULL,
+    [plnAliasNo1] varchar(200) NULL,
+    [plnAliasNo2] varchar(200) NULL,
     [plnAliasNo3] varchar(200) NULL,
     [plnCategory] varchar(200) NULL,
     [plnCheckNo] int NULL,
@@ -2249,7 +2265,8 @@ CREATE TABLE [codPlanCodePN] (
 )
 GO
 CREATE TABLE [codProdCause] (
-    [prcCode] varchar(200) NULL
+    [prcCode] varchar(200) NULL,
+    [prcName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
@@ -2447,6 +2464,12 @@ CREATE TABLE [cysalinEstimate] (
     [cysalinYear] smallint NULL
 )
 GO
+CREATE TABLE [cysalinFeePlanCode] (
+    [PK_AllSubject] varchar(200) NULL,
+    [codCodeVer] varchar(200) NULL,
+    [plnPlanCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [cysalinInspect] (
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
@@ -2457,6 +2480,7 @@ CREATE TABLE [cysalinInspect] (
 )
 GO
 CREATE TABLE [cysalinPay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
@@ -2483,6 +2507,7 @@ CREATE TABLE [cysalinPayDtl] (
 )
 GO
 CREATE TABLE [cysalinPrePay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinDecideNo] int NULL,
     [cysalinPassFlag] varchar(200) NULL,
@@ -2535,6 +2560,21 @@ CREATE TABLE [cysalinRptInputDataM] (
     [cysalinOtherNumTot] varchar(200) NULL,
     [cysalinSelfNum] varchar(200) NULL,
     [cysalinYear] smallint NULL
+)
+GO
+CREATE TABLE [cysalinTransfer] (
+    [cysalinNewApplyNo] int NULL,
+    [cysalinNewApplySeq] smallint NULL,
+    [cysalinNewApplyWordNum] varchar(200) NULL,
+    [cysalinNewDecideNo] int NULL,
+    [cysalinNewDecideSeq] smallint NULL,
+    [cysalinNewYear] smallint NULL,
+    [cysalinOldApplyNo] int NULL,
+    [cysalinOldApplySeq] smallint NULL,
+    [cysalinOldApplyWordNum] varchar(200) NULL,
+    [cysalinOldDecideNo] int NULL,
+    [cysalinOldDecideSeq] smallint NULL,
+    [cysalinOldYear] smallint NULL
 )
 GO
 CREATE TABLE [ebsAgent] (

@@ -32,7 +32,8 @@ sealed class Translator
     readonly Dictionary<string, string> _tableVariables;      // @t -> temp table name
     readonly Stack<List<Source>> _scopes = new();
     readonly HashSet<string> _ctes = new(StringComparer.OrdinalIgnoreCase);
-    public Dictionary<string, string> Substitutions;           // inline function parameters -> SQL text
+    public Dictionary<string, (string Sql, SqlType Type)> Substitutions;   // inline function parameters -> SQL text and type
+    public Func<FunctionDef, IList<ScalarExpression>, Func<int, ScalarExpression>, string> TableFunction;   // runs a multi-statement function: its table
     public Func<string, object> GlobalValue;                   // @@ROWCOUNT etc.
 
     public Translator(Engine engine, Session session, Dictionary<string, string> tableVariables)
@@ -113,6 +114,8 @@ sealed class Translator
             return Rollup(s, out cols);
         var scope = new List<Source>();
         _scopes.Push(scope);
+        var outerAliases = _selectAliases;
+        _selectAliases = null;
         try
         {
             var sb = new StringBuilder("SELECT ");
@@ -154,6 +157,8 @@ sealed class Translator
             }
             sb.Append(string.Join(", ", elems)).Append(from);
             _rolledUp = null;
+            // WHERE, GROUP BY and HAVING are read before the select list: its aliases are no names there (SQLite would take them).
+            _selectAliases = new HashSet<string>(s.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value), StringComparer.OrdinalIgnoreCase);
             try
             {
                 if (s.WhereClause != null) sb.Append(" WHERE ").Append(Bool(s.WhereClause.SearchCondition));
@@ -166,12 +171,13 @@ sealed class Translator
             }
             finally { _rolledUp = rolled; }
             if (s.HavingClause != null) sb.Append(" HAVING ").Append(Bool(s.HavingClause.SearchCondition));
+            _selectAliases = null;
             sb.Append(OrderBy(s.OrderByClause, false));
             sb.Append(Top(s.TopRowFilter));
             sb.Append(Offset(s.OffsetClause));
             return sb.ToString();
         }
-        finally { _scopes.Pop(); }
+        finally { _scopes.Pop(); _selectAliases = outerAliases; }
     }
 
     string Top(TopRowFilter top)
@@ -253,6 +259,7 @@ sealed class Translator
     }
 
     HashSet<string> _rolledUp;
+    HashSet<string> _selectAliases;           // while in WHERE / GROUP BY / HAVING: the select list's aliases
     Dictionary<string, int> _rollupOrder;     // the ORDER BY of a rollup: grouped expression -> its hidden columns' number
 
     /// <summary>How a grouped expression is known: a column by its name, anything else by its text.</summary>
@@ -340,17 +347,30 @@ sealed class Translator
     string InlineFunction(SchemaObjectFunctionTableReference ft)
     {
         var f = _engine.Function(ft.SchemaObject.BaseIdentifier.Value) ?? throw new SqlError(208, $"Invalid object name '{ft.SchemaObject.BaseIdentifier.Value}'.");
+        string alias = ft.Alias?.Value ?? f.Name;
+        if (f.ReturnTable != null && TableFunction != null)
+        {
+            // A multi-statement function runs now, with the values of its arguments (variables, parameters, literals).
+            string table = TableFunction(f, ft.Parameters, i => f.Parameters[i].Default);
+            var def = _engine.TableDef("temp", table);
+            _scopes.Peek().Add(new Source { Alias = alias, Catalog = "temp", Table = table, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
+            return "temp." + Q(table) + " AS " + Q(alias);
+        }
         if (f.InlineQuery == null) throw new SqlError(102, $"Function {f.Name} is not an inline table-valued function.");
-        var subs = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        // Each argument as the parameter's type; `default` takes the declared default.
+        var subs = new Dictionary<string, (string, SqlType)>(StringComparer.OrdinalIgnoreCase);
         for (int i = 0; i < f.Parameters.Count; i++)
-            subs[f.Parameters[i].Name] = i < ft.Parameters.Count ? "(" + Expr(ft.Parameters[i]) + ")" : "NULL";
+        {
+            var (pname, ptype, pdefault) = f.Parameters[i];
+            var arg = i < ft.Parameters.Count && ft.Parameters[i] is not DefaultLiteral ? ft.Parameters[i] : pdefault;
+            subs[pname] = (arg == null ? "NULL" : ConvertSql(ptype, arg, null), ptype);
+        }
         var saved = Substitutions;
         Substitutions = subs;
         string inner;
         List<OutColumn> cols;
         try { inner = Query(f.InlineQuery, out cols); }
         finally { Substitutions = saved; }
-        string alias = ft.Alias?.Value ?? f.Name;
         _scopes.Peek().Add(new Source { Alias = alias, Columns = cols.Select(c => (c.Name, c.Type)).ToList() });
         return "(" + inner + ") AS " + Q(alias);
     }
@@ -388,7 +408,7 @@ sealed class Translator
             case NullLiteral: return "NULL";
             case BinaryLiteral bl: return "X'" + bl.Value.Substring(2) + "'";
             case VariableReference v:
-                if (Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub)) return sub;
+                if (Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub)) return sub.Sql;
                 return v.Name.ToLowerInvariant();
             case GlobalVariableExpression g: return Global(g.Name);
             case ParenthesisExpression p: return "(" + Expr(p.Expression) + ")";
@@ -442,6 +462,8 @@ sealed class Translator
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
+            if (_selectAliases != null && _selectAliases.Contains(name) && _scopes.All(sc => sc.All(x => x.Columns.Count > 0 && !x.Has(name))))
+                throw new SqlError(207, $"Invalid column name '{name}'.");
             // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
             return Q(name);
         }
@@ -482,9 +504,10 @@ sealed class Translator
         }
     }
 
-    string Convert(DataTypeReference dt, ScalarExpression v, ScalarExpression style)
+    string Convert(DataTypeReference dt, ScalarExpression v, ScalarExpression style) => ConvertSql(TypeRef(dt), v, style);
+
+    string ConvertSql(SqlType t, ScalarExpression v, ScalarExpression style)
     {
-        var t = TypeRef(dt);
         var from = TypeOf(v);
         return "tsql_convert(" + Lit(t.ToString()) + ", " + Expr(v) + ", " + (style == null ? "NULL" : Expr(style)) + ", " + (from != null && from.IsDate ? "1" : "0") + ")";
     }
@@ -505,7 +528,12 @@ sealed class Translator
         string A(int i) => i < a.Count ? Expr(a[i]) : "NULL";
         string Part(int i) => Lit(a[i] is ColumnReferenceExpression c ? c.MultiPartIdentifier.Identifiers.Last().Value : ((Literal)a[i]).Value);
         if (f.CallTarget is MultiPartIdentifierCallTarget || _engine.Function(f.FunctionName.Value) != null && !BuiltIns.Contains(name))
-            return "tsql_udf(" + Lit(f.FunctionName.Value) + (a.Count > 0 ? ", " : "") + string.Join(", ", a.Select(Expr)) + ")";
+        {
+            // `default` takes the parameter's declared default.
+            var udf = _engine.Function(f.FunctionName.Value);
+            string Arg(ScalarExpression x, int i) => x is DefaultLiteral ? Expr(udf != null && i < udf.Parameters.Count ? udf.Parameters[i].Default : null) : Expr(x);
+            return "tsql_udf(" + Lit(f.FunctionName.Value) + (a.Count > 0 ? ", " : "") + string.Join(", ", a.Select(Arg)) + ")";
+        }
         string over = f.OverClause != null ? Over(f.OverClause) : "";
         // An aggregate reads the rows' own values, also of a rolled-up column.
         if (name is "COUNT" or "SUM" or "AVG" or "MAX" or "MIN" && _rolledUp != null)
@@ -711,7 +739,7 @@ sealed class Translator
             case RealLiteral: return SqlType.Float;
             case MoneyLiteral: return SqlType.Money;
             case StringLiteral: return SqlType.VarChar;
-            case VariableReference v: return _session.VariableType?.Invoke(v.Name);
+            case VariableReference v: return Substitutions != null && Substitutions.TryGetValue(v.Name, out var sub) ? sub.Type : _session.VariableType?.Invoke(v.Name);
             case ParenthesisExpression p: return TypeOf(p.Expression);
             case UnaryExpression u: return TypeOf(u.Expression);
             case BinaryExpression b:
