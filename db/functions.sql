@@ -2,6 +2,17 @@
 -- Loaded by the SQL Server stand-in after schema.sql.
 USE Budget
 GO
+-- A Gregorian date as the ROC date "yyy/MM/dd" (year - 1911, three digits), as the application's
+-- own WDateToCDate gives it; e.g. 2024-03-05 gives 113/03/05. NULL stays NULL.
+CREATE FUNCTION dbo.WDateToCDate (@parDate datetime)
+RETURNS varchar(10)
+AS
+BEGIN
+    RETURN RIGHT('000' + CONVERT(varchar(4), YEAR(@parDate) - 1911), 3) + '/'
+        + RIGHT('0' + CONVERT(varchar(2), MONTH(@parDate)), 2) + '/'
+        + RIGHT('0' + CONVERT(varchar(2), DAY(@parDate)), 2)
+END
+GO
 -- The payment lines (actPay with its actPayVisa lines) of the case whose word number is
 -- @acmWordNum, narrowed by sub-case numbers and pay year and number where they are given (a
 -- parameter left at its default, NULL, keeps every value).
@@ -21,14 +32,28 @@ SELECT M.acmYear, M.acmNo, M.acmWordNum, PV.acmNo1, PV.acmNo2, P.acpPayYear, P.a
    AND (PV.acmNo2 = @acmNo2 OR @acmNo2 IS NULL)
    AND (P.acpPayYear = @acpPayYear OR @acpPayYear IS NULL)
    AND (P.acpPayNo = @acpPayNo OR @acpPayNo IS NULL)
--- A Gregorian date as the ROC date "yyy/MM/dd" (year - 1911, three digits), as the application's
--- own WDateToCDate gives it; e.g. 2024-03-05 gives 113/03/05. NULL stays NULL.
-CREATE FUNCTION dbo.WDateToCDate (@parDate datetime)
-RETURNS varchar(10)
+GO
+-- The pieces of @str between the separators @sep, numbered from 1 in sno; an empty last piece (a
+-- trailing separator) is left out, and a NULL string gives no rows.
+CREATE FUNCTION dbo.fn_slip_str (@str nvarchar(4000), @sep nvarchar(10))
+RETURNS @t TABLE (sno int, DATA nvarchar(4000))
 AS
 BEGIN
-    RETURN RIGHT('000' + CONVERT(varchar(4), YEAR(@parDate) - 1911), 3) + '/'
-        + RIGHT('0' + CONVERT(varchar(2), MONTH(@parDate)), 2) + '/'
-        + RIGHT('0' + CONVERT(varchar(2), DAY(@parDate)), 2)
+    DECLARE @sno int, @i int
+    SET @sno = 0
+    SET @i = CHARINDEX(@sep, @str)
+    WHILE @i > 0
+    BEGIN
+        SET @sno = @sno + 1
+        INSERT INTO @t (sno, DATA) VALUES (@sno, LEFT(@str, @i - 1))
+        SET @str = SUBSTRING(@str, @i + LEN(@sep), 4000)
+        SET @i = CHARINDEX(@sep, @str)
+    END
+    IF LEN(@str) > 0
+    BEGIN
+        SET @sno = @sno + 1
+        INSERT INTO @t (sno, DATA) VALUES (@sno, @str)
+    END
+    RETURN
 END
 GO

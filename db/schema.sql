@@ -496,7 +496,6 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
-    [acvOutlayYear] smallint NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO

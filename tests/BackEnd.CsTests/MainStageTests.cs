@@ -159,7 +159,7 @@ namespace BackEnd.CsTests
 
             Assert.Equal(new[] { "1 1 400 1", "1 2 250 0" }, dt.Rows.Cast<DataRow>().Select(r => r["acpPayNo"] + " " + r["acvNo"] + " " + Convert.ToDecimal(r["acvMoney"]).ToString("0") + " " + r["acvPrePayFlag"]).ToArray());
             Assert.Equal(650m, Convert.ToDecimal(dt.Rows[0]["acpMoney"]));
-            Assert.Empty(ServerFuncs.fn_GetActSourPayDTData(null, null, null, "11311001", null, null, 113, 2).Rows.Cast<DataRow>());
+            Assert.Empty(ServerFuncs.fn_GetActSourPayDTData(null, null, null, "11311001", 1, null, 113, 1).Rows.Cast<DataRow>());
         }
     
         /// <summary>Sets the named columns of the row (name, value, name, value, ...) and returns it.</summary>
