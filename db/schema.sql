@@ -783,6 +783,22 @@ CREATE TABLE [actPayeeMain] (
     PRIMARY KEY ([aceYear], [aceNo])
 )
 GO
+CREATE TABLE [actPayName] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acnNameNo] smallint NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankNo] varchar(200) NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnMoney] money NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [actPayProd] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -1448,6 +1464,16 @@ CREATE TABLE [basPayName] (
     [ranCode] varchar(200) NULL
 )
 GO
+CREATE TABLE [basPhrase] (
+    [phaCode] varchar(200) NULL,
+    [phaData] nvarchar(400) NULL,
+    [phaDelKind] varchar(200) NULL,
+    [phaEditKind] varchar(200) NULL,
+    [phaShareKind] varchar(200) NULL,
+    [teaCode] varchar(200) NULL,
+    [usrNo] int NULL
+)
+GO
 CREATE TABLE [bgtBudget] (
     [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
@@ -1605,6 +1631,16 @@ GO
 CREATE TABLE [briraViaRole] (
     [briraViaRoleName] nvarchar(400) NULL,
     [briraViaRoleNo] int NULL
+)
+GO
+CREATE TABLE [BWKM] (
+    [BWAQN] varchar(200) NULL,
+    [BWDPT] varchar(200) NULL,
+    [BWEDT] datetime NULL,
+    [BWEND] varchar(200) NULL,
+    [BWENO] varchar(200) NULL,
+    [BWNUM] varchar(200) NULL,
+    [BWSDT] datetime NULL
 )
 GO
 CREATE TABLE [cashAccNo] (
@@ -1874,7 +1910,10 @@ CREATE TABLE [cmtTreaty] (
 GO
 CREATE TABLE [codAccKindName] (
     [accKind] varchar(200) NULL,
-    [accKindName] nvarchar(400) NULL
+    [accKindName] nvarchar(400) NULL,
+    [ackCreateDate] datetime NULL,
+    [ackStopDate] datetime NULL,
+    [ackStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codActKidOutlayCode] (
@@ -1902,7 +1941,10 @@ CREATE TABLE [codActPayeeKind] (
 GO
 CREATE TABLE [codBaseItems] (
     [baiCode] varchar(200) NULL,
+    [baiCreateDate] datetime NULL,
     [baiName] nvarchar(400) NULL,
+    [baiStopDate] datetime NULL,
+    [baiStopFlag] varchar(200) NULL,
     [bakCode] varchar(200) NULL
 )
 GO
@@ -1917,6 +1959,8 @@ CREATE TABLE [codBgtGroup] (
 GO
 CREATE TABLE [codBgtOrigin] (
     [codCodeVer] varchar(200) NULL,
+    [orgAliasName] nvarchar(400) NULL,
+    [orgAliasNo] int NULL,
     [orgCode] varchar(200) NULL,
     [orgCreateDate] datetime NULL,
     [orgName] nvarchar(400) NULL,
@@ -1926,7 +1970,12 @@ CREATE TABLE [codBgtOrigin] (
 GO
 CREATE TABLE [codBizName] (
     [BizCode] varchar(200) NULL,
+    [bizAliasName] nvarchar(400) NULL,
+    [bizAliasNo] int NULL,
+    [bizCreateDate] datetime NULL,
     [bizName] nvarchar(400) NULL,
+    [bizStopDate] datetime NULL,
+    [bizStopFlag] varchar(200) NULL,
     [codCodeVer] varchar(200) NULL
 )
 GO
@@ -1940,29 +1989,52 @@ CREATE TABLE [codCostKind] (
     [cskStopFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [codCtrlDepBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
+    [depCtrlAllFlag] varchar(200) NULL,
+    [dptAliasName] nvarchar(400) NULL,
     [dptAliasNo] int NULL,
+    [dptBgtFlag] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
     [dptLevel] smallint NULL,
     [dptName] nvarchar(400) NULL,
     [dptStopDate] datetime NULL,
     [dptStopFlag] varchar(200) NULL,
-    [dptYear] smallint NULL
+    [dptTeamFlag] varchar(200) NULL,
+    [dptWorkFlag] varchar(200) NULL,
+    [dptYear] smallint NULL,
+    [teaCode] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepBiz] (
     [codCodeVer] varchar(200) NULL,
     [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
     [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
     [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepWorkName] (
     [ageAgentNo] int NULL,
     [dptCode] varchar(200) NULL,
-    [dptwName] nvarchar(400) NULL
+    [dptwAliasName] nvarchar(400) NULL,
+    [dptwAliasNo] int NULL,
+    [dptwCode] varchar(200) NULL,
+    [dptwCreateDate] datetime NULL,
+    [dptwName] nvarchar(400) NULL,
+    [dptwStopDate] datetime NULL,
+    [dptwStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codExchangeDepCode] (
@@ -2052,6 +2124,14 @@ CREATE TABLE [codPayFactory] (
     [sysCreateUser] nvarchar(400) NULL,
     [sysModifyDTime] datetime NULL,
     [sysModifyUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [codPaymentMethod] (
+    [pmmCode] varchar(200) NULL,
+    [pmmCreateDate] datetime NULL,
+    [pmmName] nvarchar(400) NULL,
+    [pmmStopDate] datetime NULL,
+    [pmmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codPlanCategory] (
@@ -2176,12 +2256,19 @@ CREATE TABLE [codPlanCodePN] (
 )
 GO
 CREATE TABLE [codProdCause] (
-    [prcCode] varchar(200) NULL
+    [prcCode] varchar(200) NULL,
+    [prcCreateDate] datetime NULL,
+    [prcName] nvarchar(400) NULL,
+    [prcStopDate] datetime NULL,
+    [prcStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
     [pcmCode] varchar(200) NULL,
-    [pcmName] nvarchar(400) NULL
+    [pcmCreateDate] datetime NULL,
+    [pcmName] nvarchar(400) NULL,
+    [pcmStopDate] datetime NULL,
+    [pcmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [CodRankLevelName] (
@@ -2197,8 +2284,14 @@ CREATE TABLE [CodRankLevelName] (
 )
 GO
 CREATE TABLE [codRankName] (
+    [ranAliasName] nvarchar(400) NULL,
+    [ranAliasNo] int NULL,
     [ranCode] varchar(200) NULL,
-    [ranName] nvarchar(400) NULL
+    [ranCreateDate] datetime NULL,
+    [ranLevel] smallint NULL,
+    [ranName] nvarchar(400) NULL,
+    [ranStopDate] datetime NULL,
+    [ranStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codSubsidyCatName] (
@@ -2215,9 +2308,26 @@ CREATE TABLE [codSubsidyOutlay] (
     [codCodeVer] varchar(200) NULL
 )
 GO
+CREATE TABLE [codTeamBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codTeamName] (
+    [teaAliasNo] int NULL,
+    [teaAllFlag] varchar(200) NULL,
     [teaCode] varchar(200) NULL,
-    [teaName] nvarchar(400) NULL
+    [teaCreateDate] datetime NULL,
+    [teaDptCode] varchar(200) NULL,
+    [teaKind] varchar(200) NULL,
+    [teaLevel] smallint NULL,
+    [teaName] nvarchar(400) NULL,
+    [teaStopDate] datetime NULL,
+    [teaStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codTrlKind] (
@@ -2251,8 +2361,12 @@ CREATE TABLE [codTrlPlanCode] (
 )
 GO
 CREATE TABLE [codVisaKind] (
+    [vskCate] varchar(200) NULL,
     [vskCode] varchar(200) NULL,
-    [vskName] nvarchar(400) NULL
+    [vskCreateDate] datetime NULL,
+    [vskName] nvarchar(400) NULL,
+    [vskStopDate] datetime NULL,
+    [vskStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [Commoncode] (
@@ -3289,6 +3403,33 @@ CREATE TABLE [ZEmpCd] (
     [hireno] int NULL
 )
 
+GO
+CREATE TABLE [員工基本資料] (
+    [入職日期] datetime NULL,
+    [員工代碼] varchar(200) NULL,
+    [員工代號] varchar(200) NULL,
+    [員工姓名] nvarchar(400) NULL,
+    [身份證號] varchar(200) NULL,
+    [離職否] varchar(200) NULL,
+    [離職日期] datetime NULL,
+    [預設轉入銀行] varchar(200) NULL
+)
+GO
+CREATE TABLE [工作站名稱] (
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [部門代碼] varchar(200) NULL
+)
+GO
+CREATE TABLE [職別名稱] (
+    [職別代碼] varchar(200) NULL,
+    [職別名稱] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [部門名稱] (
+    [部門代碼] varchar(200) NULL,
+    [部門名稱] nvarchar(400) NULL
+)
 GO
 -- The workflow server's database, reached as BPMDB.dbo.X.
 CREATE DATABASE BPMDB
