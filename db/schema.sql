@@ -1653,15 +1653,10 @@ GO
 CREATE TABLE [BWKM] (
     [BWAQN] varchar(200) NULL,
     [BWDPT] varchar(200) NULL,
-    [BWEDT] datetime NULL,
-    [BWEND] varchar(200) NULL,
-    [BWENO] varchar(200) NULL,
-    [BWNUM] varchar(200) NULL,
-    [BWSDT] datetime NULL
-    [BWDPT] varchar(200) NULL,
     [BWEDT] varchar(200) NULL,
     [BWEND] varchar(200) NULL,
     [BWENO] varchar(200) NULL,
+    [BWNUM] varchar(200) NULL,
     [BWSDT] varchar(200) NULL
 )
 GO
@@ -2352,13 +2347,6 @@ CREATE TABLE [codSubsidyOutlay] (
     [codCodeVer] varchar(200) NULL
 )
 GO
-CREATE TABLE [codTeamBiz] (
-    [codCodeVer] varchar(200) NULL,
-    [dpzBizCode] varchar(200) NULL,
-    [dpzCreateDate] datetime NULL,
-    [dpzDepCode] varchar(200) NULL,
-    [dpzStopDate] datetime NULL,
-    [dpzStopFlag] varchar(200) NULL
 CREATE TABLE [codSumCode] (
     [codCodeVer] varchar(200) NULL,
     [cscCreateDate] datetime NULL,
@@ -2376,6 +2364,15 @@ CREATE TABLE [codSumCode] (
     [cscValSign] varchar(200) NULL,
     [cscValWorkCode] varchar(200) NULL,
     [cscWorkCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [codTeamBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codTeamName] (
@@ -3526,17 +3523,6 @@ CREATE TABLE [ZEmpCd] (
 )
 GO
 CREATE TABLE [員工基本資料] (
-    [員工代碼] varchar(200) NULL,
-    [員工姓名] nvarchar(400) NULL
-)
-GO
-CREATE TABLE [部門名稱] (
-    [部門代碼] varchar(200) NULL,
-    [部門名稱] nvarchar(400) NULL
-)
-
-GO
-CREATE TABLE [員工基本資料] (
     [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
     [員工代號] varchar(200) NULL,
@@ -3562,6 +3548,7 @@ CREATE TABLE [部門名稱] (
     [部門代碼] varchar(200) NULL,
     [部門名稱] nvarchar(400) NULL
 )
+
 GO
 -- The workflow server's database, reached as BPMDB.dbo.X.
 CREATE DATABASE BPMDB
