@@ -2,3 +2,22 @@
 -- Loaded by the SQL Server stand-in after schema.sql.
 USE Budget
 GO
+-- The departments a user may work with under one power (010 BasicDataDT.GetActPowerDepDT): the
+-- user's department and the departments under it, while one of the user's groups holds the power
+-- (a function number of sysGroupData); @DepCode narrows them to one branch, @Date to the
+-- departments in use on that day.
+CREATE FUNCTION dbo.fn_GetActPowerDepDT (@UsrNo int, @PowerNo int, @DepCode varchar(20) = NULL, @Date datetime = NULL)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT D.dptCode, D.dptName, D.dptLevel
+    FROM sysBaseUser U
+    JOIN codDepartName D ON D.dptCode LIKE U.depCode + '%'
+    WHERE U.PK_usrNo = @UsrNo
+      AND EXISTS (SELECT 1 FROM sysUserPower P JOIN sysGroupData G ON G.PK_grpNo = P.PK_grpNo
+                  WHERE P.PK_usrNo = @UsrNo AND G.PK_MnuNo = @PowerNo)
+      AND (@DepCode IS NULL OR D.dptCode LIKE @DepCode + '%')
+      AND (@Date IS NULL OR (ISNULL(D.dptCreateDate, '') <= @Date
+                             AND (ISNULL(D.dptStopFlag, '') <> '1' OR D.dptStopDate > @Date)))
+)
+GO

@@ -80,7 +80,7 @@ Public Class BaseicDataMDL
         Dim DT As DataTable
         Try
             Dim SqlTxt As String
-            SqlTxt = " Select * From " & parTableName & " Where accCodeVer=" & parTarYear
+            SqlTxt = " Select * From " & parTableName & " Where codCodeVer=" & parTarYear
             With objCmd
                 .Connection = Conn
                 .CommandText = SqlTxt
@@ -102,9 +102,9 @@ Public Class BaseicDataMDL
                                "                       )"
                 With objCmd
                     .CommandText &= " Select" & ControlChars.NewLine & _
-                                   "                       " & Replace(FldStr, "accCodeVer", parTarYear & " As accCodeVer") & ControlChars.NewLine & _
+                                   "                       " & Replace(FldStr, "codCodeVer", parTarYear & " As codCodeVer") & ControlChars.NewLine & _
                                    "       From " & parTableName & ControlChars.NewLine & _
-                                   "       Where accCodeVer=" & parSourYear & _
+                                   "       Where codCodeVer=" & parSourYear & _
                                    " And IsNull(plnStopFlag,'0')= '0'   "
                     .ExecuteNonQuery()
                 End With
@@ -133,7 +133,7 @@ Public Class BaseicDataMDL
         Try
             Dim SqlTxt As String
             SqlTxt = " Select * From codOutlayCode " & _
-            " Where accCodeVer=" & parTarYear
+            " Where codCodeVer=" & parTarYear
             With objCmd
                 .Connection = Conn
                 .CommandText = SqlTxt
@@ -155,9 +155,9 @@ Public Class BaseicDataMDL
                                "                       )"
                 With objCmd
                     .CommandText &= " Select" & ControlChars.NewLine & _
-                                   "                       " & Replace(FldStr, "accCodeVer", parTarYear & " As accCodeVer") & ControlChars.NewLine & _
+                                   "                       " & Replace(FldStr, "codCodeVer", parTarYear & " As codCodeVer") & ControlChars.NewLine & _
                                    "       From codOutlayCode " & ControlChars.NewLine & _
-                                   "       Where accCodeVer=" & parSourYear & _
+                                   "       Where codCodeVer=" & parSourYear & _
                                    " And IsNull(oulStopFlag,'0')= '0'   "
                     .ExecuteNonQuery()
                 End With

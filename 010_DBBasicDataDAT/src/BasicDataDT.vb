@@ -57,7 +57,7 @@ Public Class BasicDataDT
         Optional ByVal parWhereTxt As String = Nothing, _
         Optional ByVal parOrderTxt As String = Nothing) As DataTable
         Dim SqlTxt As String
-        SqlTxt = BasicData.GetAccKindSql(parField, parID, parName, parWhereTxt, parOrderTxt)
+        SqlTxt = BasicData.GetAccKindSql(parField, parID, parName, Nothing, parWhereTxt, parOrderTxt)
         Dim Dt As DataTable
         Dt = ToolsFun.MsDbFun.GetDbTable(SqlTxt)
         Return Dt
@@ -255,7 +255,7 @@ Public Class BasicDataDT
         Optional ByVal parOrderTxt As String = Nothing) As DataTable
         Dim SqlTxt As String
         SqlTxt = BasicData.GetDepStaffSql(parField, parDepID, parStationID, _
-                                        parRankID, parStaffID, _
+                                        parRankID, parStaffID, parSDate, _
                                         parWhereTxt, parOrderTxt)
         Return ToolsFun.MsDbFun.GetDbTable(SqlTxt)
     End Function

@@ -40,8 +40,7 @@ Public Class codDepartName
                     strSql = strSql & ", (Case When  IsNull(D3.dptName ,'') <>'' Then   IsNull(D3.dptName ,'')+  " & _
                         " '─'   else '' End )  + D1.dptName  As DepName " & vbCrLf
                 Case ShowNameType.LastLevelNameWithCode
-                    strSql = strSql & ", D1.dptCode + (Case When  IsNull(D3.dptName ,'') <>'' Then   IsNull(D3.dptName ,'')+  " & _
-                        " '─'   else '' End )  + D1.dptName  As DepName " & vbCrLf
+                    strSql = strSql & ", D1.dptCode + D1.dptName  As DepName " & vbCrLf
                 Case ShowNameType.LastLevelNameWithUpLevelNameWithCode
                     strSql = strSql & ", D1.dptCode +  (Case When  IsNull(D3.dptName ,'') <>'' Then   IsNull(D3.dptName ,'')+  " & _
                         " '─'   else '' End )  + D1.dptName  As DepName " & vbCrLf

@@ -9,16 +9,45 @@ Public Class codPaymentMethod
     ''' 获取编辑字段的语句数组
     ''' </summary>
     Public Shared Function GetEditSql() As String
+        Dim tmpStrSql As String
+        tmpStrSql = " Update actPayName Set " & vbCrLf & _
+        "               acmYear = @parAcmYear, acmNo = @parAcmNo " & vbCrLf & _
+        ", acpPayYear = @parAcpPayYear, acpPayNo = @parAcpPayNo " & vbCrLf & _
+        ", acnPayName = @parAcnPayName, acnBankNo = @parAcnBankNo, acnBankName = @parAcnBankName " & vbCrLf & _
+        ", acnDepositor = @parAcnDepositor, acnDepositorNo = @parAcnDepositorNo " & vbCrLf & _
+        ", acnMoney = @parAcnMoney, acnPayMethod = @parAcnPayMethod " & vbCrLf & _
+        "    Where 1=1 " & vbCrLf & _
+        "                And acmYear = @parOldAcmYear And acmNo = @parOldAcmNo " & vbCrLf & _
+        "                And acpPayYear = @parOldAcpPayYear And acpPayNo = @parOldAcpPayNo " & vbCrLf & _
+        "                And acnNameNo = @parAcnNameNo " & vbCrLf
+        Return tmpStrSql
     End Function
     ''' <summary>
     ''' 获取插入字段的语句数组
     ''' </summary>
     Public Shared Function GetInsertSql() As String
+        Dim tmpStrSql As String
+        tmpStrSql = " Insert Into actPayName ( " & vbCrLf & _
+        "acmYear , acmNo , acpPayYear , acpPayNo , acnNameNo" & vbCrLf & _
+        " , acnPayName , acnBankNo , acnBankName" & vbCrLf & _
+        " , acnDepositor , acnDepositorNo , acnMoney , acnPayMethod" & vbCrLf & _
+        "                                  ) Values (" & vbCrLf & _
+        "@parAcmYear , @parAcmNo , @parAcpPayYear , @parAcpPayNo , @parAcnNameNo" & vbCrLf & _
+        " , @parAcnPayName , @parAcnBankNo , @parAcnBankName" & vbCrLf & _
+        " , @parAcnDepositor , @parAcnDepositorNo , @parAcnMoney , @parAcnPayMethod" & vbCrLf & _
+        "                            )"
+        Return tmpStrSql
     End Function
     ''' <summary>
     ''' 获取删除的语句
     ''' </summary>
     Public Shared Function GetDeleteSql()
+        Dim tmpStrSql As String
+        tmpStrSql = " Delete From  actPayName" & vbCrLf & _
+        " Where 1=1 " & vbCrLf & _
+        " And acmYear = @parAcmYear And acmNo = @parAcmNo " & vbCrLf & _
+        " And acpPayYear = @parAcpPayYear And acpPayNo = @parAcpPayNo " & vbCrLf
+        Return tmpStrSql
     End Function
     ''' <summary>
     ''' 获取查询语句
@@ -82,7 +111,7 @@ Public Class codPaymentMethod
             End If
             If parPmmStopDate <> Nothing Then
                 oPm = New SqlClient.SqlParameter("@parPmmStopDate", SqlDbType.VarChar, 0)
-                oPm.Value = parPmmStopDate
+                oPm.Value = WebDateFun.StrToDate(parPmmStopDate)
                 tmpPc.Add(oPm)
             End If
             Dim scm As SqlClient.SqlCommand
@@ -111,7 +140,40 @@ Public Class codPaymentMethod
                          Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, _
                          Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                          ) As String
+        Dim tmpPc As New ParameterCollection
+        Dim oPm As SqlClient.SqlParameter
+        oPm = New SqlClient.SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcmYear > 0, parAcmYear, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcmNo", SqlDbType.Int, 0) : oPm.Value = IIf(parAcmNo > 0, parAcmNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcpPayYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcpPayYear > 0, parAcpPayYear, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcpPayNo", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcpPayNo > 0, parAcpPayNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnNameNo", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcnNameNo > 0, parAcnNameNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnPayName", SqlDbType.NVarChar, 0) : oPm.Value = IIf(parAcnPayName <> Nothing, parAcnPayName, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnBankNo", SqlDbType.VarChar, 0) : oPm.Value = IIf(parAcnBankNo <> Nothing, parAcnBankNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnBankName", SqlDbType.NVarChar, 0) : oPm.Value = IIf(parAcnBankNmae <> Nothing, parAcnBankNmae, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnDepositor", SqlDbType.NVarChar, 0) : oPm.Value = IIf(parAcnDepositor <> Nothing, parAcnDepositor, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnDepositorNo", SqlDbType.VarChar, 0) : oPm.Value = IIf(parAcnDepositorNo <> Nothing, parAcnDepositorNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnMoney", SqlDbType.Money, 0) : oPm.Value = IIf(parAcnMoney > 0, parAcnMoney, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnPayMethod", SqlDbType.VarChar, 0) : oPm.Value = IIf(parAcnPayMethod <> Nothing, parAcnPayMethod, DBNull.Value) : tmpPc.Add(oPm)
 
+        Dim tmpBoolean As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, tmpPc, GetInsertSql())
+        Try
+            MyDBTools.DBSQLTool.GetDBVal(parSqlCm)
+            If tmpBoolean Then
+                parSqlTrans.Commit()
+            End If
+            Return "Y"
+        Catch ex As Exception
+            If tmpBoolean Then
+                parSqlTrans.Rollback()
+            End If
+            Throw ex
+        Finally
+            If tmpBoolean Then
+                parSqlCm.Dispose()
+                parSqlCn.Close()
+                parSqlCn.Dispose()
+            End If
+        End Try
     End Function
     ''' <summary>
     ''' 执行修改
@@ -129,7 +191,44 @@ Public Class codPaymentMethod
                          Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, _
                          Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                          ) As String
+        Dim tmpPc As New ParameterCollection
+        Dim oPm As SqlClient.SqlParameter
+        oPm = New SqlClient.SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcmYear > 0, parAcmYear, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcmNo", SqlDbType.Int, 0) : oPm.Value = IIf(parAcmNo > 0, parAcmNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcpPayYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcpPayYear > 0, parAcpPayYear, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcpPayNo", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcpPayNo > 0, parAcpPayNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnNameNo", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcnNameNo > 0, parAcnNameNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnPayName", SqlDbType.NVarChar, 0) : oPm.Value = IIf(parAcnPayName <> Nothing, parAcnPayName, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnBankNo", SqlDbType.VarChar, 0) : oPm.Value = IIf(parAcnBankNo <> Nothing, parAcnBankNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnBankName", SqlDbType.NVarChar, 0) : oPm.Value = IIf(parAcnBankNmae <> Nothing, parAcnBankNmae, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnDepositor", SqlDbType.NVarChar, 0) : oPm.Value = IIf(parAcnDepositor <> Nothing, parAcnDepositor, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnDepositorNo", SqlDbType.VarChar, 0) : oPm.Value = IIf(parAcnDepositorNo <> Nothing, parAcnDepositorNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnMoney", SqlDbType.Money, 0) : oPm.Value = IIf(parAcnMoney > 0, parAcnMoney, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcnPayMethod", SqlDbType.VarChar, 0) : oPm.Value = IIf(parAcnPayMethod <> Nothing, parAcnPayMethod, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parOldAcmYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parOldAcmYear > 0, parOldAcmYear, parAcmYear) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parOldAcmNo", SqlDbType.Int, 0) : oPm.Value = IIf(parOldAcmNo > 0, parOldAcmNo, parAcmNo) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parOldAcpPayYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parOldAcpPayYear > 0, parOldAcpPayYear, parAcpPayYear) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parOldAcpPayNo", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parOldAcpPayNo > 0, parOldAcpPayNo, parAcpPayNo) : tmpPc.Add(oPm)
 
+        Dim tmpBoolean As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, tmpPc, GetEditSql())
+        Try
+            MyDBTools.DBSQLTool.GetDBVal(parSqlCm)
+            If tmpBoolean Then
+                parSqlTrans.Commit()
+            End If
+            Return "Y"
+        Catch ex As Exception
+            If tmpBoolean Then
+                parSqlTrans.Rollback()
+            End If
+            Throw ex
+        Finally
+            If tmpBoolean Then
+                parSqlCm.Dispose()
+                parSqlCn.Close()
+                parSqlCn.Dispose()
+            End If
+        End Try
     End Function
     ''' <summary>
     ''' 执行删除
@@ -140,7 +239,32 @@ Public Class codPaymentMethod
                          Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, _
                          Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                          ) As String
+        Dim tmpPc As New ParameterCollection
+        Dim oPm As SqlClient.SqlParameter
+        oPm = New SqlClient.SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcmYear > 0, parAcmYear, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcmNo", SqlDbType.Int, 0) : oPm.Value = IIf(parAcmNo > 0, parAcmNo, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcpPayYear", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcpPayYear > 0, parAcpPayYear, DBNull.Value) : tmpPc.Add(oPm)
+        oPm = New SqlClient.SqlParameter("@parAcpPayNo", SqlDbType.SmallInt, 0) : oPm.Value = IIf(parAcpPayNo > 0, parAcpPayNo, DBNull.Value) : tmpPc.Add(oPm)
 
+        Dim tmpBoolean As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, tmpPc, GetDeleteSql())
+        Try
+            MyDBTools.DBSQLTool.GetDBVal(parSqlCm)
+            If tmpBoolean Then
+                parSqlTrans.Commit()
+            End If
+            Return "Y"
+        Catch ex As Exception
+            If tmpBoolean Then
+                parSqlTrans.Rollback()
+            End If
+            Throw ex
+        Finally
+            If tmpBoolean Then
+                parSqlCm.Dispose()
+                parSqlCn.Close()
+                parSqlCn.Dispose()
+            End If
+        End Try
     End Function
 
 

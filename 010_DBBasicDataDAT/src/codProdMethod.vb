@@ -30,7 +30,7 @@ Public Class codProdMethod
                                        ) As String
         Dim strSql As String
         If parSelectTxt <> Nothing Then
-            If LCase(parSelectTxt).IndexOf("select") > 0 Then
+            If LCase(parSelectTxt).IndexOf("select") >= 0 Then
                 strSql = parSelectTxt & vbCrLf
             ElseIf Trim(parSelectTxt).IndexOf(",") = 0 Then
                 strSql = " Select * " & parSelectTxt & vbCrLf
