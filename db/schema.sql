@@ -14,7 +14,8 @@ CREATE TABLE [actAccCode] (
     [accOutlayCode] varchar(200) NULL,
     [accPlanCode] varchar(200) NULL,
     [accStopDate] datetime NULL,
-    [accStopFlag] varchar(200) NULL
+    [accStopFlag] varchar(200) NULL,
+    [polTeamKind] varchar(200) NULL
 )
 GO
 CREATE TABLE [actDtlExtra] (
@@ -44,6 +45,7 @@ CREATE TABLE [actDtlProd] (
     [acdProdUnit] varchar(200) NULL,
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
     [acmYear] smallint NULL
 )
 GO
@@ -482,7 +484,6 @@ CREATE TABLE [actPay] (
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
     [acvOutlayYear] smallint NULL,
-    [acvPlanCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -530,6 +531,7 @@ CREATE TABLE [actPay1] (
     [acpPayName] nvarchar(400) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmNo1] int NULL,
+    [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
@@ -797,6 +799,15 @@ CREATE TABLE [actPayName] (
     [acnMoney] money NULL,
     [acnPayMethod] varchar(200) NULL,
     [acnPayName] nvarchar(400) NULL
+CREATE TABLE [actPayInfor] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpInforData] nvarchar(400) NULL,
+    [acpInforFlag] varchar(200) NULL,
+    [acpInforNo] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayYear] smallint NULL
 )
 GO
 CREATE TABLE [actPayProd] (
@@ -1058,6 +1069,7 @@ CREATE TABLE [actPayVisa1] (
     [acvExchPassDate1] varchar(200) NULL,
     [acvExchPassNo] int NULL,
     [acvExchPassNo1] int NULL,
+    [FK_DetailNo] int NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo], [acpPayNo1], [acvSubNo1])
 )
 GO
@@ -1747,6 +1759,7 @@ CREATE TABLE [cashMain] (
 GO
 CREATE TABLE [cashMain1] (
     [csmBatchNo] varchar(200) NULL,
+    [csmMemo] nvarchar(400) NULL,
     [csmNo] smallint NULL,
     [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
@@ -2041,7 +2054,7 @@ CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
     [depCtrlAllFlag] varchar(200) NULL,
     [dptAliasName] nvarchar(400) NULL,
-    [dptAliasNo] int NULL,
+    [dptAliasNo] varchar(200) NULL,
     [dptBgtFlag] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
@@ -2184,9 +2197,9 @@ CREATE TABLE [codPlanCode] (
     [plnAbatedKind] varchar(200) NULL,
     [plnAccKind] varchar(200) NULL,
     [plnAliasName] nvarchar(400) NULL,
-    [plnAliasNo] int NULL,
-    [plnAliasNo1] int NULL,
-    [plnAliasNo2] int NULL,
+    [plnAliasNo] varchar(200) NULL,
+    [plnAliasNo1] varchar(200) NULL,
+    [plnAliasNo2] varchar(200) NULL,
     [plnAliasNo3] varchar(200) NULL,
     [plnCategory] varchar(200) NULL,
     [plnCheckNo] int NULL,
@@ -2300,6 +2313,7 @@ CREATE TABLE [codProdCause] (
     [prcName] nvarchar(400) NULL,
     [prcStopDate] datetime NULL,
     [prcStopFlag] varchar(200) NULL
+    [prcName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
@@ -2527,6 +2541,12 @@ CREATE TABLE [cysalinEstimate] (
     [cysalinYear] smallint NULL
 )
 GO
+CREATE TABLE [cysalinFeePlanCode] (
+    [PK_AllSubject] varchar(200) NULL,
+    [codCodeVer] varchar(200) NULL,
+    [plnPlanCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [cysalinInspect] (
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
@@ -2537,6 +2557,7 @@ CREATE TABLE [cysalinInspect] (
 )
 GO
 CREATE TABLE [cysalinPay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
@@ -2563,6 +2584,7 @@ CREATE TABLE [cysalinPayDtl] (
 )
 GO
 CREATE TABLE [cysalinPrePay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinDecideNo] int NULL,
     [cysalinPassFlag] varchar(200) NULL,
@@ -2615,6 +2637,21 @@ CREATE TABLE [cysalinRptInputDataM] (
     [cysalinOtherNumTot] varchar(200) NULL,
     [cysalinSelfNum] varchar(200) NULL,
     [cysalinYear] smallint NULL
+)
+GO
+CREATE TABLE [cysalinTransfer] (
+    [cysalinNewApplyNo] int NULL,
+    [cysalinNewApplySeq] smallint NULL,
+    [cysalinNewApplyWordNum] varchar(200) NULL,
+    [cysalinNewDecideNo] int NULL,
+    [cysalinNewDecideSeq] smallint NULL,
+    [cysalinNewYear] smallint NULL,
+    [cysalinOldApplyNo] int NULL,
+    [cysalinOldApplySeq] smallint NULL,
+    [cysalinOldApplyWordNum] varchar(200) NULL,
+    [cysalinOldDecideNo] int NULL,
+    [cysalinOldDecideSeq] smallint NULL,
+    [cysalinOldYear] smallint NULL
 )
 GO
 CREATE TABLE [ebsAgent] (
