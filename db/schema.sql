@@ -785,6 +785,17 @@ CREATE TABLE [actPayeeMain] (
     PRIMARY KEY ([aceYear], [aceNo])
 )
 GO
+CREATE TABLE [actPayInfor] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpInforData] nvarchar(400) NULL,
+    [acpInforFlag] varchar(200) NULL,
+    [acpInforNo] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayYear] smallint NULL
+)
+GO
 CREATE TABLE [actPayName] (
     [acmYear] smallint NULL,
     [acmNo] int NULL,
@@ -799,15 +810,6 @@ CREATE TABLE [actPayName] (
     [acnMoney] money NULL,
     [acnPayMethod] varchar(200) NULL,
     [acnPayName] nvarchar(400) NULL
-CREATE TABLE [actPayInfor] (
-    [acmNo] int NULL,
-    [acmNo1] smallint NULL,
-    [acmYear] smallint NULL,
-    [acpInforData] nvarchar(400) NULL,
-    [acpInforFlag] varchar(200) NULL,
-    [acpInforNo] smallint NULL,
-    [acpPayNo] smallint NULL,
-    [acpPayYear] smallint NULL
 )
 GO
 CREATE TABLE [actPayProd] (
@@ -2313,7 +2315,6 @@ CREATE TABLE [codProdCause] (
     [prcName] nvarchar(400) NULL,
     [prcStopDate] datetime NULL,
     [prcStopFlag] varchar(200) NULL
-    [prcName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
