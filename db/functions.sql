@@ -20,6 +20,7 @@ RETURN (
       AND (@Date IS NULL OR (ISNULL(D.dptCreateDate, '') <= @Date
                              AND (ISNULL(D.dptStopFlag, '') <> '1' OR D.dptStopDate > @Date)))
 )
+GO
 -- A Gregorian date as the ROC date "yyy/MM/dd" (year - 1911, three digits), as the application's
 -- own WDateToCDate gives it; e.g. 2024-03-05 gives 113/03/05. NULL stays NULL.
 CREATE FUNCTION dbo.WDateToCDate (@parDate datetime)
