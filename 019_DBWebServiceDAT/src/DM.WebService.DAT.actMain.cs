@@ -272,7 +272,7 @@ AND acmWordNum=@acmWordNum;";
                   new SqlParameter("@acmPassUser", NullToDBNullValue("")), 
             };
 
-            int myrunSQLRetVal = 0;
+            int myrunSQLRetVal = this.myRunSQLCmd(tmpsql, tmpsqlparam.ToList(), ConfigExt.GetConnectionString("SqlDbConnStr"));
         }
 
         /// <summary>
