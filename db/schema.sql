@@ -3331,7 +3331,7 @@ CREATE TABLE [RelSubSidyMemoFinal] (
 GO
 CREATE TABLE [rmtCodeRemitKindName] (
     [rmfMemo] nvarchar(400) NULL,
-    [rmkCode] varchar(200) NOT NULL,
+    [rmkCode] int NOT NULL,
     [rmkCreateDTime] datetime NULL,
     [rmkCreateUser] nvarchar(400) NULL,
     [rmkDesc] nvarchar(400) NULL,
@@ -3345,30 +3345,33 @@ CREATE TABLE [rmtCodeRemitKindName] (
 GO
 CREATE TABLE [RmtCodeRMFColName] (
     [mdfColName] nvarchar(400) NULL,
-    [mdfColNo] int NULL,
+    [mdfColNo] varchar(200) NOT NULL,
     [mdfDBFieldName] nvarchar(400) NULL,
     [mdfDesc] nvarchar(400) NULL,
     [mdfMemo] nvarchar(400) NULL,
     [mdfStopDate] datetime NULL,
-    [mdfStopFlag] varchar(200) NULL
+    [mdfStopFlag] varchar(200) NULL,
+    PRIMARY KEY ([mdfColNo])
 )
 GO
 CREATE TABLE [rmtMediaFileDtl] (
     [rmfNo] int NOT NULL,
-    [rmdNo] int NOT NULL,
-    [rmdFieldName] nvarchar(400) NULL,
-    [rmdDBFieldName] nvarchar(400) NULL,
-    [rmdStartPosition] varchar(200) NULL,
-    [rmdFieldLength] varchar(200) NULL,
-    [rmdDecimalDigits] varchar(200) NULL,
+    [rmdNo] smallint NOT NULL,
+    [rmdFieldName] varchar(200) NULL,
+    [rmdDBFieldName] varchar(200) NULL,
+    [rmdStartPosition] int NULL,
+    [rmdFieldLength] int NULL,
+    [rmdDecimalDigits] int NULL,
     [rmdAlignment] varchar(200) NULL,
-    [rmdFillContent] nvarchar(400) NULL,
+    [rmdFillContent] varchar(200) NULL,
     [rmdDefValue] varchar(200) NULL,
-    [rmdVariableName] nvarchar(400) NULL,
+    [rmdVariableName] smallint NULL,
     [rmdMemo] nvarchar(400) NULL,
     [rmdOrderNo] int NULL,
     [rmdRowPosition] varchar(200) NULL,
     [rmdMainTableFlag] varchar(200) NULL,
+    [rmdFullWidthFlag] varchar(200) NULL,
+    [rmdDataType] varchar(200) NULL,
     PRIMARY KEY ([rmfNo], [rmdNo])
 )
 GO
@@ -3400,6 +3403,8 @@ CREATE TABLE [rmtMediaFileMain] (
     [rmtRptFooterFlag] varchar(200) NULL,
     [rmtPageHeaderFlag] varchar(200) NULL,
     [rmtPageFooterFlag] varchar(200) NULL,
+    [rmfCateCode] varchar(200) NULL,
+    [rmfFileName] varchar(200) NULL,
     PRIMARY KEY ([rmfNo])
 )
 GO

@@ -94,7 +94,7 @@ Public Class rmtMediaFileFun
     End Function
 
     Public Shared Function GetSelectDTForDDL() As DataTable
-
+        Return DAL.RmtMediaFileMain.GetSelectDataForDDL()
     End Function
 
 End Class
