@@ -638,7 +638,7 @@ Public Class BLLBgtBudget
         '删除资料
         '检查connection状况
         Dim lbIsTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, lsPar, _
-                                                        DALBgtBudget.GetDeleteSql(0, 0))
+                                                        DALBgtBudget.GetDeleteSql(0, parBgtNo))
         Try
             '执行SQL
             DBSQLTool.GetDBVal(parSqlCm)

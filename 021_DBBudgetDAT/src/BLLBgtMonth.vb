@@ -199,7 +199,7 @@ Public Class BLLBgtMonth
                     myparm.Value = parBgtNo
                     SqlParametercoll.Add(myparm)
                 End If
-                sql = DALBgtBudget.GetSelectSql(parBgtYear, parBgtNo, _
+                sql = DALBgtMonth.GetSelectSql(parBgtYear, 0, parBgtNo, 0, _
                         parSelectTxt, _
                     parWhereTxt, parOrderTxt)
                 Return GetDBTable(CreateSqlCommand(sql, SqlParametercoll))

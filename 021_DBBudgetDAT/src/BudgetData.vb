@@ -200,7 +200,7 @@ Public Class BudgetData
     End Function
 
     '計算可動支金額，如應付未付的，要扣除
-    Private Function GetReserveSql(ByVal parYear As Integer, _
+    Public Function GetReserveSql(ByVal parYear As Integer, _
                                     Optional ByVal parOulYear As Integer = 0, _
                                     Optional ByVal parPlanCode As String = Nothing, _
                                     Optional ByVal parWorkDep As String = Nothing, _

@@ -9,7 +9,7 @@ Public Class GetBudgetVal
 
     '取得預算筆次流水號
     Public Shared Function GetBgtBudgetNo(ByVal parBgtYear As Integer, Optional ByVal parInitalVal As Integer = -1) As String
-        Return GetDbTableYearInc("bgtBudget", "bgtYear", parBgtYear, "bgtNo", 1)
+        Return GetDbTableYearInc("bgtBudget", "bgtYear", parBgtYear, "bgtNo", parInitalVal)
     End Function
 
 

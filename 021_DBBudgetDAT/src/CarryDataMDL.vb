@@ -83,7 +83,7 @@ Public Class CarryDataMDL
         Dim resNewNum As Integer = MsDbFun.GetDbTableYearInc("bgtBudget", "bgtYear", parAcmYear, "bgtNo", 1, False, parSqlCn, Nothing)
         Dim newAcmNo As Integer = MsDbFun.GetDbTableYearInc("actMain", "acmYear", parAcmYear, "acmNo", 1, False, parSqlCn, Nothing)
 
-        Dim dt As DataTable
+        Dim dt As DataTable = MsDbFun.GetDbTable(strSql, Nothing, parSqlCn, parSqlTran)
         Dim i As Integer = 0
         Dim rsStr As String = ""
         Dim ResStrP1 As String = ""
@@ -105,7 +105,7 @@ Public Class CarryDataMDL
             End If
 
             ' rsStr restarts with the column list on every row before the Values part is
-            ' appended.
+            ' appended; each row's statement is then added to ResStrP1.
             rsStr = " INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtYear, acvBgtMonth, acvPlanCode," & _
                 "acvOutlayYear, acvOutlayCode, acvMoney, acvMemo, acvBgtSourceCode, acvAccKind, acvBizCode, acvPrePayFlag, acvBgtKindSet) "
 
@@ -126,12 +126,15 @@ Public Class CarryDataMDL
                 "       , " & IIf(dt.Rows(rowIdx)("acvOutlayCode") & "" = "", "Null", "'" & Replace(dt.Rows(rowIdx)("acvOutlayCode") & "", "'", "''") & "'") & vbCrLf & _
                 "       , " & Val(dt.Rows(rowIdx)("acvMoney") & "") & vbCrLf & _
                 "       , N'" & Replace(dt.Rows(rowIdx)("acvMemo") & "", "'", "''") & "'" & vbCrLf & _
+                "       , " & IIf(dt.Rows(rowIdx)("acvBgtSourceCode") & "" = "", "Null", "'" & Replace(dt.Rows(rowIdx)("acvBgtSourceCode") & "", "'", "''") & "'") & vbCrLf & _
                 "       , " & IIf(dt.Rows(rowIdx)("acvAccKind") & "" = "", "Null", "'" & Replace(dt.Rows(rowIdx)("acvAccKind") & "", "'", "''") & "'") & vbCrLf & _
                 "       , " & IIf(dt.Rows(rowIdx)("acvBizCode") & "" = "", "Null", "'" & Replace(dt.Rows(rowIdx)("acvBizCode") & "", "'", "''") & "'") & vbCrLf & _
                 "       , " & IIf(dt.Rows(rowIdx)("acvPrePayFlag") & "" = "", "Null", "'" & Replace(dt.Rows(rowIdx)("acvPrePayFlag") & "", "'", "''") & "'") & vbCrLf & _
                 "       , '" & Replace(dt.Rows(rowIdx)("acvBgtKindSet") & "", "'", "''") & "'" & vbCrLf & _
                 "  ) ; " & vbCrLf
+            ResStrP1 &= rsStr
         Next
+        Return ResStrP1
 
     End Function
 
@@ -145,7 +148,7 @@ Public Class CarryDataMDL
     ''' <param name="parAcmNo1"></param>
     ''' <param name="parReason"></param>
     ''' <remarks></remarks>
-    Private Sub DeleteCarryOverReason(ByVal parAcmWordNum As String, ByVal parAcmYear As Integer, ByVal parAcmNo As Integer,
+    Public Sub DeleteCarryOverReason(ByVal parAcmWordNum As String, ByVal parAcmYear As Integer, ByVal parAcmNo As Integer,
                                       ByVal parAcmNo1 As Integer, ByVal parReason As String,
                                       Optional ByVal parSqlCm As SqlClient.SqlCommand = Nothing, _
                                       Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, _
@@ -199,7 +202,7 @@ Public Class CarryDataMDL
     ''' <param name="parAcmNo1"></param>
     ''' <param name="parReason"></param>
     ''' <remarks></remarks>
-    Private Sub UpdateCarryOverReason(ByVal parAcmWordNum As String, ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parReason As String, _
+    Public Sub UpdateCarryOverReason(ByVal parAcmWordNum As String, ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parReason As String, _
                                       Optional ByVal parSqlCm As SqlClient.SqlCommand = Nothing, _
                                       Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, _
                                       Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing)
