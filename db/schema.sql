@@ -172,7 +172,6 @@ CREATE TABLE [actMain] (
     [acmFimPK] varchar(200) NULL,
     [acmFormName] nvarchar(400) NULL,
     [acmNo1] smallint NULL,
-    [acmNo2] smallint NULL,
     [acmPayeeNo] int NULL,
     [acmTrlAppCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo])
@@ -1974,6 +1973,7 @@ CREATE TABLE [codBgtPlanCode] (
 )
 GO
 CREATE TABLE [codBizName] (
+    [bizAliasName] nvarchar(400) NULL,
     [BizCode] varchar(200) NULL,
     [bizName] nvarchar(400) NULL,
     [codCodeVer] varchar(200) NULL
@@ -2290,7 +2290,9 @@ CREATE TABLE [codSumCode] (
 )
 GO
 CREATE TABLE [codTeamName] (
+    [teaAliasName] nvarchar(400) NULL,
     [teaCode] varchar(200) NULL,
+    [teaLevel] smallint NULL,
     [teaName] nvarchar(400) NULL
 )
 GO

@@ -162,9 +162,9 @@ Partial Public Class ReportFun
                 Catch ex As Exception
                 End Try
                 ' An entry counts as stale when no use was recorded after creation, or when its
-                ' last use is at least an hour old.
-                sqlstr = " Select tmpTableName From Cache_PayDetail Where IsNull(UseDTime, CreateDTime)=CreateDTime" & _
-                      " Or IsNull(UseDTime, CreateDTime) <= DATEADD(hh, - 1, GETDATE())  "
+                ' last use is at least an hour old; the table just made is kept.
+                sqlstr = " Select tmpTableName From Cache_PayDetail Where (IsNull(UseDTime, CreateDTime)=CreateDTime" & _
+                      " Or IsNull(UseDTime, CreateDTime) <= DATEADD(hh, - 1, GETDATE()) ) And tmpTableName<>'" & Replace(ReVal, "'", "''") & "'"
                 With GetDbTable(sqlstr, Nothing, Conn, Nothing, -1)
                     For I As Integer = 0 To .Rows.Count - 1
                         ' Each stale table is handled in its own Try, so one failed drop does not

@@ -333,7 +333,7 @@ Partial Public Class ReportFun
         If parAccNoFlag = "1" Then
             SQL &= " And ( IsNull(EV.acvExchNoPV,'')<>'' Or IsNull(Ev.acvExchNoPV1,'') <>'' Or IsNull(EV.acvExchNo1PV1,'')<>'' ) "
         ElseIf parAccNoFlag = "2" Then
-            SQL &= " And ( IsNull(EV.acvExchNoPV,'')='' Or IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
+            SQL &= " And ( IsNull(EV.acvExchNoPV,'')='' And IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
         End If
         If Filter <> Nothing Then
             If InStr(LTrim(Filter), "ORDER BY ", CompareMethod.Text) = 1 Then

@@ -168,7 +168,7 @@ Partial Public Class ReportFun
                 acvOutlayYear = GetWorkCYear(EDate, 0)
             End If
         End If
-        If acvOutlayYear > 0 Then
+        If acvOutlayYear > 0 OrElse acvBizCode <> Nothing OrElse plnPlanCode <> Nothing OrElse oulOutlayCode <> Nothing Then
             myPar = New SqlParameter("@acvOutlayYear", SqlDbType.SmallInt, 0)
             myPar.Value = acvOutlayYear
             Params.Add(myPar)

@@ -34,7 +34,7 @@ Partial Public Class ReportFun
             sDate = StrToDate(SDateStr, 1)
         End If
         If EDateStr IsNot Nothing Then
-            eDate = StrToDate(EDateStr, 1)
+            eDate = StrToDate(EDateStr, 31)
         End If
 
         Dim FieldName As String
@@ -45,14 +45,13 @@ Partial Public Class ReportFun
         mySql += " SELECT " & FieldName & " FROM ActPayVisa1 V " & vbCrLf
 
 
-        ' The date range is applied only through this inner join, so without dates the payment
-        ' header is never joined and rows count regardless of pay date. In VB an empty string
-        ' equals Nothing, so a blank converted date also skips its bound.
+        ' The payment header is always joined, as the pass flag is read from it. It is matched on
+        ' acmNoPrv when present and falls back to acmNo otherwise. The date range is applied
+        ' through this inner join; in VB an empty string equals Nothing, so a blank converted date
+        ' also skips its bound.
+        mySql += "JOIN ActPay1 P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv, V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
+        mySql += " AND P.acpPayNo1=V.acpPayNo1 " & vbCrLf
         If eDate <> Nothing OrElse sDate <> Nothing Then
-            ' The payment header is matched on acmNoPrv when present and falls back to acmNo
-            ' otherwise.
-            mySql += "JOIN ActPay1 P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv, V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
-            mySql += " AND P.acpPayNo1=V.acpPayNo1 " & vbCrLf
             If sDate <> Nothing Then
                 ' Builds a Gregorian date from the stored year plus 1911, defaulting a missing day
                 ' to 1. For example, year 112, month 3 and no day give "2023/03/01". The
@@ -128,8 +127,8 @@ Partial Public Class ReportFun
             '計算獎補助
             mySql += "SELECT " & Val2 & " FROM ActPayVisa V " & vbCrLf
 
+            mySql += "JOIN ActPay P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
             If eDate <> Nothing OrElse sDate <> Nothing Then
-                mySql += "JOIN ActPay P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
                 If sDate <> Nothing Then
                     mySql += "AND (LTRIM(P.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(P.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(P.acpPayDay,1)),2))>='" & sDate & "' " & vbCrLf
                 End If
@@ -188,9 +187,9 @@ Partial Public Class ReportFun
             '加入查驗單結算項的金額
             mySql += "SELECT " & Val1 & " FROM ActVisa2 V " & vbCrLf
 
+            mySql += "JOIN ActMain2 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
+            mySql += " AND M.acmNo2=V.acmNo2" & vbCrLf
             If eDate <> Nothing OrElse sDate <> Nothing Then
-                mySql += "JOIN ActMain2 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
-                mySql += " AND M.acmNo2=V.acmNo2" & vbCrLf
                 If sDate <> Nothing Then
                     mySql += "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>='" & sDate & "' " & vbCrLf
                 End If
@@ -236,8 +235,8 @@ Partial Public Class ReportFun
             '加入驗收結算數的金額
             mySql += "SELECT " & Val1 & " FROM ActVisa1 V " & vbCrLf
 
+            mySql += "JOIN ActMain1 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv ,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
             If eDate <> Nothing OrElse sDate <> Nothing Then
-                mySql += "JOIN ActMain1 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv ,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
                 If sDate <> Nothing Then
                     mySql += "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>='" & sDate & "' " & vbCrLf
                 End If

@@ -910,10 +910,10 @@ Partial Public Class ReportFun
                             SQL = SQL & ",(CASE "
                             If ChkBudget Then
                                 SQL = SQL & "WHEN GROUPING(CP.plnPlanCode) = 1 AND GROUPING(CU.oulOutlayCode) = 1 THEN SUM((CASE WHEN ISNULL(CU.oulOutlayCode,'') = ISNULL(EV.acvOutlayCode,'') AND ISNULL(CP.plnPlanCode,'') = ISNULL(EV.acvPlanCode,'') "
-                                SQL = SQL & "AND M.acmBgtKind=1' THEN EV.acvMoney ELSE 0 END))" & vbCrLf
+                                SQL = SQL & "AND EV.acmBgtKind='1' THEN EV.acvMoney ELSE 0 END))" & vbCrLf
                             End If
-                            SQL = SQL & " WHEN GROUPING(CU.oulOutlayCode) = 1 THEN SUM((CASE WHEN M.acmBgtKind=1' AND ISNULL(CU.oulOutlayCode,'') = ISNULL(EV.acvOutlayCode,'')   THEN EV.acvMoney ELSE 0 END))" & vbCrLf
-                            SQL = SQL & "       ELSE SUM((CASE WHEN M.acmBgtKind=1' THEN EV.acvMoney ELSE 0 END)) END) AS 決標數" & vbCrLf
+                            SQL = SQL & " WHEN GROUPING(CU.oulOutlayCode) = 1 THEN SUM((CASE WHEN EV.acmBgtKind='1' AND ISNULL(CU.oulOutlayCode,'') = ISNULL(EV.acvOutlayCode,'')   THEN EV.acvMoney ELSE 0 END))" & vbCrLf
+                            SQL = SQL & "       ELSE SUM((CASE WHEN EV.acmBgtKind='1' THEN EV.acvMoney ELSE 0 END)) END) AS 決標數" & vbCrLf
                         End If
                     Case 0
                         SQL = SQL & " (CASE "
@@ -1063,7 +1063,7 @@ Partial Public Class ReportFun
             If parAccNoFlag = "1" Then
                 SQL = SQL & " And ( IsNull(EV.acvExchNoPV,'')<>'' Or IsNull(Ev.acvExchNoPV1,'') <>'' Or IsNull(EV.acvExchNo1PV1,'')<>'' ) "
             ElseIf parAccNoFlag = "2" Then
-                SQL = SQL & " And ( IsNull(EV.acvExchNoPV,'')='' Or IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
+                SQL = SQL & " And ( IsNull(EV.acvExchNoPV,'')='' And IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
             End If
 
             If Filter <> Nothing Then SQL = SQL & " AND " & Filter
