@@ -20,8 +20,8 @@ Public Class ActDataSearchTests
 
     ''' <summary>A payment (actPay PayNo, paid 113/4/10) of part of visa line 1, or of award line 1 when under the award.</summary>
     Private Shared Sub Pay(ByVal acmNo As Integer, ByVal payNo As Integer, ByVal plan As String, ByVal outlay As String, ByVal money As Decimal,
-                           Optional ByVal exchNo As String = Nothing, Optional ByVal underAward As Boolean = False)
-        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth, acpPayDay, acpMarkDate) VALUES (113, @p0, 113, @p1, 4, 10, '2024-04-10')", acmNo, payNo)
+                           Optional ByVal exchNo As String = Nothing, Optional ByVal underAward As Boolean = False, Optional ByVal passFlag As String = Nothing)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth, acpPayDay, acpMarkDate, acpPassFlag) VALUES (113, @p0, 113, @p1, 4, 10, '2024-04-10', @p2)", acmNo, payNo, passFlag)
         Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode, acvAccKind, acvBizCode, acvMoney, acvExchNo) " &
                 "VALUES (113, @p0, 113, @p1, 1, 0, 0, @p2, @p2, 1, @p3, 113, @p4, '0', 'A', 'B14', @p5, @p6)", acmNo, payNo, If(underAward, 1, 0), plan, outlay, money, exchNo)
     End Sub
@@ -208,7 +208,7 @@ Public Class ActDataSearchTests
 
     ''' <summary>The rows of GetPayDetailSQL's query for one case, deepest stage first, as the callers run it.</summary>
     Private Shared Function PayDetail(ByVal acmNo As Integer, ByVal sql As String) As DataTable
-        Return Query("SELECT acvMoney_Kind, acvMoney_ResFlag, acvMoney, acvPlanCode FROM (" & sql & ") EV WHERE EV.acmNo=@p0 ORDER BY acvMoney_Kind DESC", acmNo)
+        Return Query("SELECT acvMoney_Kind, acvMoney_ResFlag, acvMoney FROM (" & sql & ") EV WHERE EV.acmNo=@p0 ORDER BY acvMoney_Kind DESC, acvMoney DESC", acmNo)
     End Function
 
     <Fact>
@@ -236,6 +236,19 @@ Public Class ActDataSearchTests
 
         Assert.Equal({"11", "1"}, noAwardRest.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
         Assert.Equal({"11", "3"}, noVisaRest.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub PassModeSixCountsOnlyPassedPayments()
+        Visa(14095, "K14G", "14P95", "14O95", 1000)
+        Pay(14095, 1, "14P95", "14O95", 300, passFlag:="1")
+        Pay(14095, 2, "14P95", "14O95", 200)
+
+        Dim all As DataTable = PayDetail(14095, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0))
+        Dim passed As DataTable = PayDetail(14095, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0, PassMode:="6"))
+
+        Assert.Equal({300D, 200D, 500D}, all.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(2))).ToArray())
+        Assert.Equal({300D, 700D}, passed.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(2))).ToArray())
     End Sub
 
     ' ---------- 7. temp / cache tables ----------
