@@ -2,7 +2,7 @@ Imports DB.ActDataSearch.DAT
 
 ''' <summary>
 ''' Part 014 (DB.ActDataSearch.DAT.ReportFun, MDLSQL): budget-against-spending reports built from the
-''' visa/payment chain. Every case is year 113 with its own team code (K14x), acmNo 14001.. and codes 14..
+''' visa/payment chain. Every case is year 113 with its own team code (K14x), acmNo 14001.. and codes Q14..
 ''' </summary>
 <Collection("Database")>
 Public Class ActDataSearchTests
@@ -59,17 +59,17 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub GroupedReportSetsBudgetBesideSpendingPerPlanAndOutlay()
-        PlanCode("14P1", 1, "計畫一") : OutlayCode("14O1", "用途一") : OutlayCode("14O2", "用途二")
-        Visa(14001, "K141", "14P1", "14O1", 1000)
-        Pay(14001, 1, "14P1", "14O1", 300)
-        Budget(14001, "K141", "14P1", "14O1", 5000)
-        Budget(14002, "K141", "14P1", "14O1", 200, source:="5")
-        Budget(14003, "K141", "14P1", "14O1", 50, kind:="4")
-        Budget(14004, "K141", "14P1", "14O2", 1000)
+        PlanCode("Q14PA", 1, "計畫一") : OutlayCode("Q14OA", "用途一") : OutlayCode("Q14OZ", "用途二")
+        Visa(14001, "K141", "Q14PA", "Q14OA", 1000)
+        Pay(14001, 1, "Q14PA", "Q14OA", 300)
+        Budget(14001, "K141", "Q14PA", "Q14OA", 5000)
+        Budget(14002, "K141", "Q14PA", "Q14OA", 200, source:="5")
+        Budget(14003, "K141", "Q14PA", "Q14OA", 50, kind:="4")
+        Budget(14004, "K141", "Q14PA", "Q14OZ", 1000)
 
         Dim dt As DataTable = ReportFun.GetPayGroupDT("計用", "113/12/31", Nothing, 113, "K141")
 
-        Assert.Equal({"P1計畫一", "　　　　　O1用途一", "　　　　　O2用途二"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("項目"))).ToArray())
+        Assert.Equal({"PA計畫一", "　　　　　OA用途一", "　　　　　OZ用途二"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("項目"))).ToArray())
         Assert.Equal({6000D, 200D, 50D}, Amounts(dt.Rows(0)("預算金額")))
         Assert.Equal({5000D, 200D, 50D}, Amounts(dt.Rows(1)("預算金額")))
         Assert.Equal({1000D, 0D, 0D}, Amounts(dt.Rows(2)("預算金額")))
@@ -79,9 +79,9 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub AwardColumnFollowsTheBudgetKindOfTheCaseWhenPlanComesFirst()
-        PlanCode("14P11", 1, "計畫十一") : OutlayCode("14O11", "用途十一")
-        Visa(14011, "K14B", "14P11", "14O11", 700, bgtKind:="1")
-        Visa(14012, "K14B", "14P11", "14O11", 400)
+        PlanCode("Q14PB", 1, "計畫十一") : OutlayCode("Q14OB", "用途十一")
+        Visa(14011, "K14B", "Q14PB", "Q14OB", 700, bgtKind:="1")
+        Visa(14012, "K14B", "Q14PB", "Q14OB", 400)
 
         ' 決 asks for the award column; with 計 before 用 it sums the cases of budget kind 1.
         Dim dt As DataTable = ReportFun.GetPayGroupDT("計用決", "113/12/31", Nothing, 113, "K14B")
@@ -92,8 +92,8 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub QuestionMarkBudgetTableIsMadeOnTheReportsOwnConnection()
-        Visa(14021, "K14C", "14P21", "14O21", 100)
-        Budget(14021, "K14C", "14P21", "14O21", 900)
+        Visa(14021, "K14C", "Q14P21", "Q14O21", 100)
+        Budget(14021, "K14C", "Q14P21", "Q14O21", 900)
 
         ' "?" makes the report build its budget table (##_TGTmp_...) first and read it on the same connection.
         Dim cn As SqlConnection = Nothing
@@ -109,8 +109,8 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub ExpenseRegisterListsEachPaymentWithWhatIsLeftOfItsVisa()
-        Visa(14031, "K142", "14P31", "14O31", 1000, wordNum:="W14031")
-        Pay(14031, 1, "14P31", "14O31", 300)
+        Visa(14031, "K142", "Q14P31", "Q14O31", 1000, wordNum:="W14031")
+        Pay(14031, 1, "Q14P31", "Q14O31", 300)
 
         Dim dt As DataTable = ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K142")
 
@@ -126,10 +126,10 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub AccountNumberFlagSplitsPaymentsWithAndWithoutExchangeNumber()
-        Visa(14041, "K14D", "14P41", "14O41", 1000, wordNum:="W14041")
-        Pay(14041, 1, "14P41", "14O41", 300, exchNo:="X1")
-        Visa(14042, "K14D", "14P41", "14O41", 1000, wordNum:="W14042")
-        Pay(14042, 1, "14P41", "14O41", 200)
+        Visa(14041, "K14D", "Q14P41", "Q14O41", 1000, wordNum:="W14041")
+        Pay(14041, 1, "Q14P41", "Q14O41", 300, exchNo:="X1")
+        Visa(14042, "K14D", "Q14P41", "Q14O41", 1000, wordNum:="W14042")
+        Pay(14042, 1, "Q14P41", "Q14O41", 200)
 
         Dim withNo As DataTable = ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K14D", parAccNoFlag:="1")
         Dim withoutNo As DataTable = ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K14D", parAccNoFlag:="2")
@@ -142,13 +142,13 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub BudgetTotalsOfAPlanAndItsMonthlyAllocation()
-        Budget(14051, "K143", "14P51", "14O51", 1200)
-        Budget(14052, "K143", "14P51", "14O51", 80, kind:="4")
-        Budget(14053, "K143", "14P52", "14O51", 999)
+        Budget(14051, "K143", "Q14P51", "Q14O51", 1200)
+        Budget(14052, "K143", "Q14P51", "Q14O51", 80, kind:="4")
+        Budget(14053, "K143", "Q14P52", "Q14O51", 999)
         Db.Exec("INSERT INTO bgtMonth (bgtYear, bgtNo, bgtmMonth, bgtmMoney) VALUES (113, 14051, 1, 100), (113, 14051, 2, 100), (113, 14051, 3, 100), (113, 14053, 1, 9)")
 
-        Dim dt As DataTable = ReportFun.GetBudgetDT("113/12/31", Nothing, -1, -1, 113, "K143", plnPlanCode:="14P51")
-        Dim toFebruary As Double = ReportFun.GetBudgetVal("113/12/31", Nothing, 2, 1, 113, "K143", 113, plnPlanCode:="14P51")
+        Dim dt As DataTable = ReportFun.GetBudgetDT("113/12/31", Nothing, -1, -1, 113, "K143", plnPlanCode:="Q14P51")
+        Dim toFebruary As Double = ReportFun.GetBudgetVal("113/12/31", Nothing, 2, 1, 113, "K143", 113, plnPlanCode:="Q14P51")
 
         Assert.Equal(1200D, CDec(dt.Rows(0)("原預算")))
         Assert.Equal(80D, CDec(dt.Rows(0)("原預算之流入")))
@@ -160,24 +160,24 @@ Public Class ActDataSearchTests
     <Fact>
     Public Sub BudgetLookupsClimbToTheNearestPlanLevelWithBudget()
         Db.Exec("INSERT INTO codTeamName (teaCode, teaName) VALUES ('K144', N'第四組')")
-        PlanCode("14P6", 1, "計畫六") : PlanCode("14P6A", 2, "計畫六甲") : PlanCode("14P6B", 2, "計畫六乙")
-        Budget(14061, "K144", "14P6", Nothing, 6000, source:=Nothing, dept:=Nothing)
-        Budget(14062, "K144", "14P6B", Nothing, 1000, source:=Nothing, dept:=Nothing)
-        Visa(14061, "K144", "14P6A", "14O61", 250, bgtKind:="1")
+        PlanCode("Q14P6", 1, "計畫六") : PlanCode("Q14P6A", 2, "計畫六甲") : PlanCode("Q14P6B", 2, "計畫六乙")
+        Budget(14061, "K144", "Q14P6", Nothing, 6000, source:=Nothing, dept:=Nothing)
+        Budget(14062, "K144", "Q14P6B", Nothing, 1000, source:=Nothing, dept:=Nothing)
+        Visa(14061, "K144", "Q14P6A", "Q14O61", 250, bgtKind:="1")
 
-        Dim plan As String = "14P6A"
+        Dim plan As String = "Q14P6A"
         Dim found As Double = ReportFun.GetHaveBgtVal("113/12/31", Nothing, -1, -1, 113, "K144", 0, Nothing, Nothing, Nothing, Nothing, Nothing, plan)
-        Dim planV1 As String = "14P6A"
+        Dim planV1 As String = "Q14P6A"
         Dim foundV1 As Double = ReportFun.GetHaveBgtValV1("113/12/31", Nothing, -1, -1, 113, "K144", 0, Nothing, Nothing, Nothing, Nothing, Nothing, planV1)
         Dim parentVal, childVal As Double, childCnt As Integer
-        Dim leftOver As Double = ReportFun.ChkParentSumVal("K144", 0, Nothing, Nothing, Nothing, Nothing, Nothing, "14P6", Nothing, 113, "113/12/31",
+        Dim leftOver As Double = ReportFun.ChkParentSumVal("K144", 0, Nothing, Nothing, Nothing, Nothing, Nothing, "Q14P6", Nothing, 113, "113/12/31",
                                                            ParentVal:=parentVal, ChildVal:=childVal, ChildCnt:=childCnt)
 
-        ' 14P6A has no budget of its own: its parent 14P6 holds 6000 and 14P6B 1000 below it.
+        ' Q14P6A has no budget of its own: its parent Q14P6 holds 6000 and Q14P6B 1000 below it.
         Assert.Equal(7000.0, found)
-        Assert.Equal("113:14P6A", plan)
+        Assert.Equal("113:Q14P6A", plan)
         Assert.Equal(7000.0, foundV1)
-        Assert.Equal("113:14P6", planV1)
+        Assert.Equal("113:Q14P6", planV1)
         Assert.Equal({7000.0, 1000.0, 6000.0}, {parentVal, childVal, leftOver})
         Assert.Equal(1, childCnt)
         Assert.Equal(250.0, ReportFun.GetUpYearVal(113, "K144"))
@@ -190,9 +190,9 @@ Public Class ActDataSearchTests
         ' Transfer (PV1) of pay 1, passed: its approved adjustment counts; the pay line itself; award and settlement lines.
         Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayMonth, acpPayDay, acpPassFlag) VALUES (113, 14071, 113, 1, 1, 5, 20, '1')")
         Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvPlanCode, acvAdjustMoney, acvPassAdjustMoney) " &
-                "VALUES (113, 14071, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, '14P71', -20, -15)")
+                "VALUES (113, 14071, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 'Q14P71', -20, -15)")
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth, acpPayDay) VALUES (113, 14071, 113, 1, 4, 10)")
-        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvAdjustMoney) VALUES (113, 14071, 113, 1, 1, 0, 0, 0, 0, 1, '14P71', -30)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvAdjustMoney) VALUES (113, 14071, 113, 1, 1, 0, 0, 0, 0, 1, 'Q14P71', -30)")
         Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 14071, 0, 1, 3, 1)")
         Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvAdjustMoney) VALUES (113, 14071, 1, 0, 0, 1, 1, -40)")
         Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmMonth, acmDay) VALUES (113, 14071, 1, 2, 1)")
@@ -213,10 +213,10 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub PayDetailSplitsTheCaseIntoPaymentsAndWhatIsLeftAtEachStage()
-        Visa(14081, "K146", "14P81", "14O81", 1000)
+        Visa(14081, "K146", "Q14P81", "Q14O81", 1000)
         Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 14081, 0, 1, 3, 20)")
-        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, 14081, 1, 0, 0, 1, 1, '14P81', 113, 800)")
-        Pay(14081, 1, "14P81", "14O81", 300, underAward:=True)
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, 14081, 1, 0, 0, 1, 1, 'Q14P81', 113, 800)")
+        Pay(14081, 1, "Q14P81", "Q14O81", 300, underAward:=True)
 
         Dim dt As DataTable = PayDetail(14081, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0))
 
@@ -226,10 +226,10 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub KindFlagsDropTheLeftOverRowsOfTheirStage()
-        Visa(14091, "K14F", "14P91", "14O91", 1000)
+        Visa(14091, "K14F", "Q14P91", "Q14O91", 1000)
         Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 14091, 0, 1, 3, 20)")
-        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, 14091, 1, 0, 0, 1, 1, '14P91', 113, 800)")
-        Pay(14091, 1, "14P91", "14O91", 300, underAward:=True)
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, 14091, 1, 0, 0, 1, 1, 'Q14P91', 113, 800)")
+        Pay(14091, 1, "Q14P91", "Q14O91", 300, underAward:=True)
 
         Dim noAwardRest As DataTable = PayDetail(14091, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0, Kind3Res11Flag:=False))
         Dim noVisaRest As DataTable = PayDetail(14091, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0, Kind1Res2_3_11Flag:=False))
@@ -240,9 +240,9 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub PassModeSixCountsOnlyPassedPayments()
-        Visa(14095, "K14G", "14P95", "14O95", 1000)
-        Pay(14095, 1, "14P95", "14O95", 300, passFlag:="1")
-        Pay(14095, 2, "14P95", "14O95", 200)
+        Visa(14095, "K14G", "Q14P95", "Q14O95", 1000)
+        Pay(14095, 1, "Q14P95", "Q14O95", 300, passFlag:="1")
+        Pay(14095, 2, "Q14P95", "Q14O95", 200)
 
         Dim all As DataTable = PayDetail(14095, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0))
         Dim passed As DataTable = PayDetail(14095, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0, PassMode:="6"))
@@ -255,9 +255,9 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub CachedPayDetailAndBudgetTablesFeedTheReport()
-        Visa(14101, "K147", "14P101", "14O101", 600)
-        Pay(14101, 1, "14P101", "14O101", 250)
-        Budget(14101, "K147", "14P101", "14O101", 2000)
+        Visa(14101, "K147", "Q14P101", "Q14O101", 600)
+        Pay(14101, 1, "Q14P101", "Q14O101", 250)
+        Budget(14101, "K147", "Q14P101", "Q14O101", 2000)
 
         Dim payTable As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
         Dim again As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
@@ -289,10 +289,10 @@ Public Class ActDataSearchTests
 
     <Fact>
     Public Sub LevelSumUnpacksTheBudgetTextIntoItsColumns()
-        Visa(14111, "K148", "14P111", "14O111", 100)
-        Budget(14111, "K148", "14P111", "14O111", 3000)
-        Budget(14112, "K148", "14P111", "14O111", 400, source:="5")
-        Budget(14113, "K148", "14P111", "14O111", -60, kind:="4")
+        Visa(14111, "K148", "Q14P111", "Q14O111", 100)
+        Budget(14111, "K148", "Q14P111", "Q14O111", 3000)
+        Budget(14112, "K148", "Q14P111", "Q14O111", 400, source:="5")
+        Budget(14113, "K148", "Q14P111", "Q14O111", -60, kind:="4")
 
         Dim dt As DataTable = ReportFun.GetPayGroupDT("門", "113/12/31", Nothing, 113, "K148")
         ReportFun.LevelSumPayGroupDT(dt)
