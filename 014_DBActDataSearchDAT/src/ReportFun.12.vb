@@ -181,9 +181,10 @@ Partial Public Class ReportFun
         tmpCmdText &= " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) as 預算金額
 "
         If Kind = 1 OrElse Kind >= 3 Then
-            ' A NULL kind never equals '4', so 流入流出金額 is 0 for it, and the source code is not
-            ' checked for that column.
-            tmpCmdText &= " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額
+            ' The reserve or added budget is the money of the unlisted source codes. A NULL kind
+            ' never equals '4', so 流入流出金額 is 0 for it, and the source code is not checked for
+            ' that column.
+            tmpCmdText &= " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') NOT IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額
  ,(CASE WHEN bgtKind='4' THEN bgtMoney ELSE 0 END) AS 流入流出金額
 "
         End If

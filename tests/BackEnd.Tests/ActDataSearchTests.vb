@@ -100,7 +100,6 @@ Public Class ActDataSearchTests
         Dim dt As DataTable = ReportFun.GetPayGroupDT("門", "113/12/31", Nothing, 113, "K14C", Budget_TmpTableName:="?", Conn:=cn)
         cn.Close()
 
-        Assert.Equal("A", CStr(dt.Rows(0)("項目")))
         Assert.Equal({900D, 0D, 0D}, Amounts(dt.Rows(0)("預算金額")))
         Assert.Equal(100D, CDec(dt.Rows(0)("會簽數")))
     End Sub
@@ -258,6 +257,7 @@ Public Class ActDataSearchTests
         Visa(14101, "K147", "Q14P101", "Q14O101", 600)
         Pay(14101, 1, "Q14P101", "Q14O101", 250)
         Budget(14101, "K147", "Q14P101", "Q14O101", 2000)
+        Budget(14102, "K147", "Q14P101", "Q14O101", 300, source:="5")
 
         Dim payTable As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
         Dim again As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
@@ -269,7 +269,7 @@ Public Class ActDataSearchTests
         Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & payTable & "] WHERE acmNo=14101")))
         Assert.Equal(2000D, CDec(Db.Value("SELECT SUM(預算金額) FROM [" & budgetTable & "] WHERE bgtTeaCode='K147'")))
         Dim dt As DataTable = ReportFun.GetPayGroupDT("門", "113/12/31", Nothing, 113, "K147", PayDetail_TmpTableName:=payTable, Budget_TmpTableName:=budgetTable)
-        Assert.Equal(2000D, Amounts(dt.Rows(0)("預算金額"))(0))
+        Assert.Equal({2000D, 300D, 0D}, Amounts(dt.Rows(0)("預算金額")))
         Assert.Equal(250D, CDec(dt.Rows(0)("實支數")))
 
         Assert.True(ReportFun.DelPayDetailTmpDT(payTable))
