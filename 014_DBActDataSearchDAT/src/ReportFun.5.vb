@@ -183,7 +183,7 @@ Partial Public Class ReportFun
             SelectField &= ",MAX((CASE WHEN bgtKind='4' AND ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') THEN ISNULL(B.bgtMemo,BS.bgsMemo) END)) AS 流用說明欄" & vbCrLf
             JoinMainFlag = True
         End If
-        SQL = GetBudgetSQL(EDate, SDate, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, SelectField, JoinMainFlag, OwnDataKind, 0, 0, 0)
+        SQL = GetBudgetSQL(EDate, SDate, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, SelectField, JoinMainFlag, OwnDataKind, plnLevel, oulLevel, teaLevel)
         If Filter <> Nothing Then
             If InStr(LTrim(Filter), "ORDER BY ", CompareMethod.Text) = 1 Then
                 SQL &= " " & Filter
@@ -265,6 +265,9 @@ Partial Public Class ReportFun
                                              , KeepField _
                                              , Nothing _
                                              , OwnDataKind _
+                                             , plnLevel _
+                                             , oulLevel _
+                                             , teaLevel _
                                              )
         If RetDt IsNot Nothing AndAlso RetDt.Rows.Count > 0 AndAlso Not IsDBNull(RetDt.Rows(0)(0)) Then
             Return CType(RetDt.Rows(0)(0), Double)

@@ -154,6 +154,16 @@ Public Class ActDataSearchTests
         Assert.Equal(200.0, toFebruary)
     End Sub
 
+    <Fact>
+    Public Sub TeamLevelKeepsOnlyTheBudgetOfTeamsOfThatLevel()
+        Db.Exec("INSERT INTO codTeamName (teaCode, teaName, teaLevel) VALUES ('K14H', N'第八組', 2)")
+        Budget(14055, "K14H", "Q14PH", Nothing, 700, source:=Nothing, dept:=Nothing)
+
+        ' OwnDataKind 1: only the budget set at exactly the given codes.
+        Assert.Equal(700.0, ReportFun.GetBudgetVal("113/12/31", Nothing, -1, -1, 113, "K14H", 113, plnPlanCode:="Q14PH", OwnDataKind:=1, teaLevel:=2))
+        Assert.Equal(0.0, ReportFun.GetBudgetVal("113/12/31", Nothing, -1, -1, 113, "K14H", 113, plnPlanCode:="Q14PH", OwnDataKind:=1, teaLevel:=1))
+    End Sub
+
     ' ---------- 4. budget-level lookups ----------
 
     <Fact>
