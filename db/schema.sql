@@ -256,6 +256,12 @@ CREATE TABLE [actMain1] (
     [acmYear] smallint NOT NULL,
     [inspect] varchar(200) NULL,
     [acmUnitPassDate] datetime NULL,
+    [acmBgtKindSet] varchar(200) NULL,
+    [acmDtlMoney] money NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1])
 )
 GO
@@ -323,6 +329,13 @@ CREATE TABLE [actmain2] (
     [acmReadyFlag] varchar(200) NULL,
     [acmSubMemo] nvarchar(400) NULL,
     [acmTeaCode] varchar(200) NULL,
+    [acmProdCaseMoney] money NULL,
+    [acmUnitPassDate] datetime NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassFlag] varchar(200) NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1], [acmNo2])
 )
 GO
@@ -483,7 +496,6 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
-    [acvOutlayYear] smallint NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -531,6 +543,8 @@ CREATE TABLE [actPay1] (
     [acpPayName] nvarchar(400) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmNo1] int NULL,
+    [acpEtcPayment] varchar(200) NULL,
+    [acpEtcPayWordNum] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
@@ -796,6 +810,22 @@ CREATE TABLE [actPayInfor] (
     [acpPayYear] smallint NULL
 )
 GO
+CREATE TABLE [actPayName] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acnNameNo] smallint NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankNo] varchar(200) NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnMoney] money NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [actPayProd] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -986,6 +1016,7 @@ CREATE TABLE [actPayVisa] (
     [acvExchPassDate] datetime NULL,
     [acvExchPassNo] int NULL,
     [acvShouldPayFlag] varchar(200) NULL,
+    [acvShareRate] decimal(18,4) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo])
 )
 GO
@@ -1253,6 +1284,8 @@ CREATE TABLE [actVisa1] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
+    [acvBgtKindSet] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1])
 )
 GO
@@ -1322,6 +1355,7 @@ CREATE TABLE [actVisa2] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2])
 )
 GO
@@ -1477,6 +1511,16 @@ CREATE TABLE [basPayName] (
     [payTel2] varchar(200) NULL,
     [payZipCode] varchar(200) NULL,
     [ranCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [basPhrase] (
+    [phaCode] varchar(200) NULL,
+    [phaData] nvarchar(400) NULL,
+    [phaDelKind] varchar(200) NULL,
+    [phaEditKind] varchar(200) NULL,
+    [phaShareKind] varchar(200) NULL,
+    [teaCode] varchar(200) NULL,
+    [usrNo] int NULL
 )
 GO
 CREATE TABLE [bgtBudget] (
@@ -1639,10 +1683,12 @@ CREATE TABLE [briraViaRole] (
 )
 GO
 CREATE TABLE [BWKM] (
+    [BWAQN] varchar(200) NULL,
     [BWDPT] varchar(200) NULL,
     [BWEDT] varchar(200) NULL,
     [BWEND] varchar(200) NULL,
     [BWENO] varchar(200) NULL,
+    [BWNUM] varchar(200) NULL,
     [BWSDT] varchar(200) NULL
 )
 GO
@@ -1914,7 +1960,10 @@ CREATE TABLE [cmtTreaty] (
 GO
 CREATE TABLE [codAccKindName] (
     [accKind] varchar(200) NULL,
-    [accKindName] nvarchar(400) NULL
+    [accKindName] nvarchar(400) NULL,
+    [ackCreateDate] datetime NULL,
+    [ackStopDate] datetime NULL,
+    [ackStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codActKidOutlayCode] (
@@ -1942,7 +1991,10 @@ CREATE TABLE [codActPayeeKind] (
 GO
 CREATE TABLE [codBaseItems] (
     [baiCode] varchar(200) NULL,
+    [baiCreateDate] datetime NULL,
     [baiName] nvarchar(400) NULL,
+    [baiStopDate] datetime NULL,
+    [baiStopFlag] varchar(200) NULL,
     [bakCode] varchar(200) NULL
 )
 GO
@@ -1990,7 +2042,12 @@ CREATE TABLE [codBgtPlanCode] (
 GO
 CREATE TABLE [codBizName] (
     [BizCode] varchar(200) NULL,
+    [bizAliasName] nvarchar(400) NULL,
+    [bizAliasNo] int NULL,
+    [bizCreateDate] datetime NULL,
     [bizName] nvarchar(400) NULL,
+    [bizStopDate] datetime NULL,
+    [bizStopFlag] varchar(200) NULL,
     [codCodeVer] varchar(200) NULL
 )
 GO
@@ -2002,6 +2059,15 @@ CREATE TABLE [codCostKind] (
     [cskName] nvarchar(400) NULL,
     [cskStopDate] datetime NULL,
     [cskStopFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [codCtrlDepBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepartName] (
@@ -2025,14 +2091,22 @@ GO
 CREATE TABLE [codDepBiz] (
     [codCodeVer] varchar(200) NULL,
     [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
     [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
     [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepWorkName] (
     [ageAgentNo] int NULL,
     [dptCode] varchar(200) NULL,
-    [dptwName] nvarchar(400) NULL
+    [dptwAliasName] nvarchar(400) NULL,
+    [dptwAliasNo] int NULL,
+    [dptwCode] varchar(200) NULL,
+    [dptwCreateDate] datetime NULL,
+    [dptwName] nvarchar(400) NULL,
+    [dptwStopDate] datetime NULL,
+    [dptwStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codExchangeDepCode] (
@@ -2122,6 +2196,14 @@ CREATE TABLE [codPayFactory] (
     [sysCreateUser] nvarchar(400) NULL,
     [sysModifyDTime] datetime NULL,
     [sysModifyUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [codPaymentMethod] (
+    [pmmCode] varchar(200) NULL,
+    [pmmCreateDate] datetime NULL,
+    [pmmName] nvarchar(400) NULL,
+    [pmmStopDate] datetime NULL,
+    [pmmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codPlanCategory] (
@@ -2247,12 +2329,18 @@ CREATE TABLE [codPlanCodePN] (
 GO
 CREATE TABLE [codProdCause] (
     [prcCode] varchar(200) NULL,
-    [prcName] nvarchar(400) NULL
+    [prcCreateDate] datetime NULL,
+    [prcName] nvarchar(400) NULL,
+    [prcStopDate] datetime NULL,
+    [prcStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
     [pcmCode] varchar(200) NULL,
-    [pcmName] nvarchar(400) NULL
+    [pcmCreateDate] datetime NULL,
+    [pcmName] nvarchar(400) NULL,
+    [pcmStopDate] datetime NULL,
+    [pcmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [CodRankLevelName] (
@@ -2268,8 +2356,14 @@ CREATE TABLE [CodRankLevelName] (
 )
 GO
 CREATE TABLE [codRankName] (
+    [ranAliasName] nvarchar(400) NULL,
+    [ranAliasNo] int NULL,
     [ranCode] varchar(200) NULL,
-    [ranName] nvarchar(400) NULL
+    [ranCreateDate] datetime NULL,
+    [ranLevel] smallint NULL,
+    [ranName] nvarchar(400) NULL,
+    [ranStopDate] datetime NULL,
+    [ranStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codReportMemo] (
@@ -2312,9 +2406,26 @@ CREATE TABLE [codSumCode] (
     [cscWorkCode] varchar(200) NULL
 )
 GO
+CREATE TABLE [codTeamBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codTeamName] (
+    [teaAliasNo] int NULL,
+    [teaAllFlag] varchar(200) NULL,
     [teaCode] varchar(200) NULL,
-    [teaName] nvarchar(400) NULL
+    [teaCreateDate] datetime NULL,
+    [teaDptCode] varchar(200) NULL,
+    [teaKind] varchar(200) NULL,
+    [teaLevel] smallint NULL,
+    [teaName] nvarchar(400) NULL,
+    [teaStopDate] datetime NULL,
+    [teaStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codTrlKind] (
@@ -2348,8 +2459,12 @@ CREATE TABLE [codTrlPlanCode] (
 )
 GO
 CREATE TABLE [codVisaKind] (
+    [vskCate] varchar(200) NULL,
     [vskCode] varchar(200) NULL,
-    [vskName] nvarchar(400) NULL
+    [vskCreateDate] datetime NULL,
+    [vskName] nvarchar(400) NULL,
+    [vskStopDate] datetime NULL,
+    [vskStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [Commoncode] (
@@ -3489,8 +3604,25 @@ CREATE TABLE [ZEmpCd] (
 )
 GO
 CREATE TABLE [員工基本資料] (
+    [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
-    [員工姓名] nvarchar(400) NULL
+    [員工代號] varchar(200) NULL,
+    [員工姓名] nvarchar(400) NULL,
+    [身份證號] varchar(200) NULL,
+    [離職否] varchar(200) NULL,
+    [離職日期] datetime NULL,
+    [預設轉入銀行] varchar(200) NULL
+)
+GO
+CREATE TABLE [工作站名稱] (
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [部門代碼] varchar(200) NULL
+)
+GO
+CREATE TABLE [職別名稱] (
+    [職別代碼] varchar(200) NULL,
+    [職別名稱] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [部門名稱] (
