@@ -14,7 +14,8 @@ CREATE TABLE [actAccCode] (
     [accOutlayCode] varchar(200) NULL,
     [accPlanCode] varchar(200) NULL,
     [accStopDate] datetime NULL,
-    [accStopFlag] varchar(200) NULL
+    [accStopFlag] varchar(200) NULL,
+    [polTeamKind] varchar(200) NULL
 )
 GO
 CREATE TABLE [actDtlExtra] (
@@ -44,6 +45,7 @@ CREATE TABLE [actDtlProd] (
     [acdProdUnit] varchar(200) NULL,
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
     [acmYear] smallint NULL
 )
 GO
@@ -253,6 +255,12 @@ CREATE TABLE [actMain1] (
     [acmYear] smallint NOT NULL,
     [inspect] varchar(200) NULL,
     [acmUnitPassDate] datetime NULL,
+    [acmBgtKindSet] varchar(200) NULL,
+    [acmDtlMoney] money NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1])
 )
 GO
@@ -320,6 +328,13 @@ CREATE TABLE [actmain2] (
     [acmReadyFlag] varchar(200) NULL,
     [acmSubMemo] nvarchar(400) NULL,
     [acmTeaCode] varchar(200) NULL,
+    [acmProdCaseMoney] money NULL,
+    [acmUnitPassDate] datetime NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassFlag] varchar(200) NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1], [acmNo2])
 )
 GO
@@ -480,8 +495,6 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
-    [acvOutlayYear] smallint NULL,
-    [acvPlanCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -529,6 +542,9 @@ CREATE TABLE [actPay1] (
     [acpPayName] nvarchar(400) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmNo1] int NULL,
+    [acpEtcPayment] varchar(200) NULL,
+    [acpEtcPayWordNum] varchar(200) NULL,
+    [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
@@ -782,6 +798,33 @@ CREATE TABLE [actPayeeMain] (
     PRIMARY KEY ([aceYear], [aceNo])
 )
 GO
+CREATE TABLE [actPayInfor] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpInforData] nvarchar(400) NULL,
+    [acpInforFlag] varchar(200) NULL,
+    [acpInforNo] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayYear] smallint NULL
+)
+GO
+CREATE TABLE [actPayName] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acnNameNo] smallint NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankNo] varchar(200) NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnMoney] money NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [actPayProd] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -972,6 +1015,7 @@ CREATE TABLE [actPayVisa] (
     [acvExchPassDate] datetime NULL,
     [acvExchPassNo] int NULL,
     [acvShouldPayFlag] varchar(200) NULL,
+    [acvShareRate] decimal(18,4) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo])
 )
 GO
@@ -1041,6 +1085,7 @@ CREATE TABLE [actPayVisa1] (
     [acvExchPassDate1] varchar(200) NULL,
     [acvExchPassNo] int NULL,
     [acvExchPassNo1] int NULL,
+    [FK_DetailNo] int NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo], [acpPayNo1], [acvSubNo1])
 )
 GO
@@ -1238,6 +1283,8 @@ CREATE TABLE [actVisa1] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
+    [acvBgtKindSet] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1])
 )
 GO
@@ -1307,6 +1354,7 @@ CREATE TABLE [actVisa2] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2])
 )
 GO
@@ -1462,6 +1510,16 @@ CREATE TABLE [basPayName] (
     [payTel2] varchar(200) NULL,
     [payZipCode] varchar(200) NULL,
     [ranCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [basPhrase] (
+    [phaCode] varchar(200) NULL,
+    [phaData] nvarchar(400) NULL,
+    [phaDelKind] varchar(200) NULL,
+    [phaEditKind] varchar(200) NULL,
+    [phaShareKind] varchar(200) NULL,
+    [teaCode] varchar(200) NULL,
+    [usrNo] int NULL
 )
 GO
 CREATE TABLE [bgtBudget] (
@@ -1624,10 +1682,12 @@ CREATE TABLE [briraViaRole] (
 )
 GO
 CREATE TABLE [BWKM] (
+    [BWAQN] varchar(200) NULL,
     [BWDPT] varchar(200) NULL,
     [BWEDT] varchar(200) NULL,
     [BWEND] varchar(200) NULL,
     [BWENO] varchar(200) NULL,
+    [BWNUM] varchar(200) NULL,
     [BWSDT] varchar(200) NULL
 )
 GO
@@ -1718,6 +1778,7 @@ CREATE TABLE [cashMain] (
 GO
 CREATE TABLE [cashMain1] (
     [csmBatchNo] varchar(200) NULL,
+    [csmMemo] nvarchar(400) NULL,
     [csmNo] smallint NULL,
     [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
@@ -1898,7 +1959,10 @@ CREATE TABLE [cmtTreaty] (
 GO
 CREATE TABLE [codAccKindName] (
     [accKind] varchar(200) NULL,
-    [accKindName] nvarchar(400) NULL
+    [accKindName] nvarchar(400) NULL,
+    [ackCreateDate] datetime NULL,
+    [ackStopDate] datetime NULL,
+    [ackStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codActKidOutlayCode] (
@@ -1926,7 +1990,10 @@ CREATE TABLE [codActPayeeKind] (
 GO
 CREATE TABLE [codBaseItems] (
     [baiCode] varchar(200) NULL,
+    [baiCreateDate] datetime NULL,
     [baiName] nvarchar(400) NULL,
+    [baiStopDate] datetime NULL,
+    [baiStopFlag] varchar(200) NULL,
     [bakCode] varchar(200) NULL
 )
 GO
@@ -1975,7 +2042,12 @@ GO
 CREATE TABLE [codBizName] (
     [bizAliasName] nvarchar(400) NULL,
     [BizCode] varchar(200) NULL,
+    [bizAliasName] nvarchar(400) NULL,
+    [bizAliasNo] int NULL,
+    [bizCreateDate] datetime NULL,
     [bizName] nvarchar(400) NULL,
+    [bizStopDate] datetime NULL,
+    [bizStopFlag] varchar(200) NULL,
     [codCodeVer] varchar(200) NULL
 )
 GO
@@ -1989,11 +2061,20 @@ CREATE TABLE [codCostKind] (
     [cskStopFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [codCtrlDepBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codDepartName] (
     [ageAgentNo] int NULL,
     [depCtrlAllFlag] varchar(200) NULL,
     [dptAliasName] nvarchar(400) NULL,
-    [dptAliasNo] int NULL,
+    [dptAliasNo] varchar(200) NULL,
     [dptBgtFlag] varchar(200) NULL,
     [dptCode] varchar(200) NULL,
     [dptCreateDate] datetime NULL,
@@ -2010,14 +2091,22 @@ GO
 CREATE TABLE [codDepBiz] (
     [codCodeVer] varchar(200) NULL,
     [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
     [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
     [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepWorkName] (
     [ageAgentNo] int NULL,
     [dptCode] varchar(200) NULL,
-    [dptwName] nvarchar(400) NULL
+    [dptwAliasName] nvarchar(400) NULL,
+    [dptwAliasNo] int NULL,
+    [dptwCode] varchar(200) NULL,
+    [dptwCreateDate] datetime NULL,
+    [dptwName] nvarchar(400) NULL,
+    [dptwStopDate] datetime NULL,
+    [dptwStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codExchangeDepCode] (
@@ -2109,6 +2198,14 @@ CREATE TABLE [codPayFactory] (
     [sysModifyUser] nvarchar(400) NULL
 )
 GO
+CREATE TABLE [codPaymentMethod] (
+    [pmmCode] varchar(200) NULL,
+    [pmmCreateDate] datetime NULL,
+    [pmmName] nvarchar(400) NULL,
+    [pmmStopDate] datetime NULL,
+    [pmmStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codPlanCategory] (
     [plnCateCode] varchar(200) NULL,
     [plnCateName] nvarchar(400) NULL
@@ -2120,9 +2217,9 @@ CREATE TABLE [codPlanCode] (
     [plnAbatedKind] varchar(200) NULL,
     [plnAccKind] varchar(200) NULL,
     [plnAliasName] nvarchar(400) NULL,
-    [plnAliasNo] int NULL,
-    [plnAliasNo1] int NULL,
-    [plnAliasNo2] int NULL,
+    [plnAliasNo] varchar(200) NULL,
+    [plnAliasNo1] varchar(200) NULL,
+    [plnAliasNo2] varchar(200) NULL,
     [plnAliasNo3] varchar(200) NULL,
     [plnCategory] varchar(200) NULL,
     [plnCheckNo] int NULL,
@@ -2231,12 +2328,19 @@ CREATE TABLE [codPlanCodePN] (
 )
 GO
 CREATE TABLE [codProdCause] (
-    [prcCode] varchar(200) NULL
+    [prcCode] varchar(200) NULL,
+    [prcCreateDate] datetime NULL,
+    [prcName] nvarchar(400) NULL,
+    [prcStopDate] datetime NULL,
+    [prcStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
     [pcmCode] varchar(200) NULL,
-    [pcmName] nvarchar(400) NULL
+    [pcmCreateDate] datetime NULL,
+    [pcmName] nvarchar(400) NULL,
+    [pcmStopDate] datetime NULL,
+    [pcmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [CodRankLevelName] (
@@ -2252,8 +2356,21 @@ CREATE TABLE [CodRankLevelName] (
 )
 GO
 CREATE TABLE [codRankName] (
+    [ranAliasName] nvarchar(400) NULL,
+    [ranAliasNo] int NULL,
     [ranCode] varchar(200) NULL,
-    [ranName] nvarchar(400) NULL
+    [ranCreateDate] datetime NULL,
+    [ranLevel] smallint NULL,
+    [ranName] nvarchar(400) NULL,
+    [ranStopDate] datetime NULL,
+    [ranStopFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [codReportMemo] (
+    [RptYear] smallint NULL,
+    [RptCode] varchar(200) NULL,
+    [rptMemoNo] int NULL,
+    [RptMemo] nvarchar(max) NULL
 )
 GO
 CREATE TABLE [codSubsidyCatName] (
@@ -2289,11 +2406,30 @@ CREATE TABLE [codSumCode] (
     [cscWorkCode] varchar(200) NULL
 )
 GO
+CREATE TABLE [codTeamBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codTeamName] (
     [teaAliasName] nvarchar(400) NULL,
     [teaCode] varchar(200) NULL,
     [teaLevel] smallint NULL,
     [teaName] nvarchar(400) NULL
+    [teaAliasNo] int NULL,
+    [teaAllFlag] varchar(200) NULL,
+    [teaCode] varchar(200) NULL,
+    [teaCreateDate] datetime NULL,
+    [teaDptCode] varchar(200) NULL,
+    [teaKind] varchar(200) NULL,
+    [teaLevel] smallint NULL,
+    [teaName] nvarchar(400) NULL,
+    [teaStopDate] datetime NULL,
+    [teaStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codTrlKind] (
@@ -2327,8 +2463,12 @@ CREATE TABLE [codTrlPlanCode] (
 )
 GO
 CREATE TABLE [codVisaKind] (
+    [vskCate] varchar(200) NULL,
     [vskCode] varchar(200) NULL,
-    [vskName] nvarchar(400) NULL
+    [vskCreateDate] datetime NULL,
+    [vskName] nvarchar(400) NULL,
+    [vskStopDate] datetime NULL,
+    [vskStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [Commoncode] (
@@ -2431,6 +2571,12 @@ CREATE TABLE [cysalinEstimate] (
     [cysalinYear] smallint NULL
 )
 GO
+CREATE TABLE [cysalinFeePlanCode] (
+    [PK_AllSubject] varchar(200) NULL,
+    [codCodeVer] varchar(200) NULL,
+    [plnPlanCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [cysalinInspect] (
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
@@ -2441,6 +2587,7 @@ CREATE TABLE [cysalinInspect] (
 )
 GO
 CREATE TABLE [cysalinPay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
@@ -2467,6 +2614,7 @@ CREATE TABLE [cysalinPayDtl] (
 )
 GO
 CREATE TABLE [cysalinPrePay] (
+    [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinDecideNo] int NULL,
     [cysalinPassFlag] varchar(200) NULL,
@@ -2519,6 +2667,21 @@ CREATE TABLE [cysalinRptInputDataM] (
     [cysalinOtherNumTot] varchar(200) NULL,
     [cysalinSelfNum] varchar(200) NULL,
     [cysalinYear] smallint NULL
+)
+GO
+CREATE TABLE [cysalinTransfer] (
+    [cysalinNewApplyNo] int NULL,
+    [cysalinNewApplySeq] smallint NULL,
+    [cysalinNewApplyWordNum] varchar(200) NULL,
+    [cysalinNewDecideNo] int NULL,
+    [cysalinNewDecideSeq] smallint NULL,
+    [cysalinNewYear] smallint NULL,
+    [cysalinOldApplyNo] int NULL,
+    [cysalinOldApplySeq] smallint NULL,
+    [cysalinOldApplyWordNum] varchar(200) NULL,
+    [cysalinOldDecideNo] int NULL,
+    [cysalinOldDecideSeq] smallint NULL,
+    [cysalinOldYear] smallint NULL
 )
 GO
 CREATE TABLE [ebsAgent] (
@@ -2762,7 +2925,7 @@ CREATE TABLE [ficSubsidyData] (
 )
 GO
 CREATE TABLE [ficSubsidyDataFinal] (
-    [prjYear] money NOT NULL,
+    [prjYear] smallint NOT NULL,
     [prjCaseNo] int NOT NULL,
     [prjCaseNum] varchar(200) NULL,
     [OulName] varchar(200) NULL,
@@ -2817,6 +2980,18 @@ CREATE TABLE [ficSubsidyDataFinal] (
     [SubCatName] nvarchar(400) NULL,
     [acmSubsidyCode] varchar(200) NULL,
     PRIMARY KEY ([prjYear], [prjCaseNo])
+)
+GO
+CREATE TABLE [ficSubsidyMemo] (
+    [memoYear] smallint NOT NULL,
+    [memoNo] int NOT NULL,
+    [Memo] varchar(200) NULL,
+    [memoAliasNo] smallint NULL,
+    [memoShareFlag] varchar(200) NULL,
+    [memoDelFlag] varchar(200) NULL,
+    [memoEditFlag] varchar(200) NULL,
+    [memoShowFlag] varchar(200) NULL,
+    PRIMARY KEY ([memoYear], [memoNo])
 )
 GO
 CREATE TABLE [fileDetail] (
@@ -3152,6 +3327,12 @@ CREATE TABLE [RelSubSidyMemo] (
     PRIMARY KEY ([ActKeys], [PrjCaseKeys], [MemoKeys])
 )
 GO
+CREATE TABLE [RelSubSidyMemoFinal] (
+    [PrjCaseKeys] varchar(200) NOT NULL,
+    [MemoKeys] varchar(200) NOT NULL,
+    PRIMARY KEY ([PrjCaseKeys], [MemoKeys])
+)
+GO
 CREATE TABLE [rmtCodeRemitKindName] (
     [rmfMemo] nvarchar(400) NULL,
     [rmkCode] varchar(200) NOT NULL,
@@ -3427,8 +3608,25 @@ CREATE TABLE [ZEmpCd] (
 )
 GO
 CREATE TABLE [員工基本資料] (
+    [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
-    [員工姓名] nvarchar(400) NULL
+    [員工代號] varchar(200) NULL,
+    [員工姓名] nvarchar(400) NULL,
+    [身份證號] varchar(200) NULL,
+    [離職否] varchar(200) NULL,
+    [離職日期] datetime NULL,
+    [預設轉入銀行] varchar(200) NULL
+)
+GO
+CREATE TABLE [工作站名稱] (
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [部門代碼] varchar(200) NULL
+)
+GO
+CREATE TABLE [職別名稱] (
+    [職別代碼] varchar(200) NULL,
+    [職別名稱] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [部門名稱] (

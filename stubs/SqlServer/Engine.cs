@@ -10,7 +10,7 @@ using Microsoft.SqlServer.TransactSql.ScriptDom;
 
 namespace SqlServerStandIn;
 
-sealed class ColumnDef { public string Name; public SqlType Type; }
+sealed class ColumnDef { public string Name; public SqlType Type; public ScalarExpression Default; }
 
 sealed class TableDef
 {
@@ -25,10 +25,11 @@ sealed class TableDef
 sealed class FunctionDef
 {
     public string Name;
-    public List<(string Name, SqlType Type)> Parameters = new();
+    public List<(string Name, SqlType Type, ScalarExpression Default)> Parameters = new();
     public SqlType ReturnType;
     public StatementList Body;
     public QueryExpression InlineQuery;
+    public DeclareTableVariableBody ReturnTable;     // a multi-statement table-valued function's RETURNS @t TABLE (...)
 }
 
 sealed class ProcedureDef
@@ -95,6 +96,9 @@ sealed class Engine
     {
         Db = new SqliteConnection("Data Source=:memory:");
         Db.Open();
+        // A double-quoted name is always a name (SQLite would take an unknown one for a string): unknown columns fail.
+        SQLitePCL.raw.sqlite3_db_config(Db.Handle, SQLitePCL.raw.SQLITE_DBCONFIG_DQS_DML, 0, out _);
+        SQLitePCL.raw.sqlite3_db_config(Db.Handle, SQLitePCL.raw.SQLITE_DBCONFIG_DQS_DDL, 0, out _);
         Functions.Register(Db, this);
         Exec("PRAGMA case_sensitive_like = OFF");
     }
@@ -331,6 +335,9 @@ sealed class Engine
                 {
                     NonQuery("ALTER TABLE " + sql + " ADD COLUMN " + ColumnSql(col, def, c), c);
                 }
+                // ADD CONSTRAINT ... DEFAULT (x) FOR col: SQLite keeps no new default, so INSERT supplies it.
+                foreach (var dc in at.Definition.TableConstraints.OfType<DefaultConstraintDefinition>())
+                    (def.Column(dc.Column.Value) ?? throw new SqlError(1752, $"Column '{dc.Column.Value}' in table '{table}' is invalid for creating a default constraint.")).Default = dc.Expression;
                 break;
             }
             case CreateIndexStatement: break;
@@ -375,6 +382,7 @@ sealed class Engine
 
     Translator NewTranslator(Context c) => new(this, c.S, c.TableVars)
     {
+        TableFunction = (f, args, defaults) => RunTableFunction(f, args, defaults, c),
         GlobalValue = name => name switch
         {
             "@@ROWCOUNT" => c.RowCount,
@@ -567,7 +575,10 @@ sealed class Engine
             if (k is UniqueConstraintDefinition u) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
         }
         if (col.DefaultConstraint != null)
+        {
             sb.Append(" DEFAULT (").Append(NewTranslator(c).Expr(col.DefaultConstraint.Expression)).Append(')');
+            def.Columns[^1].Default = col.DefaultConstraint.Expression;
+        }
         return sb.ToString();
     }
 
@@ -638,20 +649,25 @@ sealed class Engine
             : def.Columns.Where(x => !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)).ToList();
         bool addIdentity = def.IdentityColumn != null && !cols.Any(x => x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase));
         string identity = "tsql_nextid('" + Key(def.Catalog, def.Name).Replace("'", "''") + "')";
-        var names = cols.Select(x => Q(x.Name)).ToList();
-        if (addIdentity) names.Add(Q(def.IdentityColumn));
+        // Values the statement leaves to the table: the identity, and the defaults of omitted columns.
+        var extra = new List<(string Name, string Value)>();
+        if (addIdentity) extra.Add((def.IdentityColumn, identity));
+        foreach (var d in def.Columns.Where(x => x.Default != null && !cols.Contains(x) && !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)))
+            extra.Add((d.Name, ConvertTo(d, tr.Expr(d.Default))));
+        var names = cols.Select(x => Q(x.Name)).Concat(extra.Select(x => Q(x.Name))).ToList();
+        string extraValues = string.Join(", ", extra.Select(x => x.Value));
         string text;
         switch (spec.InsertSource)
         {
             case ValuesInsertSource vs when vs.IsDefaultValues:
-                text = "INSERT INTO " + sql + (addIdentity ? " (" + Q(def.IdentityColumn) + ") VALUES (" + identity + ")" : " DEFAULT VALUES");
+                text = "INSERT INTO " + sql + (extra.Count > 0 ? " (" + string.Join(", ", names) + ") VALUES (" + extraValues + ")" : " DEFAULT VALUES");
                 break;
             case ValuesInsertSource vs:
                 text = "INSERT INTO " + sql + " (" + string.Join(", ", names) + ") VALUES " + string.Join(", ", vs.RowValues.Select(rv =>
                 {
                     if (rv.ColumnValues.Count != cols.Count) throw new SqlError(110, "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.");
-                    var vals = rv.ColumnValues.Select((v, i) => v is DefaultLiteral ? "NULL" : ConvertTo(cols[i], tr.Expr(v))).ToList();
-                    if (addIdentity) vals.Add(identity);
+                    var vals = rv.ColumnValues.Select((v, i) => v is DefaultLiteral ? (cols[i].Default != null ? ConvertTo(cols[i], tr.Expr(cols[i].Default)) : "NULL") : ConvertTo(cols[i], tr.Expr(v))).ToList();
+                    if (extra.Count > 0) vals.Add(extraValues);
                     return "(" + string.Join(", ", vals) + ")";
                 }));
                 break;
@@ -659,7 +675,7 @@ sealed class Engine
             {
                 var sb = new StringBuilder();
                 string q = tr.Query(ss.Select, out var qc);
-                string src = addIdentity ? "SELECT *, " + identity + " FROM (" + q + ")" : q;
+                string src = extra.Count > 0 ? "SELECT *, " + extraValues + " FROM (" + q + ")" : q;
                 text = "INSERT INTO " + sql + " (" + string.Join(", ", names) + ") " + src;
                 break;
             }
@@ -817,12 +833,13 @@ sealed class Engine
     void DefineFunction(SchemaObjectName name, IList<ProcedureParameter> ps, FunctionReturnType ret, StatementList body)
     {
         var f = new FunctionDef { Name = name.BaseIdentifier.Value, Body = body };
-        foreach (var p in ps) f.Parameters.Add((p.VariableName.Value, Translator.TypeRef(p.DataType)));
+        foreach (var p in ps) f.Parameters.Add((p.VariableName.Value, Translator.TypeRef(p.DataType), p.Value));
         switch (ret)
         {
             case ScalarFunctionReturnType s: f.ReturnType = Translator.TypeRef(s.DataType); break;
             case SelectFunctionReturnType sel: f.InlineQuery = sel.SelectStatement.QueryExpression; break;
-            default: throw new SqlError(102, "Only scalar and inline table-valued functions are supported.");
+            case TableValuedFunctionReturnType tv: f.ReturnTable = tv.DeclareTableVariableBody; break;
+            default: throw new SqlError(102, "Only scalar and table-valued functions are supported.");
         }
         _functions[f.Name] = f;
     }
@@ -832,6 +849,36 @@ sealed class Engine
         var p = new ProcedureDef { Name = name.Name.BaseIdentifier.Value, Body = body };
         foreach (var x in ps) p.Parameters.Add((x.VariableName.Value, Translator.TypeRef(x.DataType), x.Value, x.Modifier == ParameterModifier.Output));
         _procedures[p.Name] = p;
+    }
+
+    /// <summary>
+    /// Runs a multi-statement table-valued function with its arguments' values (taken when the query is read) into a
+    /// temporary table, dropped when the batch ends; the table's name.
+    /// </summary>
+    string RunTableFunction(FunctionDef f, IList<ScalarExpression> args, Func<int, ScalarExpression> defaults, Context outer)
+    {
+        var c = new Context { S = outer.S, Results = new List<ExecResult>() };
+        for (int i = 0; i < f.Parameters.Count; i++)
+        {
+            var arg = i < args.Count && args[i] is not DefaultLiteral ? args[i] : defaults(i);
+            c.Vars[f.Parameters[i].Name] = new Variable { Type = f.Parameters[i].Type, Value = Assignable(arg == null ? null : Scalar(arg, outer), f.Parameters[i].Type) };
+        }
+        string table = "__tv" + Interlocked.Increment(ref _tempSeq);
+        CreateTable(f.ReturnTable.Definition, "temp", table, c);
+        outer.TableVars["#" + table] = table;
+        c.TableVars[f.ReturnTable.VariableName.Value] = table;
+        var saved = c.S.VariableType;
+        c.S.VariableType = n => c.Vars.TryGetValue(n, out var v) ? v.Type : null;
+        try
+        {
+            foreach (var st in f.Body.Statements) { Run(st, c); if (c.Returned) break; }
+        }
+        finally
+        {
+            c.S.VariableType = saved;
+            foreach (var t in c.TableVars.Values) if (t != table) DropTemp(t);
+        }
+        return table;
     }
 
     /// <summary>Runs a scalar T-SQL function called from a query.</summary>
