@@ -2040,7 +2040,6 @@ CREATE TABLE [codBgtPlanCode] (
 )
 GO
 CREATE TABLE [codBizName] (
-    [bizAliasName] nvarchar(400) NULL,
     [BizCode] varchar(200) NULL,
     [bizAliasName] nvarchar(400) NULL,
     [bizAliasNo] int NULL,
@@ -2417,9 +2416,6 @@ CREATE TABLE [codTeamBiz] (
 GO
 CREATE TABLE [codTeamName] (
     [teaAliasName] nvarchar(400) NULL,
-    [teaCode] varchar(200) NULL,
-    [teaLevel] smallint NULL,
-    [teaName] nvarchar(400) NULL
     [teaAliasNo] int NULL,
     [teaAllFlag] varchar(200) NULL,
     [teaCode] varchar(200) NULL,
