@@ -174,7 +174,6 @@ CREATE TABLE [actMain] (
     [acmFimPK] varchar(200) NULL,
     [acmFormName] nvarchar(400) NULL,
     [acmNo1] smallint NULL,
-    [acmNo2] smallint NULL,
     [acmPayeeNo] int NULL,
     [acmTrlAppCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo])
@@ -2416,6 +2415,7 @@ CREATE TABLE [codTeamBiz] (
 )
 GO
 CREATE TABLE [codTeamName] (
+    [teaAliasName] nvarchar(400) NULL,
     [teaAliasNo] int NULL,
     [teaAllFlag] varchar(200) NULL,
     [teaCode] varchar(200) NULL,
