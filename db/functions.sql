@@ -33,6 +33,49 @@ SELECT M.acmYear, M.acmNo, M.acmWordNum, PV.acmNo1, PV.acmNo2, P.acpPayYear, P.a
    AND (P.acpPayYear = @acpPayYear OR @acpPayYear IS NULL)
    AND (P.acpPayNo = @acpPayNo OR @acpPayNo IS NULL)
 GO
+-- The memo of each travel-plan approval (actPlanApproval) of year @acmYear with code
+-- @plnTrlAppCode (NULL keeps every value), worded as the plan report words an approval: the
+-- representative member (codTrlMember, ctmDelegateFlag '1') + '赴' + country + city + approval name.
+CREATE FUNCTION dbo.fn_GetTrlPlanAppNameDT (@acmYear int = NULL, @plnTrlAppCode int = NULL)
+RETURNS TABLE
+AS
+RETURN
+SELECT A.acmYear, A.plnTrlAppCode
+    , ISNULL(M.ctmUserName, '') + N'赴' + ISNULL(A.appTrlCountry, '') + ISNULL(A.appTrlCity, '') + ISNULL(A.plnTrlAppName, '') AS plnTrlAppMemo
+  FROM actPlanApproval A
+  LEFT JOIN codTrlMember M ON M.acmYear = A.acmYear AND M.plnTrlAppCode = A.plnTrlAppCode AND M.ctmDelegateFlag = '1'
+ WHERE (A.acmYear = @acmYear OR @acmYear IS NULL)
+   AND (A.plnTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+GO
+-- Whether the spending on travel-plan approvals goes over their budget. The year is @acmYear, else
+-- the code version @codCodeVer. The budget is the sum of the bgtTrlBudget lines of that year for
+-- the trip plan @plnTrlPlanCode and the approval @plnTrlAppCode; the spending is the money of the
+-- cases (actMain) drawn on those approvals, plus @parMoney (an amount about to be drawn). A NULL
+-- plan or approval keeps every value. Gives a message with both sums when the spending is over the
+-- budget, else ''.
+CREATE FUNCTION dbo.fn_GetTrlPlanAppOverCheckBudget (@codCodeVer int, @plnTrlPlanCode varchar(200), @acmYear int = NULL, @plnTrlAppCode int = NULL, @parMoney money)
+RETURNS nvarchar(400)
+AS
+BEGIN
+    DECLARE @year int, @budget money, @used money
+    SET @year = ISNULL(@acmYear, @codCodeVer)
+    SELECT @budget = ISNULL(SUM(B.bgtMoney), 0)
+      FROM bgtTrlBudget B
+     WHERE B.bgtYear = @year
+       AND (B.bgtTrlPlanCode = @plnTrlPlanCode OR @plnTrlPlanCode IS NULL)
+       AND (B.bgtTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+    SELECT @used = ISNULL(SUM(M.acmMoney), 0) + ISNULL(@parMoney, 0)
+      FROM actMain M
+     WHERE M.acmYear = @year
+       AND M.acmTrlAppCode IS NOT NULL
+       AND (M.acmTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+       AND (@plnTrlPlanCode IS NULL OR M.acmTrlAppCode IN (SELECT A.plnTrlAppCode FROM actPlanApproval A
+                                                            WHERE A.acmYear = @year AND A.plnTrlPlanCode = @plnTrlPlanCode))
+    IF @used > @budget
+        RETURN N'出國計畫已動支 ' + CONVERT(varchar(30), @used) + N' 元，超過預算 ' + CONVERT(varchar(30), @budget) + N' 元'
+    RETURN ''
+END
+GO
 -- The pieces of @str between the separators @sep, numbered from 1 in sno; an empty last piece (a
 -- trailing separator) is left out, and a NULL string gives no rows.
 CREATE FUNCTION dbo.fn_slip_str (@str nvarchar(4000), @sep nvarchar(10))

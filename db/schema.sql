@@ -276,7 +276,7 @@ CREATE TABLE [actMain1Ass] (
     [assMoney] money NULL,
     [assNo] int NOT NULL,
     [assWorkUnitNo] varchar(200) NULL,
-    [assWorkUserNo] varchar(200) NULL,
+    [assWorkUserNo] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1], [assNo])
 )
 GO
@@ -2342,7 +2342,9 @@ CREATE TABLE [codTrlKind] (
 GO
 CREATE TABLE [codTrlMember] (
     [acmYear] smallint NULL,
+    [codTrlUser] varchar(200) NULL,
     [ctmDelegateFlag] varchar(200) NULL,
+    [ctmPayUnitNo] varchar(200) NULL,
     [ctmPayUserName] nvarchar(400) NULL,
     [ctmUnitName] nvarchar(400) NULL,
     [ctmUserName] nvarchar(400) NULL,
