@@ -1935,16 +1935,39 @@ CREATE TABLE [cashSort] (
 )
 GO
 CREATE TABLE [chkActBgtCode] (
+    [acmProdKind] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmProdVisaKind] varchar(200) NULL,
     [chkAccKind] varchar(200) NULL,
+    [chkActStage] varchar(200) NULL,
+    [chkAimKind] varchar(200) NULL,
+    [chkAutoSaveFlag] varchar(200) NULL,
     [chkBgtDepCode] varchar(200) NULL,
     [chkBgtSourCode] varchar(200) NULL,
+    [chkBgtUnitNo] varchar(200) NULL,
     [chkBizCode] varchar(200) NULL,
+    [chkDataKind] varchar(200) NULL,
+    [chkDateKind] varchar(200) NULL,
+    [chkEmpNo] varchar(200) NULL,
+    [chkGroupNo] varchar(200) NULL,
+    [chkMoney] money NULL,
+    [chkMoneyKind] varchar(200) NULL,
+    [chkMsgType] varchar(200) NULL,
+    [chkNo] int NOT NULL,
     [chkOulCode] varchar(200) NULL,
     [chkOulCodePN] varchar(200) NULL,
     [chkOulYear] smallint NULL,
+    [chkPercent] decimal(18,4) NULL,
     [chkPlanCode] varchar(200) NULL,
     [chkPlanCodePN] varchar(200) NULL,
-    [codCodeVer] varchar(200) NULL
+    [chkSaveFlag] varchar(200) NULL,
+    [chkSourKind] varchar(200) NULL,
+    [chkTeaCode] varchar(200) NULL,
+    [chkWorkUnitNo] varchar(200) NULL,
+    [chkWorkUserName] nvarchar(400) NULL,
+    [chsNo] int NOT NULL,
+    [codCodeVer] varchar(200) NOT NULL,
+    PRIMARY KEY ([codCodeVer], [chsNo], [chkNo])
 )
 GO
 CREATE TABLE [cmtMain] (
