@@ -10,7 +10,7 @@ using Microsoft.SqlServer.TransactSql.ScriptDom;
 
 namespace SqlServerStandIn;
 
-sealed class ColumnDef { public string Name; public SqlType Type; }
+sealed class ColumnDef { public string Name; public SqlType Type; public ScalarExpression Default; }
 
 sealed class TableDef
 {
@@ -335,6 +335,9 @@ sealed class Engine
                 {
                     NonQuery("ALTER TABLE " + sql + " ADD COLUMN " + ColumnSql(col, def, c), c);
                 }
+                // ADD CONSTRAINT ... DEFAULT (x) FOR col: SQLite keeps no new default, so INSERT supplies it.
+                foreach (var dc in at.Definition.TableConstraints.OfType<DefaultConstraintDefinition>())
+                    (def.Column(dc.Column.Value) ?? throw new SqlError(1752, $"Column '{dc.Column.Value}' in table '{table}' is invalid for creating a default constraint.")).Default = dc.Expression;
                 break;
             }
             case CreateIndexStatement: break;
@@ -572,7 +575,10 @@ sealed class Engine
             if (k is UniqueConstraintDefinition u) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
         }
         if (col.DefaultConstraint != null)
+        {
             sb.Append(" DEFAULT (").Append(NewTranslator(c).Expr(col.DefaultConstraint.Expression)).Append(')');
+            def.Columns[^1].Default = col.DefaultConstraint.Expression;
+        }
         return sb.ToString();
     }
 
@@ -643,20 +649,25 @@ sealed class Engine
             : def.Columns.Where(x => !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)).ToList();
         bool addIdentity = def.IdentityColumn != null && !cols.Any(x => x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase));
         string identity = "tsql_nextid('" + Key(def.Catalog, def.Name).Replace("'", "''") + "')";
-        var names = cols.Select(x => Q(x.Name)).ToList();
-        if (addIdentity) names.Add(Q(def.IdentityColumn));
+        // Values the statement leaves to the table: the identity, and the defaults of omitted columns.
+        var extra = new List<(string Name, string Value)>();
+        if (addIdentity) extra.Add((def.IdentityColumn, identity));
+        foreach (var d in def.Columns.Where(x => x.Default != null && !cols.Contains(x) && !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)))
+            extra.Add((d.Name, ConvertTo(d, tr.Expr(d.Default))));
+        var names = cols.Select(x => Q(x.Name)).Concat(extra.Select(x => Q(x.Name))).ToList();
+        string extraValues = string.Join(", ", extra.Select(x => x.Value));
         string text;
         switch (spec.InsertSource)
         {
             case ValuesInsertSource vs when vs.IsDefaultValues:
-                text = "INSERT INTO " + sql + (addIdentity ? " (" + Q(def.IdentityColumn) + ") VALUES (" + identity + ")" : " DEFAULT VALUES");
+                text = "INSERT INTO " + sql + (extra.Count > 0 ? " (" + string.Join(", ", names) + ") VALUES (" + extraValues + ")" : " DEFAULT VALUES");
                 break;
             case ValuesInsertSource vs:
                 text = "INSERT INTO " + sql + " (" + string.Join(", ", names) + ") VALUES " + string.Join(", ", vs.RowValues.Select(rv =>
                 {
                     if (rv.ColumnValues.Count != cols.Count) throw new SqlError(110, "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.");
-                    var vals = rv.ColumnValues.Select((v, i) => v is DefaultLiteral ? "NULL" : ConvertTo(cols[i], tr.Expr(v))).ToList();
-                    if (addIdentity) vals.Add(identity);
+                    var vals = rv.ColumnValues.Select((v, i) => v is DefaultLiteral ? (cols[i].Default != null ? ConvertTo(cols[i], tr.Expr(cols[i].Default)) : "NULL") : ConvertTo(cols[i], tr.Expr(v))).ToList();
+                    if (extra.Count > 0) vals.Add(extraValues);
                     return "(" + string.Join(", ", vals) + ")";
                 }));
                 break;
@@ -664,7 +675,7 @@ sealed class Engine
             {
                 var sb = new StringBuilder();
                 string q = tr.Query(ss.Select, out var qc);
-                string src = addIdentity ? "SELECT *, " + identity + " FROM (" + q + ")" : q;
+                string src = extra.Count > 0 ? "SELECT *, " + extraValues + " FROM (" + q + ")" : q;
                 text = "INSERT INTO " + sql + " (" + string.Join(", ", names) + ") " + src;
                 break;
             }
