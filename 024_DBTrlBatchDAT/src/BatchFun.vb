@@ -19,7 +19,7 @@ Public Class BatchFun
                                             Optional ByRef Conn As SqlClient.SqlConnection = Nothing,
                                             Optional ByRef Transaction As SqlClient.SqlTransaction = Nothing) As String
         Dim strSQL = "SELECT MAX(CAST(csmBatchNo As int)) From cashMain2 A WHERE  csmYear=" & parCsmYear
-        Dim strRecID As String = DBSQLTool.GetDBVal(strSQL) & ""
+        Dim strRecID As String = DBSQLTool.GetDBVal(strSQL, , Conn, Transaction) & ""
 
         Dim intLen As Integer = ToMyInteger(GetAppSettingVal("BatchNumLen"))
         Dim strNewBatchNum As String
@@ -338,9 +338,9 @@ Public Class BatchFun
 
             .Append("   Where 1=1 
 ")
-            .Append("   And C2.csmYear=@parCsmYear 
+            .Append("   And (C2.csmNo IS Null Or (C2.csmYear=@parCsmYear 
 ")
-            .Append("   And C2.csmNo=@parCsmNo 
+            .Append("   And C2.csmNo=@parCsmNo)) 
 ")
             ' Keeps only lines whose amount differs from the voucher or whose voucher key is
             ' missing. Matching lines are left alone.
@@ -358,10 +358,9 @@ Public Class BatchFun
         Dim iMaxOrderFlag As Integer = 0
 
         If DT.Rows.Count > 0 Then
-            ' The highest csdNo and csmOrderFlag are read from the returned rows only. Val of an
-            ' empty value gives 0, so numbering starts at 1 when nothing comes back.
-            DT.DefaultView.Sort = " csdNo Desc "
-            iMaxCsdNo = Val(DT.DefaultView(0)("csdNo") & "")
+            ' The highest csdNo is read from all stored lines of the batch, and csmOrderFlag from the
+            ' returned rows. Val of an empty value gives 0, so numbering starts at 1.
+            iMaxCsdNo = Val(DBSQLTool.GetDBVal("SELECT MAX(CAST(csdNo As int)) FROM cashDtl2 WHERE csmYear=@parCsmYear AND csmNo=@parCsmNo", Pars, parSqlCn, parSqlTrans) & "")
 
             DT.DefaultView.Sort = " csmOrderFlag Desc "
             iMaxOrderFlag = Val(DT.DefaultView(0)("csmOrderFlag") & "")
@@ -388,8 +387,8 @@ Public Class BatchFun
         DT.DefaultView.RowFilter = " IsNull(csmNo,0) > 0 And IsNull(actKeys, '') <> '' "
         If DT.DefaultView.Count > 0 Then
             For vLIdx = 0 To DT.DefaultView.Count - 1
-                Call DAL.CashDtl2.UpdateData(parCsmYear, parCsmNo, iMaxCsdNo,
-                                       DT.DefaultView(vLIdx)("csmOrderFlag") & "",
+                Call DAL.CashDtl2.UpdateData(parCsmYear, parCsmNo, DT.DefaultView(vLIdx)("csdNo") & "",
+                                       Val(DT.DefaultView(vLIdx)("csmOrderFlag") & ""),
                                        DT.DefaultView(vLIdx)("csmPassFlag") & "",
                                        DT.DefaultView(vLIdx)("csmUnitPassFlag") & "",
                                        DT.DefaultView(vLIdx)("csmRejectCause") & "",
@@ -398,7 +397,7 @@ Public Class BatchFun
                                        DT.DefaultView(vLIdx)("csmUnitRejectFlag") & "",
                                        DT.DefaultView(vLIdx)("actKeys") & "",
                                        DT.DefaultView(vLIdx)("acvMoney") & "",
-                                       parCsmYear, parCsmNo, iMaxCsdNo,
+                                       parCsmYear, parCsmNo, DT.DefaultView(vLIdx)("csdNo") & "",
                                        Nothing, parSqlCn, parSqlTrans)      '更新請款單檔
             Next
         End If
