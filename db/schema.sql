@@ -2374,7 +2374,8 @@ CREATE TABLE [CodRankLevelName] (
     [ralName] nvarchar(400) NULL,
     [ralOrderNo] smallint NULL,
     [ralStopDate] datetime NULL,
-    [ralStopFlag] varchar(200) NULL
+    [ralStopFlag] varchar(200) NULL,
+    PRIMARY KEY ([ralCode])
 )
 GO
 CREATE TABLE [codRankName] (
