@@ -39,6 +39,8 @@ CREATE TABLE [Y113_AccExch] (
     [F_AbatedVouKind] smallint NULL,
     [F_AbatedMainNo] int NULL,
     [F_AbatedDetailNo] int NULL,
+    [F_ExchKind] varchar(200) NULL,
+    [F_ExchType] varchar(200) NULL,
     PRIMARY KEY ([PFK_MainNo], [PK_DetailNo], [F_VouKind])
 )
 GO
@@ -46,7 +48,15 @@ CREATE TABLE [Y113_AccMain] (
     [PK_MainNo] int NOT NULL,
     [F_VouKind] smallint NOT NULL,
     [F_MakeCode] varchar(200) NULL,
+    [F_MakeDate] varchar(200) NULL,
     PRIMARY KEY ([PK_MainNo], [F_VouKind])
+)
+GO
+CREATE TABLE [Y113_AccName] (
+    [FK_MainNo] int NULL,
+    [FK_DetailNo] int NULL,
+    [F_VouKind] smallint NULL,
+    [F_Name] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [Y113_VisaDetail] (

@@ -26,6 +26,7 @@ CREATE TABLE [actDtlExtra] (
 )
 GO
 CREATE TABLE [actDtlProd] (
+    [acdControlledItem] varchar(200) NULL,
     [acdMemo] nvarchar(400) NULL,
     [acdMoney] money NULL,
     [acdNo] smallint NULL,
@@ -571,9 +572,12 @@ CREATE TABLE [actPayAtt] (
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
+    [atdNameHtml] varchar(200) NULL,
     [atdNo] int NULL,
     [atkCode] varchar(200) NULL,
-    [atmCode] varchar(200) NULL
+    [atkName] nvarchar(400) NULL,
+    [atmCode] varchar(200) NULL,
+    [atmName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [actPayAttPaidFrom] (
@@ -3443,6 +3447,13 @@ CREATE TABLE [VZHireType] (
     [hirename] nvarchar(400) NULL,
     [hireno] int NULL
 )
+GO
+-- The accounting database's yearly tables, which the case-status query (016) names bare.
+CREATE SYNONYM [Y113_AccExch] FOR [AccSys].[dbo].[Y113_AccExch]
+GO
+CREATE SYNONYM [Y113_AccMain] FOR [AccSys].[dbo].[Y113_AccMain]
+GO
+CREATE SYNONYM [Y113_AccName] FOR [AccSys].[dbo].[Y113_AccName]
 GO
 CREATE TABLE [z_trldatamain] (
     [acptrlabsenceno] int NULL,

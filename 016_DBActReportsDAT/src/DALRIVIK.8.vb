@@ -206,6 +206,7 @@ Partial Public Class DALRIVIK
         Sql &= "       , ISNULL(ISNULL(ISNULL(P1.acpPassMoney,P1.acpMoney),P.acpPassMoney),P.acpMoney) AS acpMoney  " & vbCrLf
         Sql &= "       , (Case When IsNull(P1.acpPayNo,0) >0 Then '0' Else IsNull(P.acpEtcPayment,'0') End ) As acpEtcPayment " & vbCrLf
         Sql &= "       , (Case When IsNull(M1.acmNo1 ,0) >0 Then IsNull(M1.acmPassFlag,'0')  Else IsNull(M.acmPassFlag,'0') End )As acmPassFlag " & vbCrLf
+        Sql &= "       , IsNull(P1.acpSubMemo, P.acpSubMemo) As acpSubMemo " & vbCrLf
         If parVisaStage = "P" Then Sql &= "       , PV.acvMoney AS acvMoney1 " & vbCrLf
         If parVisaStage = "P1" Then Sql &= "       , PV1.acvMoney AS acvMoney1 " & vbCrLf
         Sql &= "       From ( actPayVisa PV Join actPay P On PV.acmYear=" & parAcmYear & " And P.acmYear=PV.acmYear And P.acmNo=IsNull(PV.acmNoPrv, PV.acmNo) And P.acpPayYear=PV.acpPayYear And P.acpPayNo=PV.acpPayNo) " & vbCrLf

@@ -674,7 +674,7 @@ Public Class ReportGen
          "         ,  M.acmPassFlag , X.acmWordNum, M.acmWordNumSubNo, M.acmTopWordNum  " & vbCrLf & _
          "         , IsNull(M1.acmWorkUserNo, M.acmWorkUserNo) As acmWorkUserNo, IsNull(M1.acmMoney,  X.acmMoney) as acmMoney  " & vbCrLf & _
          "         , IsNull(M1.acmMemo, M.acmMemo) As acmMemo, IsNull(M1.acmNo1, 0) As acmNo1 " & vbCrLf & _
-         "         , D.dptName As DepName, IsNull(V1.acvMemo, V.acvMemo) As acvMemo " & vbCrLf
+         "         , WD.dptName As DepName, IsNull(V1.acvMemo, V.acvMemo) As acvMemo " & vbCrLf
 
         Dim mySqlMain As String = " Select DS.acmWordNum, DS.acmMarkDate, DS.DepName, DS.acmMemo, DS.acvMemo " & vbCrLf & _
                 "             , MP.acmProdFactory, MP.acmProdFactory1, MP.acmProdFactory2, MP.acmProdFactory3 " & vbCrLf & _

@@ -227,9 +227,9 @@ Partial Public Class ReportClass
         "      , PV.acvOutlayYear , O.oulOutlayCode, PV.acvPlanCode, PV.acvMemo, O.oulOutlayName As OulName, PV.acvMoney           "
         Dim SqlStr As String
 
-        SqlStr = ReportGen.GetGen03Sql(parAcmYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcmWordNum,
+        SqlStr = ReportGen.GetGen03Sql(parAcmYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, 0, parAcmWordNum,
                                        parAcmKidNum, parAcmPassFlag, parBgtUnitNo, parWorkUnitNo,
-                                       SelFld, 0, 0, Nothing, Nothing, Nothing)
+                                       0, 0, SelFld, Nothing, Nothing)
 
         If parPrintFlag Then
             ' The rows added by Union All must have the same number and order of columns as the

@@ -36,7 +36,7 @@ Optional ByVal parBgtUnitNo As String = Nothing, _
                "          , IsNull(M1.acmWorkUserNo, M.acmWorkUserNo) As acmWorkUserNo " & vbCrLf & _
                "          , IsNull(M1.acmWorkLevelNo, M.acmWorkLevelNo) As acmWorkLevelNo " & vbCrLf & _
                "          , IsNull(M1.acmWorkLevelName, M.acmWorkLevelName) As acmWorkLevelName " & vbCrLf & _
-               "          , D.dptName as WorkDepName " & vbCrLf
+               "          , WD.dptName as WorkDepName " & vbCrLf
         Dim sqlTxt2 As String = " Select   " & vbCrLf & _
               "                  DS.acmYear, DS.acmMonth, DS.acmWordNum " & vbCrLf & _
               "              , DS.acmWorkUnitNo, DS.acmWorkUserNo, DS.acmWorkLevelNo, DS.acmWorkLevelName    " & vbCrLf & _
@@ -134,7 +134,7 @@ Optional ByVal parBgtUnitNo As String = Nothing, _
                "          , IsNull(M1.acmWorkUserNo, M.acmWorkUserNo) As acmWorkUserNo " & vbCrLf & _
                "          , IsNull(M1.acmWorkLevelNo, M.acmWorkLevelNo) As acmWorkLevelNo " & vbCrLf & _
                "          , IsNull(M1.acmWorkLevelName, M.acmWorkLevelName) As acmWorkLevelName " & vbCrLf & _
-               "          , D.dptName as WorkDepName " & vbCrLf
+               "          , WD.dptName as WorkDepName " & vbCrLf
         Dim sqlTxt2 As String = " Select   " & vbCrLf & _
               "                  DS.acmYear, DS.acmMonth, DS.acmWordNum " & vbCrLf & _
               "              , DS.acmWorkUnitNo, DS.acmWorkUserNo, DS.acmWorkLevelNo, DS.acmWorkLevelName    " & vbCrLf & _

@@ -41,8 +41,8 @@ Public Class ShowReport
                 myOrderTxt = "2"
 
             Case LCase("Gen03") '----核稿單
-                myDt = ReportClass.GetGen03DT(parAcmYear, parAcmNoPrv, parAcpPayYear, _
-                         parAcpPayNo, parAcmNo1, parAcmKidNum, parAcmWordNum, Nothing, Nothing, _
+                myDt = ReportClass.GetGen03DT(parAcmYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, _
+                         parAcpPayNo, parAcmKidNum, parAcmWordNum, Nothing, Nothing, _
                          Nothing, Nothing, Nothing, Nothing, Nothing, "2", False)
                 myGroupColName = " GroupNo "
                 myOrderTxt = "2"

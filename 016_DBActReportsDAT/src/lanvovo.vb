@@ -128,7 +128,7 @@ Public Class ReportProd
                   "         ,  M.acmPassFlag , X.acmWordNum, M.acmWordNumSubNo, M.acmTopWordNum  " & vbCrLf &
                   "         , IsNull(M1.acmWorkUserNo, M.acmWorkUserNo) As acmWorkUserNo, IsNull(M1.acmMoney,  X.acmMoney) as acmMoney  " & vbCrLf &
                   "         , IsNull(M1.acmMemo, M.acmMemo) As acmMemo, IsNull(M1.acmNo1, 0) As acmNo1 " & vbCrLf &
-                  "         , D.dptName As DepName, IsNull(V1.acvMemo, V.acvMemo) As acvMemo " & vbCrLf
+                  "         , WD.dptName As DepName, IsNull(V1.acvMemo, V.acvMemo) As acvMemo " & vbCrLf
 
         Dim strSQL = " Select DS.acmWordNum, DS.acmMarkDate, DS.DepName, DS.acmMemo, DS.acvMemo " & vbCrLf &
                   "             , MP.acmProdFactory, MP.acmProdFactory1, MP.acmProdFactory2, MP.acmProdFactory3 " & vbCrLf &
