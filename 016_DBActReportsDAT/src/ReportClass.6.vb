@@ -130,9 +130,9 @@ Partial Public Class ReportClass
             dtTmp.Rows.Add(Row)
 
             '每每5筆，群組設定為一筆
-            If (i > 0) AndAlso i Mod 5 = 0 Then
+            If DataNo = 5 Then
                 '回填小計欄位
-                For sI = dtTmp.Rows.Count - 1 To dtTmp.Rows.Count - DataNo + 1 Step -1
+                For sI = dtTmp.Rows.Count - 1 To dtTmp.Rows.Count - DataNo Step -1
                     ' Subtotals are stored as text rounded to whole units. For example, 1234.6
                     ' becomes "1,235".
                     dtTmp.Rows(sI).Item("SubTotal") = Format(SubTotal, "#,0")
@@ -342,9 +342,9 @@ Partial Public Class ReportClass
             dtTmp.Rows.Add(Row)
 
             '每每5筆，群組設定為一筆
-            If (i > 0) AndAlso i Mod 5 = 0 Then
+            If DataNo = 5 Then
                 '回填小計欄位
-                For sI = dtTmp.Rows.Count - 1 To dtTmp.Rows.Count - DataNo + 1 Step -1
+                For sI = dtTmp.Rows.Count - 1 To dtTmp.Rows.Count - DataNo Step -1
                     dtTmp.Rows(sI).Item("SubTotal") = Format(SubTotal, "#,0")
                 Next
 

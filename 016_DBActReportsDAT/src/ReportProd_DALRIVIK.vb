@@ -765,6 +765,10 @@ Public Class ReportProd_DALRIVIK
         Sql += " Left Join codOutlayCode O On IsNull(IsNull(PV1.acvOutlayYear, PV.acvOutlayYear),0) = O.codCodeVer And IsNull(PV1.acvOutlayCode, PV.acvOutlayCode) = O.oulOutlayCode " & vbCrLf
         Sql += " Where 1=1  And   P.acmYear =" & parAcmYear
 
+        If parAcmNo > 0 Then
+            Sql += " And P.acmNo=" & parAcmNo
+        End If
+
         If parAcmNo1 > -1 Then
             Sql += " And IsNull(P.acmNo1,0)=" & parAcmNo1
         End If

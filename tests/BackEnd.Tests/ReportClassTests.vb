@@ -19,7 +19,8 @@ Public Class ReportClassTests
         Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmMonth, acmWordNum, acmMarkDate, acmWorkUnitNo, acmBgtUnitNo, acmMoney, acmMemo, acmSubMemo, acmPassFlag, acmExt) VALUES " &
                 "(113, 16001, 'K16', 3, '11316001', '2024-03-04', 'D16W', 'D16B', 1200, N'購買印表機', N'印表機', '1', '1601'), " &
                 "(113, 16002, 'K16', 5, '11316002', '2024-05-06', 'D16W', NULL, 500, N'押標金', NULL, '1', NULL)")
-        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvMemo) VALUES (113, 16001, 1, 'P160101', 113, 'O160101', 1200, N'印表機款')")
+        Db.Exec("INSERT INTO codAccKindName (accKind, accKindName) VALUES ('K16', N'經常門')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvAccKind, acvMoney, acvMemo) VALUES (113, 16001, 1, 'P160101', 113, 'O160101', 'K16', 1200, N'印表機款')")
         Db.Exec("INSERT INTO actMainProd (acmYear, acmNo, acmNo1, acmNo2, acmProdFactory, acmProdFactory1, acmProdMoney, acmProdMoney1, acmProdMethod) VALUES (113, 16001, 0, 0, N'甲廠商', N'乙廠商', 1200, '1300', N'公開取得')")
         Db.Exec("INSERT INTO actDtlProd (acmYear, acmNo, acmNo1, acmNo2, acdNo, acdProdName, acdProdRule, acdProdQry, acdProdUnit, acdProdPrice, acdMoney, acdMemo, acdProdMoneyFac1) VALUES " &
                 "(113, 16001, 0, 0, 1, N'印表機', N'A4', '2', N'台', 500, 1000, N'辦公用', 1100), (113, 16001, 0, 0, 2, N'碳粉', N'黑色', '4', N'盒', 50, 200, NULL, 200)")
@@ -86,6 +87,14 @@ Public Class ReportClassTests
         Assert.Equal({"印表機", "碳粉", "", "", "", "", "總計"}, Rows(page, "acdProdName"))
         Assert.Equal("1200", page.Rows(6)("acdMoney"))
         Assert.Equal("中華民國113年03月04日", page.Rows(0)("acmMarkDate"))
+
+        ' One row per item, the vendor totals running down the rows, under the plan and its outlay levels.
+        Dim perItem As DataTable = ReportClass.GetPord01DTV2(113, parAcmWordNum:="11316001")
+        Assert.Equal({"1000", "1200"}, Rows(perItem, "acdProdMoneyFac"))
+        Assert.Equal({"資訊業務" & vbCr & "業務費" & vbCr & "物品", "經常門"}, {perItem.Rows(1)("FullSubjectName"), perItem.Rows(1)("AccKindName")})
+        Dim page5 As DataTable = CType(ReportClass.GetProd01DTV5(113, parAcmWordNum:="11316001")("DT"), DataTable)
+        Assert.Equal({"印表機", "碳粉", "", "", "", "", "總計"}, Rows(page5, "acdProdName"))
+        Assert.Equal("1200", page5.Rows(6)("acdMoney"))
     End Sub
 
     ' Job 3: purchase request forms with budget subjects and item columns.
@@ -104,6 +113,13 @@ Public Class ReportClassTests
 
         Dim request As DataRow = DALRIVIK.GetPord01DTV1(113, 16001, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal("一般行政-行政管理-資訊業務", request("業務計畫"))
+
+        ' The payment's own procurement record (what was bought on payment 113/1).
+        Db.Exec("INSERT INTO actPayProd (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acmProdFactory1, acmProdMoney1, acmProdMethod) VALUES (113, 16001, 0, 113, 1, 0, N'丁廠商', '1150', N'公開取得')")
+        Db.Exec("INSERT INTO actPayDtlProd (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acdNo, acdProdName, acdProdRule, acdProdQry, acdProdUnit, acdProdPrice, acdMoney) VALUES (113, 16001, 0, 113, 1, 0, 1, N'印表機', N'A4', '2', N'台', 575, 1150)")
+        Dim paid As DataRow = DALRIVIK.GetAcpPayPord01DT(113, 16001, 113, 1).Rows(0)
+        Assert.Equal({"印表機　規格：A4　數量：2 台　單價：575　小計：1,150", "1150", "印表機兩台", "丁廠商　$1,150", "一般行政-行政管理-資訊業務", "業務費-物品-非消耗品", "11316001-0-1"},
+                     {paid("規格"), paid("預估金額"), paid("名稱"), paid("估價情形1"), paid("業務計畫"), paid("用途別"), paid("動支編號")})
 
         Dim caseForm As DataRow = DALRIVIK.GetCase01DT(113, 16001, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal({"P160資訊業務", "O160101非消耗品", "1200", "印表機"}, {caseForm("業務計畫"), caseForm("用途別"), caseForm("金額"), caseForm("事由")})
@@ -170,6 +186,10 @@ Public Class ReportClassTests
         Dim summary As DataRow = ReportClass.GetGen02DT(113, 16001, 113, 1, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal({"11316001", "1", "1200", "1200.0000", "0", "0", "113年度3月份"},
                      {summary("acmWordNum"), summary("PayCnt"), summary("TotalShouldPay"), summary("TotalThisTime"), summary("TotalLastTime"), summary("TotalUnPay"), summary("acmDate")})
+
+        Dim slip As DataRow = DALRIVIK.GetGen02DT(113, 16001, 113, 1, 0, parAcmWordNum:="11316001").Rows(0)
+        Assert.Equal({"11316001-0-1", "1", "4", "5"}, {slip("BarCode"), slip("acpPayNo") & "", slip("acpPayMonth") & "", slip("acpPayDay") & ""})
+        Assert.Equal({1200D, 1200D, 1200D}, {CDec(slip("acmMoney")), CDec(slip("TotalPay")), CDec(slip("PayThisTime"))})
     End Sub
 
     ' Job 4: the transfer voucher of a payment.
@@ -188,6 +208,20 @@ Public Class ReportClassTests
                      {line("OulName"), line("acvMoney"), line("acpPayDate"), line("PlanName"), line("DataYearMonth")})
         ' A pass flag the payment does not have selects nothing.
         Assert.Equal(0, ReportClass.GetGen03DT(113, 16001, 0, 113, 1, parAcmWordNum:="11316001", parAcmPassFlag:="0").Rows.Count)
+
+        ' Five lines to a group, each line carrying its group's subtotal.
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName, oulLevel) VALUES (113, 'R161', N'甲', 1), (113, 'R162', N'乙', 1), (113, 'R163', N'丙', 1), (113, 'R164', N'丁', 1), (113, 'R165', N'戊', 1), (113, 'R166', N'己', 1)")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMonth) VALUES (113, 16006, '11316006', 6)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpMarkDate, acpPassFlag) VALUES (113, 16006, 0, 113, 1, '2024-06-03', '1')")
+        For n As Integer = 1 To 6
+            Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 16006, 113, 1, @p0, 0, 0, 0, 0, 1, 'P160101', 113, @p1, @p2)",
+                    n, "R16" & n, n * 100)
+        Next
+        Dim groups As DataTable = ReportClass.GetGen03DT(113, 16006, 0, 113, 1, parAcmWordNum:="11316006", parAcmPassFlag:="1")
+        Assert.Equal({"1", "1", "1", "1", "1", "2"}, Rows(groups, "GroupNo"))
+        Assert.Equal({"1", "2", "3", "4", "5", "1"}, Rows(groups, "DataNo"))
+        Assert.Equal({"1,500", "1,500", "1,500", "1,500", "1,500", "600"}, Rows(groups, "SubTotal"))
+        Assert.Equal("貳仟壹佰元", groups.Rows(5)("CTotalMoney"))
     End Sub
 
     ' Job 4: collections (prepaid lines) with the payment's notes.
