@@ -249,7 +249,7 @@ Public Class ReportClassTests
     Public Sub TheChangeRequestFormTakesOneVisaLineWithItsItems()
         PutCases()
         Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMarkDate, acmWorkUnitNo, acmMoney, acmMemo) VALUES (113, 16003, '11316003', '2024-03-10', 'D16W', 900, N'更換螢幕')")
-        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 16003, 1, 'P160101', 113, 'O160101', 600), (113, 16003, 2, 'P160101', 113, 'O160101', 300)")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvMemo) VALUES (113, 16003, 1, 'P160101', 113, 'O160101', 600, N'主機'), (113, 16003, 2, 'P160101', 113, 'O160101', 300, N'螢幕')")
         Db.Exec("INSERT INTO actMainProd (acmYear, acmNo, acmNo1, acmNo2, acmProdFactory) VALUES (113, 16003, 0, 0, N'丙廠商')")
         Db.Exec("INSERT INTO actDtlProd (acmYear, acmNo, acmNo1, acmNo2, acdNo, acdProdName, acdProdQry, acdMoney) VALUES (113, 16003, 0, 0, 1, N'螢幕', '3', 900)")
 
