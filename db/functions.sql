@@ -2,6 +2,25 @@
 -- Loaded by the SQL Server stand-in after schema.sql.
 USE Budget
 GO
+-- The departments a user may work with under one power (010 BasicDataDT.GetActPowerDepDT): the
+-- user's department and the departments under it, while one of the user's groups holds the power
+-- (a function number of sysGroupData); @DepCode narrows them to one branch, @Date to the
+-- departments in use on that day.
+CREATE FUNCTION dbo.fn_GetActPowerDepDT (@UsrNo int, @PowerNo int, @DepCode varchar(20) = NULL, @Date datetime = NULL)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT D.dptCode, D.dptName, D.dptLevel
+    FROM sysBaseUser U
+    JOIN codDepartName D ON D.dptCode LIKE U.depCode + '%'
+    WHERE U.PK_usrNo = @UsrNo
+      AND EXISTS (SELECT 1 FROM sysUserPower P JOIN sysGroupData G ON G.PK_grpNo = P.PK_grpNo
+                  WHERE P.PK_usrNo = @UsrNo AND G.PK_MnuNo = @PowerNo)
+      AND (@DepCode IS NULL OR D.dptCode LIKE @DepCode + '%')
+      AND (@Date IS NULL OR (ISNULL(D.dptCreateDate, '') <= @Date
+                             AND (ISNULL(D.dptStopFlag, '') <> '1' OR D.dptStopDate > @Date)))
+)
+GO
 -- A Gregorian date as the ROC date "yyy/MM/dd" (year - 1911, three digits), as the application's
 -- own WDateToCDate gives it; e.g. 2024-03-05 gives 113/03/05. NULL stays NULL.
 CREATE FUNCTION dbo.WDateToCDate (@parDate datetime)
@@ -11,5 +30,92 @@ BEGIN
     RETURN RIGHT('000' + CONVERT(varchar(4), YEAR(@parDate) - 1911), 3) + '/'
         + RIGHT('0' + CONVERT(varchar(2), MONTH(@parDate)), 2) + '/'
         + RIGHT('0' + CONVERT(varchar(2), DAY(@parDate)), 2)
+END
+GO
+-- The payment lines (actPay with its actPayVisa lines) of the case whose word number is
+-- @acmWordNum, narrowed by sub-case numbers and pay year and number where they are given (a
+-- parameter left at its default, NULL, keeps every value).
+CREATE FUNCTION dbo.fn_GetActSourPayDT (@acmWordNum varchar(200), @acmNo1 int = NULL, @acmNo2 int = NULL, @acpPayYear int = NULL, @acpPayNo int = NULL)
+RETURNS TABLE
+AS
+RETURN
+SELECT M.acmYear, M.acmNo, M.acmWordNum, PV.acmNo1, PV.acmNo2, P.acpPayYear, P.acpPayNo, P.acpPayNoPrv
+    , PV.acvNo, PV.acvSubNo, PV.acvPlanCode, PV.acvOutlayYear, PV.acvOutlayCode, PV.acvPrePayFlag, PV.acvMoney
+    , P.acpMoney, P.acpPayName, P.acpMemo
+  FROM actMain M
+  JOIN actPay P ON P.acmYear = M.acmYear AND P.acmNo = M.acmNo
+  JOIN actPayVisa PV ON PV.acmYear = P.acmYear AND ISNULL(PV.acmNoPrv, PV.acmNo) = P.acmNo
+       AND PV.acpPayYear = P.acpPayYear AND PV.acpPayNo = P.acpPayNo
+ WHERE M.acmWordNum = @acmWordNum
+   AND (PV.acmNo1 = @acmNo1 OR @acmNo1 IS NULL)
+   AND (PV.acmNo2 = @acmNo2 OR @acmNo2 IS NULL)
+   AND (P.acpPayYear = @acpPayYear OR @acpPayYear IS NULL)
+   AND (P.acpPayNo = @acpPayNo OR @acpPayNo IS NULL)
+GO
+-- The memo of each travel-plan approval (actPlanApproval) of year @acmYear with code
+-- @plnTrlAppCode (NULL keeps every value), worded as the plan report words an approval: the
+-- representative member (codTrlMember, ctmDelegateFlag '1') + '赴' + country + city + approval name.
+CREATE FUNCTION dbo.fn_GetTrlPlanAppNameDT (@acmYear int = NULL, @plnTrlAppCode int = NULL)
+RETURNS TABLE
+AS
+RETURN
+SELECT A.acmYear, A.plnTrlAppCode
+    , ISNULL(M.ctmUserName, '') + N'赴' + ISNULL(A.appTrlCountry, '') + ISNULL(A.appTrlCity, '') + ISNULL(A.plnTrlAppName, '') AS plnTrlAppMemo
+  FROM actPlanApproval A
+  LEFT JOIN codTrlMember M ON M.acmYear = A.acmYear AND M.plnTrlAppCode = A.plnTrlAppCode AND M.ctmDelegateFlag = '1'
+ WHERE (A.acmYear = @acmYear OR @acmYear IS NULL)
+   AND (A.plnTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+GO
+-- Whether the spending on travel-plan approvals goes over their budget. The year is @acmYear, else
+-- the code version @codCodeVer. The budget is the sum of the bgtTrlBudget lines of that year for
+-- the trip plan @plnTrlPlanCode and the approval @plnTrlAppCode; the spending is the money of the
+-- cases (actMain) drawn on those approvals, plus @parMoney (an amount about to be drawn). A NULL
+-- plan or approval keeps every value. Gives a message with both sums when the spending is over the
+-- budget, else ''.
+CREATE FUNCTION dbo.fn_GetTrlPlanAppOverCheckBudget (@codCodeVer int, @plnTrlPlanCode varchar(200), @acmYear int = NULL, @plnTrlAppCode int = NULL, @parMoney money)
+RETURNS nvarchar(400)
+AS
+BEGIN
+    DECLARE @year int, @budget money, @used money
+    SET @year = ISNULL(@acmYear, @codCodeVer)
+    SELECT @budget = ISNULL(SUM(B.bgtMoney), 0)
+      FROM bgtTrlBudget B
+     WHERE B.bgtYear = @year
+       AND (B.bgtTrlPlanCode = @plnTrlPlanCode OR @plnTrlPlanCode IS NULL)
+       AND (B.bgtTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+    SELECT @used = ISNULL(SUM(M.acmMoney), 0) + ISNULL(@parMoney, 0)
+      FROM actMain M
+     WHERE M.acmYear = @year
+       AND M.acmTrlAppCode IS NOT NULL
+       AND (M.acmTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+       AND (@plnTrlPlanCode IS NULL OR M.acmTrlAppCode IN (SELECT A.plnTrlAppCode FROM actPlanApproval A
+                                                            WHERE A.acmYear = @year AND A.plnTrlPlanCode = @plnTrlPlanCode))
+    IF @used > @budget
+        RETURN N'出國計畫已動支 ' + CONVERT(varchar(30), @used) + N' 元，超過預算 ' + CONVERT(varchar(30), @budget) + N' 元'
+    RETURN ''
+END
+GO
+-- The pieces of @str between the separators @sep, numbered from 1 in sno; an empty last piece (a
+-- trailing separator) is left out, and a NULL string gives no rows.
+CREATE FUNCTION dbo.fn_slip_str (@str nvarchar(4000), @sep nvarchar(10))
+RETURNS @t TABLE (sno int, DATA nvarchar(4000))
+AS
+BEGIN
+    DECLARE @sno int, @i int
+    SET @sno = 0
+    SET @i = CHARINDEX(@sep, @str)
+    WHILE @i > 0
+    BEGIN
+        SET @sno = @sno + 1
+        INSERT INTO @t (sno, DATA) VALUES (@sno, LEFT(@str, @i - 1))
+        SET @str = SUBSTRING(@str, @i + LEN(@sep), 4000)
+        SET @i = CHARINDEX(@sep, @str)
+    END
+    IF LEN(@str) > 0
+    BEGIN
+        SET @sno = @sno + 1
+        INSERT INTO @t (sno, DATA) VALUES (@sno, @str)
+    END
+    RETURN
 END
 GO
