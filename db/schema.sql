@@ -3409,8 +3409,12 @@ CREATE TABLE [rmtMediaFileMain] (
 )
 GO
 CREATE TABLE [seaBaseFieldData] (
+    [seaCateCode] varchar(200) NULL,
+    [seaFieldName] varchar(100) NULL,
     [seaFieldNo] int NULL,
+    [seaFieldSQL] varchar(2000) NULL,
     [seaGroupFlag] varchar(200) NULL,
+    [seaGroupTag] varchar(20) NULL,
     [seaLevel] smallint NULL,
     [seaOrderFlag] varchar(200) NULL,
     [seaSelectFlag] varchar(200) NULL,
@@ -3419,6 +3423,8 @@ CREATE TABLE [seaBaseFieldData] (
 )
 GO
 CREATE TABLE [seaRuleData] (
+    [srdSelectValue] varchar(200) NULL,
+    [srdUnSelectValue] varchar(200) NULL,
     [srmBgtDepCode] varchar(200) NULL,
     [srmNo] int NULL,
     [srmTeamCode] varchar(200) NULL,

@@ -26,15 +26,15 @@ Public Class QueryFun
         End If
 
         If parSeaGroupFlag <> Nothing Then
-            strSql += " And IsNull(B.seaWhereFlag, '0')=@parSeaGroupFlag"
+            strSql += " And IsNull(B.seaGroupFlag, '0')=@parSeaGroupFlag"
         End If
 
         If parSeaOrderFlag <> Nothing Then
-            strSql += " And IsNull(B.seaGroupFlag, '0')=@parSeaOrderFlag"
+            strSql += " And IsNull(B.seaOrderFlag, '0')=@parSeaOrderFlag"
         End If
 
         If parSeaWhereFlag <> Nothing Then
-            strSql += " And IsNull(B.seaOrderFlag, '0')=@parSeaWhereFlag"
+            strSql += " And IsNull(B.seaWhereFlag, '0')=@parSeaWhereFlag"
         End If
 
         If parStopFlag <> Nothing Then
@@ -45,7 +45,7 @@ Public Class QueryFun
             If IsNumeric(parSeaLevel) Then
                 strSql += " And IsNull(seaLevel, 0) =@parSeaLevel"
             Else
-                strSql += " And IsNull(seaLevel, 0) In (@parSeaLevel)"
+                strSql += " And CharIndex(',' + Cast(IsNull(seaLevel, 0) As varchar(6)) + ',', ',' + Replace(@parSeaLevel, ' ', '') + ',') > 0"
             End If
         End If
 
@@ -148,18 +148,19 @@ Public Class QueryFun
         ) As String
         Dim strSql As String = _
         " Select * From seaUseFieldData U  " & vbCrLf & _
-        "          Left Join seaBaseFieldData B On U.seaFieldNo=B.seaFieldNo "
+        "          Left Join seaBaseFieldData B On U.seaFieldNo=B.seaFieldNo " & vbCrLf & _
+        "       Where 1=1 "
 
         If parDepCode <> Nothing Then
-            strSql += " And IsNull(NullIF(U.seaDepCode,''),'" & Replace(parDepCode, "'", "''") & "')='" & Replace(parDepCode, "'", "''") & "%'"
+            strSql += " And IsNull(NullIF(U.seaDepCode,''),'" & Replace(parDepCode, "'", "''") & "') Like '" & Replace(parDepCode, "'", "''") & "%'"
         End If
 
         If parSubDepCode <> Nothing Then
-            strSql += " And IsNull(NullIF(U.seaSubDepCode,''),'" & Replace(parSubDepCode, "'", "''") & "')='" & Replace(parSubDepCode, "'", "''") & "%'"
+            strSql += " And IsNull(NullIF(U.seaSubDepCode,''),'" & Replace(parSubDepCode, "'", "''") & "') Like '" & Replace(parSubDepCode, "'", "''") & "%'"
         End If
 
         If parTeamCode <> Nothing Then
-            strSql += " And IsNull(NullIF(U.seaTeamCode,''),'" & Replace(parTeamCode, "'", "''") & "')='" & Replace(parTeamCode, "'", "''") & "%'"
+            strSql += " And IsNull(NullIF(U.seaTeamCode,''),'" & Replace(parTeamCode, "'", "''") & "') Like '" & Replace(parTeamCode, "'", "''") & "%'"
         End If
 
         If parSelectFlag <> Nothing Then
@@ -167,15 +168,15 @@ Public Class QueryFun
         End If
 
         If parGroupFlag <> Nothing Then
-            strSql += " And IsNull(B.seaWhereFlag, '0')='" & Replace(parGroupFlag, "'", "''") & "'"
+            strSql += " And IsNull(B.seaGroupFlag, '0')='" & Replace(parGroupFlag, "'", "''") & "'"
         End If
 
         If parOrderFlag <> Nothing Then
-            strSql += " And IsNull(B.seaGroupFlag, '0')='" & Replace(parOrderFlag, "'", "''") & "'"
+            strSql += " And IsNull(B.seaOrderFlag, '0')='" & Replace(parOrderFlag, "'", "''") & "'"
         End If
 
         If parWhereFlag <> Nothing Then
-            strSql += " And IsNull(B.seaOrderFlag, '0')='" & Replace(parWhereFlag, "'", "''") & "'"
+            strSql += " And IsNull(B.seaWhereFlag, '0')='" & Replace(parWhereFlag, "'", "''") & "'"
         End If
 
         If parStopFlag <> Nothing Then
