@@ -3439,8 +3439,12 @@ CREATE TABLE [rmtMediaFileMain] (
 )
 GO
 CREATE TABLE [seaBaseFieldData] (
+    [seaCateCode] varchar(200) NULL,
+    [seaFieldName] varchar(100) NULL,
     [seaFieldNo] int NULL,
+    [seaFieldSQL] varchar(2000) NULL,
     [seaGroupFlag] varchar(200) NULL,
+    [seaGroupTag] varchar(20) NULL,
     [seaLevel] smallint NULL,
     [seaOrderFlag] varchar(200) NULL,
     [seaSelectFlag] varchar(200) NULL,
@@ -3449,6 +3453,8 @@ CREATE TABLE [seaBaseFieldData] (
 )
 GO
 CREATE TABLE [seaRuleData] (
+    [srdSelectValue] varchar(200) NULL,
+    [srdUnSelectValue] varchar(200) NULL,
     [srmBgtDepCode] varchar(200) NULL,
     [srmNo] int NULL,
     [srmTeamCode] varchar(200) NULL,
