@@ -1639,10 +1639,12 @@ CREATE TABLE [briraViaRole] (
 )
 GO
 CREATE TABLE [BWKM] (
+    [BWAQN] varchar(200) NULL,
     [BWDPT] varchar(200) NULL,
     [BWEDT] varchar(200) NULL,
     [BWEND] varchar(200) NULL,
     [BWENO] varchar(200) NULL,
+    [BWNUM] varchar(200) NULL,
     [BWSDT] varchar(200) NULL
 )
 GO
@@ -3434,16 +3436,6 @@ CREATE TABLE [vw_InspectData] (
     [cysalinYear] smallint NULL
 )
 GO
-CREATE TABLE [VZClass] (
-    [classname] nvarchar(400) NULL,
-    [classno] int NULL
-)
-GO
-CREATE TABLE [VZHireType] (
-    [hirename] nvarchar(400) NULL,
-    [hireno] int NULL
-)
-GO
 CREATE TABLE [z_trldatamain] (
     [acptrlabsenceno] int NULL,
     [acptrlkind] varchar(200) NULL,
@@ -3480,22 +3472,45 @@ CREATE TABLE [z_trlforeigndtl] (
     [acptrlseq] smallint NULL
 )
 GO
-CREATE TABLE [ZEmpCd] (
-    [EmpCd] varchar(200) NULL,
-    [classno] int NULL,
-    [empID] varchar(200) NULL,
-    [empName] nvarchar(400) NULL,
-    [hireno] int NULL
-)
-GO
 CREATE TABLE [員工基本資料] (
     [員工代碼] varchar(200) NULL,
-    [員工姓名] nvarchar(400) NULL
+    [員工姓名] nvarchar(400) NULL,
+    [員工代號] varchar(200) NULL,
+    [身份證號] varchar(200) NULL,
+    [入職日期] datetime NULL,
+    [離職否] varchar(200) NULL,
+    [離職日期] datetime NULL
+)
+GO
+CREATE TABLE [工作站代碼] (
+    [部門代碼] varchar(200) NULL,
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL,
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL
+)
+GO
+CREATE TABLE [工作站名稱] (
+    [部門代碼] varchar(200) NULL,
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL
+)
+GO
+CREATE TABLE [職別名稱] (
+    [職別代碼] varchar(200) NULL,
+    [職別名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL,
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL
 )
 GO
 CREATE TABLE [部門名稱] (
     [部門代碼] varchar(200) NULL,
-    [部門名稱] nvarchar(400) NULL
+    [部門名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL,
+    [隊別代碼] varchar(200) NULL
 )
 
 GO

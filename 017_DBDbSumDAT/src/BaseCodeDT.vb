@@ -46,7 +46,7 @@ Public Class BaseCodeDT
         Dim SQLstr As String
 
         If Code = Nothing Then Return Nothing
-        SQLstr = GetDepCodeSQL(DateStr, Code, "TOP 1 A.部門名稱") & " ORDER BY A.建立日期 DESC "
+        SQLstr = GetDepCodeSQL(DateStr, Code, "TOP 1 A.dptName") & " ORDER BY A.dptCreateDate DESC "
         Return GetDef(GetDbVal(SQLstr, , Conn))
 
     End Function
@@ -96,7 +96,7 @@ Public Class BaseCodeDT
         Optional ByVal DateStr As String = Nothing,
         Optional ByVal DepCode As String = Nothing,
         Optional ByVal JoinCodeFlag As String = ":",
-        Optional ByRef Conn As SqlClient.SqlConnection = Nothing) As DataTable
+        Optional ByRef Conn As SqlClient.SqlConnection = Nothing) As String
 
         Dim SQLstr As String
 
