@@ -49,6 +49,17 @@ CREATE TABLE [actDtlProd] (
     [acmYear] smallint NULL
 )
 GO
+CREATE TABLE [actDtlTrl] (
+    [acdMemo] nvarchar(400) NULL,
+    [acdNo] smallint NULL,
+    [acdTrlAddrE] nvarchar(400) NULL,
+    [acdTrlAddrS] nvarchar(400) NULL,
+    [acdTrlDate] datetime NULL,
+    [acdTrlOrgName] nvarchar(400) NULL,
+    [acmNo] int NULL,
+    [acmYear] smallint NULL
+)
+GO
 CREATE TABLE [actExtraDtl] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,

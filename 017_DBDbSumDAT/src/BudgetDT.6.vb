@@ -324,9 +324,9 @@ Partial Public Class BudgetDT
             ' next duplicate check.
             If AutoSaveFlag = True Then
                 Dim ActSqlstr As String
-                ' The saved number gets one "0" prefix and is cut to 8 characters, so "124" is
-                ' stored as "0124".
-                ActSqlstr = "UPDATE actMain SET acmWordNum='" & Left("0" & acmWordNum, 8).Replace("'", "''") & "',acmWordNumSubNo=" & acmWordNumSubNo & _
+                ' The saved number is padded with one "0" and keeps its last 8 characters, so
+                ' "9500124" is stored as "09500124" and "11300124" as it is.
+                ActSqlstr = "UPDATE actMain SET acmWordNum='" & Right("0" & acmWordNum, 8).Replace("'", "''") & "',acmWordNumSubNo=" & acmWordNumSubNo & _
                                 " WHERE acmYear=" & acmYear & _
                                 " AND acmNo=" & acmNo
                 ToolsFun.MsDbFun.GetDbVal(ActSqlstr, , Conn, Transaction)

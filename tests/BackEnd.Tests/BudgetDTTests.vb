@@ -25,5 +25,88 @@ Public Class BudgetDTTests
         Assert.Equal(17001, CInt(own("登入編號")))
         Dim agent As DataRow = dt.Rows(0)
         Assert.Equal({"第二科", "M1799", "0", "委任"}, {agent("工作站名稱"), agent("指形編號"), agent("職等種類"), agent("職等名稱")})
+
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName, dptCreateDate) VALUES ('D17A', N'舊主計室', '2000-01-01'), ('D17A', N'主計室', '2010-01-01')")
+        Db.Exec("INSERT INTO 工作站代碼 (部門代碼, 工作站代碼, 工作站名稱, 建立日期) VALUES ('D17A', 'W17A', N'第一科', '2010-01-01')")
+        Assert.Equal("主計室", BaseCodeDT.GetDepName("D17A"))
+        Assert.Equal("第一科", BaseCodeDT.GetSubDepName("D17A:W17A"))
+    End Sub
+
+    <Fact>
+    Public Sub SumsTheBudgetTheVisasAndThePaymentsOfAPlan()
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, PassFlag, bgtKind, bgtPlanCode, bgtOutlayCode, bgtOutlayYear, bgtMoney) VALUES " &
+                "(113, 17001, '1', '0', 'P17X', 'O17X', 113, 10000), (113, 17002, '1', '1', 'P17X', 'O17X', 113, 500), (113, 17003, NULL, '0', 'P17X', 'O17X', 113, 700)")
+        ' 17011 was carried over (budget kind 1) with 300 paid last year; 17012 is passed with 1000 paid at its passed amount and -100 adjusted; 17013 is not passed.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmBgtKind, acmPassFlag) VALUES (113, 17011, 'W17011', '1', '1'), (113, 17012, 'W17012', '0', '1'), (113, 17013, 'W17013', '0', NULL)")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayCode, acvOutlayYear, acvMoney) VALUES " &
+                "(113, 17011, 1, 'P17X', 'O17X', 113, 2000), (113, 17012, 1, 'P17X', 'O17X', 113, 5000), (113, 17013, 1, 'P17X', 'O17X', 113, 400)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPassFlag) VALUES (113, 17011, 112, 1, '1'), (113, 17012, 113, 1, '1')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvMoney, acvPassMoney, acvAdjustMoney) VALUES " &
+                "(113, 17011, 112, 1, 1, 0, 0, 0, 0, 1, 'P17X', 113, 300, NULL, NULL), (113, 17012, 113, 1, 1, 0, 0, 0, 0, 1, 'P17X', 113, 1200, 1000, -100)")
+
+        ' The passed budget of the plan plus what is left of the carried-over case.
+        Assert.Equal(11700.0, BudgetVal.GetBudgetVal(2, 113, PlanCode:="P17X"))
+        ' Passed visas net of passed adjustments and of last year's payments: 2000 - 300 and 5000 + 100.
+        Assert.Equal(6800.0, BudgetVal.GetActVisaVal(2, WorkYear:=113, PlanCode:="P17X"))
+        Assert.Equal(400.0, BudgetVal.GetActVisaVal(1, WorkYear:=113, PlanCode:="P17X"))
+        Assert.Equal(1000.0, BudgetVal.GetActPayVisaVal(2, WorkYear:=113, PlanCode:="P17X"))
+    End Sub
+
+    <Fact>
+    Public Sub ListsWhatIsLeftToPayOfAVisaAndOfATrip()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmPassFlag) VALUES (113, 17021, 'W17021', 0, 'CASE', '1'), (113, 17022, 'W17022', 0, 'TRAVEL', '1')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 17021, 1, 1000), (113, 17021, 2, 500)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPassFlag) VALUES (113, 17021, 113, 1, '1')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvMoney, acvAdjustMoney) VALUES " &
+                "(113, 17021, 113, 1, 1, 0, 0, 0, 0, 1, 1000, NULL), (113, 17021, 113, 1, 2, 0, 0, 0, 0, 1, 200, -50)")
+        Db.Exec("INSERT INTO actDtlTrl (acmYear, acmNo, acdNo, acdTrlDate, acdTrlAddrS) VALUES (113, 17022, 1, '2024-03-04', N'臺北'), (113, 17022, 2, '2024-03-05', N'臺中')")
+        Db.Exec("INSERT INTO actPayDtlTrl (acmYear, acpTrlNo, acmTrlNo, acdNo, acmNo, acpPayYear, acpPayNo) VALUES (113, 17022, 17022, 1, 17022, 113, 1)")
+
+        Dim visa As DataTable = BudgetDT.GetActVisaDT(1, "W17021", 113)
+        Assert.Equal(1, visa.Rows.Count)
+        Assert.Equal({2D, 150D, 350D}, {CDec(visa.Rows(0)("acvNo")), CDec(visa.Rows(0)("PayVal")), CDec(visa.Rows(0)("RestVal"))})
+        Dim trip As DataTable = BudgetDT.GetActTrlDT(1, "W17022", 113)
+        Assert.Equal(1, trip.Rows.Count)
+        Assert.Equal("臺中", trip.Rows(0)("acdTrlAddrS"))
+        ' Travel days left unpaid, or for a case without travel days its visa lines left unpaid.
+        Assert.Equal(1, BudgetDT.GetNoPayCnt("W17022", 113))
+        Assert.Equal(1, BudgetDT.GetNoPayCnt("W17021", 113))
+    End Sub
+
+    <Fact>
+    Public Sub MarksACaseFinalOnceItIsPaidAndOpensItAgain()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmFinalKind) VALUES (113, 17025, 'W17025', 0, '0')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 17025, 1, 300)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo) VALUES (113, 17025, 113, 1)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvMoney) VALUES (113, 17025, 113, 1, 1, 0, 0, 0, 0, 1, 300)")
+
+        Assert.True(BudgetDT.SetPayOk("W17025", 113))
+        Assert.Equal("1", Db.Value("SELECT acmFinalKind FROM actMain WHERE acmYear = 113 AND acmNo = 17025"))
+        Assert.Equal(Today, CDate(Db.Value("SELECT acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 17025")))
+
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 17025, 2, 200)")
+        Assert.False(BudgetDT.SetPayOk("W17025", 113))
+        Assert.Equal("0", Db.Value("SELECT acmFinalKind FROM actMain WHERE acmYear = 113 AND acmNo = 17025"))
+        Assert.Equal(DBNull.Value, Db.Value("SELECT acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 17025"))
+    End Sub
+
+    <Fact>
+    Public Sub GivesANewCaseTheOpenWordNumberOfItsUserOrAFreshOne()
+        ' Year 117 holds only this test's cases, so the fresh number follows 11700005.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmWorkUserNo, acmKidNum, acmMonth, acmMarkDate, acmFinalKind) VALUES " &
+                "(117, 17031, '11700005', 0, 'U17', 'CASE', 3, '2028-03-01', '0')")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWorkUserNo, acmKidNum, acmMonth) VALUES (117, 17032, 'U17', 'CASE', 3), (117, 17033, NULL, NULL, 3)")
+
+        Dim wordNum As String = Nothing, subNo As Integer = -1
+        Assert.Equal(1, BudgetDT.ChkWordNum(wordNum, subNo, "U17", "CASE", 3, Nothing, "117/03/31", 117, 17032))
+        Assert.Equal({"11700005", "1"}, {wordNum, CStr(subNo)})
+        Assert.Equal("11700005:1", Db.Value("SELECT acmWordNum + ':' + CAST(acmWordNumSubNo AS varchar(5)) FROM actMain WHERE acmYear = 117 AND acmNo = 17032"))
+
+        wordNum = Nothing : subNo = -1
+        BudgetDT.ChkWordNum(wordNum, subNo, Nothing, Nothing, 3, Nothing, Nothing, 117, 17033)
+        Assert.Equal({"11700006", "0"}, {wordNum, CStr(subNo)})
+        Assert.Equal("11700006", Db.Value("SELECT acmWordNum FROM actMain WHERE acmYear = 117 AND acmNo = 17033"))
+        ' Taken numbers are refused: the case holding it comes back.
+        Assert.Equal(17031, CInt(BudgetDT.ChkExistWordNum("11700005", 0, 0, 117)))
     End Sub
 End Class
