@@ -109,4 +109,41 @@ Public Class BudgetDTTests
         ' Taken numbers are refused: the case holding it comes back.
         Assert.Equal(17031, CInt(BudgetDT.ChkExistWordNum("11700005", 0, 0, 117)))
     End Sub
+
+    <Fact>
+    Public Sub ListsAUsersCasesByWorkKind()
+        ' 17041 is open; 17042 has a payment, 17043 is final and 17044 is passed.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmWorkUserNo, acmMarkUserNo, acmBgtUnitNo, acmPassFlag, acmFinalKind) VALUES " &
+                "(113, 17041, 'W17041', 0, 'CASE', 4, 'U17B', 'U17B', 'D17B', '0', '0'), (113, 17042, 'W17042', 0, 'CASE', 4, 'U17B', 'U17B', 'D17B', '0', '0'), " &
+                "(113, 17043, 'W17043', 0, 'CASE', 4, 'U17B', 'U17B', 'D17B', '0', '1'), (113, 17044, 'W17044', 0, 'CASE', 4, 'U17B', 'U17B', 'D17B', '1', '0')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth) VALUES (113, 17042, 113, 1, 5)")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 17041, 1, 'P17X', 113, 'O17X', 100)")
+        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱) VALUES ('D17B', N'會計室')")
+        Db.Exec("INSERT INTO 員工基本資料 (員工代碼, 員工姓名) VALUES ('U17B', N'陳大文')")
+
+        Dim cashier As DataTable = BudgetDT.GetKindAutoActMainDT(BudgetDT.WorkKindType.出納, "U17B", WorkYear:=113)
+        Assert.Equal({17041}, cashier.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acmNo"))).ToArray())
+        Assert.Equal("D17B", cashier.Rows(0)("acmBgtUnitNo"))
+        Dim accounting As DataTable = BudgetDT.GetKindAutoActMainDT(BudgetDT.WorkKindType.會計作業, "U17B", WorkYear:=113)
+        Assert.Equal({17044, 17043, 17042, 17041}, accounting.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acmNo"))).ToArray())
+
+        Dim visa As DataTable = BudgetDT.VisaGetKindAutoActMainDT(BudgetDT.WorkKindType.出納, "U17B", WorkYear:=113)
+        Assert.Equal({"P17X,113,O17X", "會計室", "陳大文"}, {visa.Rows(0)("Code"), visa.Rows(0)("DepName"), visa.Rows(0)("StaffName")})
+        ' Not passed and never paid: status 2 of its own month.
+        Dim pay As DataTable = BudgetDT.PayGetKindAutoActMainDT(BudgetDT.WorkKindType.出納, "U17B", WorkYear:=113)
+        Assert.Equal({"", "2,4"}, {pay.Rows(0)("Code"), pay.Rows(0)("Pay")})
+    End Sub
+
+    <Fact>
+    Public Sub DescribesACaseAndItsPaymentsByWordNumber()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmWorkUnitNo, acmWorkUserNo, acmPassFlag, acmFinalKind) VALUES " &
+                "(113, 17045, 'W17045', 0, 'CASE', 4, 'D17C', 'U17C', '0', '1')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayKind, acpPayMonth, acpMarkUnitNo, acpMarkUserNo, acpPassFlag) VALUES (113, 17045, 113, 1, '0', 5, 'D17C', 'U17C', '1')")
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D17C', N'人事室')")
+        Db.Exec("INSERT INTO 員工基本資料 (員工代碼, 員工姓名) VALUES ('U17C', N'林小美')")
+
+        Assert.Equal(" 動支編號:W17045-0 種類:一般動支單 年度:113 月份:4 單位:人事室 人員:林小美 日期: [已結案]" &
+                     "\n 報支號:1 種類:報支 年度:113 月份:5 單位:人事室 人員:林小美 日期: [ 已核支]", BudgetDT.FindWordNum("W17045"))
+        Assert.Equal("找不到該動支資料!!", BudgetDT.FindWordNum("W17099"))
+    End Sub
 End Class
