@@ -29,9 +29,8 @@ Public Class codPlanOutlayDT
             LevelStr, DateStr, oulYear, _
             Code, SelectField, Filter, _
             GetFlag, FullNameFlag, JoinCodeFlag, Nothing, Nothing _
-        ) & " ORDER BY 1"
-        ' ORDER BY 1 sorts on the first selected column. The built SQL must not already end in an
-        ' ORDER BY.
+        )
+        ' The built SQL already ends in ORDER BY 1, which sorts on the first selected column.
         Return GetDbTable(SQL, Nothing, Conn, Nothing, -1)
     End Function
 

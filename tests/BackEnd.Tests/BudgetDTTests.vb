@@ -146,4 +146,28 @@ Public Class BudgetDTTests
                      "\n 報支號:1 種類:報支 年度:113 月份:5 單位:人事室 人員:林小美 日期: [ 已核支]", BudgetDT.FindWordNum("W17045"))
         Assert.Equal("找不到該動支資料!!", BudgetDT.FindWordNum("W17099"))
     End Sub
+
+    <Fact>
+    Public Sub PicksPlanAndOutlayCodesOfAYearAndOfAUnitsMapping()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('117', 'P17', 1, N'一般行政'), ('117', 'P1701', 2, N'行政管理')")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('117', 'O17', 1, N'業務費'), ('117', 'O1701', 2, N'辦公費')")
+        Db.Exec("INSERT INTO actAccCode (accCodeVer, accDepCode, accPlanCode, accOutlayCode) VALUES ('117', 'D17A', '', 'O1701')")
+        WebContext.Open()
+
+        Dim plans As DataTable = codPlanOutlayDT.GetPlanCodeDT(oulYear:=117)
+        Assert.Equal({"117:P1701", "P1701 行政管理"}, {plans.Rows(0)("Code"), plans.Rows(0)("Name")})
+        Assert.Equal(1, plans.Rows.Count)
+        Dim outlays As DataTable = codPlanOutlayDT.GetOutlayCodeDT(oulYear:=117)
+        Assert.Equal({"業務費", "業務費－辦公費"}, outlays.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).ToArray())
+        Assert.Equal("辦公費", codPlanOutlayDT.GetOutlayName("O1701", 117))
+        Assert.Equal("行政管理", codPlanOutlayDT.GetPlanName("P1701", 117))
+
+        Assert.Equal({"117:P1701"}, codPlanOutlayDT.GetAccPlanCodeDT("D17A", oulYear:=117).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Code"))).ToArray())
+        Assert.Equal({"117:O1701"}, codPlanOutlayDT.GetAccOutlayCodeDT("D17A", oulYear:=117, GetFlag:=1).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Code"))).ToArray())
+        ' A unit without a mapping gets nothing in a year that has mappings, and the base codes where the session says there are none.
+        Assert.Equal(0, codPlanOutlayDT.GetAccOutlayCodeDT("D17Z", oulYear:=117, GetFlag:=1).Rows.Count)
+        Assert.Equal(117, CInt(Web.HttpContext.Current.Session("_actAccCodeFlag")))
+        WebContext.Open(New Dictionary(Of String, Object) From {{"_actAccCodeFlag", 0}})
+        Assert.Equal({"117:O1701"}, codPlanOutlayDT.GetAccOutlayCodeDT("D17Z", oulYear:=117, GetFlag:=1).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Code"))).ToArray())
+    End Sub
 End Class
