@@ -487,14 +487,12 @@ CREATE TABLE [actPay] (
     [acpBatchMemo] varchar(200) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmAutoPrePayFlag] varchar(200) NULL,
-    [acmMarkUnitNo] varchar(200) NULL,
     [acmTrlAppCode] varchar(200) NULL,
     [acpAutoShouldPayFlag] varchar(200) NULL,
     [acpDirectPay] varchar(200) NULL,
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
-    [acvOutlayYear] smallint NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -1722,9 +1720,12 @@ GO
 CREATE TABLE [cashIn] (
     [CreateUser] nvarchar(400) NULL,
     [cinDate] datetime NULL,
+    [cinMemo] nvarchar(400) NULL,
+    [cinMoney] money NULL,
     [cinNo] int NULL,
     [cinYear] smallint NULL,
-    [csmNo] smallint NULL
+    [csmNo] smallint NULL,
+    [csmYear] smallint NULL
 )
 GO
 CREATE TABLE [cashMain] (
@@ -1746,13 +1747,17 @@ CREATE TABLE [cashMain] (
 GO
 CREATE TABLE [cashMain1] (
     [csmBatchNo] varchar(200) NULL,
+    [csmEDate] datetime NULL,
+    [csmInFlag] varchar(200) NULL,
     [csmMemo] nvarchar(400) NULL,
+    [csmMoney] money NULL,
     [csmNo] smallint NULL,
     [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
     [csmPassFlag] varchar(200) NULL,
     [csmPassMemo] nvarchar(400) NULL,
     [csmPassUser] nvarchar(400) NULL,
+    [csmSDate] datetime NULL,
     [csmUnitPassDTime] datetime NULL,
     [csmUnitPassDate] datetime NULL,
     [csmUnitPassFlag] varchar(200) NULL,
@@ -3509,6 +3514,13 @@ CREATE TABLE [工作站名稱] (
     [建立日期] datetime NULL
 )
 GO
+CREATE TABLE [用途別科目] (
+    [科目年度別] smallint NULL,
+    [用途別代碼] varchar(200) NULL,
+    [用途別代號] varchar(200) NULL,
+    [用途別名稱] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [職別名稱] (
     [職別代碼] varchar(200) NULL,
     [職別名稱] nvarchar(400) NULL,
@@ -3517,9 +3529,17 @@ CREATE TABLE [職別名稱] (
     [停用日期] datetime NULL
 )
 GO
+CREATE TABLE [計畫科目] (
+    [科目年度別] smallint NULL,
+    [計畫代碼] varchar(200) NULL,
+    [計畫代號] varchar(200) NULL,
+    [計畫名稱] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [部門名稱] (
     [部門代碼] varchar(200) NULL,
     [部門名稱] nvarchar(400) NULL,
+    [部門代號] varchar(200) NULL,
     [建立日期] datetime NULL,
     [隊別代碼] varchar(200) NULL
 )

@@ -1188,7 +1188,7 @@ Public Class PayReport
             Outlay = Outlay.Split(":")(1)
         End If
         '-----------------------------------------------
-        BasicSql = GetPay_ExpensesSQL(TopBigFlag, OnlyTravel, Outlay)
+        BasicSql = GetPay_ExpensesSQL(TopBigFlag, OnlyTravel, Outlay, WorkUnitFlag)
 
         DTConn = New SqlConnection(ConfigurationSettings.AppSettings("SqlDbConnStr"))
         DTCmd = New SqlCommand(BasicSql, DTConn)
@@ -1488,7 +1488,7 @@ Public Class PayReport
                 ' This adds one summary row per batch, with 排序號 3 so it follows the batch's
                 ' income and details. For a batch from 2023-03-01 to 2023-03-31, 摘要 reads
                 ' '112年3月1日至112年3月31日，第 5 批，共付零用金合計'. 餘額 is income recorded against batches
-                ' numbered up to this one, less csmMoney of batches numbered up to this one.
+                ' numbered up to this one, less csmMoney of the year's batches numbered up to this one.
                 ' With 50,000 in and batches of 12,000 and 8,000, it is 30,000.
                 BasicSql &= " Union   " & _
 " Select   " & _
@@ -1508,7 +1508,7 @@ Public Class PayReport
 " '受款人'='',  " & _
 " '收入金額'= NULL,  " & _
 " Sum(PV.acvMoney) As 支出金額,  " & _
-" '餘額'= (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain" & parTableKind & " where csmNo<=CM.csmNo)" & _
+" '餘額'= (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain" & parTableKind & " where csmYear=CM.csmYear And csmNo<=CM.csmNo)" & _
 " From CashIn  Where csmYear=@年度 And csmNo <=CM.csmNo),   " & _
 "'撥入'=''  " & _
 " From cashmain" & parTableKind & " CM  " & _
@@ -1757,15 +1757,15 @@ Public Class PayReport
     Public Shared Function GetCash_RestSQL() As String
         Dim BasicSql As String = ""
 
-        ' 上期結存 is income of the year dated before the batch start, less csmMoney of batches
-        ' numbered below this one. 本期收入 is income dated from the batch's start to its end.
+        ' 上期結存 is income of the year dated before the batch start, less csmMoney of the year's
+        ' batches numbered below this one. 本期收入 is income dated from the batch's start to its end.
         ' 本期支出 is this batch's csmMoney. 本期結存 is income up to the end date, less csmMoney of
-        ' batches up to and including this one. That equals 上期結存 + 本期收入 - 本期支出: opening 40,000
+        ' the year's batches up to and including this one. That equals 上期結存 + 本期收入 - 本期支出: opening 40,000
         ' - 25,000 = 15,000, then 10,000 in and 6,000 out, give 19,000. Batch dates become
         ' 'yyyy/m/d' strings, dropping any time part, before they are compared with cinDate.
         ' Income with a NULL csmYear counts by its cinYear. If the batch does not exist, the
         ' date subqueries return NULL, no date test passes, and 本期支出 is NULL.
-        BasicSql = "SELECT (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmNo<@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate < (Select CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 上期結存, (Select IsNull(Sum(cinMoney),0) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate >= (Select Top 1 CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號) And cinDate <= (Select Top 1 CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期收入, (Select IsNull(csmMoney,0) From cashMain1 where csmYear = @年度 And csmNo = @批號) as 本期支出, (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmNo<=@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate <= (Select CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期結存 "
+        BasicSql = "SELECT (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmYear=@年度 And csmNo<@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate < (Select CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 上期結存, (Select IsNull(Sum(cinMoney),0) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate >= (Select Top 1 CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號) And cinDate <= (Select Top 1 CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期收入, (Select IsNull(csmMoney,0) From cashMain1 where csmYear = @年度 And csmNo = @批號) as 本期支出, (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmYear=@年度 And csmNo<=@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate <= (Select CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期結存 "
         Return BasicSql
     End Function
 

@@ -170,4 +170,63 @@ Public Class BudgetDTTests
         WebContext.Open(New Dictionary(Of String, Object) From {{"_actAccCodeFlag", 0}})
         Assert.Equal({"117:O1701"}, codPlanOutlayDT.GetAccOutlayCodeDT("D17Z", oulYear:=117, GetFlag:=1).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Code"))).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub ReportsSpendingAgainstTheBudgetOfAUnitAndPerWorker()
+        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱, 部門代號) VALUES ('D17G', N'總務室', 'G1')")
+        Db.Exec("INSERT INTO 計畫科目 (科目年度別, 計畫代碼, 計畫代號, 計畫名稱) VALUES (113, 'P17G', 'PG', N'行政業務')")
+        Db.Exec("INSERT INTO 用途別科目 (科目年度別, 用途別代碼, 用途別代號, 用途別名稱) VALUES (113, '02', '2', N'業務費'), (113, '0201', '21', N'通訊費')")
+        ' A budget of 12000 allotted by quarter and cut by 2000 in April.
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtKind, PassFlag, bgtDepCode, bgtPlanCode, bgtOutlayCode, bgtOutlayYear, bgtMoney, bgtDate) VALUES " &
+                "(113, 17101, '3', '1', 'D17G', 'P17G', '0201', 113, 12000, '2024-01-01'), (113, 17102, '0', '1', 'D17G', 'P17G', '0201', 113, -2000, '2024-02-01')")
+        Db.Exec("INSERT INTO bgtMonth (bgtYear, bgtNo, bgtmMonth, bgtmMoney) VALUES (113, 17101, 1, 3000), (113, 17101, 4, 3000), (113, 17101, 7, 3000), (113, 17101, 10, 3000), (113, 17102, 4, -2000)")
+        ' A visa of 800 of which 750 is paid; the budget unit is D17G, the work unit D17H.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMonth, acmBgtUnitNo, acmWorkUnitNo, acmWorkUserNo, acmPassFlag) VALUES (113, 17101, 'W17101', 3, 'D17G', 'D17H', 'U17G', '1')")
+        Db.Exec("INSERT INTO 員工基本資料 (員工代碼, 員工姓名) VALUES ('U17G', N'張三')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 17101, 1, 'P17G', 113, '0201', 800)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth, acpPassFlag) VALUES (113, 17101, 113, 1, 3, '1')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES " &
+                "(113, 17101, 113, 1, 1, 0, 0, 0, 0, 1, 'P17G', 113, '0201', 750)")
+
+        Dim dt As DataTable = PayReport.GetPay_UnitDT(113, "D17G", "P17G", 1, 6)
+        Assert.Equal({"總務室", "　行政業務", "　　　業務費", "　　　　通訊費"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("隊別計畫用途別"))).ToArray())
+        Dim outlay As DataRow = dt.Rows(3)
+        Assert.Equal({12000D, -2000D, 4000D, 800D, 800D}, {CDec(outlay("預算數")), CDec(outlay("預算調整數")), CDec(outlay("累計分配數")), CDec(outlay("報支金額")), CDec(outlay("累計報支數"))})
+        Assert.Equal("累計支用數含未核支金額:$50", outlay("備註"))
+
+        ' Paid amounts per worker count under the budget unit, or under the work unit when asked.
+        Dim byBudgetUnit As DataTable = PayReport.GetPay_ExpensesDT(113, "D17G", "P17G", 1, 6)
+        Assert.Equal({"U17G", "張三", "750"}, {byBudgetUnit.Rows(0)("員工代碼"), byBudgetUnit.Rows(0)("員工姓名"), CDec(byBudgetUnit.Rows(0)("核支金額")).ToString("0")})
+        Assert.Equal(0, PayReport.GetPay_ExpensesDT(113, "D17H", "P17G", 1, 6).Rows.Count)
+        Assert.Equal(1, PayReport.GetPay_ExpensesDT(113, "D17H", "P17G", 1, 6, WorkUnitFlag:=True).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub KeepsThePettyCashBookListAndBalanceOfABatch()
+        ' Year 117 holds only this test's petty cash; a batch of another year does not count.
+        Db.Exec("INSERT INTO cashIn (cinYear, cinNo, cinDate, cinMoney, cinMemo, csmYear, csmNo) VALUES (117, 17001, '2028-01-05', 40000, N'撥補', 117, 17001), (117, 17002, '2028-03-10', 10000, N'再撥補', 117, 17002)")
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmSDate, csmEDate, csmMoney) VALUES (116, 17000, '2027-02-01', '2027-02-28', 9999), (117, 17001, '2028-02-01', '2028-02-29', 25000), (117, 17002, '2028-03-01', '2028-03-31', 6000)")
+        Db.Exec("INSERT INTO 計畫科目 (科目年度別, 計畫代碼, 計畫代號, 計畫名稱) VALUES (117, 'P17C', 'PC', N'一般行政')")
+        Db.Exec("INSERT INTO 用途別科目 (科目年度別, 用途別代碼, 用途別代號, 用途別名稱) VALUES (117, '02', '2', N'業務費'), (117, '0201', '21', N'通訊費'), (117, '020101', '211', N'郵電費'), " &
+                "(117, '02010100', '2111', N'電話費'), (117, '020102', '212', N'郵務費'), (117, '02010200', '2121', N'郵資')")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWorkUnitNo, acmPayName) VALUES (117, 17051, 'W17051', 'D17C', N'中華電信')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpMemo) VALUES (117, 17051, 117, 1, N'三月')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvMemo) VALUES " &
+                "(117, 17051, 117, 1, 1, 0, 0, 0, 0, 1, 'P17C', 117, '02010100', 1000, N'電話費'), (117, 17051, 117, 1, 2, 0, 0, 0, 0, 1, 'P17C', 117, '02010200', 500, NULL)")
+        Db.Exec("INSERT INTO cashDtl1 (csmYear, csmNo, acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acvSubNo) VALUES (117, 17002, 117, 17051, 117, 1, 1, 1), (117, 17002, 117, 17051, 117, 1, 2, 1)")
+
+        Dim rest As DataRow = PayReport.GetCash_RestDT(117, 17002).Rows(0)
+        Assert.Equal({15000D, 10000D, 6000D, 19000D}, {CDec(rest("上期結存")), CDec(rest("本期收入")), CDec(rest("本期支出")), CDec(rest("本期結存"))})
+
+        Dim list As DataTable = PayReport.GetCash_ListDT(117, 17002)
+        Assert.Equal({"02:2:1500", "0201:2:1500", "02010100:1:1000", "02010200:1:500"},
+                     list.Rows.Cast(Of DataRow).Select(Function(r) r("acvOutlayCode") & ":" & r("數量") & ":" & CDec(r("金額")).ToString("0")).ToArray())
+        Assert.Equal({"電話費", "詳零用金備查簿"}, {list.Rows(2)("摘要"), list.Rows(2)("商號名稱")})
+
+        ' March: the batch's two payments, the income booked to it and the batch total with what is left of the year's cash.
+        Dim book As DataTable = PayReport.GetCash_BookDT(117, 3, 1, 3, 31, parTableKind:="1")
+        Assert.Equal({"一般行政＼業務費＼通訊費＼郵電費＼電話費|電話費|1000", "一般行政＼業務費＼通訊費＼郵務費＼郵資|三月|500", "|再撥補|", "|117年3月1日至117年3月31日，第 17002 批，共付零用金合計|1500"},
+                     book.Rows.Cast(Of DataRow).Select(Function(r) r("科目") & "|" & r("摘要") & "|" & If(IsDBNull(r("支出金額")), "", CDec(r("支出金額")).ToString("0"))).ToArray())
+        Assert.Equal({"3/10", "10000", "19000"}, {book.Rows(2)("日期"), CDec(book.Rows(2)("收入金額")).ToString("0"), CDec(book.Rows(3)("餘額")).ToString("0")})
+    End Sub
 End Class
