@@ -794,6 +794,11 @@ CREATE TABLE [actPayeeMain] (
     PRIMARY KEY ([aceYear], [aceNo])
 )
 GO
+CREATE TABLE [actPayDtlExtra] (
+    [acmNo] int NULL,
+    [acmYear] smallint NULL
+)
+GO
 CREATE TABLE [actPayInfor] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -1237,6 +1242,7 @@ CREATE TABLE [actVisa1] (
     [acvAccKind] varchar(200) NULL,
     [acvAdjustMoney] money NULL,
     [acvBgtDepCode] varchar(200) NULL,
+    [acvBgtKindSet] varchar(200) NULL,
     [acvBgtMonth] smallint NULL,
     [acvBgtSourceCode] varchar(200) NULL,
     [acvBgtYear] smallint NULL,
@@ -1536,7 +1542,8 @@ CREATE TABLE [bgtBudget] (
 )
 GO
 CREATE TABLE [bgtBudget_bgtYear_bgtNo_Inc] (
-    [bgtNo] int NULL
+    [bgtNo] int NULL,
+    [bgtYear] smallint NULL
 )
 GO
 CREATE TABLE [bgtBudgetSet] (

@@ -19,7 +19,7 @@ Partial Public Class BudgetDT
         Dim Sqr As String
         ' The most detailed row wins: values from V2 override V1, and V1 overrides V, in every
         ' IsNull chain below.
-        Sqr = " Select * From actVisa V " _
+        Sqr = " Select Count(*) From actVisa V " _
                & vbCrLf & "               Left Join actVisa1 V1 On V1.acmYear=V.acmYear And V1.acmNo=V.acmNo And V1.acvNo=V.acvNo " _
                & vbCrLf & "               Left Join actVisa2 V2 On V2.acmYear=IsNull(V1.acmYear, V.acmYear) And V2.acmNo=IsNull(V1.acmNo, V.acmNo) And V2.acvNo=IsNull(V1.acvNo, V.acvNo) And V2.acmNo1=IsNull(V1.acmNo1,0) And V2.acvNo2=IsNull(V1.acvNo1,0)  " _
           & vbCrLf & "          Where V.acmYear=" & parNewAcmYear & " And V.acmNo=" & parNewAcmNo

@@ -209,7 +209,7 @@ Public Class BudgetDTTests
         Db.Exec("INSERT INTO 計畫科目 (科目年度別, 計畫代碼, 計畫代號, 計畫名稱) VALUES (117, 'P17C', 'PC', N'一般行政')")
         Db.Exec("INSERT INTO 用途別科目 (科目年度別, 用途別代碼, 用途別代號, 用途別名稱) VALUES (117, '02', '2', N'業務費'), (117, '0201', '21', N'通訊費'), (117, '020101', '211', N'郵電費'), " &
                 "(117, '02010100', '2111', N'電話費'), (117, '020102', '212', N'郵務費'), (117, '02010200', '2121', N'郵資')")
-        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWorkUnitNo, acmPayName) VALUES (117, 17051, 'W17051', 'D17C', N'中華電信')")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWorkUnitNo, acmPayName) VALUES (117, 17051, NULL, 'D17C', N'中華電信')")
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpMemo) VALUES (117, 17051, 117, 1, N'三月')")
         Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvMemo) VALUES " &
                 "(117, 17051, 117, 1, 1, 0, 0, 0, 0, 1, 'P17C', 117, '02010100', 1000, N'電話費'), (117, 17051, 117, 1, 2, 0, 0, 0, 0, 1, 'P17C', 117, '02010200', 500, NULL)")
@@ -229,4 +229,87 @@ Public Class BudgetDTTests
                      book.Rows.Cast(Of DataRow).Select(Function(r) r("科目") & "|" & r("摘要") & "|" & If(IsDBNull(r("支出金額")), "", CDec(r("支出金額")).ToString("0"))).ToArray())
         Assert.Equal({"3/10", "10000", "19000"}, {book.Rows(2)("日期"), CDec(book.Rows(2)("收入金額")).ToString("0"), CDec(book.Rows(3)("餘額")).ToString("0")})
     End Sub
+
+    ''' <summary>
+    ''' A passed case of the year with word number year &amp; no: one visa line of 1000 with 300 paid, a procurement line and,
+    ''' unless told otherwise, a temporary receipt of 100 paid ahead (pay kind 2). The years after 117 hold only this part's cases.
+    ''' </summary>
+    Private Shared Sub PutCaseToCarryOver(ByVal year As Integer, ByVal no As Integer, Optional ByVal paidAhead As Boolean = True)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmPassFlag, acmFinalKind, acmMoney, acmBgtUnitNo, acmWorkUnitNo) VALUES (@p0, @p1, @p2, 0, 'CASE', 5, '1', '0', 1000, 'D17K', 'D17K')", year, no, CStr(year) & no)
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtYear, acvBgtMonth, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvCostKind) VALUES (@p0, @p1, 1, @p0, 5, 'P17K', @p0, 'O17K', 1000, 'CK17')", year, no)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayKind, acpPassFlag, acpMoney) VALUES (@p0, @p1, 0, @p0, 1, '0', '1', 300)", year, no)
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (@p0, @p1, @p0, 1, 1, 0, 0, 0, 0, 1, 'P17K', @p0, 300)", year, no)
+        If paidAhead Then
+            Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayKind, acpPassFlag, acpMoney) VALUES (@p0, @p1, 0, @p0, 2, '2', '1', 100)", year, no)
+            Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvMoney, acvPrePayFlag) VALUES (@p0, @p1, @p0, 2, 1, 0, 0, 0, 0, 1, 'P17K', @p0, 100, '1')", year, no)
+        End If
+        Db.Exec("INSERT INTO actDtlProd (acmYear, acmNo, acmNo1, acdNo, acdProdName, acdMoney) VALUES (@p0, @p1, 0, 1, N'電腦', 1000)", year, no)
+    End Sub
+
+    <Fact>
+    Public Sub CarriesTheUnpaidRestOfACaseIntoNextYearOnceAndTakesItBack()
+        PutCaseToCarryOver(118, 17061)
+
+        Dim n As Integer = BudgetDT.ActNoToNextYearRestV2("11817061", 118)
+        Assert.True(n > 0)
+        Assert.Equal("1:118:17061:700:1000", Db.Value("SELECT acmBgtKind + ':' + CAST(acmBgtYear AS varchar(5)) + ':' + CAST(acmBgtAcmNo AS varchar(9)) + ':' + CAST(CAST(acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(acmDtlMoney AS int) AS varchar(9)) FROM actMain WHERE acmYear = 119 AND acmNo = @p0", n))
+        Assert.Equal(700D, CDec(Db.Value("SELECT acvMoney FROM actVisa WHERE acmYear = 119 AND acmNo = @p0 AND acvNo = 1", n)))
+        ' The receipt paid ahead goes along; the ordinary payment, settled, stays behind.
+        Assert.Equal("2:100", Db.Value("SELECT CAST(P.acpPayNo AS varchar(5)) + ':' + CAST(CAST(PV.acvMoney AS int) AS varchar(9)) FROM actPay P JOIN actPayVisa PV ON PV.acmYear = P.acmYear AND PV.acmNo = P.acmNo AND PV.acpPayNo = P.acpPayNo WHERE P.acmYear = 119 AND P.acmNo = @p0", n))
+        Assert.Equal("3:2:118:700:【保留結轉簽證數】", Db.Value("SELECT bgtKind + ':' + bgtIndepFlag + ':' + CAST(bgtOutlayYear AS varchar(5)) + ':' + CAST(CAST(bgtMoney AS int) AS varchar(9)) + ':' + bgtMemo FROM bgtBudget WHERE bgtYear = 119 AND acmNo = @p0", n))
+        ' A second carry-over answers with the case already made.
+        Assert.Equal(-n, BudgetDT.ActNoToNextYearRestV2("11817061", 118))
+
+        ' A carried case paid in the new year is kept; unpaid, it goes with its budget and last year's receipt paid ahead.
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo) VALUES (119, @p0, 119, 5)", n)
+        Assert.Equal(-5, BudgetDT.DelActNoData("11817061", 119))
+        Db.Exec("DELETE FROM actPay WHERE acmYear = 119 AND acmNo = @p0 AND acpPayYear = 119", n)
+        Assert.Equal(n, BudgetDT.DelActNoData("11817061", 119))
+        Assert.Equal(0, CInt(Db.Value("SELECT (SELECT COUNT(*) FROM actMain WHERE acmYear = 119) + (SELECT COUNT(*) FROM actVisa WHERE acmYear = 119) + (SELECT COUNT(*) FROM actPay WHERE acmYear = 119) + (SELECT COUNT(*) FROM bgtBudget WHERE bgtYear = 119)")))
+        Assert.Equal("1", Db.Value("SELECT CAST(COUNT(*) AS varchar(5)) FROM actPay WHERE acmYear = 118 AND acmNo = 17061"))
+    End Sub
+
+    <Fact>
+    Public Sub TheEarlierCarryOverVersionsCarryTheSameRest()
+        PutCaseToCarryOver(122, 17063, False)
+        PutCaseToCarryOver(124, 17064, False)
+
+        Dim rest As Integer = BudgetDT.ActNoToNextYearRest("12217063", 122)
+        Assert.Equal("700:700", Db.Value("SELECT CAST(CAST(M.acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(V.acvMoney AS int) AS varchar(9)) FROM actMain M JOIN actVisa V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo WHERE M.acmYear = 123 AND M.acmNo = @p0", rest))
+        Dim v1 As Integer = BudgetDT.ActNoToNextYearRestV1("12417064", 124)
+        Assert.Equal("700:700", Db.Value("SELECT CAST(CAST(M.acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(V.acvMoney AS int) AS varchar(9)) FROM actMain M JOIN actVisa V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo WHERE M.acmYear = 125 AND M.acmNo = @p0", v1))
+        Assert.Equal(700D, CDec(Db.Value("SELECT bgtMoney FROM bgtBudget WHERE bgtYear = 125 AND acmNo = @p0", v1)))
+    End Sub
+
+    <Fact>
+    Public Sub CompletesACarriedCaseWithItsLaterLinesItsBudgetAndLastYearsDetails()
+        PutCaseToCarryOver(128, 17067)
+        ' Visa lines kept for later years: one falls due in 129, one in 131.
+        Db.Exec("INSERT INTO actVisaMore (acmYear, acmNo, acvNo, acvBgtYear, acvPlanCode, acvMoney) VALUES (128, 17067, 2, 129, 'P17K', 50), (128, 17067, 3, 131, 'P17K', 60)")
+        Db.Exec("INSERT INTO bgtBudget_bgtYear_bgtNo_Inc (bgtYear, bgtNo) VALUES (129, 100)")
+        Dim n As Integer = BudgetDT.ActNoToNextYearRestV2("12817067", 128)
+
+        Using cn = Db.Connection()
+            cn.Open()
+            BudgetDT.ActVisaMoreToNexYear(128, 17067, 129, n, parSqlCn:=cn)
+            BudgetDT.UpdateCarrayOverBgtData(129, n, "1", parSqlCn:=cn)
+            BudgetDT.UpdateNexYearActData(129, n, parSqlCn:=cn)
+        End Using
+
+        Assert.Equal(50D, CDec(Db.Value("SELECT acvMoney FROM actVisa WHERE acmYear = 129 AND acmNo = @p0 AND acvNo = 2", n)))
+        Assert.Equal("3:1", Db.Value("SELECT CAST(acvNo AS varchar(5)) + ':' + acvNextYearFlag FROM actVisaMore WHERE acmYear = 129 AND acmNo = @p0", n))
+        ' Both lines enter the budget under the numbers reserved after 100.
+        Assert.Equal({"101:700", "102:50"}, Rows("SELECT CAST(bgtNo AS varchar(9)) + ':' + CAST(CAST(bgtMoney AS int) AS varchar(9)) FROM bgtBudget WHERE bgtYear = 129 AND CreateUser = N'系統自動(結轉)' ORDER BY bgtNo"))
+        Assert.Equal(102, CInt(Db.Value("SELECT bgtNo FROM bgtBudget_bgtYear_bgtNo_Inc WHERE bgtYear = 129")))
+        ' What the copy left empty is taken from last year's line.
+        Assert.Equal("CK17", Db.Value("SELECT acvCostKind FROM actVisa WHERE acmYear = 129 AND acmNo = @p0 AND acvNo = 1", n))
+    End Sub
+
+    Private Shared Function Rows(ByVal sql As String) As String()
+        Dim dt As New DataTable
+        Using cn = Db.Connection(), ad As New SqlDataAdapter(sql, cn)
+            ad.Fill(dt)
+        End Using
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray()
+    End Function
 End Class
