@@ -411,7 +411,7 @@ Public Class Budget
             strSQL &= " AND ISNULL(NULLIF(A.acmRepayKind,''),'0') = '" & SqlLiteral(RepayKind) & "'"
         End If
         If PayNo > 0 Then
-            strSQL &= " AND acpPayNo= " & PayNo
+            strSQL &= " AND C.acpPayNo= " & PayNo
         End If
         If OkFlag <> 0 Then
             If OkFlag <> 1 Then
@@ -575,10 +575,10 @@ Public Class Budget
         End If
 
         If ETrlDate <> Nothing Then
-            strSQL &= " AND B.acdTrlDate<=" & ETrlDate
+            strSQL &= " AND B.acdTrlDate<='" & SqlLiteral(ETrlDate) & "'"
         End If
         If STrlDate <> Nothing Then
-            strSQL &= " AND B.acdTrlDate>=" & STrlDate
+            strSQL &= " AND B.acdTrlDate>='" & SqlLiteral(STrlDate) & "'"
         End If
 
         Return strSQL

@@ -50,6 +50,7 @@ Public Class BudgetDTTests
         Assert.Equal(6800.0, BudgetVal.GetActVisaVal(2, WorkYear:=113, PlanCode:="P17X"))
         Assert.Equal(400.0, BudgetVal.GetActVisaVal(1, WorkYear:=113, PlanCode:="P17X"))
         Assert.Equal(1000.0, BudgetVal.GetActPayVisaVal(2, WorkYear:=113, PlanCode:="P17X"))
+        Assert.Equal(0.0, BudgetVal.GetActPayVisaVal(2, PayNo:=2, WorkYear:=113, PlanCode:="P17X"))
     End Sub
 
     <Fact>
@@ -68,6 +69,7 @@ Public Class BudgetDTTests
         Dim trip As DataTable = BudgetDT.GetActTrlDT(1, "W17022", 113)
         Assert.Equal(1, trip.Rows.Count)
         Assert.Equal("臺中", trip.Rows(0)("acdTrlAddrS"))
+        Assert.Equal({"臺北"}, BudgetDT.GetActTrlDT(0, "W17022", 113, ETrlDate:="2024/03/04").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("acdTrlAddrS"))).ToArray())
         ' Travel days left unpaid, or for a case without travel days its visa lines left unpaid.
         Assert.Equal(1, BudgetDT.GetNoPayCnt("W17022", 113))
         Assert.Equal(1, BudgetDT.GetNoPayCnt("W17021", 113))
@@ -270,15 +272,20 @@ Public Class BudgetDTTests
     End Sub
 
     <Fact>
-    Public Sub TheEarlierCarryOverVersionsCarryTheSameRest()
+    Public Sub TheEarlierCarryOverVersionsCarryTheSameRestOrTheWholeCase()
         PutCaseToCarryOver(122, 17063, False)
         PutCaseToCarryOver(124, 17064, False)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmPassFlag, acmFinalKind, acmMoney) VALUES (126, 17065, '12617065', 0, 'CASE', 5, '1', '0', 1000)")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (126, 17065, 1, 'P17K', 126, 1000)")
 
         Dim rest As Integer = BudgetDT.ActNoToNextYearRest("12217063", 122)
         Assert.Equal("700:700", Db.Value("SELECT CAST(CAST(M.acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(V.acvMoney AS int) AS varchar(9)) FROM actMain M JOIN actVisa V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo WHERE M.acmYear = 123 AND M.acmNo = @p0", rest))
         Dim v1 As Integer = BudgetDT.ActNoToNextYearRestV1("12417064", 124)
         Assert.Equal("700:700", Db.Value("SELECT CAST(CAST(M.acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(V.acvMoney AS int) AS varchar(9)) FROM actMain M JOIN actVisa V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo WHERE M.acmYear = 125 AND M.acmNo = @p0", v1))
         Assert.Equal(700D, CDec(Db.Value("SELECT bgtMoney FROM bgtBudget WHERE bgtYear = 125 AND acmNo = @p0", v1)))
+        ' The first version copies a case with nothing paid as it is.
+        Dim whole As Integer = BudgetDT.ActNoToNextYear("12617065", 126)
+        Assert.Equal("1:126:1000:1000", Db.Value("SELECT M.acmBgtKind + ':' + CAST(M.acmBgtYear AS varchar(5)) + ':' + CAST(CAST(M.acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(V.acvMoney AS int) AS varchar(9)) FROM actMain M JOIN actVisa V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo WHERE M.acmYear = 127 AND M.acmNo = @p0", whole))
     End Sub
 
     <Fact>
