@@ -267,6 +267,12 @@ CREATE TABLE [actMain1] (
     [acmYear] smallint NOT NULL,
     [inspect] varchar(200) NULL,
     [acmUnitPassDate] datetime NULL,
+    [acmBgtKindSet] varchar(200) NULL,
+    [acmDtlMoney] money NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1])
 )
 GO
@@ -334,6 +340,13 @@ CREATE TABLE [actmain2] (
     [acmReadyFlag] varchar(200) NULL,
     [acmSubMemo] nvarchar(400) NULL,
     [acmTeaCode] varchar(200) NULL,
+    [acmProdCaseMoney] money NULL,
+    [acmUnitPassDate] datetime NULL,
+    [acmUnitPassDTime] datetime NULL,
+    [acmUnitPassFlag] varchar(200) NULL,
+    [acmUnitPassMemo] varchar(200) NULL,
+    [acmUnitPassMoney] money NULL,
+    [acmUnitPassUser] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1], [acmNo2])
 )
 GO
@@ -540,6 +553,8 @@ CREATE TABLE [actPay1] (
     [acpPayName] nvarchar(400) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmNo1] int NULL,
+    [acpEtcPayment] varchar(200) NULL,
+    [acpEtcPayWordNum] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
@@ -810,6 +825,22 @@ CREATE TABLE [actPayInfor] (
     [acpPayYear] smallint NULL
 )
 GO
+CREATE TABLE [actPayName] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acnNameNo] smallint NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankNo] varchar(200) NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnMoney] money NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [actPayProd] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -1000,6 +1031,7 @@ CREATE TABLE [actPayVisa] (
     [acvExchPassDate] datetime NULL,
     [acvExchPassNo] int NULL,
     [acvShouldPayFlag] varchar(200) NULL,
+    [acvShareRate] decimal(18,4) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo])
 )
 GO
@@ -1268,6 +1300,8 @@ CREATE TABLE [actVisa1] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
+    [acvBgtKindSet] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1])
 )
 GO
@@ -1337,6 +1371,7 @@ CREATE TABLE [actVisa2] (
     [acvPrePayKind] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL,
+    [acvBgtKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2])
 )
 GO
@@ -1492,6 +1527,16 @@ CREATE TABLE [basPayName] (
     [payTel2] varchar(200) NULL,
     [payZipCode] varchar(200) NULL,
     [ranCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [basPhrase] (
+    [phaCode] varchar(200) NULL,
+    [phaData] nvarchar(400) NULL,
+    [phaDelKind] varchar(200) NULL,
+    [phaEditKind] varchar(200) NULL,
+    [phaShareKind] varchar(200) NULL,
+    [teaCode] varchar(200) NULL,
+    [usrNo] int NULL
 )
 GO
 CREATE TABLE [bgtBudget] (
@@ -1939,7 +1984,10 @@ CREATE TABLE [cmtTreaty] (
 GO
 CREATE TABLE [codAccKindName] (
     [accKind] varchar(200) NULL,
-    [accKindName] nvarchar(400) NULL
+    [accKindName] nvarchar(400) NULL,
+    [ackCreateDate] datetime NULL,
+    [ackStopDate] datetime NULL,
+    [ackStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codActKidOutlayCode] (
@@ -1967,7 +2015,10 @@ CREATE TABLE [codActPayeeKind] (
 GO
 CREATE TABLE [codBaseItems] (
     [baiCode] varchar(200) NULL,
+    [baiCreateDate] datetime NULL,
     [baiName] nvarchar(400) NULL,
+    [baiStopDate] datetime NULL,
+    [baiStopFlag] varchar(200) NULL,
     [bakCode] varchar(200) NULL
 )
 GO
@@ -2015,7 +2066,12 @@ CREATE TABLE [codBgtPlanCode] (
 GO
 CREATE TABLE [codBizName] (
     [BizCode] varchar(200) NULL,
+    [bizAliasName] nvarchar(400) NULL,
+    [bizAliasNo] int NULL,
+    [bizCreateDate] datetime NULL,
     [bizName] nvarchar(400) NULL,
+    [bizStopDate] datetime NULL,
+    [bizStopFlag] varchar(200) NULL,
     [codCodeVer] varchar(200) NULL
 )
 GO
@@ -2027,6 +2083,15 @@ CREATE TABLE [codCostKind] (
     [cskName] nvarchar(400) NULL,
     [cskStopDate] datetime NULL,
     [cskStopFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [codCtrlDepBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepartName] (
@@ -2050,14 +2115,22 @@ GO
 CREATE TABLE [codDepBiz] (
     [codCodeVer] varchar(200) NULL,
     [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
     [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
     [dpzStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codDepWorkName] (
     [ageAgentNo] int NULL,
     [dptCode] varchar(200) NULL,
-    [dptwName] nvarchar(400) NULL
+    [dptwAliasName] nvarchar(400) NULL,
+    [dptwAliasNo] int NULL,
+    [dptwCode] varchar(200) NULL,
+    [dptwCreateDate] datetime NULL,
+    [dptwName] nvarchar(400) NULL,
+    [dptwStopDate] datetime NULL,
+    [dptwStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codExchangeDepCode] (
@@ -2147,6 +2220,14 @@ CREATE TABLE [codPayFactory] (
     [sysCreateUser] nvarchar(400) NULL,
     [sysModifyDTime] datetime NULL,
     [sysModifyUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [codPaymentMethod] (
+    [pmmCode] varchar(200) NULL,
+    [pmmCreateDate] datetime NULL,
+    [pmmName] nvarchar(400) NULL,
+    [pmmStopDate] datetime NULL,
+    [pmmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codPlanCategory] (
@@ -2272,12 +2353,18 @@ CREATE TABLE [codPlanCodePN] (
 GO
 CREATE TABLE [codProdCause] (
     [prcCode] varchar(200) NULL,
-    [prcName] nvarchar(400) NULL
+    [prcCreateDate] datetime NULL,
+    [prcName] nvarchar(400) NULL,
+    [prcStopDate] datetime NULL,
+    [prcStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codProdMethod] (
     [pcmCode] varchar(200) NULL,
-    [pcmName] nvarchar(400) NULL
+    [pcmCreateDate] datetime NULL,
+    [pcmName] nvarchar(400) NULL,
+    [pcmStopDate] datetime NULL,
+    [pcmStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [CodRankLevelName] (
@@ -2293,8 +2380,14 @@ CREATE TABLE [CodRankLevelName] (
 )
 GO
 CREATE TABLE [codRankName] (
+    [ranAliasName] nvarchar(400) NULL,
+    [ranAliasNo] int NULL,
     [ranCode] varchar(200) NULL,
-    [ranName] nvarchar(400) NULL
+    [ranCreateDate] datetime NULL,
+    [ranLevel] smallint NULL,
+    [ranName] nvarchar(400) NULL,
+    [ranStopDate] datetime NULL,
+    [ranStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codReportMemo] (
@@ -2337,9 +2430,26 @@ CREATE TABLE [codSumCode] (
     [cscWorkCode] varchar(200) NULL
 )
 GO
+CREATE TABLE [codTeamBiz] (
+    [codCodeVer] varchar(200) NULL,
+    [dpzBizCode] varchar(200) NULL,
+    [dpzCreateDate] datetime NULL,
+    [dpzDepCode] varchar(200) NULL,
+    [dpzStopDate] datetime NULL,
+    [dpzStopFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [codTeamName] (
+    [teaAliasNo] int NULL,
+    [teaAllFlag] varchar(200) NULL,
     [teaCode] varchar(200) NULL,
-    [teaName] nvarchar(400) NULL
+    [teaCreateDate] datetime NULL,
+    [teaDptCode] varchar(200) NULL,
+    [teaKind] varchar(200) NULL,
+    [teaLevel] smallint NULL,
+    [teaName] nvarchar(400) NULL,
+    [teaStopDate] datetime NULL,
+    [teaStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [codTrlKind] (
@@ -2373,8 +2483,12 @@ CREATE TABLE [codTrlPlanCode] (
 )
 GO
 CREATE TABLE [codVisaKind] (
+    [vskCate] varchar(200) NULL,
     [vskCode] varchar(200) NULL,
-    [vskName] nvarchar(400) NULL
+    [vskCreateDate] datetime NULL,
+    [vskName] nvarchar(400) NULL,
+    [vskStopDate] datetime NULL,
+    [vskStopFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [Commoncode] (
@@ -3496,6 +3610,7 @@ CREATE TABLE [z_trlforeigndtl] (
 )
 GO
 CREATE TABLE [員工基本資料] (
+    [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
     [員工姓名] nvarchar(400) NULL,
     [員工代號] varchar(200) NULL,
@@ -3526,6 +3641,18 @@ CREATE TABLE [用途別科目] (
     [用途別代碼] varchar(200) NULL,
     [用途別代號] varchar(200) NULL,
     [用途別名稱] nvarchar(400) NULL
+    [員工代號] varchar(200) NULL,
+    [員工姓名] nvarchar(400) NULL,
+    [身份證號] varchar(200) NULL,
+    [離職否] varchar(200) NULL,
+    [離職日期] datetime NULL,
+    [預設轉入銀行] varchar(200) NULL
+)
+GO
+CREATE TABLE [工作站名稱] (
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [部門代碼] varchar(200) NULL
 )
 GO
 CREATE TABLE [職別名稱] (
@@ -3541,6 +3668,7 @@ CREATE TABLE [計畫科目] (
     [計畫代碼] varchar(200) NULL,
     [計畫代號] varchar(200) NULL,
     [計畫名稱] nvarchar(400) NULL
+    [職別名稱] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [部門名稱] (
