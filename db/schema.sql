@@ -1274,7 +1274,6 @@ CREATE TABLE [actVisa1] (
     [acvAccKind] varchar(200) NULL,
     [acvAdjustMoney] money NULL,
     [acvBgtDepCode] varchar(200) NULL,
-    [acvBgtKindSet] varchar(200) NULL,
     [acvBgtMonth] smallint NULL,
     [acvBgtSourceCode] varchar(200) NULL,
     [acvBgtYear] smallint NULL,
@@ -3612,35 +3611,6 @@ GO
 CREATE TABLE [員工基本資料] (
     [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
-    [員工姓名] nvarchar(400) NULL,
-    [員工代號] varchar(200) NULL,
-    [身份證號] varchar(200) NULL,
-    [入職日期] datetime NULL,
-    [離職否] varchar(200) NULL,
-    [離職日期] datetime NULL
-)
-GO
-CREATE TABLE [工作站代碼] (
-    [部門代碼] varchar(200) NULL,
-    [工作站代碼] varchar(200) NULL,
-    [工作站名稱] nvarchar(400) NULL,
-    [建立日期] datetime NULL,
-    [停用否] varchar(200) NULL,
-    [停用日期] datetime NULL
-)
-GO
-CREATE TABLE [工作站名稱] (
-    [部門代碼] varchar(200) NULL,
-    [工作站代碼] varchar(200) NULL,
-    [工作站名稱] nvarchar(400) NULL,
-    [建立日期] datetime NULL
-)
-GO
-CREATE TABLE [用途別科目] (
-    [科目年度別] smallint NULL,
-    [用途別代碼] varchar(200) NULL,
-    [用途別代號] varchar(200) NULL,
-    [用途別名稱] nvarchar(400) NULL
     [員工代號] varchar(200) NULL,
     [員工姓名] nvarchar(400) NULL,
     [身份證號] varchar(200) NULL,
@@ -3649,18 +3619,35 @@ CREATE TABLE [用途別科目] (
     [預設轉入銀行] varchar(200) NULL
 )
 GO
-CREATE TABLE [工作站名稱] (
+CREATE TABLE [工作站代碼] (
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL,
     [工作站代碼] varchar(200) NULL,
     [工作站名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL,
     [部門代碼] varchar(200) NULL
 )
 GO
-CREATE TABLE [職別名稱] (
-    [職別代碼] varchar(200) NULL,
-    [職別名稱] nvarchar(400) NULL,
+CREATE TABLE [工作站名稱] (
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
     [建立日期] datetime NULL,
+    [部門代碼] varchar(200) NULL
+)
+GO
+CREATE TABLE [用途別科目] (
+    [用途別代碼] varchar(200) NULL,
+    [用途別代號] varchar(200) NULL,
+    [用途別名稱] nvarchar(400) NULL,
+    [科目年度別] smallint NULL
+)
+GO
+CREATE TABLE [職別名稱] (
     [停用否] varchar(200) NULL,
-    [停用日期] datetime NULL
+    [停用日期] datetime NULL,
+    [建立日期] datetime NULL,
+    [職別代碼] varchar(200) NULL,
+    [職別名稱] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [計畫科目] (
@@ -3668,14 +3655,13 @@ CREATE TABLE [計畫科目] (
     [計畫代碼] varchar(200) NULL,
     [計畫代號] varchar(200) NULL,
     [計畫名稱] nvarchar(400) NULL
-    [職別名稱] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [部門名稱] (
-    [部門代碼] varchar(200) NULL,
-    [部門名稱] nvarchar(400) NULL,
-    [部門代號] varchar(200) NULL,
     [建立日期] datetime NULL,
+    [部門代碼] varchar(200) NULL,
+    [部門代號] varchar(200) NULL,
+    [部門名稱] nvarchar(400) NULL,
     [隊別代碼] varchar(200) NULL
 )
 

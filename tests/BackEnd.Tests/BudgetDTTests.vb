@@ -235,9 +235,10 @@ Public Class BudgetDTTests
     ''' <summary>
     ''' A passed case of the year with word number year &amp; no: one visa line of 1000 with 300 paid, a procurement line and,
     ''' unless told otherwise, a temporary receipt of 100 paid ahead (pay kind 2). The years after 117 hold only this part's cases.
+    ''' Unit codes are digits, as RestV1 writes the work unit into its budget entry unquoted.
     ''' </summary>
     Private Shared Sub PutCaseToCarryOver(ByVal year As Integer, ByVal no As Integer, Optional ByVal paidAhead As Boolean = True)
-        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmPassFlag, acmFinalKind, acmMoney, acmBgtUnitNo, acmWorkUnitNo) VALUES (@p0, @p1, @p2, 0, 'CASE', 5, '1', '0', 1000, 'D17K', 'D17K')", year, no, CStr(year) & no)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmPassFlag, acmFinalKind, acmMoney, acmBgtUnitNo, acmWorkUnitNo) VALUES (@p0, @p1, @p2, 0, 'CASE', 5, '1', '0', 1000, '1701', '1701')", year, no, CStr(year) & no)
         Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtYear, acvBgtMonth, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvCostKind) VALUES (@p0, @p1, 1, @p0, 5, 'P17K', @p0, 'O17K', 1000, 'CK17')", year, no)
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayKind, acpPassFlag, acpMoney) VALUES (@p0, @p1, 0, @p0, 1, '0', '1', 300)", year, no)
         Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (@p0, @p1, @p0, 1, 1, 0, 0, 0, 0, 1, 'P17K', @p0, 300)", year, no)
