@@ -185,7 +185,6 @@ CREATE TABLE [actMain] (
     [acmFimPK] varchar(200) NULL,
     [acmFormName] nvarchar(400) NULL,
     [acmNo1] smallint NULL,
-    [acmNo2] smallint NULL,
     [acmPayeeNo] int NULL,
     [acmTrlAppCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo])
@@ -287,7 +286,7 @@ CREATE TABLE [actMain1Ass] (
     [assMoney] money NULL,
     [assNo] int NOT NULL,
     [assWorkUnitNo] varchar(200) NULL,
-    [assWorkUserNo] varchar(200) NULL,
+    [assWorkUserNo] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acmNo1], [assNo])
 )
 GO
@@ -1958,16 +1957,39 @@ CREATE TABLE [cashSort] (
 )
 GO
 CREATE TABLE [chkActBgtCode] (
+    [acmProdKind] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmProdVisaKind] varchar(200) NULL,
     [chkAccKind] varchar(200) NULL,
+    [chkActStage] varchar(200) NULL,
+    [chkAimKind] varchar(200) NULL,
+    [chkAutoSaveFlag] varchar(200) NULL,
     [chkBgtDepCode] varchar(200) NULL,
     [chkBgtSourCode] varchar(200) NULL,
+    [chkBgtUnitNo] varchar(200) NULL,
     [chkBizCode] varchar(200) NULL,
+    [chkDataKind] varchar(200) NULL,
+    [chkDateKind] varchar(200) NULL,
+    [chkEmpNo] varchar(200) NULL,
+    [chkGroupNo] varchar(200) NULL,
+    [chkMoney] money NULL,
+    [chkMoneyKind] varchar(200) NULL,
+    [chkMsgType] varchar(200) NULL,
+    [chkNo] int NOT NULL,
     [chkOulCode] varchar(200) NULL,
     [chkOulCodePN] varchar(200) NULL,
     [chkOulYear] smallint NULL,
+    [chkPercent] decimal(18,4) NULL,
     [chkPlanCode] varchar(200) NULL,
     [chkPlanCodePN] varchar(200) NULL,
-    [codCodeVer] varchar(200) NULL
+    [chkSaveFlag] varchar(200) NULL,
+    [chkSourKind] varchar(200) NULL,
+    [chkTeaCode] varchar(200) NULL,
+    [chkWorkUnitNo] varchar(200) NULL,
+    [chkWorkUserName] nvarchar(400) NULL,
+    [chsNo] int NOT NULL,
+    [codCodeVer] varchar(200) NOT NULL,
+    PRIMARY KEY ([codCodeVer], [chsNo], [chkNo])
 )
 GO
 CREATE TABLE [cmtMain] (
@@ -2439,6 +2461,7 @@ CREATE TABLE [codTeamBiz] (
 )
 GO
 CREATE TABLE [codTeamName] (
+    [teaAliasName] nvarchar(400) NULL,
     [teaAliasNo] int NULL,
     [teaAllFlag] varchar(200) NULL,
     [teaCode] varchar(200) NULL,
@@ -2458,7 +2481,9 @@ CREATE TABLE [codTrlKind] (
 GO
 CREATE TABLE [codTrlMember] (
     [acmYear] smallint NULL,
+    [codTrlUser] varchar(200) NULL,
     [ctmDelegateFlag] varchar(200) NULL,
+    [ctmPayUnitNo] varchar(200) NULL,
     [ctmPayUserName] nvarchar(400) NULL,
     [ctmUnitName] nvarchar(400) NULL,
     [ctmUserName] nvarchar(400) NULL,
@@ -3354,7 +3379,7 @@ CREATE TABLE [RelSubSidyMemoFinal] (
 GO
 CREATE TABLE [rmtCodeRemitKindName] (
     [rmfMemo] nvarchar(400) NULL,
-    [rmkCode] varchar(200) NOT NULL,
+    [rmkCode] int NOT NULL,
     [rmkCreateDTime] datetime NULL,
     [rmkCreateUser] nvarchar(400) NULL,
     [rmkDesc] nvarchar(400) NULL,
@@ -3368,30 +3393,33 @@ CREATE TABLE [rmtCodeRemitKindName] (
 GO
 CREATE TABLE [RmtCodeRMFColName] (
     [mdfColName] nvarchar(400) NULL,
-    [mdfColNo] int NULL,
+    [mdfColNo] varchar(200) NOT NULL,
     [mdfDBFieldName] nvarchar(400) NULL,
     [mdfDesc] nvarchar(400) NULL,
     [mdfMemo] nvarchar(400) NULL,
     [mdfStopDate] datetime NULL,
-    [mdfStopFlag] varchar(200) NULL
+    [mdfStopFlag] varchar(200) NULL,
+    PRIMARY KEY ([mdfColNo])
 )
 GO
 CREATE TABLE [rmtMediaFileDtl] (
     [rmfNo] int NOT NULL,
-    [rmdNo] int NOT NULL,
-    [rmdFieldName] nvarchar(400) NULL,
-    [rmdDBFieldName] nvarchar(400) NULL,
-    [rmdStartPosition] varchar(200) NULL,
-    [rmdFieldLength] varchar(200) NULL,
-    [rmdDecimalDigits] varchar(200) NULL,
+    [rmdNo] smallint NOT NULL,
+    [rmdFieldName] varchar(200) NULL,
+    [rmdDBFieldName] varchar(200) NULL,
+    [rmdStartPosition] int NULL,
+    [rmdFieldLength] int NULL,
+    [rmdDecimalDigits] int NULL,
     [rmdAlignment] varchar(200) NULL,
-    [rmdFillContent] nvarchar(400) NULL,
+    [rmdFillContent] varchar(200) NULL,
     [rmdDefValue] varchar(200) NULL,
-    [rmdVariableName] nvarchar(400) NULL,
+    [rmdVariableName] smallint NULL,
     [rmdMemo] nvarchar(400) NULL,
     [rmdOrderNo] int NULL,
     [rmdRowPosition] varchar(200) NULL,
     [rmdMainTableFlag] varchar(200) NULL,
+    [rmdFullWidthFlag] varchar(200) NULL,
+    [rmdDataType] varchar(200) NULL,
     PRIMARY KEY ([rmfNo], [rmdNo])
 )
 GO
@@ -3423,6 +3451,8 @@ CREATE TABLE [rmtMediaFileMain] (
     [rmtRptFooterFlag] varchar(200) NULL,
     [rmtPageHeaderFlag] varchar(200) NULL,
     [rmtPageFooterFlag] varchar(200) NULL,
+    [rmfCateCode] varchar(200) NULL,
+    [rmfFileName] varchar(200) NULL,
     PRIMARY KEY ([rmfNo])
 )
 GO
