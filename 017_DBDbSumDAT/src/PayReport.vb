@@ -840,7 +840,7 @@ Public Class PayReport
             End If
             PP &= ") as 累計報支數" & vbCrLf
             If WorkUnitFlag Then
-                PP &= ",SUM(CASE WHEN ISNULL(AM.acmBgtUnitNo,'')<>ISNULL(AM.acmWorkUnitNo,ISNULL(AM.acmMarkUnitNo,'')) AND V.acmNo IS NULL AND ISNULL(B_PM.acpPassFlag,'0')<>'0' THEN ISNULL(ISNULL(B_PD.acvPassMoney,B_PD.acvMoney),0) WHEN ISNULL(AM.acmBgtUnitNo,'')<>ISNULL(AM.acmWorkUnitNo,ISNULL(AM.acmMarkUnitNo,'')) AND V.acmNo IS NOT NULL AND ISNULL(acmPassFlag,'0')<>'0' THEN ISNULL(ISNULL(B_PD.acvPassAdjustMoney,B_PD.acvAdjustMoney),0)*-1 ELSE 0 END) " & vbCrLf
+                PP &= ",SUM(CASE WHEN ISNULL(B_AM.acmBgtUnitNo,'')<>ISNULL(B_AM.acmWorkUnitNo,ISNULL(B_AM.acmMarkUnitNo,'')) AND V.acmNo IS NULL AND ISNULL(B_PM.acpPassFlag,'0')<>'0' THEN ISNULL(ISNULL(B_PD.acvPassMoney,B_PD.acvMoney),0) WHEN ISNULL(B_AM.acmBgtUnitNo,'')<>ISNULL(B_AM.acmWorkUnitNo,ISNULL(B_AM.acmMarkUnitNo,'')) AND V.acmNo IS NOT NULL AND ISNULL(acmPassFlag,'0')<>'0' THEN ISNULL(ISNULL(B_PD.acvPassAdjustMoney,B_PD.acvAdjustMoney),0)*-1 ELSE 0 END) " & vbCrLf
                 '-------------------------------------------------
                 PP &= "+(SELECT ISNULL(SUM(AV.acvMoney),0) "
                 PP &= " FROM ActVisa AV Join ActMain AM ON AV.acmYear=AM.acmYear AND AV.acmNo=AM.acmNo "

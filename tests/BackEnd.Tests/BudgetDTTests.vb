@@ -175,7 +175,7 @@ Public Class BudgetDTTests
 
     <Fact>
     Public Sub ReportsSpendingAgainstTheBudgetOfAUnitAndPerWorker()
-        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱, 部門代號) VALUES ('D17G', N'總務室', 'G1')")
+        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱, 部門代號) VALUES ('D17G', N'總務室', 'G1'), ('D17H', N'總務一組', 'G2')")
         Db.Exec("INSERT INTO 計畫科目 (科目年度別, 計畫代碼, 計畫代號, 計畫名稱) VALUES (113, 'P17G', 'PG', N'行政業務')")
         Db.Exec("INSERT INTO 用途別科目 (科目年度別, 用途別代碼, 用途別代號, 用途別名稱) VALUES (113, '02', '2', N'業務費'), (113, '0201', '21', N'通訊費')")
         ' A budget of 12000 allotted by quarter and cut by 2000 in April.
@@ -195,6 +195,10 @@ Public Class BudgetDTTests
         Dim outlay As DataRow = dt.Rows(3)
         Assert.Equal({12000D, -2000D, 4000D, 800D, 800D}, {CDec(outlay("預算數")), CDec(outlay("預算調整數")), CDec(outlay("累計分配數")), CDec(outlay("報支金額")), CDec(outlay("累計報支數"))})
         Assert.Equal("累計支用數含未核支金額:$50", outlay("備註"))
+        ' By work unit the team shows the spending, and the same amount as budget it used of another unit's.
+        Dim byTeam As DataTable = PayReport.GetPay_UnitDT(113, "D17H", "P17G", 1, 6, WorkUnitFlag:=True)
+        Assert.Equal({"總務一組", "　行政業務", "　　　業務費", "　　　　通訊費"}, byTeam.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("隊別計畫用途別"))).ToArray())
+        Assert.Equal({800D, 0D, 800D}, {CDec(byTeam.Rows(3)("預算數")), CDec(byTeam.Rows(3)("預算調整數")), CDec(byTeam.Rows(3)("報支金額"))})
 
         ' Paid amounts per worker count under the budget unit, or under the work unit when asked.
         Dim byBudgetUnit As DataTable = PayReport.GetPay_ExpensesDT(113, "D17G", "P17G", 1, 6)
