@@ -50,6 +50,17 @@ CREATE TABLE [actDtlProd] (
     [acmYear] smallint NULL
 )
 GO
+CREATE TABLE [actDtlTrl] (
+    [acdMemo] nvarchar(400) NULL,
+    [acdNo] smallint NULL,
+    [acdTrlAddrE] nvarchar(400) NULL,
+    [acdTrlAddrS] nvarchar(400) NULL,
+    [acdTrlDate] datetime NULL,
+    [acdTrlOrgName] nvarchar(400) NULL,
+    [acmNo] int NULL,
+    [acmYear] smallint NULL
+)
+GO
 CREATE TABLE [actExtraDtl] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -489,7 +500,6 @@ CREATE TABLE [actPay] (
     [acpBatchMemo] varchar(200) NULL,
     [acpPayNoPrv] smallint NULL,
     [acmAutoPrePayFlag] varchar(200) NULL,
-    [acmMarkUnitNo] varchar(200) NULL,
     [acmTrlAppCode] varchar(200) NULL,
     [acpAutoShouldPayFlag] varchar(200) NULL,
     [acpDirectPay] varchar(200) NULL,
@@ -800,6 +810,11 @@ CREATE TABLE [actPayeeMain] (
     [acePassDTime] datetime NULL,
     [acePassMemo] nvarchar(400) NULL,
     PRIMARY KEY ([aceYear], [aceNo])
+)
+GO
+CREATE TABLE [actPayDtlExtra] (
+    [acmNo] int NULL,
+    [acmYear] smallint NULL
 )
 GO
 CREATE TABLE [actPayInfor] (
@@ -1574,7 +1589,8 @@ CREATE TABLE [bgtBudget] (
 )
 GO
 CREATE TABLE [bgtBudget_bgtYear_bgtNo_Inc] (
-    [bgtNo] int NULL
+    [bgtNo] int NULL,
+    [bgtYear] smallint NULL
 )
 GO
 CREATE TABLE [bgtBudgetSet] (
@@ -1758,9 +1774,12 @@ GO
 CREATE TABLE [cashIn] (
     [CreateUser] nvarchar(400) NULL,
     [cinDate] datetime NULL,
+    [cinMemo] nvarchar(400) NULL,
+    [cinMoney] money NULL,
     [cinNo] int NULL,
     [cinYear] smallint NULL,
-    [csmNo] smallint NULL
+    [csmNo] smallint NULL,
+    [csmYear] smallint NULL
 )
 GO
 CREATE TABLE [cashMain] (
@@ -1782,13 +1801,17 @@ CREATE TABLE [cashMain] (
 GO
 CREATE TABLE [cashMain1] (
     [csmBatchNo] varchar(200) NULL,
+    [csmEDate] datetime NULL,
+    [csmInFlag] varchar(200) NULL,
     [csmMemo] nvarchar(400) NULL,
+    [csmMoney] money NULL,
     [csmNo] smallint NULL,
     [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
     [csmPassFlag] varchar(200) NULL,
     [csmPassMemo] nvarchar(400) NULL,
     [csmPassUser] nvarchar(400) NULL,
+    [csmSDate] datetime NULL,
     [csmUnitPassDTime] datetime NULL,
     [csmUnitPassDate] datetime NULL,
     [csmUnitPassFlag] varchar(200) NULL,
@@ -3643,14 +3666,6 @@ CREATE TABLE [z_trlforeigndtl] (
     [acptrlseq] smallint NULL
 )
 GO
-CREATE TABLE [ZEmpCd] (
-    [EmpCd] varchar(200) NULL,
-    [classno] int NULL,
-    [empID] varchar(200) NULL,
-    [empName] nvarchar(400) NULL,
-    [hireno] int NULL
-)
-GO
 CREATE TABLE [員工基本資料] (
     [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
@@ -3662,20 +3677,50 @@ CREATE TABLE [員工基本資料] (
     [預設轉入銀行] varchar(200) NULL
 )
 GO
-CREATE TABLE [工作站名稱] (
+CREATE TABLE [工作站代碼] (
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL,
     [工作站代碼] varchar(200) NULL,
     [工作站名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL,
     [部門代碼] varchar(200) NULL
 )
 GO
+CREATE TABLE [工作站名稱] (
+    [工作站代碼] varchar(200) NULL,
+    [工作站名稱] nvarchar(400) NULL,
+    [建立日期] datetime NULL,
+    [部門代碼] varchar(200) NULL
+)
+GO
+CREATE TABLE [用途別科目] (
+    [用途別代碼] varchar(200) NULL,
+    [用途別代號] varchar(200) NULL,
+    [用途別名稱] nvarchar(400) NULL,
+    [科目年度別] smallint NULL
+)
+GO
 CREATE TABLE [職別名稱] (
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL,
+    [建立日期] datetime NULL,
     [職別代碼] varchar(200) NULL,
     [職別名稱] nvarchar(400) NULL
 )
 GO
+CREATE TABLE [計畫科目] (
+    [科目年度別] smallint NULL,
+    [計畫代碼] varchar(200) NULL,
+    [計畫代號] varchar(200) NULL,
+    [計畫名稱] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [部門名稱] (
+    [建立日期] datetime NULL,
     [部門代碼] varchar(200) NULL,
-    [部門名稱] nvarchar(400) NULL
+    [部門代號] varchar(200) NULL,
+    [部門名稱] nvarchar(400) NULL,
+    [隊別代碼] varchar(200) NULL
 )
 
 GO
