@@ -10,7 +10,7 @@ using Microsoft.SqlServer.TransactSql.ScriptDom;
 
 namespace SqlServerStandIn;
 
-sealed class ColumnDef { public string Name; public SqlType Type; }
+sealed class ColumnDef { public string Name; public SqlType Type; public ScalarExpression Default; }
 
 sealed class TableDef
 {
@@ -335,6 +335,9 @@ sealed class Engine
                 {
                     NonQuery("ALTER TABLE " + sql + " ADD COLUMN " + ColumnSql(col, def, c), c);
                 }
+                // ADD CONSTRAINT ... DEFAULT (x) FOR col: SQLite keeps no new default, so INSERT supplies it.
+                foreach (var dc in at.Definition.TableConstraints.OfType<DefaultConstraintDefinition>())
+                    (def.Column(dc.Column.Value) ?? throw new SqlError(1752, $"Column '{dc.Column.Value}' in table '{table}' is invalid for creating a default constraint.")).Default = dc.Expression;
                 break;
             }
             case CreateIndexStatement: break;
@@ -524,7 +527,7 @@ sealed class Engine
         text.Append(tr.Query(sel.QueryExpression, out var outCols, true));
         if (sel.Into != null)
         {
-            SelectInto(sel.Into, text.ToString(), outCols, c);
+            SelectInto(sel.Into, text.ToString(), outCols, sel.QueryExpression as QuerySpecification, c);
             return;
         }
         var set = Query(text.ToString(), c, outCols);
@@ -532,7 +535,7 @@ sealed class Engine
         c.Results.Add(new ExecResult { Set = set, RowCount = set.Rows.Count, CurCmd = 0xC1 });
     }
 
-    void SelectInto(SchemaObjectName into, string query, List<OutColumn> outCols, Context c)
+    void SelectInto(SchemaObjectName into, string query, List<OutColumn> outCols, QuerySpecification spec, Context c)
     {
         var tr = NewTranslator(c);
         var (sql, cat, table) = tr.TableName(into);
@@ -549,6 +552,16 @@ sealed class Engine
         _tables[Key(cat, table)] = def;
         if (cat == "temp") c.S.TempTables.Add(table);
         c.RowCount = NonQuery("INSERT INTO " + sql + " SELECT * FROM (" + query + ")", c);
+        // IDENTITY(type, seed, increment) AS col makes col the new table's identity, numbered on from the rows written.
+        var idf = spec?.SelectElements.OfType<SelectScalarExpression>().FirstOrDefault(e => e.Expression is IdentityFunctionCall && e.ColumnName != null);
+        if (idf != null)
+        {
+            var f = (IdentityFunctionCall)idf.Expression;
+            def.IdentityColumn = idf.ColumnName.Value;
+            if (f.Seed != null) def.IdentitySeed = System.Convert.ToInt64(Scalar(f.Seed, c), CultureInfo.InvariantCulture);
+            if (f.Increment != null) def.IdentityIncrement = System.Convert.ToInt64(Scalar(f.Increment, c), CultureInfo.InvariantCulture);
+            if (c.RowCount > 0) def.IdentityCurrent = def.IdentitySeed + (c.RowCount - 1) * def.IdentityIncrement;
+        }
         c.Results.Add(new ExecResult { RowCount = c.RowCount, CurCmd = 0xC3 });
     }
 
@@ -572,7 +585,10 @@ sealed class Engine
             if (k is UniqueConstraintDefinition u) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
         }
         if (col.DefaultConstraint != null)
+        {
             sb.Append(" DEFAULT (").Append(NewTranslator(c).Expr(col.DefaultConstraint.Expression)).Append(')');
+            def.Columns[^1].Default = col.DefaultConstraint.Expression;
+        }
         return sb.ToString();
     }
 
@@ -643,20 +659,25 @@ sealed class Engine
             : def.Columns.Where(x => !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)).ToList();
         bool addIdentity = def.IdentityColumn != null && !cols.Any(x => x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase));
         string identity = "tsql_nextid('" + Key(def.Catalog, def.Name).Replace("'", "''") + "')";
-        var names = cols.Select(x => Q(x.Name)).ToList();
-        if (addIdentity) names.Add(Q(def.IdentityColumn));
+        // Values the statement leaves to the table: the identity, and the defaults of omitted columns.
+        var extra = new List<(string Name, string Value)>();
+        if (addIdentity) extra.Add((def.IdentityColumn, identity));
+        foreach (var d in def.Columns.Where(x => x.Default != null && !cols.Contains(x) && !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)))
+            extra.Add((d.Name, ConvertTo(d, tr.Expr(d.Default))));
+        var names = cols.Select(x => Q(x.Name)).Concat(extra.Select(x => Q(x.Name))).ToList();
+        string extraValues = string.Join(", ", extra.Select(x => x.Value));
         string text;
         switch (spec.InsertSource)
         {
             case ValuesInsertSource vs when vs.IsDefaultValues:
-                text = "INSERT INTO " + sql + (addIdentity ? " (" + Q(def.IdentityColumn) + ") VALUES (" + identity + ")" : " DEFAULT VALUES");
+                text = "INSERT INTO " + sql + (extra.Count > 0 ? " (" + string.Join(", ", names) + ") VALUES (" + extraValues + ")" : " DEFAULT VALUES");
                 break;
             case ValuesInsertSource vs:
                 text = "INSERT INTO " + sql + " (" + string.Join(", ", names) + ") VALUES " + string.Join(", ", vs.RowValues.Select(rv =>
                 {
                     if (rv.ColumnValues.Count != cols.Count) throw new SqlError(110, "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.");
-                    var vals = rv.ColumnValues.Select((v, i) => v is DefaultLiteral ? "NULL" : ConvertTo(cols[i], tr.Expr(v))).ToList();
-                    if (addIdentity) vals.Add(identity);
+                    var vals = rv.ColumnValues.Select((v, i) => v is DefaultLiteral ? (cols[i].Default != null ? ConvertTo(cols[i], tr.Expr(cols[i].Default)) : "NULL") : ConvertTo(cols[i], tr.Expr(v))).ToList();
+                    if (extra.Count > 0) vals.Add(extraValues);
                     return "(" + string.Join(", ", vals) + ")";
                 }));
                 break;
@@ -664,7 +685,7 @@ sealed class Engine
             {
                 var sb = new StringBuilder();
                 string q = tr.Query(ss.Select, out var qc);
-                string src = addIdentity ? "SELECT *, " + identity + " FROM (" + q + ")" : q;
+                string src = extra.Count > 0 ? "SELECT *, " + extraValues + " FROM (" + q + ")" : q;
                 text = "INSERT INTO " + sql + " (" + string.Join(", ", names) + ") " + src;
                 break;
             }
@@ -733,6 +754,7 @@ sealed class Engine
         var fromTr = NewTranslator(c);
         string from = spec.FromClause == null ? null : fromTr.FromClause(spec.FromClause);
         if (from == null) tr.PushTarget(def);
+        else if (instance == null) fromTr.AddSource(def);   // the target, not named in the FROM, is joined by its name
         var sets = new List<string>();
         foreach (var sc in spec.SetClauses)
         {
@@ -751,8 +773,9 @@ sealed class Engine
         else
         {
             string where = spec.WhereClause != null ? fromTr.Bool(spec.WhereClause.SearchCondition) : "1=1";
-            string link = instance != null ? "\"__t\".rowid = " + Q(instance) + ".rowid AND " : "";
-            text = "UPDATE " + sql + " AS \"__t\" SET " + string.Join(", ", sets) + " FROM " + from + " WHERE " + link + "(" + where + ")";
+            text = instance != null
+                ? "UPDATE " + sql + " AS \"__t\" SET " + string.Join(", ", sets) + " FROM " + from + " WHERE \"__t\".rowid = " + Q(instance) + ".rowid AND (" + where + ")"
+                : "UPDATE " + sql + " SET " + string.Join(", ", sets) + " FROM " + from + " WHERE " + where;
         }
         c.RowCount = NonQuery(text, c);
         c.Results.Add(new ExecResult { RowCount = c.RowCount, CurCmd = 0xC5 });

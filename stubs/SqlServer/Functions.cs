@@ -15,8 +15,10 @@ static class Functions
         cn.CreateCollation("TSQL", (a, b) => string.Compare(a.TrimEnd(' '), b.TrimEnd(' '), StringComparison.OrdinalIgnoreCase));
 
         cn.CreateFunction("tsql_add", (object a, object b) => Add(a, b), isDeterministic: true);
-        cn.CreateFunction("tsql_convert", (string type, object v, object style, long fromDate) =>
-            Convert2.Convert(v, SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type."), style == null ? null : (int)System.Convert.ToInt64(style, Inv), fromDate != 0), isDeterministic: true);
+        // The last argument is the T-SQL type of the value converted, when known (1 for a date, as before; 0 or NULL: not known).
+        cn.CreateFunction("tsql_convert", (string type, object v, object style, object from) =>
+            Convert2.Convert(v, SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type."), style == null ? null : (int)System.Convert.ToInt64(style, Inv),
+                from is long l ? l != 0 : false, from as string), isDeterministic: true);
         cn.CreateFunction("tsql_getdate", () => Convert2.DateText(DateTime.Now), isDeterministic: false);
         cn.CreateFunction("tsql_datepart", (string part, object d) => DatePart(part, d), isDeterministic: true);
         cn.CreateFunction("tsql_dateadd", (string part, object n, object d) => DateAdd(part, n, d), isDeterministic: true);

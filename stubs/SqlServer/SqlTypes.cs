@@ -141,7 +141,7 @@ static class Convert2
     }
 
     /// <summary>CONVERT/CAST to the T-SQL type; style as in CONVERT's third argument; fromDate tells a date source.</summary>
-    public static object Convert(object v, SqlType t, int? style, bool fromDate)
+    public static object Convert(object v, SqlType t, int? style, bool fromDate, string fromType = null)
     {
         if (v == null) return null;
         if (t.IsInteger)
@@ -199,6 +199,9 @@ static class Convert2
         string text;
         if (v is string str && (fromDate || style is not null and not 0) && IsDateText(str) && TryParseDate(str, out var dt))
             text = FormatDate(dt, style ?? 0);
+        else if (v is long or double && SqlType.Parse(fromType) is { IsExact: true } ft)
+            // money as 0.00 (style 1: with commas, 2: four digits); decimal with its scale
+            text = System.Convert.ToDouble(v, Inv).ToString(ft.Name is "money" or "smallmoney" ? (style == 1 ? "#,0.00" : style == 2 ? "0.0000" : "0.00") : "F" + ft.Scale, Inv);
         else text = ToText(v, style);
         int len = t.Length > 0 ? t.Length : (t.Length == 0 && t.Name is "char" or "varchar" or "nchar" or "nvarchar" ? 30 : -1);
         if (len > 0 && text.Length > len) text = text.Substring(0, len);

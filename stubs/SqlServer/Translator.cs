@@ -116,18 +116,24 @@ sealed class Translator
         _scopes.Push(scope);
         var outerAliases = _selectAliases;
         _selectAliases = null;
+        // A level of a rollup: its FROM, WHERE and GROUP BY see the rows' own values; rolled-up columns are NULL only in
+        // its select list and HAVING (also inside their subqueries, where these columns are outer references).
+        bool member = ReferenceEquals(s, _rollupMember);
+        var outerRollupScope = _rollupScope;
+        if (member) { _rollupScope = scope; _rollupMember = null; }
         try
         {
             var sb = new StringBuilder("SELECT ");
             if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Append("DISTINCT ");
             string from = "";
-            // FROM, WHERE and GROUP BY see the rows' own values; rolled-up columns are NULL only in the select list, HAVING and ORDER BY.
             var rolled = _rolledUp;
             _rolledUp = null;
             try { if (s.FromClause != null) from = " FROM " + string.Join(", ", s.FromClause.TableReferences.Select(TableRef)); }
             finally { _rolledUp = rolled; }
             cols = new List<OutColumn>();
             var elems = new List<string>();
+            var lift = FindLift(s);
+            var outerElems = new List<string>();
             int n = 0;
             foreach (var e in s.SelectElements)
             {
@@ -136,7 +142,10 @@ sealed class Translator
                     case SelectScalarExpression se:
                     {
                         string name = se.ColumnName?.Value ?? (se.Expression is ColumnReferenceExpression cr && cr.ColumnType == ColumnType.Regular ? cr.MultiPartIdentifier.Identifiers.Last().Value : "");
-                        elems.Add(Expr(se.Expression) + " AS " + Q(name.Length == 0 ? "__c" + n : name));
+                        string outName = Q(name.Length == 0 ? "__c" + n : name);
+                        if (lift == null) elems.Add(Expr(se.Expression) + " AS " + outName);
+                        else if (!lift.Elements.Contains(se)) { elems.Add(Expr(se.Expression) + " AS " + Q("__v" + n)); outerElems.Add(Q("__v" + n) + " AS " + outName); }
+                        else outerElems.Add(null);
                         cols.Add(new OutColumn { Name = name, Type = TypeOf(se.Expression) });
                         break;
                     }
@@ -155,8 +164,17 @@ sealed class Translator
                 }
                 n++;
             }
+            if (lift != null)
+            {
+                if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Length -= "DISTINCT ".Length;
+                for (int k = 0; k < lift.Atoms.Count; k++)
+                {
+                    elems.Add(Expr(lift.Atoms[k]) + " AS " + Q("__a" + k));
+                    lift.Columns[lift.Atoms[k]] = (k, TypeOf(lift.Atoms[k]));
+                }
+            }
             sb.Append(string.Join(", ", elems)).Append(from);
-            _rolledUp = null;
+            if (member) _rolledUp = null;
             // WHERE, GROUP BY and HAVING are read before the select list: its aliases are no names there (SQLite would take them).
             _selectAliases = new HashSet<string>(s.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value), StringComparer.OrdinalIgnoreCase);
             try
@@ -172,21 +190,172 @@ sealed class Translator
             finally { _rolledUp = rolled; }
             if (s.HavingClause != null) sb.Append(" HAVING ").Append(Bool(s.HavingClause.SearchCondition));
             _selectAliases = null;
+            if (lift != null) return Lifted(s, lift, sb.ToString(), outerElems);
             sb.Append(OrderBy(s.OrderByClause, false));
-            sb.Append(Top(s.TopRowFilter));
+            sb.Append(Top(s.TopRowFilter, sb.ToString()));
             sb.Append(Offset(s.OffsetClause));
             return sb.ToString();
         }
-        finally { _scopes.Pop(); _selectAliases = outerAliases; }
+        finally { _scopes.Pop(); _selectAliases = outerAliases; _rollupScope = outerRollupScope; }
     }
 
-    string Top(TopRowFilter top)
+    // ---------- aggregates of a grouped query inside its subqueries ----------
+
+    /// <summary>What a grouped query computes per group for the subqueries of its select list that use its aggregates.</summary>
+    sealed class Lift
+    {
+        public readonly HashSet<SelectScalarExpression> Elements = new();                       // computed over the groups
+        public readonly List<ScalarExpression> Atoms = new();                                    // computed per group, as __a#
+        public readonly Dictionary<ScalarExpression, (int Index, SqlType Type)> Columns = new(ReferenceEqualityComparer.Instance);
+    }
+
+    static readonly HashSet<string> Aggregates = new(StringComparer.OrdinalIgnoreCase) { "COUNT", "COUNT_BIG", "SUM", "AVG", "MAX", "MIN", "GROUPING" };
+
+    /// <summary>
+    /// A select-list item whose subquery uses an aggregate of this query's own rows (SELECT (SELECT n FROM Z WHERE
+    /// Z.k = MAX(t.k)) ... GROUP BY ...) can't be run by SQLite as written: the query then runs in two steps, the groups
+    /// first with those aggregates and the item's other per-group parts as columns, then the items over them. Null when
+    /// no item needs it.
+    /// </summary>
+    Lift FindLift(QuerySpecification s)
+    {
+        Lift lift = null;
+        foreach (var se in s.SelectElements.OfType<SelectScalarExpression>())
+        {
+            var f = new LiftFinder(this);
+            se.Expression.Accept(f);
+            if (!f.OuterAggregate) continue;
+            lift ??= new Lift();
+            lift.Elements.Add(se);
+            foreach (var a in f.Atoms) if (!lift.Atoms.Contains(a)) lift.Atoms.Add(a);
+        }
+        if (lift == null || s.OrderByClause == null) return lift;
+        var names = new HashSet<string>(s.SelectElements.OfType<SelectScalarExpression>().Select(e => e.ColumnName?.Value ?? (e.Expression as ColumnReferenceExpression)?.MultiPartIdentifier?.Identifiers.Last().Value).Where(x => x != null), StringComparer.OrdinalIgnoreCase);
+        foreach (var o in s.OrderByClause.OrderByElements)
+        {
+            var f = new LiftFinder(this);
+            o.Expression.Accept(f);
+            foreach (var a in f.Atoms)
+                if (!(a is ColumnReferenceExpression c && c.MultiPartIdentifier.Identifiers.Count == 1 && names.Contains(c.MultiPartIdentifier.Identifiers[0].Value)) && !lift.Atoms.Contains(a))
+                    lift.Atoms.Add(a);
+        }
+        return lift;
+    }
+
+    Dictionary<ScalarExpression, (int Index, SqlType Type)> _atoms;   // while reading the items of a lifted query: its per-group parts (__a#)
+
+    string Lifted(QuerySpecification s, Lift lift, string inner, List<string> outerElems)
+    {
+        var savedAtoms = _atoms; var rolled = _rolledUp;
+        _atoms = lift.Columns; _rolledUp = null;
+        try
+        {
+            var items = s.SelectElements.Select((e, i) => outerElems[i] ?? Expr(((SelectScalarExpression)e).Expression) + " AS " + Q(((SelectScalarExpression)e).ColumnName?.Value ?? "__c" + i));
+            string sql = "SELECT " + (s.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + string.Join(", ", items) + " FROM (" + inner + ") AS \"__l\""
+                   + OrderBy(s.OrderByClause, false);
+            return sql + Top(s.TopRowFilter, sql) + Offset(s.OffsetClause);
+        }
+        finally { _atoms = savedAtoms; _rolledUp = rolled; }
+    }
+
+    /// <summary>Finds in an expression the aggregates and columns of the query's own rows, also inside its subqueries.</summary>
+    sealed class LiftFinder : TSqlFragmentVisitor
+    {
+        readonly Translator _t;
+        readonly Stack<List<(string Alias, string Table, HashSet<string> Cols)>> _own = new();   // the sources of each subquery level
+        public readonly List<ScalarExpression> Atoms = new();
+        public bool OuterAggregate;
+
+        public LiftFinder(Translator t) { _t = t; }
+
+        public override void ExplicitVisit(QuerySpecification node)
+        {
+            var own = new List<(string, string, HashSet<string>)>();
+            if (node.FromClause != null) foreach (var r in node.FromClause.TableReferences) Sources(r, own);
+            _own.Push(own);
+            base.ExplicitVisit(node);
+            _own.Pop();
+        }
+
+        public override void ExplicitVisit(FunctionCall node)
+        {
+            if (node.OverClause == null && node.CallTarget == null && Aggregates.Contains(node.FunctionName.Value))
+            {
+                if (_own.Count == 0) { Atoms.Add(node); return; }
+                var refs = new ColumnFinder();
+                node.Accept(refs);
+                if (refs.Found.Count > 0 && refs.Found.All(c => !Own(c))) { Atoms.Add(node); OuterAggregate = true; return; }
+            }
+            base.ExplicitVisit(node);
+        }
+
+        public override void ExplicitVisit(ColumnReferenceExpression node)
+        {
+            if (node.ColumnType == ColumnType.Regular && (_own.Count == 0 || !Own(node))) Atoms.Add(node);
+        }
+
+        /// <summary>True when a column names a source of the subquery (or of one inside it); unknown columns count as its own.</summary>
+        bool Own(ColumnReferenceExpression c)
+        {
+            var ids = c.MultiPartIdentifier.Identifiers;
+            string col = ids[^1].Value, q = ids.Count > 1 ? ids[^2].Value : null;
+            return _own.Any(level => level.Any(x => q != null
+                ? q.Equals(x.Alias, StringComparison.OrdinalIgnoreCase) || q.Equals(x.Table, StringComparison.OrdinalIgnoreCase)
+                : x.Cols == null || x.Cols.Contains(col)));
+        }
+
+        void Sources(TableReference r, List<(string, string, HashSet<string>)> own)
+        {
+            switch (r)
+            {
+                case NamedTableReference nt:
+                {
+                    var (_, cat, table) = _t.TableName(nt.SchemaObject);
+                    var def = cat == null ? null : _t._engine.TableDef(cat, table);
+                    own.Add((nt.Alias?.Value ?? table, table, def == null ? null : new HashSet<string>(def.Columns.Select(x => x.Name), StringComparer.OrdinalIgnoreCase)));
+                    break;
+                }
+                case JoinTableReference j: Sources(j.FirstTableReference, own); Sources(j.SecondTableReference, own); break;
+                case JoinParenthesisTableReference p: Sources(p.Join, own); break;
+                case TableReferenceWithAlias a: own.Add((a.Alias?.Value, null, null)); break;
+            }
+        }
+    }
+
+    static bool HasAggregate(QuerySpecification q)
+    {
+        var f = new AggregateFinder();
+        foreach (var e in q.SelectElements) e.Accept(f);
+        q.HavingClause?.Accept(f);
+        return f.Found;
+    }
+
+    /// <summary>Finds an aggregate of the query itself (not of its subqueries).</summary>
+    sealed class AggregateFinder : TSqlFragmentVisitor
+    {
+        public bool Found;
+        public override void ExplicitVisit(QuerySpecification node) { }
+        public override void ExplicitVisit(FunctionCall node)
+        {
+            if (node.OverClause == null && node.CallTarget == null && Aggregates.Contains(node.FunctionName.Value)) Found = true;
+            else base.ExplicitVisit(node);
+        }
+    }
+
+    sealed class ColumnFinder : TSqlFragmentVisitor
+    {
+        public readonly List<ColumnReferenceExpression> Found = new();
+        public override void ExplicitVisit(ColumnReferenceExpression node) { if (node.ColumnType == ColumnType.Regular) Found.Add(node); }
+    }
+
+    /// <summary>TOP as LIMIT; TOP n PERCENT takes CEILING(n * rows / 100) rows of the query (its text without TOP).</summary>
+    string Top(TopRowFilter top, string query)
     {
         if (top == null) return "";
         if (top.Percent)
         {
             if (top.Expression is IntegerLiteral il && il.Value == "100" || top.Expression is ParenthesisExpression { Expression: IntegerLiteral { Value: "100" } }) return "";
-            throw new SqlError(102, "TOP ... PERCENT is not supported.");
+            return " LIMIT (SELECT CAST(tsql_ceiling(" + Expr(top.Expression) + " * COUNT(*) / 100.0) AS INTEGER) FROM (" + query + "))";
         }
         return " LIMIT " + Expr(top.Expression);
     }
@@ -206,8 +375,8 @@ sealed class Translator
 
     /// <summary>
     /// GROUP BY ... WITH ROLLUP as the union of its grouping levels; GROUPING(col) is 1 on rows where col is rolled up.
-    /// With ORDER BY, each level also carries every grouped expression (__g#) and its GROUPING flag (__r#) as hidden
-    /// columns, so the outer query can order by them; the visible columns are __v# inside.
+    /// With ORDER BY, each level also computes every ORDER BY term (__o#) as a hidden column, as it computes its select
+    /// list (GROUPING(), rolled-up columns, aggregates); the outer query orders by them. Visible columns are __v# inside.
     /// </summary>
     string Rollup(QuerySpecification s, out List<OutColumn> cols)
     {
@@ -220,6 +389,18 @@ sealed class Translator
         bool ordered = s.OrderByClause != null;
         var names = s.SelectElements.Select(e => e is SelectScalarExpression se ? se.ColumnName?.Value ?? (se.Expression is ColumnReferenceExpression cr && cr.ColumnType == ColumnType.Regular ? cr.MultiPartIdentifier.Identifiers.Last().Value : "") : null).ToList();
         static IdentifierOrValueExpression Name(string n) => new() { Identifier = new Identifier { Value = n } };
+        // Each ORDER BY term: a position or an output column's name orders by that column, anything else by a hidden column.
+        var order = new List<string>();
+        var hidden = new List<ScalarExpression>();
+        if (ordered)
+            foreach (var e in s.OrderByClause.OrderByElements)
+            {
+                int v = e.Expression is IntegerLiteral il ? int.Parse(il.Value, CultureInfo.InvariantCulture) - 1
+                    : e.Expression is ColumnReferenceExpression { MultiPartIdentifier.Identifiers.Count: 1 } oc ? names.FindIndex(n => oc.MultiPartIdentifier.Identifiers[0].Value.Equals(n, StringComparison.OrdinalIgnoreCase)) : -1;
+                if (v < 0) { v = hidden.Count; hidden.Add(e.Expression); order.Add(Q("__o" + v)); }
+                else order.Add(Q("__v" + v));
+                if (e.SortOrder == SortOrder.Descending) order[^1] += " DESC";
+            }
         var parts = new List<string>();
         cols = null;
         var saved = _rolledUp;
@@ -230,43 +411,51 @@ sealed class Translator
             var copy = new QuerySpecification { UniqueRowFilter = s.UniqueRowFilter, FromClause = s.FromClause, WhereClause = s.WhereClause, HavingClause = s.HavingClause };
             for (int i = 0; i < s.SelectElements.Count; i++)
                 copy.SelectElements.Add(ordered && s.SelectElements[i] is SelectScalarExpression se ? new SelectScalarExpression { Expression = se.Expression, ColumnName = Name("__v" + i) } : s.SelectElements[i]);
-            if (ordered)
-                for (int j = 0; j < groups.Count; j++)
-                {
-                    copy.SelectElements.Add(new SelectScalarExpression { Expression = j < level ? groups[j] : new NullLiteral(), ColumnName = Name("__g" + j) });
-                    copy.SelectElements.Add(new SelectScalarExpression { Expression = new IntegerLiteral { Value = j < level ? "0" : "1" }, ColumnName = Name("__r" + j) });
-                }
+            for (int k = 0; k < hidden.Count; k++)
+                copy.SelectElements.Add(new SelectScalarExpression { Expression = hidden[k], ColumnName = Name("__o" + k) });
             if (level > 0)
             {
                 copy.GroupByClause = new GroupByClause();
                 foreach (var g in groups.Take(level)) copy.GroupByClause.GroupingSpecifications.Add(new ExpressionGroupingSpecification { Expression = g });
             }
+            else if (!HasAggregate(copy))
+            {
+                // The grand total is one row also when the select list holds no aggregate: all rows in one group.
+                copy.GroupByClause = new GroupByClause();
+                copy.GroupByClause.GroupingSpecifications.Add(new ExpressionGroupingSpecification { Expression = new StringLiteral { Value = "" } });
+            }
+            _rollupMember = copy;
             try { parts.Add(QuerySpec(copy, out var c, false)); cols ??= c; }
-            finally { _rolledUp = saved; }
+            finally { _rolledUp = saved; _rollupMember = null; }
         }
         string sql = string.Join(" UNION ALL ", parts);
         if (!ordered) return sql;
         cols = cols.Take(s.SelectElements.Count).ToList();
         for (int i = 0; i < cols.Count; i++) if (names[i] != null) cols[i].Name = names[i];
         var outer = cols.Select((c, i) => names[i] == null ? Q(c.Name) : Q("__v" + i) + " AS " + Q(names[i].Length == 0 ? "__c" + i : names[i]));
-        _rollupOrder = groups.Select((g, j) => (Key: ExprKey(g), j)).GroupBy(x => x.Key).ToDictionary(x => x.Key, x => x.First().j);
-        try
-        {
-            return "SELECT " + string.Join(", ", outer) + " FROM (" + sql + ") ORDER BY " + string.Join(", ", s.OrderByClause.OrderByElements.Select(e =>
-                (_rollupOrder.TryGetValue(ExprKey(e.Expression), out int j) ? Q("__g" + j) : Expr(e.Expression)) + (e.SortOrder == SortOrder.Descending ? " DESC" : "")));
-        }
-        finally { _rollupOrder = null; }
+        return "SELECT " + string.Join(", ", outer) + " FROM (" + sql + ") ORDER BY " + string.Join(", ", order);
     }
 
     HashSet<string> _rolledUp;
+    QuerySpecification _rollupMember;         // the level of a rollup about to be read
+    List<Source> _rollupScope;                // the sources of the level being read
+
+    /// <summary>True when a column names a source of a subquery inside the rollup level, not the level's own (grouped) rows.</summary>
+    bool SubqueryColumn(IList<Identifier> ids)
+    {
+        if (_rollupScope == null || _scopes.Count == 0 || ReferenceEquals(_scopes.Peek(), _rollupScope)) return false;
+        string col = ids[^1].Value, q = ids.Count > 1 ? ids[^2].Value : null;
+        return _scopes.Peek().Where(x => !_rollupScope.Contains(x)).Any(x => q != null
+            ? q.Equals(x.Alias, StringComparison.OrdinalIgnoreCase) || q.Equals(x.Table, StringComparison.OrdinalIgnoreCase)
+            : x.Has(col));
+    }
     HashSet<string> _selectAliases;           // while in WHERE / GROUP BY / HAVING: the select list's aliases
-    Dictionary<string, int> _rollupOrder;     // the ORDER BY of a rollup: grouped expression -> its hidden columns' number
 
     /// <summary>How a grouped expression is known: a column by its name, anything else by its text.</summary>
     static string ExprKey(ScalarExpression e)
     {
         if (e is ColumnReferenceExpression c) return c.MultiPartIdentifier.Identifiers.Last().Value.ToLowerInvariant();
-        if (e.ScriptTokenStream == null || e.FirstTokenIndex < 0) return e.ToString();
+        if (e.ScriptTokenStream == null || e.FirstTokenIndex < 0) return null;
         var sb = new StringBuilder();
         for (int i = e.FirstTokenIndex; i <= e.LastTokenIndex; i++)
             if (e.ScriptTokenStream[i].TokenType != TSqlTokenType.WhiteSpace) sb.Append(e.ScriptTokenStream[i].Text);
@@ -396,6 +585,9 @@ sealed class Translator
 
     public string Expr(ScalarExpression e)
     {
+        if (_atoms != null && e != null && _atoms.TryGetValue(e, out var atom)) return Q("__a" + atom.Index);
+        // A grouping expression (not a plain column) that is rolled up on this level of a rollup.
+        if (_rolledUp != null && e is not (ColumnReferenceExpression or Microsoft.SqlServer.TransactSql.ScriptDom.Literal or null) && _rolledUp.Contains(ExprKey(e))) return "NULL";
         switch (e)
         {
             case null: return "NULL";
@@ -428,12 +620,18 @@ sealed class Translator
             case CastCall ca: return Convert(ca.DataType, ca.Parameter, null);
             case TryCastCall tca: return Convert(tca.DataType, tca.Parameter, null);
             case SearchedCaseExpression sc:
-                return "CASE" + string.Concat(sc.WhenClauses.Select(w => " WHEN " + Bool(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
-                       + (sc.ElseExpression != null ? " ELSE " + Expr(sc.ElseExpression) : "") + " END";
+            {
+                var t = TypeOf(sc);
+                return "CASE" + string.Concat(sc.WhenClauses.Select(w => " WHEN " + Bool(w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
+                       + (sc.ElseExpression != null ? " ELSE " + Branch(sc.ElseExpression, t) : "") + " END";
+            }
             case SimpleCaseExpression sc2:
-                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
-                       + (sc2.ElseExpression != null ? " ELSE " + Expr(sc2.ElseExpression) : "") + " END";
-            case CoalesceExpression co: return "COALESCE(" + string.Join(", ", co.Expressions.Select(Expr)) + ")";
+            {
+                var t = TypeOf(sc2);
+                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
+                       + (sc2.ElseExpression != null ? " ELSE " + Branch(sc2.ElseExpression, t) : "") + " END";
+            }
+            case CoalesceExpression co: { var t = TypeOf(co); return "COALESCE(" + string.Join(", ", co.Expressions.Select(x => Branch(x, t))) + ")"; }
             case NullIfExpression ni: return "NULLIF(" + Expr(ni.FirstExpression) + ", " + Expr(ni.SecondExpression) + ")";
             case IIfCall iif: return "CASE WHEN " + Bool(iif.Predicate) + " THEN " + Expr(iif.ThenExpression) + " ELSE " + Expr(iif.ElseExpression) + " END";
             case ScalarSubquery sq:
@@ -448,6 +646,8 @@ sealed class Translator
                     _ => Lit(_session.User)
                 };
             case DefaultLiteral: return "DEFAULT";
+            case IdentityFunctionCall idf:   // SELECT ... INTO: the rows numbered as they come
+                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER () - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
             default:
                 throw new SqlError(102, "Unsupported expression " + e.GetType().Name);
         }
@@ -457,8 +657,7 @@ sealed class Translator
     {
         if (c.ColumnType == ColumnType.Wildcard) return "*";
         var ids = c.MultiPartIdentifier.Identifiers;
-        if (_rolledUp != null && _rolledUp.Contains(ids.Last().Value.ToLowerInvariant())) return "NULL";
-        if (_rollupOrder != null) return _rollupOrder.TryGetValue(ids.Last().Value.ToLowerInvariant(), out int g) ? Q("__g" + g) : Q(ids.Last().Value);
+        if (_rolledUp != null && _rolledUp.Contains(ids.Last().Value.ToLowerInvariant()) && !SubqueryColumn(ids)) return "NULL";
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
@@ -509,7 +708,7 @@ sealed class Translator
     string ConvertSql(SqlType t, ScalarExpression v, ScalarExpression style)
     {
         var from = TypeOf(v);
-        return "tsql_convert(" + Lit(t.ToString()) + ", " + Expr(v) + ", " + (style == null ? "NULL" : Expr(style)) + ", " + (from != null && from.IsDate ? "1" : "0") + ")";
+        return "tsql_convert(" + Lit(t.ToString()) + ", " + Expr(v) + ", " + (style == null ? "NULL" : Expr(style)) + ", " + (from == null ? "0" : from.IsDate ? "1" : Lit(from.ToString())) + ")";
     }
 
     public static SqlType TypeRef(DataTypeReference dt)
@@ -536,7 +735,7 @@ sealed class Translator
         }
         string over = f.OverClause != null ? Over(f.OverClause) : "";
         // An aggregate reads the rows' own values, also of a rolled-up column.
-        if (name is "COUNT" or "SUM" or "AVG" or "MAX" or "MIN" && _rolledUp != null)
+        if (name is "COUNT" or "SUM" or "AVG" or "MAX" or "MIN" && _rolledUp != null && _scopes.Count > 0 && ReferenceEquals(_scopes.Peek(), _rollupScope))
         {
             var rolled = _rolledUp;
             _rolledUp = null;
@@ -585,7 +784,6 @@ sealed class Translator
             case "DB_NAME": return Lit(_session.Database);
             case "USER_NAME": case "SUSER_SNAME": case "SUSER_NAME": case "CURRENT_USER": return Lit(_session.User);
             case "GROUPING":
-                if (_rollupOrder != null) return _rollupOrder.TryGetValue(ExprKey(a[0]), out int g) ? Q("__r" + g) : "0";
                 return _rolledUp != null && _rolledUp.Contains(ExprKey(a[0])) ? "1" : "0";
             case "COUNT":
                 if (a.Count == 1 && a[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard }) return "count(*)" + over;
@@ -657,8 +855,8 @@ sealed class Translator
                     try { list = Query(ip.Subquery.QueryExpression, out _); }
                     finally { _scopes.Pop(); }
                 }
-                else list = string.Join(", ", ip.Values.Select(v => DateSide(ip.Expression, v)));
-                return Expr(ip.Expression) + (ip.NotDefined ? " NOT IN (" : " IN (") + list + ")";
+                else list = string.Join(", ", ip.Values.Select(v => Side(ip.Expression, v)));
+                return Target(ip.Expression, ip.Values) + (ip.NotDefined ? " NOT IN (" : " IN (") + list + ")";
             }
             case LikePredicate lp:
             {
@@ -674,9 +872,9 @@ sealed class Translator
             }
             case BooleanTernaryExpression t:
             {
-                string x = Expr(t.FirstExpression);
+                string x = Target(t.FirstExpression, new[] { t.SecondExpression, t.ThirdExpression });
                 return "(" + x + (t.TernaryExpressionType == BooleanTernaryExpressionType.NotBetween ? " NOT BETWEEN " : " BETWEEN ")
-                       + DateSide(t.FirstExpression, t.SecondExpression) + " AND " + DateSide(t.FirstExpression, t.ThirdExpression) + ")";
+                       + Side(t.FirstExpression, t.SecondExpression) + " AND " + Side(t.FirstExpression, t.ThirdExpression) + ")";
             }
             default:
                 throw new SqlError(102, "Unsupported condition " + b.GetType().Name);
@@ -696,11 +894,18 @@ sealed class Translator
         return l + op + r;
     }
 
-    string DateSide(ScalarExpression target, ScalarExpression v)
+    /// <summary>A value compared with the target (IN, BETWEEN): read as a date or a number when the target is one and the value is not.</summary>
+    string Side(ScalarExpression target, ScalarExpression v)
     {
-        var t = TypeOf(target);
-        return t != null && t.IsDate && (TypeOf(v) is not { IsDate: true }) ? "tsql_convert('datetime', " + Expr(v) + ", NULL, 0)" : Expr(v);
+        var t = TypeOf(target); var tv = TypeOf(v);
+        if (t != null && t.IsDate && tv is not { IsDate: true }) return "tsql_convert('datetime', " + Expr(v) + ", NULL, 0)";
+        if (t is { IsNumeric: true } && tv is { IsString: true }) return "tsql_num(" + Expr(v) + ")";
+        return Expr(v);
     }
+
+    /// <summary>The target of IN / BETWEEN: text read as a number when it is compared with numbers.</summary>
+    string Target(ScalarExpression target, IEnumerable<ScalarExpression> values) =>
+        TypeOf(target) is { IsString: true } && values.Any(v => TypeOf(v) is { IsNumeric: true }) ? "tsql_num(" + Expr(target) + ")" : Expr(target);
 
     // ---------- UPDATE / DELETE helpers ----------
 
@@ -711,6 +916,10 @@ sealed class Translator
         return string.Join(", ", f.TableReferences.Select(TableRef));
     }
 
+    /// <summary>Adds the UPDATE target that its FROM does not name to the FROM's sources.</summary>
+    public void AddSource(TableDef def) =>
+        _scopes.Peek().Add(new Source { Alias = def.Name, Catalog = def.Catalog, Table = def.Name, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
+
     /// <summary>Puts the UPDATE/DELETE target table in scope, so its columns' types are known.</summary>
     public void PushTarget(TableDef def)
     {
@@ -719,9 +928,23 @@ sealed class Translator
 
     // ---------- types ----------
 
+    /// <summary>The type of highest precedence (dates, float, decimal and money, integers, text); the first of equals; null when none is known.</summary>
+    static SqlType Highest(IEnumerable<SqlType> types)
+    {
+        static int Rank(SqlType t) => t.IsDate ? 5 : t.IsFloat ? 4 : t.IsExact ? 3 : t.IsInteger ? 2 : 1;
+        SqlType best = null;
+        foreach (var t in types) if (t != null && (best == null || Rank(t) > Rank(best))) best = t;
+        return best;
+    }
+
+    /// <summary>A branch of CASE / COALESCE: text read as a number when the whole is a number.</summary>
+    string Branch(ScalarExpression e, SqlType result) =>
+        result is { IsNumeric: true } && TypeOf(e) is { IsString: true } ? "tsql_num(" + Expr(e) + ")" : Expr(e);
+
     /// <summary>The T-SQL type of an expression where it can be told from the query; null when not known.</summary>
     public SqlType TypeOf(ScalarExpression e)
     {
+        if (_atoms != null && e != null && _atoms.TryGetValue(e, out var atom)) return atom.Type;
         switch (e)
         {
             case ColumnReferenceExpression c when c.ColumnType == ColumnType.Regular:
@@ -754,10 +977,11 @@ sealed class Translator
             case ConvertCall cc: return TypeRef(cc.DataType);
             case CastCall ca: return TypeRef(ca.DataType);
             case TryConvertCall tc: return TypeRef(tc.DataType);
+            case IdentityFunctionCall idf: return TypeRef(idf.DataType);
             case LeftFunctionCall or RightFunctionCall: return SqlType.NVarChar;
-            case SearchedCaseExpression sc: return sc.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc.ElseExpression)).FirstOrDefault(t => t != null);
-            case SimpleCaseExpression sc2: return sc2.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc2.ElseExpression)).FirstOrDefault(t => t != null);
-            case CoalesceExpression co: return co.Expressions.Select(TypeOf).FirstOrDefault(t => t != null);
+            case SearchedCaseExpression sc: return Highest(sc.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc.ElseExpression)));
+            case SimpleCaseExpression sc2: return Highest(sc2.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc2.ElseExpression)));
+            case CoalesceExpression co: return Highest(co.Expressions.Select(TypeOf));
             case NullIfExpression ni: return TypeOf(ni.FirstExpression);
             case IIfCall iif: return TypeOf(iif.ThenExpression) ?? TypeOf(iif.ElseExpression);
             case ScalarSubquery sq when sq.QueryExpression is QuerySpecification qs && qs.SelectElements.Count == 1 && qs.SelectElements[0] is SelectScalarExpression se:

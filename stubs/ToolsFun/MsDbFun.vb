@@ -123,10 +123,12 @@ Namespace ToolsFun
 
         ''' <summary>
         ''' Runs the command on Conn/Transaction when given, else on the command's own connection, else on a new default one.
-        ''' A connection that was closed is opened for the call and closed again after it.
+        ''' A closed Conn of the caller is opened and left open for the calls that follow on it (its #tables stay); the caller
+        ''' closes it. Any other connection that was closed is opened for the call and closed again after it.
         ''' </summary>
         Private Sub Run(ByVal Cmd As SqlCommand, ByVal Conn As SqlConnection, ByVal Transaction As SqlTransaction, ByVal TimeOut As Integer, ByVal work As Action(Of SqlCommand))
             If Conn Is Nothing AndAlso Transaction IsNot Nothing Then Conn = Transaction.Connection
+            Dim callersConn As Boolean = Conn IsNot Nothing
             If Conn IsNot Nothing Then
                 Cmd.Connection = Conn
                 Cmd.Transaction = Transaction
@@ -139,7 +141,7 @@ Namespace ToolsFun
             Try
                 work(Cmd)
             Finally
-                If opened Then Cmd.Connection.Close()
+                If opened AndAlso Not callersConn Then Cmd.Connection.Close()
             End Try
         End Sub
     End Module
