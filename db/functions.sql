@@ -76,3 +76,107 @@ BEGIN
     RETURN
 END
 GO
+-- The trip days of one payment for the travel-expense sheet (027 ReportTrl): the first and the last
+-- day of the detail rows of its trips as ROC dates, e.g. 113/03/05~113/03/07, or the one day when
+-- they are the same. The payment is matched on its previous pay number when one is set.
+CREATE FUNCTION dbo.fn_GetFullTrlDateForGen01Rpt (@acmYear smallint, @acmNo int, @acpPayYear smallint, @acpPayNo smallint)
+RETURNS nvarchar(100)
+AS
+BEGIN
+    DECLARE @sDate datetime, @eDate datetime
+    SELECT @sDate = MIN(T.acdTrlDate), @eDate = MAX(ISNULL(T.acdTrlEDate, T.acdTrlDate))
+      FROM actPayTrl P
+      JOIN actPayDtlTrl T ON T.acmYear = P.acmYear AND T.acpTrlNo = P.acpTrlNo AND T.acmTrlNo = P.acmTrlNo
+     WHERE P.acmYear = @acmYear AND P.acmNo = @acmNo AND P.acpPayYear = @acpPayYear
+       AND ISNULL(P.acpPayNoPrv, P.acpPayNo) = @acpPayNo
+    IF @sDate = @eDate
+        RETURN dbo.WDateToCDate(@sDate)
+    RETURN dbo.WDateToCDate(@sDate) + '~' + dbo.WDateToCDate(@eDate)
+END
+GO
+-- The plan's name for the voucher (027 ReportTrl): in the code version of @Year, its parent's name
+-- and its own joined by '－', as the code lists give full names, or its own name at the top level.
+CREATE FUNCTION dbo.fn_GetFullPlanNameForGen01Rpt (@Year smallint, @PlanCode varchar(200))
+RETURNS nvarchar(800)
+AS
+BEGIN
+    DECLARE @Name nvarchar(800)
+    SELECT TOP 1 @Name = CASE WHEN C.plnPlanCode IS NULL THEN A.plnPlanName ELSE C.plnPlanName + N'－' + A.plnPlanName END
+      FROM codPlanCode A
+      LEFT JOIN codPlanCode C ON A.codCodeVer = C.codCodeVer AND A.plnPlanCode LIKE C.plnPlanCode + '_%' AND A.plnLevel = C.plnLevel + 1
+     WHERE A.codCodeVer = @Year AND A.plnPlanCode = @PlanCode
+    RETURN @Name
+END
+GO
+-- The outlay's name for the voucher (027 ReportTrl): in the code version of @Year, its parent's
+-- name and its own joined by '－', or its own name at the top level.
+CREATE FUNCTION dbo.fn_GetFullOulNameForGen01Rpt (@Year smallint, @OutlayCode varchar(200))
+RETURNS nvarchar(800)
+AS
+BEGIN
+    DECLARE @Name nvarchar(800)
+    SELECT TOP 1 @Name = CASE WHEN C.oulOutlayCode IS NULL THEN A.oulOutlayName ELSE C.oulOutlayName + N'－' + A.oulOutlayName END
+      FROM codOutlayCode A
+      LEFT JOIN codOutlayCode C ON A.codCodeVer = C.codCodeVer AND A.oulOutlayCode LIKE C.oulOutlayCode + '_%' AND A.oulLevel = C.oulLevel + 1
+     WHERE A.codCodeVer = @Year AND A.oulOutlayCode = @OutlayCode
+    RETURN @Name
+END
+GO
+-- An amount in capital numerals as a voucher writes it, in whole units with 元整: 12305 gives
+-- 壹萬貳仟參佰零伍元整, 101000 gives 壹拾萬壹仟元整, 100001000 gives 壹億零壹仟元整, 0 gives 零元整.
+CREATE FUNCTION dbo.f_num_chn (@num money)
+RETURNS nvarchar(100)
+AS
+BEGIN
+    DECLARE @s varchar(20), @r nvarchar(100), @i int, @len int, @d int, @p int, @zero int, @grp int
+    SET @s = CONVERT(varchar(20), CONVERT(bigint, ROUND(@num, 0)))
+    SET @len = LEN(@s)
+    SET @r = N''
+    SET @zero = 0
+    SET @grp = 0
+    SET @i = 1
+    WHILE @i <= @len
+    BEGIN
+        SET @d = CONVERT(int, SUBSTRING(@s, @i, 1))
+        SET @p = @len - @i
+        IF @d = 0
+            SET @zero = 1
+        ELSE
+        BEGIN
+            IF @zero = 1
+                SET @r = @r + N'零'
+            SET @r = @r + SUBSTRING(N'壹貳參肆伍陸柒捌玖', @d, 1)
+                + CASE @p % 4 WHEN 1 THEN N'拾' WHEN 2 THEN N'佰' WHEN 3 THEN N'仟' ELSE N'' END
+            SET @zero = 0
+            SET @grp = 1
+        END
+        IF @p % 4 = 0 AND @p > 0
+        BEGIN
+            IF @grp = 1
+            BEGIN
+                SET @r = @r + CASE @p / 4 WHEN 1 THEN N'萬' WHEN 2 THEN N'億' ELSE N'兆' END
+                SET @zero = 0
+            END
+            SET @grp = 0
+        END
+        SET @i = @i + 1
+    END
+    IF @r = N''
+        SET @r = N'零'
+    RETURN @r + N'元整'
+END
+GO
+-- One digit of an amount in whole units for the digit cells of a voucher: @pos 1 is the units
+-- digit, 2 the tens, and so on; '' where the amount has no digit at @pos (12305, 3 gives '3',
+-- 12305, 6 gives '').
+CREATE FUNCTION dbo.fn_GetMoneySingleDigital (@num money, @pos int)
+RETURNS varchar(1)
+AS
+BEGIN
+    DECLARE @s varchar(20)
+    SET @s = CONVERT(varchar(20), CONVERT(bigint, ROUND(@num, 0)))
+    IF @pos > LEN(@s)
+        RETURN ''
+    RETURN SUBSTRING(@s, LEN(@s) - @pos + 1, 1)
+END
+GO

@@ -721,7 +721,7 @@ CREATE TABLE [actPayDtlTrl] (
     [acvSubNo1] smallint NULL,
     [acmNoPrv] int NULL,
     [acpPayNoPrv] smallint NULL,
-    [acdTrlMetro] varchar(200) NULL,
+    [acdTrlMetro] money NULL,
     PRIMARY KEY ([acmYear], [acpTrlNo], [acmTrlNo], [acdNo])
 )
 GO
@@ -914,6 +914,7 @@ CREATE TABLE [actPayTrl] (
     [acpTransportation] nvarchar(400) NULL,
     [acpTrlProxyName] nvarchar(400) NULL,
     [acpTrlProxyExt] varchar(200) NULL,
+    [acpTrlSubMemo] nvarchar(400) NULL,
     PRIMARY KEY ([acmYear], [acpTrlNo], [acmTrlNo])
 )
 GO

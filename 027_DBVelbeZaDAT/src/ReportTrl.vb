@@ -111,6 +111,7 @@ Public Class ReportTrl
 
         Dim MyComm As New StringBuilder
         Dim MyParameters As DBBaseTool.ParameterCollection
+        If parDataQty = 0 Then parDataQty = 4
 
         With MyComm
             .Append(vbCrLf)
@@ -215,7 +216,7 @@ Public Class ReportTrl
             .Append("               FROM actPayTrlExchangeRate R WHERE R.acmYear=P.acmYear And R.acmTrlNo=P.acmTrlNo AND R.acpTrlNo=P.acpTrlNo)" & vbCrLf)
             .Append("           ,0) As [美金匯率] " & vbCrLf)
             .Append("		FROM actPayTrl P " & vbCrLf)
-            .Append("		JOIN actPayDtlTrl T ON P.acmYear=T.acmYear AND P.acpTrlNo=T.acpTrlNo" & vbCrLf)
+            .Append("		JOIN actPayDtlTrl T ON P.acmYear=T.acmYear AND P.acpTrlNo=T.acpTrlNo AND P.acmTrlNo=T.acmTrlNo" & vbCrLf)
             ' A payment is matched on its previous pay number when one is set and on its own
             ' number otherwise. The totals SELECT below uses the same filter, so both halves cover
             ' the same trips.
@@ -268,7 +269,7 @@ Public Class ReportTrl
             .Append("               FROM actPayTrlExchangeRate R WHERE R.acmYear=P.acmYear And R.acmTrlNo=P.acmTrlNo AND R.acpTrlNo=P.acpTrlNo)" & vbCrLf)
             .Append("           ,0) As [美金匯率] " & vbCrLf)
             .Append("		FROM actPayTrl P " & vbCrLf)
-            .Append("		JOIN actPayDtlTrl T ON P.acmYear=T.acmYear AND P.acpTrlNo=T.acpTrlNo" & vbCrLf)
+            .Append("		JOIN actPayDtlTrl T ON P.acmYear=T.acmYear AND P.acpTrlNo=T.acpTrlNo AND P.acmTrlNo=T.acmTrlNo" & vbCrLf)
             .Append("		Where P.acmYear=@parAcmYear And P.acmNo=@parAcmNo " & vbCrLf)
             .Append("		And P.acpPayYear=@parAcpPayYear And IsNull(P.acpPayNoPrv, P.acpPayNo)=@parAcpPayNo" & vbCrLf)
             .Append("		GROUP BY  P.acmYear, P.acmNo, P.acpPayYear, IsNull(P.acpPayNoPrv, P.acpPayNo),P.acmTrlNo,P.acpTrlNo" & vbCrLf)
@@ -514,8 +515,8 @@ Public Class ReportTrl
             .Append("	, dbo.fn_GetMoneySingleDigital(Sum(PV.acvMoney), 10) AS [D10]" & vbCrLf)
             .Append("FROM actPayVisa PV " & vbCrLf)
             .Append("  JOIN actPay P ON P.acmYear=PV.acmYear AND P.acmNo=ISNULL(PV.acmNoPrv, PV.acmNo)" & vbCrLf)
-            .Append("  LEFT JOIN actMain M ON M.acmYear=P.acmYear AND M.acmNo=P.acmNo" & vbCrLf)
             .Append("       AND P.acpPayYear=PV.acpPayYear AND P.acpPayNo=PV.acpPayNo" & vbCrLf)
+            .Append("  LEFT JOIN actMain M ON M.acmYear=P.acmYear AND M.acmNo=P.acmNo" & vbCrLf)
             .Append("Where P.acmYear=@parAcmYear And P.acmNo=@parAcmNo And P.acpPayYear=@parAcpPayYear And P.acpPayNo=@parAcpPayNo " & vbCrLf)
             ' Grouping keeps plan and outlay codes, so the total, the amount in words and the
             ' digit cells are per budget line, not for the whole payment.
