@@ -582,7 +582,7 @@ sealed class Engine
         foreach (var k in col.Constraints)
         {
             if (k is NullableConstraintDefinition nc && !nc.Nullable) sb.Append(" NOT NULL");
-            if (k is UniqueConstraintDefinition u) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
+            if (k is UniqueConstraintDefinition u && u.Columns.Count == 0) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
         }
         if (col.DefaultConstraint != null)
         {
@@ -597,8 +597,9 @@ sealed class Engine
         if (TableDef(cat, table) != null) throw new SqlError(2714, $"There is already an object named '{table}' in the database.");
         var def = new TableDef { Catalog = cat, Name = table };
         var parts = d.ColumnDefinitions.Select(col => ColumnSql(col, def, c)).ToList();
-        foreach (var k in d.TableConstraints)
-            if (k is UniqueConstraintDefinition u)
+        // A key with a column list is the table's, also when it is written after a column without a comma.
+        foreach (var k in d.TableConstraints.Concat(d.ColumnDefinitions.SelectMany(x => x.Constraints)))
+            if (k is UniqueConstraintDefinition u && u.Columns.Count > 0)
                 parts.Add((u.IsPrimaryKey ? "PRIMARY KEY (" : "UNIQUE (") + string.Join(", ", u.Columns.Select(x => Q(x.Column.MultiPartIdentifier.Identifiers.Last().Value))) + ")");
         string prefix = cat == "temp" ? "temp." : Q(cat) + ".";
         NonQuery("CREATE TABLE " + prefix + Q(table) + " (" + string.Join(", ", parts) + ")", c);
@@ -992,7 +993,7 @@ sealed class Engine
         Match x;
         if ((x = Regex.Match(m, @"no such table: (?:[^.'\s]+\.)?([^'\s]+)")).Success) return new SqlError(208, $"Invalid object name '{x.Groups[1].Value.Trim('\'', '"')}'.");
         if ((x = Regex.Match(m, @"no such column: ([^'\s]+)")).Success) return new SqlError(207, $"Invalid column name '{x.Groups[1].Value.Split('.').Last().Trim('"')}'.");
-        if ((x = Regex.Match(m, @"UNIQUE constraint failed: (?:\w+\.)?(\w+)")).Success) return new SqlError(2627, $"Violation of PRIMARY KEY constraint 'PK_{x.Groups[1].Value}'. Cannot insert duplicate key in object 'dbo.{x.Groups[1].Value}'.", 14);
+        if ((x = Regex.Match(m, @"UNIQUE constraint failed: ([^.\s]+)\.")).Success) return new SqlError(2627, $"Violation of PRIMARY KEY constraint 'PK_{x.Groups[1].Value}'. Cannot insert duplicate key in object 'dbo.{x.Groups[1].Value}'.", 14);
         if ((x = Regex.Match(m, @"NOT NULL constraint failed: (?:\w+\.)?(\w+)\.(\w+)")).Success) return new SqlError(515, $"Cannot insert the value NULL into column '{x.Groups[2].Value}', table '{x.Groups[1].Value}'; column does not allow nulls. INSERT fails.");
         if ((x = Regex.Match(m, @"Must add values for the following parameters: (@\w+)")).Success) return new SqlError(137, $"Must declare the scalar variable \"{x.Groups[1].Value}\".", 15);
         if ((x = Regex.Match(m, @"no such function: (\w+)")).Success) return new SqlError(195, $"'{x.Groups[1].Value}' is not a recognized built-in function name.", 15);
