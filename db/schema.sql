@@ -26,6 +26,7 @@ CREATE TABLE [actDtlExtra] (
 )
 GO
 CREATE TABLE [actDtlProd] (
+    [acdControlledItem] varchar(200) NULL,
     [acdMemo] nvarchar(400) NULL,
     [acdMoney] money NULL,
     [acdNo] smallint NULL,
@@ -584,9 +585,12 @@ CREATE TABLE [actPayAtt] (
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
+    [atdNameHtml] varchar(200) NULL,
     [atdNo] int NULL,
     [atkCode] varchar(200) NULL,
-    [atmCode] varchar(200) NULL
+    [atkName] nvarchar(400) NULL,
+    [atmCode] varchar(200) NULL,
+    [atmName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [actPayAttPaidFrom] (
@@ -2374,7 +2378,8 @@ CREATE TABLE [CodRankLevelName] (
     [ralName] nvarchar(400) NULL,
     [ralOrderNo] smallint NULL,
     [ralStopDate] datetime NULL,
-    [ralStopFlag] varchar(200) NULL
+    [ralStopFlag] varchar(200) NULL,
+    PRIMARY KEY ([ralCode])
 )
 GO
 CREATE TABLE [codRankName] (
@@ -3434,8 +3439,12 @@ CREATE TABLE [rmtMediaFileMain] (
 )
 GO
 CREATE TABLE [seaBaseFieldData] (
+    [seaCateCode] varchar(200) NULL,
+    [seaFieldName] varchar(100) NULL,
     [seaFieldNo] int NULL,
+    [seaFieldSQL] varchar(2000) NULL,
     [seaGroupFlag] varchar(200) NULL,
+    [seaGroupTag] varchar(20) NULL,
     [seaLevel] smallint NULL,
     [seaOrderFlag] varchar(200) NULL,
     [seaSelectFlag] varchar(200) NULL,
@@ -3444,6 +3453,8 @@ CREATE TABLE [seaBaseFieldData] (
 )
 GO
 CREATE TABLE [seaRuleData] (
+    [srdSelectValue] varchar(200) NULL,
+    [srdUnSelectValue] varchar(200) NULL,
     [srmBgtDepCode] varchar(200) NULL,
     [srmNo] int NULL,
     [srmTeamCode] varchar(200) NULL,
@@ -3588,6 +3599,13 @@ CREATE TABLE [VZHireType] (
     [hirename] nvarchar(400) NULL,
     [hireno] int NULL
 )
+GO
+-- The accounting database's yearly tables, which the case-status query (016) names bare.
+CREATE SYNONYM [Y113_AccExch] FOR [AccSys].[dbo].[Y113_AccExch]
+GO
+CREATE SYNONYM [Y113_AccMain] FOR [AccSys].[dbo].[Y113_AccMain]
+GO
+CREATE SYNONYM [Y113_AccName] FOR [AccSys].[dbo].[Y113_AccName]
 GO
 CREATE TABLE [z_trldatamain] (
     [acptrlabsenceno] int NULL,
