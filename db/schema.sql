@@ -582,6 +582,9 @@ CREATE TABLE [actPayAtt] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmYear] smallint NULL,
+    [acpAttContent] nvarchar(max) NULL,
+    [acpAttMemo] nvarchar(400) NULL,
+    [acpAttOrderNo] smallint NULL,
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
@@ -590,7 +593,8 @@ CREATE TABLE [actPayAtt] (
     [atkCode] varchar(200) NULL,
     [atkName] nvarchar(400) NULL,
     [atmCode] varchar(200) NULL,
-    [atmName] nvarchar(400) NULL
+    [atmName] nvarchar(400) NULL,
+    [attNo] smallint NULL
 )
 GO
 CREATE TABLE [actPayAttPaidFrom] (
@@ -1428,6 +1432,7 @@ CREATE TABLE [AttDtlData] (
     [atdName] nvarchar(400) NULL,
     [atdNameHtml] varchar(200) NULL,
     [atdNo] int NULL,
+    [atdOrderNo] smallint NULL,
     [atmCode] varchar(200) NULL
 )
 GO
@@ -1439,7 +1444,8 @@ GO
 CREATE TABLE [attKind] (
     [atkAtiCode] varchar(200) NULL,
     [atkCode] varchar(200) NULL,
-    [atkName] nvarchar(400) NULL
+    [atkName] nvarchar(400) NULL,
+    [atkOrderNo] smallint NULL
 )
 GO
 CREATE TABLE [AttMain] (
@@ -1447,6 +1453,7 @@ CREATE TABLE [AttMain] (
     [atmCode] varchar(200) NULL,
     [atmCreateDate] datetime NULL,
     [atmName] nvarchar(400) NULL,
+    [atmOrderNo] smallint NULL,
     [atmStopDate] datetime NULL,
     [atmStopFlag] varchar(200) NULL
 )

@@ -68,11 +68,11 @@ Public Class ActMainAtt
         Parameters.Add(DirectCast(parDbCtl, IDataParameter))
 
         parDbCtl = New SqlParameter("@parOldAcmNo1", SqlDbType.SmallInt)
-        parDbCtl.Value = IIf(parOldAcmNo1 > 0, parOldAcmNo1, IIf(parAcmNo1 > 0, parAcmNo1, SqlTypes.SqlInt16.Null))
+        parDbCtl.Value = IIf(parOldAcmNo1 > 0, parOldAcmNo1, IIf(parAcmNo1 > -1, parAcmNo1, SqlTypes.SqlInt16.Null))
         Parameters.Add(DirectCast(parDbCtl, IDataParameter))
 
         parDbCtl = New SqlParameter("@parAcmNo1", SqlDbType.SmallInt)
-        parDbCtl.Value = IIf(parAcmNo1 > 0, parAcmNo1, SqlTypes.SqlInt16.Null)
+        parDbCtl.Value = IIf(parAcmNo1 > -1, parAcmNo1, SqlTypes.SqlInt16.Null)
         Parameters.Add(DirectCast(parDbCtl, IDataParameter))
 
         parDbCtl = New SqlParameter("@parOldAttNo", SqlDbType.SmallInt)

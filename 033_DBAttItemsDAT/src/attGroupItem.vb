@@ -263,7 +263,7 @@ Public Class attGroupItem
         If parSelectTxt <> Nothing Then
             wSqlTxt = parSelectTxt & vbCrLf
         Else
-            wSqlTxt = " Select Distinct  atkCode, atkName, atmCode,  atmName,  atdNo,  atdName  " & vbCrLf
+            wSqlTxt = " Select Distinct  atkCode, atkName, atmCode,  atmName,  atdNo,  atdNameHtml  " & vbCrLf
         End If
 
         wSqlTxt += " From ( " & vbCrLf & _
