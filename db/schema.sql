@@ -173,7 +173,6 @@ CREATE TABLE [actMain] (
     [acmExt] varchar(200) NULL,
     [acmFimPK] varchar(200) NULL,
     [acmFormName] nvarchar(400) NULL,
-    [acmNo1] smallint NULL,
     [acmPayeeNo] int NULL,
     [acmTrlAppCode] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo])
