@@ -49,6 +49,8 @@ CREATE TABLE [Y113_AccMain] (
     [F_VouKind] smallint NOT NULL,
     [F_MakeCode] varchar(200) NULL,
     [F_MakeDate] varchar(200) NULL,
+    [F_PassCode] varchar(200) NULL,
+    [F_PassDate] varchar(200) NULL,
     PRIMARY KEY ([PK_MainNo], [F_VouKind])
 )
 GO

@@ -1017,7 +1017,7 @@ CREATE TABLE [actPayVisa] (
     [acvBgtKindMoney] money NULL,
     [acvExchMakeDate] datetime NULL,
     [acvExchPassDate] datetime NULL,
-    [acvExchPassNo] int NULL,
+    [acvExchPassNo] varchar(200) NULL,
     [acvShouldPayFlag] varchar(200) NULL,
     [acvShareRate] decimal(18,4) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo])
@@ -1087,8 +1087,8 @@ CREATE TABLE [actPayVisa1] (
     [acvExchMakeDate1] varchar(200) NULL,
     [acvExchPassDate] datetime NULL,
     [acvExchPassDate1] varchar(200) NULL,
-    [acvExchPassNo] int NULL,
-    [acvExchPassNo1] int NULL,
+    [acvExchPassNo] varchar(200) NULL,
+    [acvExchPassNo1] varchar(200) NULL,
     [FK_DetailNo] int NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acvNo], [acmNo1], [acvNo1], [acmNo2], [acvNo2], [acvSubNo], [acpPayNo1], [acvSubNo1])
 )

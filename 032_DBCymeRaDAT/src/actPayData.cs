@@ -532,7 +532,7 @@ namespace DB.CymeRa.DAT
             tStrBuilder.AppendLine("       AND Z2.F_AbatedVouKind=AE.F_AbatedVouKind AND Z2.F_AbatedMainNo=AE.F_AbatedMainNo AND Z2.F_AbatedDetailNo=AE.F_AbatedDetailNo ");
             tStrBuilder.AppendLine("       AND Z2.F_Money=AE.F_Money ");
             tStrBuilder.AppendLine("       ) ");
-            tStrBuilder.AppendLine("  And PV1.acmYear=@parAcmYear And IsNull(PV1.acvExchNo,'')=''  And IsNull(PV1.acvMoney,0)>0  ");
+            tStrBuilder.AppendLine("  And PV1.acmYear=@parAcmYear And IsNull(PV1.acvExchPassNo,'')=''  And IsNull(PV1.acvMoney,0)>0  ");
             tStrBuilder.AppendLine("      And IsNull(AM.F_PassCode,'')<>''");
             
             ParameterCollection tParams = new ParameterCollection();
@@ -614,7 +614,7 @@ namespace DB.CymeRa.DAT
             tStrBuilder.AppendLine("      Where 1=1");
             tStrBuilder.AppendLine("      And AM.F_MakeDate >= P1.acpMarkDate");
             tStrBuilder.AppendLine("      And PV1.acmYear=@parAcmYear");
-            tStrBuilder.AppendLine("      And IsNull(PV1.acvExchNo1,'')='' And IsNull(PV1.acvAdjustMoney,0)>0");
+            tStrBuilder.AppendLine("      And IsNull(PV1.acvExchPassNo1,'')='' And IsNull(PV1.acvAdjustMoney,0)>0");
             tStrBuilder.AppendLine("      And IsNull(AM.F_PassCode,'')<>''");
             
             ParameterCollection tParams = new ParameterCollection();
