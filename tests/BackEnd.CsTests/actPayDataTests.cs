@@ -129,12 +129,13 @@ namespace BackEnd.CsTests
         {
             // The payable line 32021/1 is abated by transfer voucher 32021 (kind 8), whose other
             // side (F_DC 0) names voucher line 32022/1 that abates the same visa line with the same
-            // money; it is abated again (kind 6) by voucher 32023, made after the transfer was marked.
+            // money; it is abated again (kind 6) by voucher 32023, made after transfer 1 was marked
+            // and before transfer 2 was.
             Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvMoney, FK_VisaNo, FK_DetailNo, acvExchNo) " +
                     "VALUES (113, 32021, 113, 1, 1, 0, 0, 0, 0, 1, 300, 32021, 1, 'PV-OWN')");
-            Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpMarkDate) VALUES (113, 32021, 113, 1, 1, '2024-07-05')");
+            Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpMarkDate) VALUES (113, 32021, 113, 1, 1, '2024-07-05'), (113, 32021, 113, 1, 2, '2024-07-20')");
             Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvMoney, acvAdjustMoney) " +
-                    "VALUES (113, 32021, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 300, 300)");
+                    "VALUES (113, 32021, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 300, 300), (113, 32021, 113, 1, 1, 0, 0, 0, 0, 1, 2, 1, 0, 300)");
             Db.Exec("INSERT INTO Y113_AccMain (PK_MainNo, F_VouKind, F_MakeCode, F_MakeDate, F_PassCode, F_PassDate) VALUES " +
                     "(32021, 8, 'TM-32021', '2024/07/01', 'TP-32021', '2024/07/02'), (32023, 3, 'AM-32023', '2024/07/10', 'AP-32023', '2024/07/11')");
             Db.Exec("INSERT INTO Y113_AccExch (PFK_MainNo, PK_DetailNo, F_VouKind, F_DC, F_Money, F_AbatedVouKind, F_AbatedMainNo, F_AbatedDetailNo) VALUES " +
@@ -142,7 +143,7 @@ namespace BackEnd.CsTests
 
             actPayData.BatchUpdateAllAcvExchNoInPV1(113);
 
-            DataRow r = Row("actPayVisa1", "acmYear = 113 AND acmNo = 32021");
+            DataRow r = Row("actPayVisa1", "acmYear = 113 AND acmNo = 32021 AND acpPayNo1 = 1");
             Assert.Equal("TM-32021", r["acvExchNo"]);
             Assert.Equal(new DateTime(2024, 7, 1), r["acvExchMakeDate"]);
             Assert.Equal("TP-32021", r["acvExchPassNo"]);
@@ -151,6 +152,10 @@ namespace BackEnd.CsTests
             Assert.Equal("2024/07/10", r["acvExchMakeDate1"]);
             Assert.Equal("AP-32023", r["acvExchPassNo1"]);
             Assert.Equal("2024/07/11", r["acvExchPassDate1"]);
+            DataRow later = Row("actPayVisa1", "acmYear = 113 AND acmNo = 32021 AND acpPayNo1 = 2");
+            Assert.Equal(DBNull.Value, later["acvExchNo"]);
+            Assert.Equal(DBNull.Value, later["acvExchNo1"]);
+            Assert.Equal(DBNull.Value, later["acvExchPassNo1"]);
         }
 
         [Fact]
