@@ -110,11 +110,15 @@ Public Class ActMain1Group
         "   From actMain1 M1" & vbCrLf & _
         "       Left Join actMain1Group G On M1.acmYear=G.acmYear And M1.acmNo=G.acmNo And M1.acmNo1=G.acmNo1" & vbCrLf & _
         "       Left Join actMain M On M.acmYear=M1.acmYear And M.acmNo=M1.acmNo " & vbCrLf & _
-        "   Where 1=1 And M1.acmYear=@parAcmYear  " & vbCrLf & _
+        "   Where 1=1 " & vbCrLf & _
         ""
 
         ' A filter of 0 counts as absent, because comparing an Integer with Nothing compares it
         ' with 0.
+        If paracmYear <> Nothing Then
+            sql += " And M1.acmYear=@parAcmYear  "
+        End If
+
         If paracmNo <> Nothing Then
             sql += " And M1.acmNo =  @paracmNo"
         End If
@@ -330,8 +334,8 @@ Public Class ActMain1Group
         Dim sqlstr As String
         Dim paramCollection As ParameterCollection = parParams
         If paramCollection Is Nothing Then paramCollection = New ParameterCollection
-        ' The year parameter is always added, even at 0, because GetSelectSql always refers to
-        ' @parAcmYear.
+        ' The year parameter is always added, even at 0; GetSelectSql refers to it only for a year
+        ' other than 0.
         paramCollection.Add(TableDBParameter.acmYear(parAcmYear))
         '---Begin 安排查詢參數與欄位---------------------------------------------------   
         If parAcmNo <> Nothing Then
