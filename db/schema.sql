@@ -3613,6 +3613,12 @@ CREATE TABLE [vw_InspectData] (
     [cysalinYear] smallint NULL
 )
 GO
+-- The batch numbers of the payee batches and of the travel batches, one series for both (034).
+CREATE VIEW [vw_MixBatchNum] AS
+SELECT aceYear AS mixYear, aceNo AS mixNo, aceWordNum AS mixWordNum FROM actPayeeMain
+UNION ALL
+SELECT csmYear, csmNo, csmBatchNo FROM cashMain2
+GO
 CREATE TABLE [VZClass] (
     [classname] nvarchar(400) NULL,
     [classno] int NULL
