@@ -356,6 +356,18 @@ CREATE TABLE [actMainAss] (
     [assWorkUnitNo] varchar(200) NULL
 )
 GO
+CREATE TABLE [actMainAssDepData] (
+    [acmAssDepCode] varchar(200) NULL,
+    [acmAssMemo] nvarchar(400) NULL,
+    [acmAssModifyDTime] datetime NULL,
+    [acmAssModifyUser] nvarchar(400) NULL,
+    [acmAssMoney] money NULL,
+    [acmAssUserID] varchar(200) NULL,
+    [acmNo] int NULL,
+    [acmYear] smallint NULL,
+    [assNo] smallint NULL
+)
+GO
 CREATE TABLE [actMainAtt] (
     [acmAtkOrderNo] int NULL,
     [acmAtmOrderNo] int NULL,
@@ -585,6 +597,20 @@ CREATE TABLE [ActPayAllDetail] (
     [acvPrePayFlag] varchar(200) NULL,
     [acvSubNo] smallint NULL,
     [acvSubNo1] smallint NULL
+)
+GO
+CREATE TABLE [ActPayAssDepData] (
+    [acmNo] int NULL,
+    [acmYear] smallint NULL,
+    [acpAssDepCode] varchar(200) NULL,
+    [acpAssMemo] varchar(200) NULL,
+    [acpAssModifyDTime] datetime NULL,
+    [acpAssModifyUser] varchar(200) NULL,
+    [acpAssMoney] money NULL,
+    [acpAssUserID] varchar(200) NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL
 )
 GO
 CREATE TABLE [actPayAtt] (

@@ -257,7 +257,7 @@ Public Class ActPayAssDepData
         parameter.Value = IIf(parAcpAssModifyUser <> Nothing, parAcpAssModifyUser, DBNull.Value)
         paraCollection.Add(parameter)
 
-            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetEditSql())
+            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetEditSql(IIf(parOldacpAssDepCode <> Nothing, parOldacpAssDepCode, paracpAssDepCode), IIf(parOldacpAssUserID <> Nothing, parOldacpAssUserID, paracpAssUserID)))
             Try
                 DBSQLTool.GetDBVal(parSqlCm)
 
@@ -328,7 +328,7 @@ Public Class ActPayAssDepData
         paraCollection.Add(parameter)
 
 
-            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetDeleteSql())
+            fgNewTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, paraCollection, GetDeleteSql(paracpAssDepCode, paracpAssUserID))
             Try
                 DBSQLTool.GetDBVal(parSqlCm)
 
