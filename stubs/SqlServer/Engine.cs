@@ -175,9 +175,13 @@ sealed class Engine
         return script;
     }
 
-    /// <summary>Runs a batch (all its GO-separated parts) with the given parameter values; results go to the list.</summary>
-    public void Execute(Session s, string sql, Dictionary<string, (SqlType Type, object Value)> parameters, List<ExecResult> results)
+    /// <summary>
+    /// Runs a batch (all its GO-separated parts) with the given parameter values; results go to the list. A scoped batch
+    /// (sp_executesql, EXEC of a string) drops the local #tables it made when it ends.
+    /// </summary>
+    public void Execute(Session s, string sql, Dictionary<string, (SqlType Type, object Value)> parameters, List<ExecResult> results, bool scoped = false)
     {
+        var before = scoped ? s.TempTables.ToList() : null;
         var script = Parse(sql);
         var c = new Context { S = s, Results = results };
         if (parameters != null)
@@ -196,6 +200,17 @@ sealed class Engine
         finally
         {
             foreach (var t in c.TableVars.Values) DropTemp(t);
+            if (before != null) DropTempsSince(s, before);
+        }
+    }
+
+    /// <summary>Drops the local #tables (not ##) the session made since the list was taken.</summary>
+    void DropTempsSince(Session s, List<string> before)
+    {
+        foreach (var t in s.TempTables.Except(before).Where(t => !t.StartsWith("##")).ToList())
+        {
+            DropTemp(t);
+            s.TempTables.Remove(t);
         }
     }
 
@@ -756,6 +771,7 @@ sealed class Engine
         string from = spec.FromClause == null ? null : fromTr.FromClause(spec.FromClause);
         if (from == null) tr.PushTarget(def);
         else if (instance == null) fromTr.AddSource(def);   // the target, not named in the FROM, is joined by its name
+        else fromTr.QualifyBareNames();
         var sets = new List<string>();
         foreach (var sc in spec.SetClauses)
         {
@@ -932,7 +948,7 @@ sealed class Engine
                         var t = decls.FirstOrDefault(d => d.Name.Equals(pname, StringComparison.OrdinalIgnoreCase)).Type;
                         vars[pname] = (t, Assignable(Scalar(p.ParameterValue, c), t));
                     }
-                    Execute(c.S, text, vars, c.Results);
+                    Execute(c.S, text, vars, c.Results, scoped: true);
                     Current = c.S;
                     return;
                 }
@@ -950,11 +966,12 @@ sealed class Engine
                 }
                 var saved = c.S.VariableType;
                 c.S.VariableType = n => pc.Vars.TryGetValue(n, out var v) ? v.Type : null;
+                var temps = c.S.TempTables.ToList();
                 try
                 {
                     foreach (var st in proc.Body.Statements) { Run(st, pc); if (pc.Returned) break; }
                 }
-                finally { c.S.VariableType = saved; foreach (var t in pc.TableVars.Values) DropTemp(t); }
+                finally { c.S.VariableType = saved; foreach (var t in pc.TableVars.Values) DropTemp(t); DropTempsSince(c.S, temps); }
                 foreach (var (p, v) in outputs) c.Vars[v].Value = Assignable(pc.Vars[p].Value, c.Vars[v].Type);
                 if (spec.Variable != null && c.Vars.TryGetValue(spec.Variable.Name, out var rv)) rv.Value = pc.ReturnValue ?? 0L;
                 c.RowCount = pc.RowCount;
@@ -963,7 +980,7 @@ sealed class Engine
             case ExecutableStringList sl:
             {
                 string text = string.Concat(sl.Strings.Select(s => Convert2.ToText(Scalar(s, c))));
-                Execute(c.S, text, null, c.Results);
+                Execute(c.S, text, null, c.Results, scoped: true);
                 Current = c.S;
                 break;
             }

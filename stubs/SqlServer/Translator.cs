@@ -665,6 +665,13 @@ sealed class Translator
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
+            // (also inside its subqueries, for a name that none of the subqueries' own sources has)
+            if (_qualifyScope != null && _scopes.Contains(_qualifyScope)
+                && _scopes.TakeWhile(sc => !ReferenceEquals(sc, _qualifyScope)).SelectMany(sc => sc).Where(x => !_qualifyScope.Contains(x)).All(x => x.Columns.Count > 0 && !x.Has(name)))
+            {
+                var having = _qualifyScope.Where(x => x.Has(name)).ToList();
+                if (having.Count == 1 && !string.IsNullOrEmpty(having[0].Alias)) return Q(having[0].Alias) + "." + Q(name);
+            }
             if (_selectAliases != null && _selectAliases.Contains(name) && _scopes.All(sc => sc.All(x => x.Columns.Count > 0 && !x.Has(name))))
                 throw new SqlError(207, $"Invalid column name '{name}'.");
             // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
@@ -921,6 +928,14 @@ sealed class Translator
         _scopes.Push(new List<Source>());
         return string.Join(", ", f.TableReferences.Select(TableRef));
     }
+
+    /// <summary>
+    /// In the FROM's SET values and WHERE, a bare column name is written with the one FROM source that has it (the UPDATE
+    /// target then also stands in SQLite's statement, so the bare name would be ambiguous there).
+    /// </summary>
+    public void QualifyBareNames() => _qualifyScope = _scopes.Peek();
+
+    List<Source> _qualifyScope;
 
     /// <summary>Adds the UPDATE target that its FROM does not name to the FROM's sources.</summary>
     public void AddSource(TableDef def) =>
