@@ -592,6 +592,9 @@ CREATE TABLE [actPayAtt] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmYear] smallint NULL,
+    [acpAttContent] nvarchar(max) NULL,
+    [acpAttMemo] nvarchar(400) NULL,
+    [acpAttOrderNo] smallint NULL,
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
@@ -600,7 +603,8 @@ CREATE TABLE [actPayAtt] (
     [atkCode] varchar(200) NULL,
     [atkName] nvarchar(400) NULL,
     [atmCode] varchar(200) NULL,
-    [atmName] nvarchar(400) NULL
+    [atmName] nvarchar(400) NULL,
+    [attNo] smallint NULL
 )
 GO
 CREATE TABLE [actPayAttPaidFrom] (
@@ -1444,6 +1448,7 @@ CREATE TABLE [AttDtlData] (
     [atdName] nvarchar(400) NULL,
     [atdNameHtml] varchar(200) NULL,
     [atdNo] int NULL,
+    [atdOrderNo] smallint NULL,
     [atmCode] varchar(200) NULL
 )
 GO
@@ -1455,7 +1460,8 @@ GO
 CREATE TABLE [attKind] (
     [atkAtiCode] varchar(200) NULL,
     [atkCode] varchar(200) NULL,
-    [atkName] nvarchar(400) NULL
+    [atkName] nvarchar(400) NULL,
+    [atkOrderNo] smallint NULL
 )
 GO
 CREATE TABLE [AttMain] (
@@ -1463,6 +1469,7 @@ CREATE TABLE [AttMain] (
     [atmCode] varchar(200) NULL,
     [atmCreateDate] datetime NULL,
     [atmName] nvarchar(400) NULL,
+    [atmOrderNo] smallint NULL,
     [atmStopDate] datetime NULL,
     [atmStopFlag] varchar(200) NULL
 )
