@@ -452,8 +452,9 @@ sealed class Engine
                 string name = r.GetName(i);
                 if (name.StartsWith("__c")) name = "";
                 SqlType t = IsStorageName(decl[i]) ? null : SqlType.Parse(decl[i]);
-                if (t == null && known != null)
-                    t = aligned ? known[i].Type : known.FirstOrDefault(k => k.Name.Equals(name, StringComparison.OrdinalIgnoreCase))?.Type;
+                var k = known == null ? null : aligned ? known[i].Type : known.FirstOrDefault(x => x.Name.Equals(name, StringComparison.OrdinalIgnoreCase))?.Type;
+                // SQLite declares a compound query's column by one member; the query's own type (int over smallint) wins.
+                if (t == null || t.IsNumeric && k is { IsNumeric: true } && k.Precedence > t.Precedence) t = k;
                 t ??= FromValues(rs.Rows, i);
                 rs.Columns.Add(new OutColumn { Name = name, Type = Fit(t, rs.Rows, i) });
             }
@@ -539,7 +540,23 @@ sealed class Engine
         }
         var text = new StringBuilder();
         tr.RegisterCtes(sel.WithCtesAndXmlNamespaces, text);
-        text.Append(tr.Query(sel.QueryExpression, out var outCols, true));
+        List<OutColumn> outCols;
+        int identityAt = sel.Into != null && qs != null && (qs.UniqueRowFilter == UniqueRowFilter.Distinct || qs.GroupByClause != null)
+            ? qs.SelectElements.ToList().FindIndex(e => e is SelectScalarExpression { Expression: IdentityFunctionCall }) : -1;
+        if (identityAt >= 0)
+        {
+            // IDENTITY() numbers the rows that DISTINCT / GROUP BY leave: the query without it first, numbered around it.
+            var copy = new QuerySpecification { UniqueRowFilter = qs.UniqueRowFilter, FromClause = qs.FromClause, WhereClause = qs.WhereClause, GroupByClause = qs.GroupByClause, HavingClause = qs.HavingClause, OrderByClause = qs.OrderByClause, TopRowFilter = qs.TopRowFilter };
+            foreach (var e in qs.SelectElements) if (copy.SelectElements.Count != identityAt || e is not SelectScalarExpression { Expression: IdentityFunctionCall }) copy.SelectElements.Add(e);
+            string inner = tr.Query(copy, out outCols, true);
+            var idSel = (SelectScalarExpression)qs.SelectElements[identityAt];
+            var f = (IdentityFunctionCall)idSel.Expression;
+            var items = outCols.Select(x => Q(x.Name)).ToList();
+            items.Insert(identityAt, "(" + (f.Seed == null ? "1" : tr.Expr(f.Seed)) + " + (row_number() OVER () - 1) * " + (f.Increment == null ? "1" : tr.Expr(f.Increment)) + ") AS " + Q(idSel.ColumnName.Value));
+            outCols.Insert(identityAt, new OutColumn { Name = idSel.ColumnName.Value, Type = Translator.TypeRef(f.DataType) });
+            text.Append("SELECT " + string.Join(", ", items) + " FROM (" + inner + ")");
+        }
+        else text.Append(tr.Query(sel.QueryExpression, out outCols, true));
         if (sel.Into != null)
         {
             SelectInto(sel.Into, text.ToString(), outCols, sel.QueryExpression as QuerySpecification, c);

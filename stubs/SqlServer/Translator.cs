@@ -86,7 +86,8 @@ sealed class Translator
             {
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
-                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type ??= rc[i].Type;
+                // Each column has the type of highest precedence of its members (int over smallint).
+                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type = Highest(new[] { cols[i].Type, rc[i].Type });
                 string op = b.BinaryQueryExpressionType switch
                 {
                     BinaryQueryExpressionType.Union => b.All ? " UNION ALL " : " UNION ",
@@ -952,9 +953,8 @@ sealed class Translator
     /// <summary>The type of highest precedence (dates, float, decimal and money, integers, text); the first of equals; null when none is known.</summary>
     static SqlType Highest(IEnumerable<SqlType> types)
     {
-        static int Rank(SqlType t) => t.IsDate ? 5 : t.IsFloat ? 4 : t.IsExact ? 3 : t.IsInteger ? 2 : 1;
         SqlType best = null;
-        foreach (var t in types) if (t != null && (best == null || Rank(t) > Rank(best))) best = t;
+        foreach (var t in types) if (t != null && (best == null || t.Precedence > best.Precedence)) best = t;
         return best;
     }
 
