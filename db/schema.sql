@@ -3173,7 +3173,7 @@ CREATE TABLE [mmsDraftsBox] (
     [mailSubject] nvarchar(400) NULL,
     [mailSubjectEncoding] varchar(200) NULL,
     [mailTo] varchar(200) NULL,
-    [draftsNo] int NOT NULL,
+    [draftsNo] int IDENTITY(1,1) NOT NULL,
     PRIMARY KEY ([draftsNo])
 )
 GO
@@ -3248,7 +3248,7 @@ CREATE TABLE [mmsOutBoxAttachment] (
 )
 GO
 CREATE TABLE [mmsSentBox] (
-    [mailSentNo] int NOT NULL,
+    [mailSentNo] int IDENTITY(1,1) NOT NULL,
     [mailYear] smallint NULL,
     [mailNo] int NULL,
     [mailFrom] varchar(200) NULL,
@@ -3294,7 +3294,7 @@ CREATE TABLE [mmsSentBoxAttachment] (
 )
 GO
 CREATE TABLE [mmsTrashBox] (
-    [trashNo] int NOT NULL,
+    [trashNo] int IDENTITY(1,1) NOT NULL,
     [mailYear] smallint NULL,
     [mailNo] int NULL,
     [mailFrom] varchar(200) NULL,

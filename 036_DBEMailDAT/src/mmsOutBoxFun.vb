@@ -56,6 +56,8 @@ Public Class mmsOutBoxFun
         mParam.Add(TableDBParameter.mailDeliveryNotification(BooleanTool.BooleanToString(parMailMessage.MailDeliveryNotification).ToString))
         mParam.Add(TableDBParameter.mailGroupCode(parMailMessage.MailGroupNo))
         mParam.Add(TableDBParameter.mailDataSourCode(parMailMessage.MailDataSourCode))
+        mParam.Add(TableDBParameter.mailAttachmentCode(Nothing))
+        mParam.Add(TableDBParameter.mailAppointmentDTime(Nothing))
 
         ' The sent IP, user and time are filled at insert as well. UpdateSentDateData
         ' overwrites them when the message actually goes out.
@@ -438,13 +440,14 @@ Public Class mmsOutBoxFun
                 ' committed on its own, so a later failure does not undo it.
                 If parOnErrBreak AndAlso mCurrCn Then
                     parSqlTrans.Commit()
+                    parSqlTrans = parSqlCn.BeginTransaction()
                 End If
             Catch ex As Exception
                 ' With parOnErrBreak the rollback and rethrow end the run at the first failing
                 ' row. Otherwise the failure adds one line with the row's mailTo and the
                 ' exception message, and the loop goes on.
                 If parOnErrBreak Then
-                    If mCurrCn Then parSqlTrans.Rollback()
+                    If mCurrCn Then parSqlTrans.Rollback() : CloseCn(parSqlCn, parSqlTrans)
                     Throw ex
                 Else
                     mErrMsg &= dr.Item("mailTo") & "寄送失敗(" & ex.Message & ")" & vbCrLf
@@ -453,13 +456,13 @@ Public Class mmsOutBoxFun
                 ' This releases the attachments of the message built in this pass, whether the
                 ' send succeeded or failed.
                 If mMailMessage IsNot Nothing Then mMailMessage.Attachments.Dispose()
-                If parOnErrBreak AndAlso mCurrCn Then CloseCn(parSqlCn, parSqlTrans)
             End Try
         Next
 
         ' Because the parameter is ByRef, this hands Nothing back to the caller instead of the
         ' client built inside this call.
         If mSmtpClientFrom Then parSmtpClient = Nothing
+        If mCurrCn AndAlso Not parOnErrBreak Then parSqlTrans.Commit()
         If mCurrCn Then CloseCn(parSqlCn, parSqlTrans)
         ' Collected failures are raised together as one exception after all rows are tried. An
         ' empty message list counts as Nothing and raises nothing.

@@ -10,9 +10,9 @@ Public Class mmsSentBoxFun
 
     '以MailHelper為傳入參數的新增資料【無交易】
     Public Shared Sub InsertData(parMailMessage As MyEMailTools.MailHelper)
-        ' Collects the column values for one mmsOutBox row from a MailHelper. parMailMessage and
-        ' each address object on it must not be Nothing, because their properties are read
-        ' directly.
+        ' Writes one mmsSentBox row from a MailHelper, its mailNo taken from the mmsOutBox
+        ' counter of the session year. parMailMessage and each address object on it must not be
+        ' Nothing, because their properties are read directly.
         Dim paras As New MyDBTools.DBBaseTool.ParameterCollection
 
         ' One timestamp is taken up front so the sent, create and modify times below are
@@ -57,6 +57,11 @@ Public Class mmsSentBoxFun
         paras.Add(DataModule.mmsOutBox.TableDBParameter.mailModifyUser(MySessionTools.SessionManager.Login_UserName))
         paras.Add(DataModule.mmsOutBox.TableDBParameter.mailModifyDTime(DTNow))
 
+        paras.Add(DataModule.mmsOutBox.TableDBParameter.mailAttachmentCode(Nothing))
+        paras.Add(DataModule.mmsOutBox.TableDBParameter.mailGroupCode(parMailMessage.MailGroupNo))
+        paras.Add(DataModule.mmsOutBox.TableDBParameter.mailDataSourCode(parMailMessage.MailDataSourCode))
+        paras.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parNewmailSentNo", 0, SqlDbType.Int))
+        MyDBTools.DBSQLTool.GetDBVal(DAL.MmsSentBox.GetInsertSql, paras)
     End Sub
 
     '補寄傳送資料【無交易】

@@ -317,6 +317,7 @@ Public Class MmsDraftsBox
         pParams.Add(TableDBParameter.mailModifyUser(parMailModifyUser))
         pParams.Add(TableDBParameter.mailModifyDTime(parMailModifyDTime))
         pParams.Add(TableDBParameter.mailAppointmentDTime(parMailAppointmentDTime))
+        pParams.Add(DBSQLTool.GetSqlParameter("@parNewdraftsNo", 0, SqlDbType.Int))
         blnNeedClose = DBSQLTool.CheckConnection(parSqlCn, parSqlTrans, parSqlCm, pParams, GetInsertSql())
         Try
             DBSQLTool.GetDBVal(parSqlCm)

@@ -283,6 +283,7 @@ Public Class MmsSentBox
         pCol.Add(TableDBParameter.mailCreateDTime(parMailCreateDTime))
         pCol.Add(TableDBParameter.mailModifyUser(parMailModifyUser))
         pCol.Add(TableDBParameter.mailModifyDTime(parMailModifyDTime))
+        pCol.Add(GetSqlParameter("@parNewmailSentNo", 0, SqlDbType.Int))
         ' Transaction ownership follows the same rule as in UpdateData. The return value is "Y",
         ' not the new key.
         iHasTrans = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, pCol, GetInsertSql)

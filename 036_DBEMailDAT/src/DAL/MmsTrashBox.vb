@@ -297,6 +297,7 @@ Public Class MmsTrashBox
             .Add(DataModule.mmsTrashBox.TableDBParameter.mailModifyUser(parMailModifyUser))
             .Add(DataModule.mmsTrashBox.TableDBParameter.mailModifyDTime(parMailModifyDTime))
         End With
+        I_Params.Add(GetSqlParameter("@parNewtrashNo", 0, SqlDbType.Int))
         I_isNewConnection = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, I_Params, GetInsertSql)
 
         Try
