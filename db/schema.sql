@@ -3020,9 +3020,86 @@ CREATE TABLE [fileDetail] (
     [fimPK] varchar(200) NULL
 )
 GO
+CREATE TABLE [GBA2_ActTran] (
+    [trnAccountType] varchar(200) NULL,
+    [trnBgtKind] varchar(200) NULL,
+    [trnBgtKindSet] varchar(200) NULL,
+    [trnDcId] varchar(200) NULL,
+    [trnEntryNo] int NULL,
+    [trnExchKind] varchar(200) NULL,
+    [trnNegative] varchar(200) NULL,
+    [trnPlanCode] varchar(200) NULL,
+    [trnProdVisaKind] varchar(200) NULL,
+    [trnTranKind] varchar(200) NULL,
+    [trnYear] smallint NULL
+)
+GO
+CREATE TABLE [GBA2_agtcglmasteracc] (
+    [gb_accountno] varchar(200) NULL,
+    [gb_accounttype] varchar(200) NULL,
+    [gb_dcid] varchar(200) NULL,
+    [gb_entryno] int NULL
+)
+GO
+CREATE TABLE [GBA2_OutlayCodeMapping] (
+    [acvAccKindCode] varchar(200) NULL,
+    [acvOutlayCode] varchar(200) NULL,
+    [acvOutlayYear] smallint NULL,
+    [gbaOutlayCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [GBA2_tagtmbudgetdetail] (
-    [gf_budgetno] int NULL,
-    [gf_budgetyear] smallint NULL
+    [GBAFlag] int NULL,
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmWordNum] varchar(200) NULL,
+    [acmWorkUnitNo] varchar(200) NULL,
+    [acmWorkUserNo] nvarchar(400) NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [actGroupNo] varchar(200) NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [ge_amount] money NULL,
+    [ge_entrydate] varchar(200) NULL,
+    [ge_entryno] int NULL,
+    [ge_receptcnt] int NULL,
+    [ge_summarization] nvarchar(400) NULL,
+    [gf_accountno] varchar(200) NULL,
+    [gf_accounttype] varchar(200) NULL,
+    [gf_agenno] varchar(200) NULL,
+    [gf_agentype] varchar(200) NULL,
+    [gf_amount] money NULL,
+    [gf_budgetno] varchar(200) NULL,
+    [gf_budgetsource] varchar(200) NULL,
+    [gf_budgetyear] smallint NULL,
+    [gf_customername] nvarchar(400) NULL,
+    [gf_customeruniversalno] varchar(200) NULL,
+    [gf_dcid] varchar(200) NULL,
+    [gf_expanlno] varchar(200) NULL,
+    [gf_fiscalyear] smallint NULL,
+    [gf_importrecno] int NULL,
+    [gf_objectno] varchar(200) NULL,
+    [gf_ordinaryid] varchar(200) NULL,
+    [gf_processdate] varchar(200) NULL,
+    [gf_processno] varchar(200) NULL,
+    [gf_seqno] int NULL,
+    [gf_subprojectno] varchar(200) NULL,
+    [gf_summarization] nvarchar(400) NULL,
+    [gf_upddatetime] datetime NULL,
+    [gf_upduserno] varchar(200) NULL,
+    [gh_deducamt] money NULL,
+    [gh_deducseqno] int NULL,
+    [gh_deducvoucherno] varchar(200) NULL,
+    [gh_deducyear] smallint NULL,
+    [gk_Memo] nvarchar(400) NULL,
+    [trnExchKind] varchar(200) NULL,
+    [trnTranKind] varchar(200) NULL
 )
 GO
 CREATE TABLE [GBA_ActTran] (
