@@ -527,7 +527,7 @@ sealed class Engine
         text.Append(tr.Query(sel.QueryExpression, out var outCols, true));
         if (sel.Into != null)
         {
-            SelectInto(sel.Into, text.ToString(), outCols, c);
+            SelectInto(sel.Into, text.ToString(), outCols, sel.QueryExpression as QuerySpecification, c);
             return;
         }
         var set = Query(text.ToString(), c, outCols);
@@ -535,7 +535,7 @@ sealed class Engine
         c.Results.Add(new ExecResult { Set = set, RowCount = set.Rows.Count, CurCmd = 0xC1 });
     }
 
-    void SelectInto(SchemaObjectName into, string query, List<OutColumn> outCols, Context c)
+    void SelectInto(SchemaObjectName into, string query, List<OutColumn> outCols, QuerySpecification spec, Context c)
     {
         var tr = NewTranslator(c);
         var (sql, cat, table) = tr.TableName(into);
@@ -552,6 +552,16 @@ sealed class Engine
         _tables[Key(cat, table)] = def;
         if (cat == "temp") c.S.TempTables.Add(table);
         c.RowCount = NonQuery("INSERT INTO " + sql + " SELECT * FROM (" + query + ")", c);
+        // IDENTITY(type, seed, increment) AS col makes col the new table's identity, numbered on from the rows written.
+        var idf = spec?.SelectElements.OfType<SelectScalarExpression>().FirstOrDefault(e => e.Expression is IdentityFunctionCall && e.ColumnName != null);
+        if (idf != null)
+        {
+            var f = (IdentityFunctionCall)idf.Expression;
+            def.IdentityColumn = idf.ColumnName.Value;
+            if (f.Seed != null) def.IdentitySeed = System.Convert.ToInt64(Scalar(f.Seed, c), CultureInfo.InvariantCulture);
+            if (f.Increment != null) def.IdentityIncrement = System.Convert.ToInt64(Scalar(f.Increment, c), CultureInfo.InvariantCulture);
+            if (c.RowCount > 0) def.IdentityCurrent = def.IdentitySeed + (c.RowCount - 1) * def.IdentityIncrement;
+        }
         c.Results.Add(new ExecResult { RowCount = c.RowCount, CurCmd = 0xC3 });
     }
 
@@ -572,7 +582,7 @@ sealed class Engine
         foreach (var k in col.Constraints)
         {
             if (k is NullableConstraintDefinition nc && !nc.Nullable) sb.Append(" NOT NULL");
-            if (k is UniqueConstraintDefinition u) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
+            if (k is UniqueConstraintDefinition u && u.Columns.Count == 0) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
         }
         if (col.DefaultConstraint != null)
         {
@@ -587,8 +597,9 @@ sealed class Engine
         if (TableDef(cat, table) != null) throw new SqlError(2714, $"There is already an object named '{table}' in the database.");
         var def = new TableDef { Catalog = cat, Name = table };
         var parts = d.ColumnDefinitions.Select(col => ColumnSql(col, def, c)).ToList();
-        foreach (var k in d.TableConstraints)
-            if (k is UniqueConstraintDefinition u)
+        // A key with a column list is the table's, also when it is written after a column without a comma.
+        foreach (var k in d.TableConstraints.Concat(d.ColumnDefinitions.SelectMany(x => x.Constraints)))
+            if (k is UniqueConstraintDefinition u && u.Columns.Count > 0)
                 parts.Add((u.IsPrimaryKey ? "PRIMARY KEY (" : "UNIQUE (") + string.Join(", ", u.Columns.Select(x => Q(x.Column.MultiPartIdentifier.Identifiers.Last().Value))) + ")");
         string prefix = cat == "temp" ? "temp." : Q(cat) + ".";
         NonQuery("CREATE TABLE " + prefix + Q(table) + " (" + string.Join(", ", parts) + ")", c);
@@ -744,6 +755,7 @@ sealed class Engine
         var fromTr = NewTranslator(c);
         string from = spec.FromClause == null ? null : fromTr.FromClause(spec.FromClause);
         if (from == null) tr.PushTarget(def);
+        else if (instance == null) fromTr.AddSource(def);   // the target, not named in the FROM, is joined by its name
         var sets = new List<string>();
         foreach (var sc in spec.SetClauses)
         {
@@ -762,8 +774,9 @@ sealed class Engine
         else
         {
             string where = spec.WhereClause != null ? fromTr.Bool(spec.WhereClause.SearchCondition) : "1=1";
-            string link = instance != null ? "\"__t\".rowid = " + Q(instance) + ".rowid AND " : "";
-            text = "UPDATE " + sql + " AS \"__t\" SET " + string.Join(", ", sets) + " FROM " + from + " WHERE " + link + "(" + where + ")";
+            text = instance != null
+                ? "UPDATE " + sql + " AS \"__t\" SET " + string.Join(", ", sets) + " FROM " + from + " WHERE \"__t\".rowid = " + Q(instance) + ".rowid AND (" + where + ")"
+                : "UPDATE " + sql + " SET " + string.Join(", ", sets) + " FROM " + from + " WHERE " + where;
         }
         c.RowCount = NonQuery(text, c);
         c.Results.Add(new ExecResult { RowCount = c.RowCount, CurCmd = 0xC5 });
@@ -980,7 +993,7 @@ sealed class Engine
         Match x;
         if ((x = Regex.Match(m, @"no such table: (?:[^.'\s]+\.)?([^'\s]+)")).Success) return new SqlError(208, $"Invalid object name '{x.Groups[1].Value.Trim('\'', '"')}'.");
         if ((x = Regex.Match(m, @"no such column: ([^'\s]+)")).Success) return new SqlError(207, $"Invalid column name '{x.Groups[1].Value.Split('.').Last().Trim('"')}'.");
-        if ((x = Regex.Match(m, @"UNIQUE constraint failed: (?:\w+\.)?(\w+)")).Success) return new SqlError(2627, $"Violation of PRIMARY KEY constraint 'PK_{x.Groups[1].Value}'. Cannot insert duplicate key in object 'dbo.{x.Groups[1].Value}'.", 14);
+        if ((x = Regex.Match(m, @"UNIQUE constraint failed: ([^.\s]+)\.")).Success) return new SqlError(2627, $"Violation of PRIMARY KEY constraint 'PK_{x.Groups[1].Value}'. Cannot insert duplicate key in object 'dbo.{x.Groups[1].Value}'.", 14);
         if ((x = Regex.Match(m, @"NOT NULL constraint failed: (?:\w+\.)?(\w+)\.(\w+)")).Success) return new SqlError(515, $"Cannot insert the value NULL into column '{x.Groups[2].Value}', table '{x.Groups[1].Value}'; column does not allow nulls. INSERT fails.");
         if ((x = Regex.Match(m, @"Must add values for the following parameters: (@\w+)")).Success) return new SqlError(137, $"Must declare the scalar variable \"{x.Groups[1].Value}\".", 15);
         if ((x = Regex.Match(m, @"no such function: (\w+)")).Success) return new SqlError(195, $"'{x.Groups[1].Value}' is not a recognized built-in function name.", 15);
