@@ -54,6 +54,45 @@ Public Class TranDataTests
         Assert.Equal(0, TranData.GetGBATmpTableDT("114030101", 113).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub EachRecordTypeIsExtractedFromTheStagedLines()
+        Dim longSummary As String = New String("甲"c, 70)
+        ' Record 1 (kind 0): two debit lines of one account and a credit line with a deduction voucher.
+        Stage("11", 1, 1, "510000", "1", "3030301", "01", "220100", longSummary, 300D, 1000D, "0", 30011, memo:="M1")
+        Stage("11", 1, 2, "510000", "1", "3030301", "01", "220100", N("二"), 700D, 1000D, "0", 30011)
+        Stage("11", 1, 3, "110901", "2", "3030301", "01", "220100", N("三"), 1000D, 1000D, "0", 30011, "V1")
+        ' Record 2 (kind 1): a debit line and a credit line with a deduction voucher.
+        Stage("11", 2, 1, "120000", "1", "3030301", "01", "220100", N("四"), 200D, 200D, "1", 30012)
+        Stage("11", 2, 2, "220000", "2", "3030301", "01", "220100", N("五"), 200D, 200D, "1", 30012, "V2")
+        Const bno As String = "114030111"
+
+        Dim ge As DataTable = TranData.GetTranGEDT("U30", bno)
+        Assert.Equal({"1:1000:U30:0101", "2:200:U30:0101"}, ge.Select("", "ge_importrecno").Select(Function(r) $"{r("ge_importrecno")}:{CDec(r("ge_amount")):0}:{r("ge_entryuserno")}:{r("ge_pusdcno")}"))
+
+        ' GF: kind-0 lines per account and side, the last line number padded, the summary cut to 120 columns.
+        Dim gf As DataTable = TranData.GetTranGFDT(bno)
+        Assert.Equal({"110901:2:003:1000", "510000:1:002:1000"}, gf.Select("", "gf_accountno").Select(Function(r) $"{r("gf_accountno")}:{r("gf_dcid")}:{r("gf_seqno")}:{CDec(r("gf_amount")):0}"))
+        Assert.Equal(New String("甲"c, 60), gf.Select("gf_accountno = '510000'")(0)("gf_summarization"))
+        Assert.Equal({"120000:200", "220000:200"}, TranData.GetTranGGDT(bno).Select("", "gg_accountno").Select(Function(r) $"{r("gg_accountno")}:{CDec(r("gg_amount")):0}"))
+
+        ' GH and GI: the credit lines with a deduction voucher, of kind 0 and kind 1.
+        Dim gh As DataRow = TranData.GetTranGHDT(bno).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"110901", "V1", "1000"}, {gh("gh_accountno"), gh("gh_deducvoucherno"), CDec(gh("gh_deducamount")).ToString("0")})
+        Dim gi As DataRow = TranData.GetTranGIDT(bno).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"220000", "V2", "200"}, {gi("gi_accountno"), gi("gi_deducvoucherno"), CDec(gi("gi_deducamount")).ToString("0")})
+
+        Dim gj As DataTable = TranData.GetTranGJDT(bno)
+        Assert.Equal({"1:4", "2:4"}, gj.Select("", "gj_importrecno").Select(Function(r) $"{r("gj_importrecno")}:{r("gj_takemethod")}"))
+        ' GK: one cheque line per record, numbered from 001, the record's largest memo or 1.
+        Dim gk As DataTable = TranData.GetTranGKDT(bno)
+        Assert.Equal({"1:1000:M1", "2:200:1"}, gk.Select("", "gk_importrecno").Select(Function(r) $"{r("gk_importrecno")}:{CDec(r("gk_checkamt")):0}:{r("gk_memo")}"))
+        Assert.Equal({"001", "002"}, gk.Select("", "gk_seqno").Select(Function(r) CStr(r("gk_seqno"))))
+
+        ' G05 and G09 give only their layout.
+        Dim g05 As DataTable = TranData.GetTranG05DT(bno), g09 As DataTable = TranData.GetTranG09DT(bno)
+        Assert.True(g05.Rows.Count = 0 AndAlso g05.Columns.Contains("g05_summarization") AndAlso g09.Rows.Count = 0 AndAlso g09.Columns.Contains("g09_total"))
+    End Sub
+
     Private Shared Function N(ByVal s As String) As String
         Return "摘要" & s
     End Function
