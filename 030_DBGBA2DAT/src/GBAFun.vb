@@ -188,7 +188,7 @@ Public Class GBAFun
             ' parts line up by position. A column added to one part must be added at the same
             ' position in the other.
             .Append("               , acpPayYear, acpPayNo, acvSubNo, '' AS acpPayNo1, '' AS acvSubNo1  " & vbCrLf)
-            .Append("               , Left(acvWTranBNo, 7) As acvWTranBatchDate, RIGHT(acvTranBNo,2) As acvWTranBatchNum  " & vbCrLf)
+            .Append("               , Left(acvWTranBNo, 7) As acvWTranBatchDate, RIGHT(acvWTranBNo,2) As acvWTranBatchNum  " & vbCrLf)
             .Append("               , acvWTranBNo   " & vbCrLf)
             .Append("               , acvWTranID, acvWExchNo, 0 As acvWTranID1, '' As acvWExchNo1" & vbCrLf)
             .Append("               , acvMoney, 0 As acvAdjustMoney " & vbCrLf)
@@ -199,7 +199,7 @@ Public Class GBAFun
             .Append("           Select " & vbCrLf)
             .Append("               acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2" & vbCrLf)
             .Append("               , acpPayYear, acpPayNo, acvSubNo, '' AS acpPayNo1, '' AS acvSubNo1  " & vbCrLf)
-            .Append("               , Left(acvWTranBNo, 7) As acvWTranBatchDate, RIGHT(acvTranBNo,2) As acvWTranBatchNum  " & vbCrLf)
+            .Append("               , Left(acvWTranBNo, 7) As acvWTranBatchDate, RIGHT(acvWTranBNo,2) As acvWTranBatchNum  " & vbCrLf)
             .Append("               , acvWTranBNo   " & vbCrLf)
             .Append("               , acvWTranID, acvWExchNo, acvWTranID1, acvWExchNo1" & vbCrLf)
             .Append("               , acvMoney, acvAdjustMoney " & vbCrLf)

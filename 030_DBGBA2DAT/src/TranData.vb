@@ -716,43 +716,43 @@ Public Class TranData
 
     'GE_XML-------------------------------------------------------------
     Public Shared Function GetTranGEXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGFXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGGXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGHXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGIXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGJXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGKXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranGLXML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranG05XML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     Public Shared Function GetTranG09XML(ByRef parDT As DataTable) As String
-
+        Return TableToElem(parDT).OuterXml
     End Function
 
     '抓取所有單一單號的XML檔案

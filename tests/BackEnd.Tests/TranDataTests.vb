@@ -1,4 +1,5 @@
 Imports DB.GBA2.DAT
+Imports WorkStatus = DB.GBA2.DAT.GBAFun.enumWorkStatus
 
 ''' <summary>Part 030 (GBA2 export): case numbers 30001 to 30999, export batches of the dates 1140301 to 1140331.</summary>
 <Collection("Database")>
@@ -91,6 +92,77 @@ Public Class TranDataTests
         ' G05 and G09 give only their layout.
         Dim g05 As DataTable = TranData.GetTranG05DT(bno), g09 As DataTable = TranData.GetTranG09DT(bno)
         Assert.True(g05.Rows.Count = 0 AndAlso g05.Columns.Contains("g05_summarization") AndAlso g09.Rows.Count = 0 AndAlso g09.Columns.Contains("g09_total"))
+    End Sub
+
+    <Fact>
+    Public Sub AnExtractBecomesXml()
+        Stage("21", 1, 1, "510000", "1", "3030301", "01", "220100", N("一"), 400D, 400D, "0", 30021)
+        Dim ge As DataTable = TranData.GetTranGEDT("U30", "114030121")
+        Dim xml As New Xml.XmlDocument
+        xml.LoadXml(TranData.GetTranGEXML(ge))
+        Dim row As Xml.XmlElement = CType(xml.SelectSingleNode("/results/row"), Xml.XmlElement)
+        Assert.Equal({"1", "U30", "購置文具", ""}, {row.GetAttribute("ge_importrecno"), row.GetAttribute("ge_entryuserno"), row.GetAttribute("ge_summarization"), row.GetAttribute("ge_receptcnt")})
+        Assert.Equal(1, xml.SelectNodes("/results/row").Count)
+    End Sub
+
+    ''' <summary>Case 114/acmNo with pay item 1 (passed) and its pay item 1-1, written by unit D30.</summary>
+    Private Shared Sub CaseWithPay(ByVal acmNo As Integer)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWorkUnitNo, acmWorkUserNo, acmBgtKind, acmPayName) VALUES (114, @p0, @p1, 'D30', 'U30', '0', N'乙廠商')", acmNo, "W" & acmNo)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpMemo, acpPayCnt, acpPassFlag, acpEtcPayment, acpProdVisaKind, acpSubMemo) VALUES (114, @p0, 114, 1, N'文具費', 2, '1', '0', '0', N'備註')", acmNo)
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPassFlag, acpSubMemo) VALUES (114, @p0, 114, 1, 1, '1', N'備註1')", acmNo)
+    End Sub
+
+    ''' <summary>A line of pay item 1 of case 114/acmNo: plan 303001, outlay 220100 of year 114.</summary>
+    Private Shared Sub Visa(ByVal acmNo As Integer, ByVal acvNo As Integer, ByVal money As Decimal, ByVal wTranBNo As String, Optional ByVal acvNo2 As Integer = 0,
+                            Optional ByVal wTranID As String = Nothing, Optional ByVal wExchNo As String = Nothing, Optional ByVal wTranUser As String = Nothing, Optional ByVal tranBNo As String = Nothing)
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode, acvAccKind, acvPrePayFlag, " &
+                "acvMoney, acvMemo, acvWTranBNo, acvWTranID, acvWExchNo, acvWTranUser, acvTranBNo) VALUES (114, @p0, 114, 1, @p1, 0, 0, 0, @p2, 1, '303001', 114, '220100', '1', '2', '0', @p3, N'購置文具', @p4, @p5, @p6, @p7, @p8)",
+                acmNo, acvNo, acvNo2, money, wTranBNo, wTranID, wExchNo, wTranUser, tranBNo)
+    End Sub
+
+    ''' <summary>A line of pay item 1-1 of case 114/acmNo, under the line acvNo of pay item 1.</summary>
+    Private Shared Sub Visa1(ByVal acmNo As Integer, ByVal acvNo As Integer, ByVal subNo1 As Integer, ByVal money As Decimal, ByVal adjustMoney As Decimal, ByVal wTranBNo As String,
+                             Optional ByVal wTranID1 As String = Nothing, Optional ByVal wExchNo1 As String = Nothing)
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvMoney, acvAdjustMoney, acvMemo, acvWTranBNo, acvWTranID1, acvWExchNo1) " &
+                "VALUES (114, @p0, 114, 1, @p1, 0, 0, 0, 0, 1, 1, @p2, @p3, @p4, N'沖轉', @p5, @p6, @p7)", acmNo, acvNo, subNo1, money, adjustMoney, wTranBNo, wTranID1, wExchNo1)
+    End Sub
+
+    ''' <summary>The export rule of plans 3030...: entry 30001 of account type E, debit 510000 (mapped by outlay 2201 to 5102010), credit 211400.</summary>
+    Private Shared Sub Rule()
+        Codes()
+        If CInt(Db.Value("SELECT COUNT(*) FROM GBA2_ActTran WHERE trnEntryNo = 30001")) > 0 Then Return
+        Db.Exec("INSERT INTO GBA2_ActTran (trnYear, trnPlanCode, trnBgtKind, trnProdVisaKind, trnExchKind, trnBgtKindSet, trnNegative, trnAccountType, trnEntryNo, trnDcId, trnTranKind) " &
+                "VALUES (114, '3030', '', '', '', NULL, '', 'E', 30001, '1', '0')")
+        Db.Exec("INSERT INTO GBA2_agtcglmasteracc (gb_accounttype, gb_entryno, gb_dcid, gb_accountno) VALUES ('E', 30001, '1', '510000'), ('E', 30001, '2', '211400')")
+        Db.Exec("INSERT INTO GBA2_OutlayCodeMapping (acvOutlayYear, acvOutlayCode, acvAccKindCode, gbaOutlayCode) VALUES (114, '2201', '', '5102010')")
+    End Sub
+
+    <Fact>
+    Public Sub BatchesAreListedCheckedAndNumbered()
+        CaseWithPay(30101)
+        Visa(30101, 1, 100D, "114033001", wTranID:="1", wExchNo:="X1", wTranUser:="U30")
+        Visa(30101, 2, 200D, "114033001", wTranID:="2", wExchNo:="")
+        Visa(30101, 3, 300D, "114033007", wTranID:="0", tranBNo:="113123199")
+        Visa1(30101, 1, 1, 50D, 0D, "114033009", wTranID1:="5", wExchNo1:="X5")
+
+        Dim dt As DataTable = GBAFun.GetWTranBNoDT("1140330", "1140330")
+        Assert.Equal({"114033009:1:1:否", "114033007:0:0:否", "114033001:2:1:是"},
+                     dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("acvWTranBNo")}:{r("acvWTranIDCnt")}:{r("acvWExchNoCnt")}:{r("OutputCnt")}"))
+        Assert.Equal("114033007", GBAFun.GetWTranBNoDT("1140330", "1140330", "114033007").Rows.Cast(Of DataRow).Single()("acvWTranBNo"))
+        Dim byUser As DataRow = GBAFun.GetWTranBNoDT("1140330", "1140330", , " And acvWTranUser = 'U30' ").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("114033001:1:1", $"{byUser("acvWTranBNo")}:{byUser("acvWTranIDCnt")}:{byUser("acvWExchNoCnt")}")
+
+        ' The number of a batch is the end of its own batch number; an unknown number is free.
+        Assert.True(GBAFun.CheckWGBABatchNumExist(114, "1140330", "07"))
+        Assert.False(GBAFun.CheckWGBABatchNumExist(114, "1140330", "05"))
+
+        ' The next number of the date follows the highest of both voucher tables, inside the caller's transaction.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("10", GBAFun.GetNewAcvWTranBatchNum("1140330", trans))
+            trans.Rollback()
+        End Using
     End Sub
 
     Private Shared Function N(ByVal s As String) As String
