@@ -165,6 +165,43 @@ Public Class TranDataTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub BatchNumbersRunFromDigitsToLetters()
+        CaseWithPay(30111)
+        Visa(30111, 1, 100D, Nothing)
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Dim nextAfter = Function(last As String) As String
+                                Dim cm As New SqlCommand("UPDATE actPayVisa SET acvWTranBNo = @p0 WHERE acmYear = 114 AND acmNo = 30111", cn, trans)
+                                cm.Parameters.AddWithValue("@p0", If(last Is Nothing, CObj(DBNull.Value), "1140329" & last))
+                                cm.ExecuteNonQuery()
+                                Return GBAFun.GetNewAcvWTranBatchNum("1140329", trans)
+                            End Function
+            ' A date without batches starts at 01; 99 is followed by A1, A9 by AA; after ZZ no number is left.
+            Assert.Equal({"01", "09", "A1", "A4", "AA", "AB", ""}, {nextAfter(Nothing), nextAfter("08"), nextAfter("99"), nextAfter("A3"), nextAfter("A9"), nextAfter("AA"), nextAfter("ZZ")})
+            trans.Rollback()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VoucherLinesWithoutABatchAreCounted()
+        CaseWithPay(30201)
+        Visa(30201, 1, 100D, Nothing)
+        Visa(30201, 2, 100D, "114032701")
+        Visa1(30201, 1, 1, 50D, 0D, "")
+        Visa1(30201, 1, 2, 50D, 0D, "114032701")
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim cm As New SqlCommand() With {.Connection = cn}
+            Assert.Equal(1, GBAFun.GetNoAcvWTranBNoQty(cm, 114, 30201, 0, 0, 1, 0, 0, 114, 1, 1))
+            Assert.Equal(0, GBAFun.GetNoAcvWTranBNoQty(cm, 114, 30201, 0, 0, 2, 0, 0, 114, 1, 1))
+            ' With a pay item 1-1 line number the lines of actPayVisa1 are counted.
+            Assert.Equal(1, GBAFun.GetNoAcvWTranBNoQty(cm, 114, 30201, 0, 0, 1, 0, 0, 114, 1, 1, 1, 1))
+            Assert.Equal(0, GBAFun.GetNoAcvWTranBNoQty(cm, 114, 30201, 0, 0, 1, 0, 0, 114, 1, 1, 1, 2))
+        End Using
+    End Sub
+
     Private Shared Function N(ByVal s As String) As String
         Return "摘要" & s
     End Function
