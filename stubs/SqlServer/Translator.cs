@@ -86,7 +86,8 @@ sealed class Translator
             {
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
-                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type ??= rc[i].Type;
+                // Each column has the type of highest precedence of its members (int over smallint).
+                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type = Highest(new[] { cols[i].Type, rc[i].Type });
                 string op = b.BinaryQueryExpressionType switch
                 {
                     BinaryQueryExpressionType.Union => b.All ? " UNION ALL " : " UNION ",
@@ -665,6 +666,13 @@ sealed class Translator
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
+            // (also inside its subqueries, for a name that none of the subqueries' own sources has)
+            if (_qualifyScope != null && _scopes.Contains(_qualifyScope)
+                && _scopes.TakeWhile(sc => !ReferenceEquals(sc, _qualifyScope)).SelectMany(sc => sc).Where(x => !_qualifyScope.Contains(x)).All(x => x.Columns.Count > 0 && !x.Has(name)))
+            {
+                var having = _qualifyScope.Where(x => x.Has(name)).ToList();
+                if (having.Count == 1 && !string.IsNullOrEmpty(having[0].Alias)) return Q(having[0].Alias) + "." + Q(name);
+            }
             if (_selectAliases != null && _selectAliases.Contains(name) && _scopes.All(sc => sc.All(x => x.Columns.Count > 0 && !x.Has(name))))
                 throw new SqlError(207, $"Invalid column name '{name}'.");
             // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
@@ -922,6 +930,14 @@ sealed class Translator
         return string.Join(", ", f.TableReferences.Select(TableRef));
     }
 
+    /// <summary>
+    /// In the FROM's SET values and WHERE, a bare column name is written with the one FROM source that has it (the UPDATE
+    /// target then also stands in SQLite's statement, so the bare name would be ambiguous there).
+    /// </summary>
+    public void QualifyBareNames() => _qualifyScope = _scopes.Peek();
+
+    List<Source> _qualifyScope;
+
     /// <summary>Adds the UPDATE target that its FROM does not name to the FROM's sources.</summary>
     public void AddSource(TableDef def) =>
         _scopes.Peek().Add(new Source { Alias = def.Name, Catalog = def.Catalog, Table = def.Name, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
@@ -937,9 +953,8 @@ sealed class Translator
     /// <summary>The type of highest precedence (dates, float, decimal and money, integers, text); the first of equals; null when none is known.</summary>
     static SqlType Highest(IEnumerable<SqlType> types)
     {
-        static int Rank(SqlType t) => t.IsDate ? 5 : t.IsFloat ? 4 : t.IsExact ? 3 : t.IsInteger ? 2 : 1;
         SqlType best = null;
-        foreach (var t in types) if (t != null && (best == null || Rank(t) > Rank(best))) best = t;
+        foreach (var t in types) if (t != null && (best == null || t.Precedence > best.Precedence)) best = t;
         return best;
     }
 
