@@ -202,6 +202,44 @@ Public Class TranDataTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheExportSqlStagesTheLinesOfABatch()
+        Rule()
+        CaseWithPay(30301)
+        Visa(30301, 1, 1000D, "114033101")
+        ' A line of pay item 1-1 under line 1, and a line that differs from line 1 only in acvNo2 and is in no batch.
+        Visa(30301, 1, 900D, Nothing, acvNo2:=1)
+        Visa1(30301, 1, 1, 300D, 0D, "114033101")
+
+        ' As the export page does: the batch's SQL with its parameters, on its connection.
+        Using cn As SqlConnection = Db.Connection(), cm As New SqlCommand(CStr(GBAFun.getSQL("1140331", "01", , "U30")), cn)
+            cm.Parameters.AddWithValue("@acmYear", 114)
+            cm.Parameters.AddWithValue("@AcvTranBNo", "114033101")
+            cm.Parameters.AddWithValue("@Processdate", "1140331")
+            cm.Parameters.AddWithValue("@ProcessNo", "01")
+            cn.Open()
+            cm.ExecuteNonQuery()
+        End Using
+
+        Dim dt As New DataTable
+        Using cn As SqlConnection = Db.Connection(), cm As New SqlCommand("SELECT * FROM GBA2_tagtmbudgetdetail WHERE gf_processdate = '1140331' AND gf_processno = '01' ORDER BY gf_seqno", cn)
+            cn.Open()
+            dt.Load(cm.ExecuteReader())
+        End Using
+        ' Each voucher line (its own group key) gives a header record and one line per master account: the debit side first.
+        Assert.Equal({"1:5102010:1:1000:_W303011-0", "2:5102010:1:300:_W303011-1", "3:211400:2:1000:_W303011-0", "4:211400:2:300:_W303011-1"},
+                     dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("gf_seqno")}:{r("gf_accountno")}:{r("gf_dcid")}:{CDec(r("gf_amount")):0}:{r("actGroupNo")}"))
+        Dim debit As DataRow = dt.Rows(0), credit As DataRow = dt.Rows(2)
+        ' Budget fields are written on the rule's side only, with the plan's alias numbers.
+        Assert.Equal({"3030301", "01", "220100", "2", "1"}, {debit("gf_budgetno"), debit("gf_subprojectno"), debit("gf_objectno"), debit("gf_ordinaryid"), debit("gf_budgetsource")})
+        Assert.True(IsDBNull(credit("gf_budgetno")) AndAlso IsDBNull(credit("gf_objectno")))
+        Assert.Equal({"114", "5705", "C", "E", "30001", "1140331", "乙廠商", "購置文具", "U30", "0", "0", "備註"},
+                     {CStr(debit("gf_fiscalyear")), debit("gf_agenno"), debit("gf_agentype"), debit("gf_accounttype"), CStr(debit("ge_entryno")), debit("ge_entrydate"),
+                      debit("gf_customername"), debit("gf_summarization"), debit("gf_upduserno"), debit("trnTranKind"), debit("trnExchKind"), debit("gk_Memo")})
+        Assert.Equal({"1000", "2", "2"}, {CDec(credit("ge_amount")).ToString("0"), CStr(credit("ge_receptcnt")), CStr(dt.Rows(3)("trnExchKind"))})
+        Assert.Equal(CInt(debit("gf_importrecno")), CInt(credit("gf_importrecno")))
+    End Sub
+
     Private Shared Function N(ByVal s As String) As String
         Return "摘要" & s
     End Function
