@@ -723,7 +723,7 @@ Public Class GBAFun
         ' Links the actPayVisa1 row to its actPayVisa row through the full voucher key. That
         ' row supplies the fallback fields and the Prv_ values.
         c.Append(" JOIN (ActPayVisa PV Join ActPay P ON PV.acmYear=P.acmYear And IsNull(PV.acmNoPrv,PV.acmNo)=P.acmNo And PV.acpPayYear=P.acpPayYear And PV.acpPayNo=P.acpPayNo) " & vbCrLf)
-        c.Append("   ON PV1.acmYear=PV.acmYear And  PV1.acmNo= PV.acmNo   And PV1.acvNo=PV.acvNo   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1   And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV1.acvNo2  And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo " & vbCrLf)
+        c.Append("   ON PV1.acmYear=PV.acmYear And  PV1.acmNo= PV.acmNo   And PV1.acvNo=PV.acvNo   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1   And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV.acvNo2  And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo " & vbCrLf)
         c.Append(" LEFT OUTER JOIN" & vbCrLf)
         c.Append(" ActPayVisaGBA PVB ON PVB.acmYear=PV.acmYear And PVB.acmNo=IsNull(PV.acmNoPrv,PV.acmNo) And PVB.acvNo=PV.acvNo" & vbCrLf)
         c.Append(" And PVB.acpPayYear=PV.acpPayYear And PVB.acpPayNo=PV.acpPayNo And PVB.acvSubNo=PV.acvSubNo" & vbCrLf)
@@ -770,7 +770,7 @@ Public Class GBAFun
         c.Append(" And PV1B.acpPayNo1=PV1.acpPayNo1 And PV1B.acvSubNo1=PV1.acvSubNo1 And PV1B.acvSubNo=PV1.acvSubNo " & vbCrLf)
         c.Append(" JOIN ActMain M ON M.acmYear=PV1.acmYear AND M.acmNo=IsNull(PV1.acmNoPrv,PV1.acmNo) ")
         c.Append(" JOIN (ActPayVisa PV Join ActPay P ON  PV.acmYear=P.acmYear And IsNull(PV.acmNoPrv,PV.acmNo)=P.acmNo And PV.acpPayYear=P.acpPayYear And PV.acpPayNo=P.acpPayNo) " & vbCrLf)
-        c.Append("   ON PV1.acmYear=PV.acmYear And  PV1.acmNo = PV.acmNo   And PV1.acvNo=PV.acvNo   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1   And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV1.acvNo2  And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo " & vbCrLf)
+        c.Append("   ON PV1.acmYear=PV.acmYear And  PV1.acmNo = PV.acmNo   And PV1.acvNo=PV.acvNo   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1   And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV.acvNo2  And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo " & vbCrLf)
         c.Append(" LEFT OUTER JOIN" & vbCrLf)
         c.Append(" ActPayVisaGBA PVB ON PVB.acmYear=PV.acmYear And IsNull(PVB.acmNoPRv,PVB.acmNo)=IsNull(PV.acmNoPrv,PV.acmNo) And PVB.acvNo=PV.acvNo" & vbCrLf)
         c.Append(" And PVB.acpPayYear=PV.acpPayYear And PVB.acpPayNo=PV.acpPayNo And PVB.acvSubNo=PV.acvSubNo" & vbCrLf)
@@ -1080,7 +1080,7 @@ Public Class GBAFun
         vGetActDataForGBASql &= " And PV1B.acpPayNo1=PV1.acpPayNo1 And PV1B.acvSubNo1=PV1.acvSubNo1 And PV1B.acvSubNo=PV1.acvSubNo " & vbCrLf
         vGetActDataForGBASql &= " JOIN ActMain M ON M.acmYear=PV1.acmYear AND M.acmNo=IsNull(PV1.acmNoPrv, PV1.acmNo) "
         vGetActDataForGBASql &= " JOIN (ActPayVisa PV Join ActPay P ON   PV.acmYear=P.acmYear And IsNull(PV.acmNoPrv,PV.acmNo) =P.acmNo And PV.acpPayYear=P.acpPayYear And PV.acpPayNo=P.acpPayNo) " & vbCrLf
-        vGetActDataForGBASql &= "   ON PV1.acmYear=PV.acmYear And  PV1.acmNo= PV.acmNo   And PV1.acvNo=PV.acvNo   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1   And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV1.acvNo2  And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo " & vbCrLf
+        vGetActDataForGBASql &= "   ON PV1.acmYear=PV.acmYear And  PV1.acmNo= PV.acmNo   And PV1.acvNo=PV.acvNo   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1   And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV.acvNo2  And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo AND PV1.acvSubNo=PV.acvSubNo " & vbCrLf
 
         vGetActDataForGBASql &= " JOIN GBA2_ActTran T ON T.trnYear=PV1.acmYear AND ISNULL(ISNULL(PV1B.acvPlanCode,PV1.acvPlanCode),PV.acvPlanCode) LIKE T.trnPlanCode+'%' AND (T.trnBgtKind='' OR T.trnBgtKind=ISNULL(M.acmBgtKind,'0')) AND (T.trnProdVisaKind='' OR T.trnProdVisaKind=ISNULL(P.acpProdVisaKind,'0')) AND (T.trnExchKind='' OR T.trnExchKind='2') " & vbCrLf
         vGetActDataForGBASql &= "  AND (T.trnNegative='' OR T.trnNegative=(CASE WHEN PV1.acvMoney<0 THEN '1' ELSE '0' END)) " & vbCrLf

@@ -240,6 +240,29 @@ Public Class TranDataTests
         Assert.Equal(CInt(debit("gf_importrecno")), CInt(credit("gf_importrecno")))
     End Sub
 
+    <Fact>
+    Public Sub VouchersForExportAreListedByWorkStatus()
+        Rule()
+        CaseWithPay(30401)
+        Visa(30401, 1, 500D, Nothing)
+        Visa(30401, 1, 600D, Nothing, acvNo2:=1)
+        Visa(30401, 2, 700D, "114032801", wTranID:="3")
+        Visa1(30401, 1, 1, 300D, 0D, Nothing)
+        Const mine As String = " And acmNo = 30401 "
+        Dim lines = Function(dt As DataTable) dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("actKeys")}={CDec(r("acvMoney")):0}:{r("SelectFlag")}").OrderBy(Function(x) x).ToArray()
+
+        ' Add: the lines in no batch, the pay item 1-1 line once, waiting (0) while its pay item 1 line has no exchange number.
+        Dim add As DataTable = GBAFun.GetActDataForGBADT(114, Nothing, WorkStatus.Add, parWhereTxt:=mine)
+        Assert.Equal({"114:30401:1:0:0:0:0:114:1:1:0:0=500:1", "114:30401:1:0:0:0:0:114:1:1:1:1=300:0", "114:30401:1:0:0:0:1:114:1:1:0:0=600:1"}, lines(add))
+        Dim row As DataRow = add.Select("acvMoney = 500")(0)
+        Assert.Equal({"303001-基本行政", "220100-物品", "3030301-一般行政", "01-基本行政", "單位預算", "資本門", "W30401", "乙廠商"},
+                     {row("plnPlanName"), row("oulOutlayName"), row("WorkPlanName"), row("SubPlanName"), row("orgName"), row("accKindName"), row("acmWordNum"), row("acmPayName")})
+        ' Edit: also the lines of the batch being edited; View: only those.
+        Assert.Equal(4, GBAFun.GetActDataForGBADT(114, "114032801", WorkStatus.Edit, parWhereTxt:=mine).Rows.Count)
+        Assert.Equal({"114:30401:2:0:0:0:0:114:1:1:0:0=700:1"}, lines(GBAFun.GetActDataForGBADT(114, "114032801", WorkStatus.View, parWhereTxt:=mine)))
+        Assert.Equal(0, GBAFun.GetActDataForGBADT(114, "114032801", WorkStatus.View, parWorkDepCode:="D99", parWhereTxt:=mine).Rows.Count)
+    End Sub
+
     Private Shared Function N(ByVal s As String) As String
         Return "摘要" & s
     End Function
