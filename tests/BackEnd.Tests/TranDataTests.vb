@@ -14,40 +14,40 @@ Public Class TranDataTests
                              ByVal geAmount As Object, ByVal tranKind As String, ByVal acmNo As Integer, Optional ByVal deducVoucherNo As String = Nothing,
                              Optional ByVal memo As String = Nothing)
         Db.Exec("INSERT INTO GBA2_tagtmbudgetdetail (" & StagingColumns & ") VALUES (114, '5705', 'C', 'E', '1140301', @p0, @p1, @p2, @p3, @p4, " &
-                "114, '1', @p5, '2', @p6, @p7, '', N'甲公司', @p8, @p9, 114, @p10, @p11, '1140301', 30001, @p12, N'購置文具', @p13, '_W30001', @p14, 1, 'W30001', 'D30', 'U30', @p15)",
+                "114, 'B30', @p5, 'K30', @p6, @p7, '', N'甲公司', @p8, @p9, 114, @p10, @p11, '1140301', 30001, @p12, N'購置文具', @p13, '_W30001', @p14, 1, 'W30001', 'D30', 'U30', @p15)",
                 processNo, importRecNo, seqNo, accountNo, dcId, budgetNo, subProjectNo, objectNo, summary, amount,
                 deducVoucherNo, If(deducVoucherNo Is Nothing, Nothing, CObj(amount)), geAmount, tranKind, acmNo, memo)
     End Sub
 
-    ''' <summary>The code names the staged lines are shown with: plan 3030 (alias 3030301, sub alias 01), outlay 220100, department D30.</summary>
+    ''' <summary>The code names the staged lines are shown with: plan 3030 (alias 3030301, sub alias 01), outlay O30301, source B30, kind K30, department D30.</summary>
     Private Shared Sub Codes()
-        If CInt(Db.Value("SELECT COUNT(*) FROM codPlanCode WHERE plnPlanCode LIKE '3030%'")) > 0 Then Return
+        If CInt(Db.Value("SELECT COUNT(*) FROM codBgtOrigin WHERE orgCode = 'B30'")) > 0 Then Return
         Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnAliasNo, plnAliasNo1, plnLevel, plnLevelEnd, plnAbatedKind) VALUES " &
                 "('114', '3030', N'一般行政', '3030301', NULL, 3, NULL, '1'), ('114', '303001', N'基本行政', '3030301', '01', 4, NULL, NULL)")
-        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('114', '220100', N'物品')")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('114', 'O30301', N'物品')")
         Db.Exec("INSERT INTO codDepartName (dptCode, dptName, dptCreateDate) VALUES ('D30', N'舊會計室', '2010-01-01'), ('D30', N'會計室', '2020-01-01'), ('D30', N'未來室', '2030-01-01')")
-        If CInt(Db.Value("SELECT COUNT(*) FROM codBgtOrigin WHERE orgCode = '1'")) = 0 Then Db.Exec("INSERT INTO codBgtOrigin (orgCode, orgName) VALUES ('1', N'單位預算')")
-        If CInt(Db.Value("SELECT COUNT(*) FROM codAccKindName WHERE accKind = '2'")) = 0 Then Db.Exec("INSERT INTO codAccKindName (accKind, accKindName) VALUES ('2', N'資本門')")
+        Db.Exec("INSERT INTO codBgtOrigin (orgCode, orgName) VALUES ('B30', N'單位預算')")
+        Db.Exec("INSERT INTO codAccKindName (accKind, accKindName) VALUES ('K30', N'資本門')")
     End Sub
 
     <Fact>
     Public Sub StagedLinesOfABatchAreSummedAndNamed()
         Codes()
         ' Record 1: two lines of one account on the debit side (summed), one on the credit side of account 211400.
-        Stage("01", 1, 1, "510000", "1", "3030301", "01", "220100", N("一"), 300D, 1000D, "0", 30001)
-        Stage("01", 1, 2, "510000", "1", "3030301", "01", "220100", N("二"), 700D, 1000D, "0", 30002)
+        Stage("01", 1, 1, "510000", "1", "3030301", "01", "O30301", N("一"), 300D, 1000D, "0", 30001)
+        Stage("01", 1, 2, "510000", "1", "3030301", "01", "O30301", N("二"), 700D, 1000D, "0", 30002)
         Stage("01", 1, 3, "211400", "2", "3030301", "01", "2201", N("三"), 1000D, 1000D, "0", 30001)
         ' A line that nets to nothing is dropped, and another batch is not read.
-        Stage("01", 2, 1, "510000", "1", "3030301", "01", "220100", "", 0D, 0D, "0", 30003)
-        Stage("02", 1, 1, "510000", "1", "3030301", "01", "220100", "", 50D, 50D, "0", 30004)
+        Stage("01", 2, 1, "510000", "1", "3030301", "01", "O30301", "", 0D, 0D, "0", 30003)
+        Stage("02", 1, 1, "510000", "1", "3030301", "01", "O30301", "", 50D, 50D, "0", 30004)
 
         Dim dt As DataTable = TranData.GetGBATmpTableDT("114030101")
         Assert.Equal(2, dt.Rows.Count)
         Dim debit As DataRow = dt.Select("gf_dcid = '1'")(0), credit As DataRow = dt.Select("gf_dcid = '2'")(0)
         Assert.Equal("114-30001-E-_W30001", CStr(debit("MyKey")))
-        Assert.Equal({"510000", "220100", "211400", "2200"}, {debit("gf_accountno"), debit("gf_objectno"), credit("gf_accountno"), credit("gf_objectno")})
+        Assert.Equal({"510000", "O30301", "211400", "2200"}, {debit("gf_accountno"), debit("gf_objectno"), credit("gf_accountno"), credit("gf_objectno")})
         Assert.Equal(1000D, CDec(debit("gf_amount")))
-        Assert.Equal({"基本行政", "3030301-一般行政", "01-基本行政", "220100-物品", "會計室", "單位預算", "資本門", "甲公司"},
+        Assert.Equal({"基本行政", "3030301-一般行政", "01-基本行政", "O30301-物品", "會計室", "單位預算", "資本門", "甲公司"},
                      {debit("plnPlanName"), debit("WorkPlanName"), debit("SubPlanName"), debit("OulName"), debit("dptName"), debit("orgName"), debit("accKindName"), debit("gf_customername")})
 
         ' Grouped by voucher too, the two debit lines stay apart; the year filter keeps or drops the batch.
@@ -59,12 +59,12 @@ Public Class TranDataTests
     Public Sub EachRecordTypeIsExtractedFromTheStagedLines()
         Dim longSummary As String = New String("甲"c, 70)
         ' Record 1 (kind 0): two debit lines of one account and a credit line with a deduction voucher.
-        Stage("11", 1, 1, "510000", "1", "3030301", "01", "220100", longSummary, 300D, 1000D, "0", 30011, memo:="M1")
-        Stage("11", 1, 2, "510000", "1", "3030301", "01", "220100", N("二"), 700D, 1000D, "0", 30011)
-        Stage("11", 1, 3, "110901", "2", "3030301", "01", "220100", N("三"), 1000D, 1000D, "0", 30011, "V1")
+        Stage("11", 1, 1, "510000", "1", "3030301", "01", "O30301", longSummary, 300D, 1000D, "0", 30011, memo:="M1")
+        Stage("11", 1, 2, "510000", "1", "3030301", "01", "O30301", N("二"), 700D, 1000D, "0", 30011)
+        Stage("11", 1, 3, "110901", "2", "3030301", "01", "O30301", N("三"), 1000D, 1000D, "0", 30011, "V1")
         ' Record 2 (kind 1): a debit line and a credit line with a deduction voucher.
-        Stage("11", 2, 1, "120000", "1", "3030301", "01", "220100", N("四"), 200D, 200D, "1", 30012)
-        Stage("11", 2, 2, "220000", "2", "3030301", "01", "220100", N("五"), 200D, 200D, "1", 30012, "V2")
+        Stage("11", 2, 1, "120000", "1", "3030301", "01", "O30301", N("四"), 200D, 200D, "1", 30012)
+        Stage("11", 2, 2, "220000", "2", "3030301", "01", "O30301", N("五"), 200D, 200D, "1", 30012, "V2")
         Const bno As String = "114030111"
 
         Dim ge As DataTable = TranData.GetTranGEDT("U30", bno)
@@ -96,7 +96,7 @@ Public Class TranDataTests
 
     <Fact>
     Public Sub AnExtractBecomesXml()
-        Stage("21", 1, 1, "510000", "1", "3030301", "01", "220100", N("一"), 400D, 400D, "0", 30021)
+        Stage("21", 1, 1, "510000", "1", "3030301", "01", "O30301", N("一"), 400D, 400D, "0", 30021)
         Dim ge As DataTable = TranData.GetTranGEDT("U30", "114030121")
         Dim xml As New Xml.XmlDocument
         xml.LoadXml(TranData.GetTranGEXML(ge))
@@ -112,11 +112,11 @@ Public Class TranDataTests
         Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPassFlag, acpSubMemo) VALUES (114, @p0, 114, 1, 1, '1', N'備註1')", acmNo)
     End Sub
 
-    ''' <summary>A line of pay item 1 of case 114/acmNo: plan 303001, outlay 220100 of year 114.</summary>
+    ''' <summary>A line of pay item 1 of case 114/acmNo: plan 303001, outlay O30301 of year 114.</summary>
     Private Shared Sub Visa(ByVal acmNo As Integer, ByVal acvNo As Integer, ByVal money As Decimal, ByVal wTranBNo As String, Optional ByVal acvNo2 As Integer = 0,
                             Optional ByVal wTranID As String = Nothing, Optional ByVal wExchNo As String = Nothing, Optional ByVal wTranUser As String = Nothing, Optional ByVal tranBNo As String = Nothing)
         Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode, acvAccKind, acvPrePayFlag, " &
-                "acvMoney, acvMemo, acvWTranBNo, acvWTranID, acvWExchNo, acvWTranUser, acvTranBNo) VALUES (114, @p0, 114, 1, @p1, 0, 0, 0, @p2, 1, '303001', 114, '220100', '1', '2', '0', @p3, N'購置文具', @p4, @p5, @p6, @p7, @p8)",
+                "acvMoney, acvMemo, acvWTranBNo, acvWTranID, acvWExchNo, acvWTranUser, acvTranBNo) VALUES (114, @p0, 114, 1, @p1, 0, 0, 0, @p2, 1, '303001', 114, 'O30301', 'B30', 'K30', '0', @p3, N'購置文具', @p4, @p5, @p6, @p7, @p8)",
                 acmNo, acvNo, acvNo2, money, wTranBNo, wTranID, wExchNo, wTranUser, tranBNo)
     End Sub
 
@@ -127,14 +127,14 @@ Public Class TranDataTests
                 "VALUES (114, @p0, 114, 1, @p1, 0, 0, 0, 0, 1, 1, @p2, @p3, @p4, N'沖轉', @p5, @p6, @p7)", acmNo, acvNo, subNo1, money, adjustMoney, wTranBNo, wTranID1, wExchNo1)
     End Sub
 
-    ''' <summary>The export rule of plans 3030...: entry 30001 of account type E, debit 510000 (mapped by outlay 2201 to 5102010), credit 211400.</summary>
+    ''' <summary>The export rule of plans 3030...: entry 30001 of account type E, debit 510000 (mapped by outlay O303 to 5102010), credit 211400.</summary>
     Private Shared Sub Rule()
         Codes()
         If CInt(Db.Value("SELECT COUNT(*) FROM GBA2_ActTran WHERE trnEntryNo = 30001")) > 0 Then Return
         Db.Exec("INSERT INTO GBA2_ActTran (trnYear, trnPlanCode, trnBgtKind, trnProdVisaKind, trnExchKind, trnBgtKindSet, trnNegative, trnAccountType, trnEntryNo, trnDcId, trnTranKind) " &
                 "VALUES (114, '3030', '', '', '', NULL, '', 'E', 30001, '1', '0')")
         Db.Exec("INSERT INTO GBA2_agtcglmasteracc (gb_accounttype, gb_entryno, gb_dcid, gb_accountno) VALUES ('E', 30001, '1', '510000'), ('E', 30001, '2', '211400')")
-        Db.Exec("INSERT INTO GBA2_OutlayCodeMapping (acvOutlayYear, acvOutlayCode, acvAccKindCode, gbaOutlayCode) VALUES (114, '2201', '', '5102010')")
+        Db.Exec("INSERT INTO GBA2_OutlayCodeMapping (acvOutlayYear, acvOutlayCode, acvAccKindCode, gbaOutlayCode) VALUES (114, 'O303', '', '5102010')")
     End Sub
 
     <Fact>
@@ -231,7 +231,7 @@ Public Class TranDataTests
                      dt.Rows.Cast(Of DataRow).Select(Function(r) $"{r("gf_seqno")}:{r("gf_accountno")}:{r("gf_dcid")}:{CDec(r("gf_amount")):0}:{r("actGroupNo")}"))
         Dim debit As DataRow = dt.Rows(0), credit As DataRow = dt.Rows(2)
         ' Budget fields are written on the rule's side only, with the plan's alias numbers.
-        Assert.Equal({"3030301", "01", "220100", "2", "1"}, {debit("gf_budgetno"), debit("gf_subprojectno"), debit("gf_objectno"), debit("gf_ordinaryid"), debit("gf_budgetsource")})
+        Assert.Equal({"3030301", "01", "O30301", "K30", "B30"}, {debit("gf_budgetno"), debit("gf_subprojectno"), debit("gf_objectno"), debit("gf_ordinaryid"), debit("gf_budgetsource")})
         Assert.True(IsDBNull(credit("gf_budgetno")) AndAlso IsDBNull(credit("gf_objectno")))
         Assert.Equal({"114", "5705", "C", "E", "30001", "1140331", "乙廠商", "購置文具", "U30", "0", "0", "備註"},
                      {CStr(debit("gf_fiscalyear")), debit("gf_agenno"), debit("gf_agentype"), debit("gf_accounttype"), CStr(debit("ge_entryno")), debit("ge_entrydate"),
@@ -255,7 +255,7 @@ Public Class TranDataTests
         Dim add As DataTable = GBAFun.GetActDataForGBADT(114, Nothing, WorkStatus.Add, parWhereTxt:=mine)
         Assert.Equal({"114:30401:1:0:0:0:0:114:1:1:0:0=500:1", "114:30401:1:0:0:0:0:114:1:1:1:1=300:0", "114:30401:1:0:0:0:1:114:1:1:0:0=600:1"}, lines(add))
         Dim row As DataRow = add.Select("acvMoney = 500")(0)
-        Assert.Equal({"303001-基本行政", "220100-物品", "3030301-一般行政", "01-基本行政", "單位預算", "資本門", "W30401", "乙廠商"},
+        Assert.Equal({"303001-基本行政", "O30301-物品", "3030301-一般行政", "01-基本行政", "單位預算", "資本門", "W30401", "乙廠商"},
                      {row("plnPlanName"), row("oulOutlayName"), row("WorkPlanName"), row("SubPlanName"), row("orgName"), row("accKindName"), row("acmWordNum"), row("acmPayName")})
         ' Edit: also the lines of the batch being edited; View: only those.
         Assert.Equal(4, GBAFun.GetActDataForGBADT(114, "114032801", WorkStatus.Edit, parWhereTxt:=mine).Rows.Count)
