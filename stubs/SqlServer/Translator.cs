@@ -135,8 +135,8 @@ sealed class Translator
             var elems = new List<string>();
             var lift = FindLift(s);
             var outerElems = new List<string>();
-            var outerOrder = _selectOrder;
-            _selectOrder = s.OrderByClause;
+            var outerSpec = _selectSpec;
+            _selectSpec = s;
             int n = 0;
             foreach (var e in s.SelectElements)
             {
@@ -167,7 +167,7 @@ sealed class Translator
                 }
                 n++;
             }
-            _selectOrder = outerOrder;
+            _selectSpec = outerSpec;
             if (lift != null)
             {
                 if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Length -= "DISTINCT ".Length;
@@ -441,7 +441,27 @@ sealed class Translator
     }
 
     HashSet<string> _rolledUp;
-    OrderByClause _selectOrder;               // while reading a select list: its query's ORDER BY
+    QuerySpecification _selectSpec;           // while reading a select list: its query
+
+    /// <summary>
+    /// The ORDER BY of the query whose select list is being read, for a window over its rows: a position or a bare
+    /// name of the select list stands for that item's expression (the window sees no select-list names).
+    /// </summary>
+    string SelectOrderForWindow()
+    {
+        var o = _selectSpec?.OrderByClause;
+        if (o == null) return "";
+        var items = _selectSpec.SelectElements.OfType<SelectScalarExpression>().ToList();
+        return "ORDER BY " + string.Join(", ", o.OrderByElements.Select(e =>
+        {
+            var item = e.Expression is IntegerLiteral il && int.TryParse(il.Value, out int n) && n >= 1 && n <= items.Count ? items[n - 1]
+                : e.Expression is ColumnReferenceExpression { MultiPartIdentifier.Identifiers.Count: 1 } c
+                    ? items.FirstOrDefault(x => x.ColumnName != null && x.ColumnName.Value.Equals(c.MultiPartIdentifier.Identifiers[0].Value, StringComparison.OrdinalIgnoreCase))
+                    : null;
+            string x = item != null && item.Expression is not IdentityFunctionCall ? Expr(item.Expression) : Expr(e.Expression);
+            return x + (e.SortOrder == SortOrder.Descending ? " DESC" : "");
+        }));
+    }
     QuerySpecification _rollupMember;         // the level of a rollup about to be read
     List<Source> _rollupScope;                // the sources of the level being read
 
@@ -652,7 +672,7 @@ sealed class Translator
                 };
             case DefaultLiteral: return "DEFAULT";
             case IdentityFunctionCall idf:   // SELECT ... INTO: the rows numbered in the statement's ORDER BY order
-                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER (" + OrderBy(_selectOrder, false).Trim() + ") - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
+                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER (" + SelectOrderForWindow() + ") - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
             default:
                 throw new SqlError(102, "Unsupported expression " + e.GetType().Name);
         }
