@@ -3747,7 +3747,7 @@ GO
 CREATE SYNONYM [Y113_AccName] FOR [AccSys].[dbo].[Y113_AccName]
 GO
 CREATE TABLE [z_trldatamain] (
-    [acptrlabsenceno] int NULL,
+    [acptrlabsenceno] varchar(20) NULL,
     [acptrlkind] varchar(200) NULL,
     [acptrlmemo] nvarchar(400) NULL
 )
@@ -3760,9 +3760,10 @@ CREATE TABLE [z_trldomesticdtl] (
     [acdtrlday] smallint NULL,
     [acdtrldesc] nvarchar(400) NULL,
     [acdtrlmonth] smallint NULL,
-    [acdtrlswitht] varchar(200) NULL,
-    [acdtrlttrain] varchar(200) NULL,
-    [acptrlabsenceno] int NULL,
+    [acdtrlswitht] money NULL,
+    [acdtrltcar] money NULL,
+    [acdtrlttrain] money NULL,
+    [acptrlabsenceno] varchar(20) NULL,
     [acptrlseq] smallint NULL
 )
 GO
@@ -3775,10 +3776,11 @@ CREATE TABLE [z_trlforeigndtl] (
     [acdTrlTBoats] money NULL,
     [acdtrlday] smallint NULL,
     [acdtrldesc] nvarchar(400) NULL,
-    [acdtrlfadmin] varchar(200) NULL,
+    [acdtrlfadmin] money NULL,
     [acdtrllivingcost] money NULL,
     [acdtrlmonth] smallint NULL,
-    [acptrlabsenceno] int NULL,
+    [acdtrltrail] money NULL,
+    [acptrlabsenceno] varchar(20) NULL,
     [acptrlseq] smallint NULL
 )
 GO

@@ -10,10 +10,9 @@ namespace DB.BriraVia.DAT
     {
         public DataTable getTrlData(string tmpacpTrlAbsenceNo)
         {
-            // Both halves return the same column layout so they can be combined. Plain UNION drops
-            // identical rows, so two detail lines with the same date, description and total appear
-            // once. ORDER BY applies to the combined result: month ascending, then day descending
-            // within each month.
+            // Both halves return the same column layout so they can be combined; UNION ALL keeps
+            // every detail line, even two with the same date, description and total. ORDER BY
+            // applies to the combined result: month ascending, then day descending within each month.
             var sSQL = @"
 --Declare @acpTrlAbsenceNo As varchar(20)
 --Set @acpTrlAbsenceNo = '104050417472127A2005'
@@ -38,7 +37,7 @@ GROUP  BY A.acptrlabsenceno,
           B.acdtrlday, 
           B.acdtrlmonth, 
           B.acdtrldesc 
-UNION 
+UNION ALL 
 SELECT A.acptrlabsenceno, 
        A.acptrlkind, 
        A.acptrlmemo,
