@@ -91,6 +91,12 @@ CREATE TABLE [actFee] (
     [totamount] money NULL
 )
 GO
+CREATE TABLE [actKind] (
+    [kidNum] varchar(200) NOT NULL,
+    [kidName] nvarchar(400) NULL,
+    PRIMARY KEY ([kidNum])
+)
+GO
 CREATE TABLE [actMain] (
     [acmYear] smallint NOT NULL,
     [acmNo] int NOT NULL,
@@ -3471,6 +3477,15 @@ CREATE TABLE [RelActSubSidyDtl] (
     [attachFilesCode] varchar(200) NULL,
     [AutoSaveFlag] varchar(200) NULL,
     PRIMARY KEY ([ActKeys], [PrjCaseKeys])
+)
+GO
+CREATE TABLE [RelActTrlData] (
+    [Absence_No] varchar(200) NOT NULL,
+    [ActKeys] varchar(200) NOT NULL,
+    [acvOutlayCode] varchar(200) NOT NULL,
+    [acvPlanCode] varchar(200) NOT NULL,
+    [acvOutlayYear] smallint NULL,
+    PRIMARY KEY ([Absence_No], [ActKeys], [acvOutlayCode], [acvPlanCode])
 )
 GO
 CREATE TABLE [RelEntrustMemoFinal] (

@@ -98,8 +98,8 @@ Public Class relActTrlDataFun
         vSqlString = " Delete From relActTrlData Where [Absence_No]=@parAbsenceNo And [ActKeys]=@parActKeys 
 "
         If (parAddDataFlag) Then
-            vSqlString &= "; Insert Into relActTrlData([Absence_No], [ActKeys])
-                   Values (@parAbsenceNo, @parActKeys)"
+            vSqlString &= "; Insert Into relActTrlData([Absence_No], [ActKeys], [acvPlanCode], [acvOutlayCode])
+                   Values (@parAbsenceNo, @parActKeys, @parAcvPlanCode, @parAcvOutlayCode)"
         End If
 
         GetDBExec(vSqlString, vParams, parSqlCn, parSqlTrans)
