@@ -85,10 +85,10 @@ Public Class DALSubOul
                             " O.oulOutlayCode + ' ' + " & _
                             " O.oulOutlayName As oulOutlayName, O.oulLevel " & vbCrLf
         End If
-        sqlCommand &= "  From  codSubsidyOutlay S " & vbCrLf & _
+        sqlCommand &= "  From  codSubsidyOutlay S Left Join codOutlayCode O ON S.codCodeVer = O.codCodeVer And S.OutlayCode = O.oulOutlayCode " & vbCrLf & _
                       "                                Where 1=1 " & vbCrLf
         If parcodCodeVer > 0 Then
-            sqlCommand &= " And codCodeVer =  @parcodCodeVer"
+            sqlCommand &= " And S.codCodeVer =  @parcodCodeVer"
         End If
         If parSubCatCode <> Nothing Then
             sqlCommand &= " And SubCatCode =  @parSubCatCode"
