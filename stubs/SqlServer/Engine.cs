@@ -527,7 +527,7 @@ sealed class Engine
         text.Append(tr.Query(sel.QueryExpression, out var outCols, true));
         if (sel.Into != null)
         {
-            SelectInto(sel.Into, text.ToString(), outCols, c);
+            SelectInto(sel.Into, text.ToString(), outCols, sel.QueryExpression as QuerySpecification, c);
             return;
         }
         var set = Query(text.ToString(), c, outCols);
@@ -535,7 +535,7 @@ sealed class Engine
         c.Results.Add(new ExecResult { Set = set, RowCount = set.Rows.Count, CurCmd = 0xC1 });
     }
 
-    void SelectInto(SchemaObjectName into, string query, List<OutColumn> outCols, Context c)
+    void SelectInto(SchemaObjectName into, string query, List<OutColumn> outCols, QuerySpecification spec, Context c)
     {
         var tr = NewTranslator(c);
         var (sql, cat, table) = tr.TableName(into);
@@ -552,6 +552,16 @@ sealed class Engine
         _tables[Key(cat, table)] = def;
         if (cat == "temp") c.S.TempTables.Add(table);
         c.RowCount = NonQuery("INSERT INTO " + sql + " SELECT * FROM (" + query + ")", c);
+        // IDENTITY(type, seed, increment) AS col makes col the new table's identity, numbered on from the rows written.
+        var idf = spec?.SelectElements.OfType<SelectScalarExpression>().FirstOrDefault(e => e.Expression is IdentityFunctionCall && e.ColumnName != null);
+        if (idf != null)
+        {
+            var f = (IdentityFunctionCall)idf.Expression;
+            def.IdentityColumn = idf.ColumnName.Value;
+            if (f.Seed != null) def.IdentitySeed = System.Convert.ToInt64(Scalar(f.Seed, c), CultureInfo.InvariantCulture);
+            if (f.Increment != null) def.IdentityIncrement = System.Convert.ToInt64(Scalar(f.Increment, c), CultureInfo.InvariantCulture);
+            if (c.RowCount > 0) def.IdentityCurrent = def.IdentitySeed + (c.RowCount - 1) * def.IdentityIncrement;
+        }
         c.Results.Add(new ExecResult { RowCount = c.RowCount, CurCmd = 0xC3 });
     }
 
@@ -744,6 +754,7 @@ sealed class Engine
         var fromTr = NewTranslator(c);
         string from = spec.FromClause == null ? null : fromTr.FromClause(spec.FromClause);
         if (from == null) tr.PushTarget(def);
+        else if (instance == null) fromTr.AddSource(def);   // the target, not named in the FROM, is joined by its name
         var sets = new List<string>();
         foreach (var sc in spec.SetClauses)
         {
@@ -762,8 +773,9 @@ sealed class Engine
         else
         {
             string where = spec.WhereClause != null ? fromTr.Bool(spec.WhereClause.SearchCondition) : "1=1";
-            string link = instance != null ? "\"__t\".rowid = " + Q(instance) + ".rowid AND " : "";
-            text = "UPDATE " + sql + " AS \"__t\" SET " + string.Join(", ", sets) + " FROM " + from + " WHERE " + link + "(" + where + ")";
+            text = instance != null
+                ? "UPDATE " + sql + " AS \"__t\" SET " + string.Join(", ", sets) + " FROM " + from + " WHERE \"__t\".rowid = " + Q(instance) + ".rowid AND (" + where + ")"
+                : "UPDATE " + sql + " SET " + string.Join(", ", sets) + " FROM " + from + " WHERE " + where;
         }
         c.RowCount = NonQuery(text, c);
         c.Results.Add(new ExecResult { RowCount = c.RowCount, CurCmd = 0xC5 });

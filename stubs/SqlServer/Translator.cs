@@ -192,7 +192,7 @@ sealed class Translator
             _selectAliases = null;
             if (lift != null) return Lifted(s, lift, sb.ToString(), outerElems);
             sb.Append(OrderBy(s.OrderByClause, false));
-            sb.Append(Top(s.TopRowFilter));
+            sb.Append(Top(s.TopRowFilter, sb.ToString()));
             sb.Append(Offset(s.OffsetClause));
             return sb.ToString();
         }
@@ -251,8 +251,9 @@ sealed class Translator
         try
         {
             var items = s.SelectElements.Select((e, i) => outerElems[i] ?? Expr(((SelectScalarExpression)e).Expression) + " AS " + Q(((SelectScalarExpression)e).ColumnName?.Value ?? "__c" + i));
-            return "SELECT " + (s.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + string.Join(", ", items) + " FROM (" + inner + ") AS \"__l\""
-                   + OrderBy(s.OrderByClause, false) + Top(s.TopRowFilter) + Offset(s.OffsetClause);
+            string sql = "SELECT " + (s.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + string.Join(", ", items) + " FROM (" + inner + ") AS \"__l\""
+                   + OrderBy(s.OrderByClause, false);
+            return sql + Top(s.TopRowFilter, sql) + Offset(s.OffsetClause);
         }
         finally { _atoms = savedAtoms; _rolledUp = rolled; }
     }
@@ -321,19 +322,40 @@ sealed class Translator
         }
     }
 
+    static bool HasAggregate(QuerySpecification q)
+    {
+        var f = new AggregateFinder();
+        foreach (var e in q.SelectElements) e.Accept(f);
+        q.HavingClause?.Accept(f);
+        return f.Found;
+    }
+
+    /// <summary>Finds an aggregate of the query itself (not of its subqueries).</summary>
+    sealed class AggregateFinder : TSqlFragmentVisitor
+    {
+        public bool Found;
+        public override void ExplicitVisit(QuerySpecification node) { }
+        public override void ExplicitVisit(FunctionCall node)
+        {
+            if (node.OverClause == null && node.CallTarget == null && Aggregates.Contains(node.FunctionName.Value)) Found = true;
+            else base.ExplicitVisit(node);
+        }
+    }
+
     sealed class ColumnFinder : TSqlFragmentVisitor
     {
         public readonly List<ColumnReferenceExpression> Found = new();
         public override void ExplicitVisit(ColumnReferenceExpression node) { if (node.ColumnType == ColumnType.Regular) Found.Add(node); }
     }
 
-    string Top(TopRowFilter top)
+    /// <summary>TOP as LIMIT; TOP n PERCENT takes CEILING(n * rows / 100) rows of the query (its text without TOP).</summary>
+    string Top(TopRowFilter top, string query)
     {
         if (top == null) return "";
         if (top.Percent)
         {
             if (top.Expression is IntegerLiteral il && il.Value == "100" || top.Expression is ParenthesisExpression { Expression: IntegerLiteral { Value: "100" } }) return "";
-            throw new SqlError(102, "TOP ... PERCENT is not supported.");
+            return " LIMIT (SELECT CAST(tsql_ceiling(" + Expr(top.Expression) + " * COUNT(*) / 100.0) AS INTEGER) FROM (" + query + "))";
         }
         return " LIMIT " + Expr(top.Expression);
     }
@@ -396,6 +418,12 @@ sealed class Translator
                 copy.GroupByClause = new GroupByClause();
                 foreach (var g in groups.Take(level)) copy.GroupByClause.GroupingSpecifications.Add(new ExpressionGroupingSpecification { Expression = g });
             }
+            else if (!HasAggregate(copy))
+            {
+                // The grand total is one row also when the select list holds no aggregate: all rows in one group.
+                copy.GroupByClause = new GroupByClause();
+                copy.GroupByClause.GroupingSpecifications.Add(new ExpressionGroupingSpecification { Expression = new StringLiteral { Value = "" } });
+            }
             _rollupMember = copy;
             try { parts.Add(QuerySpec(copy, out var c, false)); cols ??= c; }
             finally { _rolledUp = saved; _rollupMember = null; }
@@ -427,7 +455,7 @@ sealed class Translator
     static string ExprKey(ScalarExpression e)
     {
         if (e is ColumnReferenceExpression c) return c.MultiPartIdentifier.Identifiers.Last().Value.ToLowerInvariant();
-        if (e.ScriptTokenStream == null || e.FirstTokenIndex < 0) return e.ToString();
+        if (e.ScriptTokenStream == null || e.FirstTokenIndex < 0) return null;
         var sb = new StringBuilder();
         for (int i = e.FirstTokenIndex; i <= e.LastTokenIndex; i++)
             if (e.ScriptTokenStream[i].TokenType != TSqlTokenType.WhiteSpace) sb.Append(e.ScriptTokenStream[i].Text);
@@ -558,6 +586,8 @@ sealed class Translator
     public string Expr(ScalarExpression e)
     {
         if (_atoms != null && e != null && _atoms.TryGetValue(e, out var atom)) return Q("__a" + atom.Index);
+        // A grouping expression (not a plain column) that is rolled up on this level of a rollup.
+        if (_rolledUp != null && e is not (ColumnReferenceExpression or Microsoft.SqlServer.TransactSql.ScriptDom.Literal or null) && _rolledUp.Contains(ExprKey(e))) return "NULL";
         switch (e)
         {
             case null: return "NULL";
@@ -590,12 +620,18 @@ sealed class Translator
             case CastCall ca: return Convert(ca.DataType, ca.Parameter, null);
             case TryCastCall tca: return Convert(tca.DataType, tca.Parameter, null);
             case SearchedCaseExpression sc:
-                return "CASE" + string.Concat(sc.WhenClauses.Select(w => " WHEN " + Bool(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
-                       + (sc.ElseExpression != null ? " ELSE " + Expr(sc.ElseExpression) : "") + " END";
+            {
+                var t = TypeOf(sc);
+                return "CASE" + string.Concat(sc.WhenClauses.Select(w => " WHEN " + Bool(w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
+                       + (sc.ElseExpression != null ? " ELSE " + Branch(sc.ElseExpression, t) : "") + " END";
+            }
             case SimpleCaseExpression sc2:
-                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Expr(w.ThenExpression)))
-                       + (sc2.ElseExpression != null ? " ELSE " + Expr(sc2.ElseExpression) : "") + " END";
-            case CoalesceExpression co: return "COALESCE(" + string.Join(", ", co.Expressions.Select(Expr)) + ")";
+            {
+                var t = TypeOf(sc2);
+                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
+                       + (sc2.ElseExpression != null ? " ELSE " + Branch(sc2.ElseExpression, t) : "") + " END";
+            }
+            case CoalesceExpression co: { var t = TypeOf(co); return "COALESCE(" + string.Join(", ", co.Expressions.Select(x => Branch(x, t))) + ")"; }
             case NullIfExpression ni: return "NULLIF(" + Expr(ni.FirstExpression) + ", " + Expr(ni.SecondExpression) + ")";
             case IIfCall iif: return "CASE WHEN " + Bool(iif.Predicate) + " THEN " + Expr(iif.ThenExpression) + " ELSE " + Expr(iif.ElseExpression) + " END";
             case ScalarSubquery sq:
@@ -610,6 +646,8 @@ sealed class Translator
                     _ => Lit(_session.User)
                 };
             case DefaultLiteral: return "DEFAULT";
+            case IdentityFunctionCall idf:   // SELECT ... INTO: the rows numbered as they come
+                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER () - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
             default:
                 throw new SqlError(102, "Unsupported expression " + e.GetType().Name);
         }
@@ -817,8 +855,8 @@ sealed class Translator
                     try { list = Query(ip.Subquery.QueryExpression, out _); }
                     finally { _scopes.Pop(); }
                 }
-                else list = string.Join(", ", ip.Values.Select(v => DateSide(ip.Expression, v)));
-                return Expr(ip.Expression) + (ip.NotDefined ? " NOT IN (" : " IN (") + list + ")";
+                else list = string.Join(", ", ip.Values.Select(v => Side(ip.Expression, v)));
+                return Target(ip.Expression, ip.Values) + (ip.NotDefined ? " NOT IN (" : " IN (") + list + ")";
             }
             case LikePredicate lp:
             {
@@ -834,9 +872,9 @@ sealed class Translator
             }
             case BooleanTernaryExpression t:
             {
-                string x = Expr(t.FirstExpression);
+                string x = Target(t.FirstExpression, new[] { t.SecondExpression, t.ThirdExpression });
                 return "(" + x + (t.TernaryExpressionType == BooleanTernaryExpressionType.NotBetween ? " NOT BETWEEN " : " BETWEEN ")
-                       + DateSide(t.FirstExpression, t.SecondExpression) + " AND " + DateSide(t.FirstExpression, t.ThirdExpression) + ")";
+                       + Side(t.FirstExpression, t.SecondExpression) + " AND " + Side(t.FirstExpression, t.ThirdExpression) + ")";
             }
             default:
                 throw new SqlError(102, "Unsupported condition " + b.GetType().Name);
@@ -856,11 +894,18 @@ sealed class Translator
         return l + op + r;
     }
 
-    string DateSide(ScalarExpression target, ScalarExpression v)
+    /// <summary>A value compared with the target (IN, BETWEEN): read as a date or a number when the target is one and the value is not.</summary>
+    string Side(ScalarExpression target, ScalarExpression v)
     {
-        var t = TypeOf(target);
-        return t != null && t.IsDate && (TypeOf(v) is not { IsDate: true }) ? "tsql_convert('datetime', " + Expr(v) + ", NULL, 0)" : Expr(v);
+        var t = TypeOf(target); var tv = TypeOf(v);
+        if (t != null && t.IsDate && tv is not { IsDate: true }) return "tsql_convert('datetime', " + Expr(v) + ", NULL, 0)";
+        if (t is { IsNumeric: true } && tv is { IsString: true }) return "tsql_num(" + Expr(v) + ")";
+        return Expr(v);
     }
+
+    /// <summary>The target of IN / BETWEEN: text read as a number when it is compared with numbers.</summary>
+    string Target(ScalarExpression target, IEnumerable<ScalarExpression> values) =>
+        TypeOf(target) is { IsString: true } && values.Any(v => TypeOf(v) is { IsNumeric: true }) ? "tsql_num(" + Expr(target) + ")" : Expr(target);
 
     // ---------- UPDATE / DELETE helpers ----------
 
@@ -871,6 +916,10 @@ sealed class Translator
         return string.Join(", ", f.TableReferences.Select(TableRef));
     }
 
+    /// <summary>Adds the UPDATE target that its FROM does not name to the FROM's sources.</summary>
+    public void AddSource(TableDef def) =>
+        _scopes.Peek().Add(new Source { Alias = def.Name, Catalog = def.Catalog, Table = def.Name, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
+
     /// <summary>Puts the UPDATE/DELETE target table in scope, so its columns' types are known.</summary>
     public void PushTarget(TableDef def)
     {
@@ -878,6 +927,19 @@ sealed class Translator
     }
 
     // ---------- types ----------
+
+    /// <summary>The type of highest precedence (dates, float, decimal and money, integers, text); the first of equals; null when none is known.</summary>
+    static SqlType Highest(IEnumerable<SqlType> types)
+    {
+        static int Rank(SqlType t) => t.IsDate ? 5 : t.IsFloat ? 4 : t.IsExact ? 3 : t.IsInteger ? 2 : 1;
+        SqlType best = null;
+        foreach (var t in types) if (t != null && (best == null || Rank(t) > Rank(best))) best = t;
+        return best;
+    }
+
+    /// <summary>A branch of CASE / COALESCE: text read as a number when the whole is a number.</summary>
+    string Branch(ScalarExpression e, SqlType result) =>
+        result is { IsNumeric: true } && TypeOf(e) is { IsString: true } ? "tsql_num(" + Expr(e) + ")" : Expr(e);
 
     /// <summary>The T-SQL type of an expression where it can be told from the query; null when not known.</summary>
     public SqlType TypeOf(ScalarExpression e)
@@ -915,10 +977,11 @@ sealed class Translator
             case ConvertCall cc: return TypeRef(cc.DataType);
             case CastCall ca: return TypeRef(ca.DataType);
             case TryConvertCall tc: return TypeRef(tc.DataType);
+            case IdentityFunctionCall idf: return TypeRef(idf.DataType);
             case LeftFunctionCall or RightFunctionCall: return SqlType.NVarChar;
-            case SearchedCaseExpression sc: return sc.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc.ElseExpression)).FirstOrDefault(t => t != null);
-            case SimpleCaseExpression sc2: return sc2.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc2.ElseExpression)).FirstOrDefault(t => t != null);
-            case CoalesceExpression co: return co.Expressions.Select(TypeOf).FirstOrDefault(t => t != null);
+            case SearchedCaseExpression sc: return Highest(sc.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc.ElseExpression)));
+            case SimpleCaseExpression sc2: return Highest(sc2.WhenClauses.Select(w => TypeOf(w.ThenExpression)).Append(TypeOf(sc2.ElseExpression)));
+            case CoalesceExpression co: return Highest(co.Expressions.Select(TypeOf));
             case NullIfExpression ni: return TypeOf(ni.FirstExpression);
             case IIfCall iif: return TypeOf(iif.ThenExpression) ?? TypeOf(iif.ElseExpression);
             case ScalarSubquery sq when sq.QueryExpression is QuerySpecification qs && qs.SelectElements.Count == 1 && qs.SelectElements[0] is SelectScalarExpression se:
