@@ -119,3 +119,45 @@ BEGIN
     RETURN
 END
 GO
+-- The money carried over to the next year from a case of year @acmYear, as report 06 (028
+-- Report6.GetRpt06DT) shows it: the carry-over lines of actPayVisa that the year-end carry-over
+-- writes (acvDesc N'歲出應付款結轉' for payables, @Kind '1'; N'保留數準備結轉' for reserves,
+-- @Kind '2'; 022 CarryOverFun removes the same lines), drawn on case @acmNo (acmNoPrv, else
+-- acmNo). Each of @acvNo, @acmNo1, @acvNo1, @acmNo2 and @acvNo2 narrows the lines when given
+-- (NULL keeps every value). The pay numbers name the payment being reported; the carry-over lines
+-- sit in payments of their own, so they do not narrow. 0 when there is none.
+CREATE FUNCTION dbo.GetCarryOverMoneyForFinalReport (@acmYear int, @acmNo int, @acvNo int, @acmNo1 int, @acvNo1 int, @acmNo2 int, @acvNo2 int
+    , @acpPayYear int, @acpPayNo int, @acvSubNo int, @Kind varchar(1))
+RETURNS money
+AS
+BEGIN
+    DECLARE @money money
+    SELECT @money = ISNULL(SUM(PV.acvMoney), 0)
+      FROM actPayVisa PV
+     WHERE PV.acmYear = @acmYear
+       AND ISNULL(PV.acmNoPrv, PV.acmNo) = @acmNo
+       AND PV.acvDesc = (CASE WHEN @Kind = '1' THEN N'歲出應付款結轉' ELSE N'保留數準備結轉' END)
+       AND (PV.acvNo = @acvNo OR @acvNo IS NULL)
+       AND (PV.acmNo1 = @acmNo1 OR @acmNo1 IS NULL)
+       AND (PV.acvNo1 = @acvNo1 OR @acvNo1 IS NULL)
+       AND (PV.acmNo2 = @acmNo2 OR @acmNo2 IS NULL)
+       AND (PV.acvNo2 = @acvNo2 OR @acvNo2 IS NULL)
+    RETURN @money
+END
+GO
+-- The attached files of the link between activity @ActKeys and entrusted case @PrjCaseKeys
+-- (RelActEntrustDtl.attachFilesCode, the fimPK of its fileDetail rows), as report 06 (028
+-- Report6.GetRpt06DT) adds them to the case's memo: each file's name with its extension, joined
+-- with '、'. NULL when the link has no file.
+CREATE FUNCTION dbo.GetActEntrustFilesMemo (@ActKeys varchar(200), @PrjCaseKeys varchar(200))
+RETURNS nvarchar(4000)
+AS
+BEGIN
+    DECLARE @memo nvarchar(4000)
+    SELECT @memo = ISNULL(@memo + N'、', N'') + F.fidName + ISNULL(F.fidExtension, '')
+      FROM RelActEntrustDtl R
+      JOIN fileDetail F ON F.fimPK = R.attachFilesCode
+     WHERE R.ActKeys = @ActKeys AND R.PrjCaseKeys = @PrjCaseKeys
+    RETURN @memo
+END
+GO

@@ -3016,7 +3016,9 @@ CREATE TABLE [ficSubsidyMemo] (
 )
 GO
 CREATE TABLE [fileDetail] (
-    [fimPK] varchar(200) NULL
+    [fimPK] varchar(200) NULL,
+    [fidName] nvarchar(400) NULL,
+    [fidExtension] varchar(200) NULL
 )
 GO
 CREATE TABLE [GBA2_tagtmbudgetdetail] (
@@ -3335,6 +3337,13 @@ CREATE TABLE [RelActSubSidyDtl] (
     PRIMARY KEY ([ActKeys], [PrjCaseKeys])
 )
 GO
+CREATE TABLE [RelEntrustMemo] (
+    [ActKeys] varchar(200) NOT NULL,
+    [PrjCaseKeys] varchar(200) NOT NULL,
+    [MemoKeys] varchar(200) NOT NULL,
+    PRIMARY KEY ([ActKeys], [PrjCaseKeys], [MemoKeys])
+)
+GO
 CREATE TABLE [RelEntrustMemoFinal] (
     [PrjCaseKeys] varchar(200) NOT NULL,
     [MemoKeys] varchar(200) NOT NULL,
@@ -3352,6 +3361,91 @@ CREATE TABLE [RelSubSidyMemoFinal] (
     [PrjCaseKeys] varchar(200) NOT NULL,
     [MemoKeys] varchar(200) NOT NULL,
     PRIMARY KEY ([PrjCaseKeys], [MemoKeys])
+)
+GO
+CREATE TABLE [Report6] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acvNo] smallint NULL,
+    [acmNo1] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [acmNoPrv] int NULL,
+    [PayName] nvarchar(400) NULL,
+    [acmMemo] nvarchar(400) NULL,
+    [V2Money] money NULL,
+    [ContractDate] datetime NULL,
+    [ContractBDate] datetime NULL,
+    [ContractEDate] datetime NULL,
+    [PlanName] varchar(200) NULL,
+    [AcpPayMoney] money NULL,
+    [VisaMoney] money NULL,
+    [ReserveMoney] money NULL,
+    [TotalMoney] money NULL,
+    [gov_y] varchar(200) NULL,
+    [gov_n] varchar(200) NULL,
+    [auth_a] varchar(200) NULL,
+    [auth_s] varchar(200) NULL,
+    [auth_o] varchar(200) NULL,
+    [report_y] varchar(200) NULL,
+    [report_n] varchar(200) NULL,
+    [judge_y] varchar(200) NULL,
+    [judge_n] varchar(200) NULL,
+    [proc_s] varchar(200) NULL,
+    [proc_p] varchar(200) NULL,
+    [proc_o] varchar(200) NULL,
+    [check_y] varchar(200) NULL,
+    [check_n] varchar(200) NULL,
+    [memo1] varchar(200) NULL,
+    [CreateUser] nvarchar(400) NULL,
+    [LoginUser] nvarchar(400) NULL,
+    [ActKeys] varchar(200) NULL,
+    [PrjCaseKeys] varchar(200) NULL,
+    [AutoSaveFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [Report7] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acvNo] smallint NULL,
+    [acmNo1] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [acmNoPrv] int NULL,
+    [OulName] varchar(200) NULL,
+    [acmMemo] varchar(200) NULL,
+    [PlanName] varchar(200) NULL,
+    [subsidy_y] varchar(200) NULL,
+    [subsidy_n] varchar(200) NULL,
+    [PayMoney] money NULL,
+    [KeepMoney] money NULL,
+    [TotalMoney] money NULL,
+    [finish_y] varchar(200) NULL,
+    [finish_n] varchar(200) NULL,
+    [bgt_y] varchar(200) NULL,
+    [bgt_n] varchar(200) NULL,
+    [unfinishmemo] varchar(200) NULL,
+    [ReturnMoney] money NULL,
+    [markdate] datetime NULL,
+    [check_y] varchar(200) NULL,
+    [check_n] varchar(200) NULL,
+    [memo1] varchar(200) NULL,
+    [subsidykind] varchar(200) NULL,
+    [ActKeys] varchar(200) NULL,
+    [PrjCaseKeys] varchar(200) NULL,
+    [AutoSaveFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [rmtCodeRemitKindName] (
@@ -3431,6 +3525,12 @@ CREATE TABLE [rmtMediaFileMain] (
     [rmfCateCode] varchar(200) NULL,
     [rmfFileName] varchar(200) NULL,
     PRIMARY KEY ([rmfNo])
+)
+GO
+CREATE TABLE [rptGroupWordNum] (
+    [acmYear] smallint NULL,
+    [acmWordNum] varchar(200) NULL,
+    [grpWordNum] varchar(200) NULL
 )
 GO
 CREATE TABLE [seaBaseFieldData] (

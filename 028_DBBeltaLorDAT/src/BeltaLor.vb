@@ -104,10 +104,10 @@ Public Class BeltaLor
                     & "           And PV1.acpPayYear=@parAcpPayYear And PV1.acpPayNo=@parAcpPayNo And PV1.acvSubNo=@parAcvSubNo " & vbCrLf _
                     & "           And PV1.acpPayNo1=@parAcpPayNo1 And PV1.acvSubNo1=@parAcvSubNo1 " & vbCrLf
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcpPayNo1", Val(Convert.ToString(parNVCParams("acpPayNo1")) + ""), SqlDbType.Int))
-                myParams.Add(DBSQLTool.GetSqlParameter("@parAcvSubNo1", Val(Convert.ToString(parNVCParams("acpPayNo")) + ""), SqlDbType.Int))
+                myParams.Add(DBSQLTool.GetSqlParameter("@parAcvSubNo1", Val(Convert.ToString(parNVCParams("acvSubNo1")) + ""), SqlDbType.Int))
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcpPayYear", Val(Convert.ToString(parNVCParams("acpPayYear")) + ""), SqlDbType.Int))
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcpPayNo", Val(Convert.ToString(parNVCParams("acpPayNo")) + ""), SqlDbType.Int))
-                myParams.Add(DBSQLTool.GetSqlParameter("@parAcvSubNo", Val(Convert.ToString(parNVCParams("acpPayNo")) + ""), SqlDbType.Int))
+                myParams.Add(DBSQLTool.GetSqlParameter("@parAcvSubNo", Val(Convert.ToString(parNVCParams("acvSubNo")) + ""), SqlDbType.Int))
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcmNo1", Val(Convert.ToString(parNVCParams("acmNo1")) + ""), SqlDbType.Int))
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcvNo1", Val(Convert.ToString(parNVCParams("acvNo1")) + ""), SqlDbType.Int))
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcmNo2", Val(Convert.ToString(parNVCParams("acmNo2")) + ""), SqlDbType.Int))
@@ -142,7 +142,7 @@ Public Class BeltaLor
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcmNo1", Val(Convert.ToString(parNVCParams("acmNo1")) + ""), SqlDbType.Int))
                 myParams.Add(DBSQLTool.GetSqlParameter("@parAcvNo1", Val(Convert.ToString(parNVCParams("acvNo1")) + ""), SqlDbType.Int))
             Else
-                mySQL = " Select acmPayName As PayName, acmMemo As Memo, acvOutlayCode From actMain Where acmYear=@parAcmYear And acmNo=@parAcmNo And acvNo=@parAcvNo " & vbCrLf
+                mySQL = " Select acmPayName As PayName, acmMemo As Memo, acvOutlayCode From actMain M Join actVisa V On V.acmYear=M.acmYear And V.acmNo=M.acmNo Where M.acmYear=@parAcmYear And M.acmNo=@parAcmNo And V.acvNo=@parAcvNo " & vbCrLf
             End If
         End With
         Return DBSQLTool.GetDBTable(mySQL, myParams, parSqlCn)

@@ -183,6 +183,8 @@ Public Class RelActEntrustDtl
 
         objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.ActKeys(parActKeys))
         objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
+        objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.ModifyDTime(Nothing))
+        objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.ModifyUser(Nothing))
 
         blnManuTrans = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, objParameterCollection, RelActEntrustDtl.GetDeleteSql)
 
@@ -357,7 +359,7 @@ Public Class RelActEntrustDtl
         If Not parActKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.ActKeys(parActKeys))
         If Not parPrjCaseKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
 
-        Dim strSelect As String = " Select ActKeys, PrjCaseKeys, CreateDTime"
+        Dim strSelect As String = " Select ActKeys, PrjCaseKeys, E.CreateDTime"
 
         Try
             Return GetSelectDT(parActKeys, parPrjCaseKeys, strSelect)

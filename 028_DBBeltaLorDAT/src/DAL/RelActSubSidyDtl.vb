@@ -173,6 +173,8 @@ Namespace DAL
             Dim ParObj As New DBBaseTool.ParameterCollection
             ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.ActKeys(parActKeys))
             ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
+            ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.ModifyDTime(Nothing))
+            ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.ModifyUser(Nothing))
             Dim BeDisposedOfSqlCmAndSqlCn As Boolean = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, ParObj, GetDeleteSql)
             Try
                 DBSQLTool.GetDBVal(parSqlCm)
@@ -320,7 +322,7 @@ Namespace DAL
             Dim ParObj As New DBBaseTool.ParameterCollection
             If parActKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.ActKeys(parActKeys))
             If parPrjCaseKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
-            Dim ParSql As String = " Select ActKeys, PrjCaseKeys, CreateDTime"
+            Dim ParSql As String = " Select ActKeys, PrjCaseKeys, S.CreateDTime"
             Try
                 Return GetSelectDT(parActKeys, parPrjCaseKeys, ParSql)
             Catch ex As Exception

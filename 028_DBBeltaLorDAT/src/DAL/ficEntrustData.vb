@@ -261,6 +261,8 @@ Namespace DAL
         Dim myparam As New ParameterCollection
         myparam.Add(TableDBParameter.prjYear(parPrjYear))
         myparam.Add(TableDBParameter.prjCaseNo(parPrjCaseNo))
+        myparam.Add(TableDBParameter.ModifyDTime(Nothing))
+        myparam.Add(TableDBParameter.ModifyUser(Nothing))
 
         bolDoConnection = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, myparam, GetDeleteSql)
         Try

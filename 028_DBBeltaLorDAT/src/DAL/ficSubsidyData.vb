@@ -577,6 +577,8 @@ Namespace DAL
 				.Add( _
 					TableDBParameter. _
 						prjCaseNo(parPrjCaseNo))
+				.Add(TableDBParameter.ModifyDTime(Nothing))
+				.Add(TableDBParameter.ModifyUser(Nothing))
 			End With
 
 			myIsCreateConn = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, myParameterCollection, GetDeleteSql)

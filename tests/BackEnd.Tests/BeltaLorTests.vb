@@ -1,0 +1,153 @@
+Imports System.Collections.Specialized
+Imports DB.BeltaLor.DAT
+
+''' <summary>Part 028 (DBBeltaLorDAT): entrusted and subsidy cases, their memos and activity links, the report tables, report 06. Keys 28001..28999, footnote year 128.</summary>
+<Collection("Database")>
+Public Class BeltaLorTests
+    ''' <summary>The activity keys as the pages hand them on: year, numbers of case, item, award, payment and line.</summary>
+    Private Shared Function Activity(ByVal acmNo As Integer, Optional ByVal acmNo1 As Integer = 0, Optional ByVal acmNo2 As Integer = 0,
+                                     Optional ByVal acpPayNo As Integer = 0, Optional ByVal acpPayNo1 As Integer = 0) As NameValueCollection
+        Dim nvc As New NameValueCollection
+        nvc("acmYear") = "113" : nvc("acmNo") = CStr(acmNo) : nvc("acvNo") = "1" : nvc("acmNoPrv") = CStr(acmNo)
+        If acmNo1 > 0 Then nvc("acmNo1") = CStr(acmNo1) : nvc("acvNo1") = "1"
+        If acmNo2 > 0 Then nvc("acmNo2") = CStr(acmNo2) : nvc("acvNo2") = "1"
+        If acpPayNo > 0 Then nvc("acpPayYear") = "113" : nvc("acpPayNo") = CStr(acpPayNo) : nvc("acvSubNo") = "2"
+        If acpPayNo1 > 0 Then nvc("acpPayNo1") = CStr(acpPayNo1) : nvc("acvSubNo1") = "3"
+        Return nvc
+    End Function
+
+    ' ---------- 1. entrust / subsidy cases and memos ----------
+
+    <Fact>
+    Public Sub EntrustAndSubsidyCasesAreInsertedReadMovedAndDeleted()
+        Assert.Equal("Y", DAL.ficEntrustData.InsertData(113, 28001, parPrjCaseNum:="委28001", parPayName:="甲顧問公司", parAcmMemo:="委辦研究",
+                                                        parV2Money:="1200000", parContractDate:="2024/03/01", parAcpPayMoney:="300000",
+                                                        parGov_y:="V", parCreateUser:="u28"))
+        Dim dt As DataTable = DAL.ficEntrustData.GetSelectDT(113, 28001)
+        Assert.Equal("甲顧問公司", dt.Rows(0)("PayName"))
+        Assert.Equal(1200000D, CDec(dt.Rows(0)("V2Money")))
+        Assert.Equal(#3/1/2024#, dt.Rows(0)("ContractDate"))
+        Assert.Equal("V", dt.Rows(0)("gov_y"))
+        ' The key is taken: the second insert fails and the first row stays as it was.
+        Assert.Throws(Of SqlException)(Function() DAL.ficEntrustData.InsertData(113, 28001, parPayName:="乙"))
+        Assert.Equal("甲顧問公司", DAL.ficEntrustData.GetSelectDT(113, 28001).Rows(0)("PayName"))
+
+        ' The update moves the case to number 28002 and rewrites every column.
+        Assert.Equal("Y", DAL.ficEntrustData.UpdateData(113, 28002, parPayName:="乙顧問公司", parV2Money:="1250000", parReserveMoney:="50000",
+                                                        parOldPrjYear:=113, parOldPrjCaseNo:=28001))
+        Assert.Equal(0, DAL.ficEntrustData.GetSelectDT(113, 28001).Rows.Count)
+        dt = DAL.ficEntrustData.GetSelectDT(113, 28002)
+        Assert.Equal(50000D, CDec(dt.Rows(0)("ReserveMoney")))
+        Assert.True(IsDBNull(dt.Rows(0)("ContractDate")))
+        Assert.Equal("Y", DAL.ficEntrustData.DeleteData(113, 28002))
+        Assert.Equal(0, DAL.ficEntrustData.GetSelectDT(113, 28002).Rows.Count)
+
+        Assert.Equal("Y", DAL.ficSubsidyData.InsertData(113, 28011, parOulName:="丙協會", parAcmMemo:="社區活動", parPayMoney:="80000",
+                                                        parKeepMoney:="20000", parTotalMoney:="100000", parMarkdate:="2024/06/30", parSubsidy_y:="V"))
+        dt = DAL.ficSubsidyData.GetSelectDT(113, 28011)
+        Assert.Equal("丙協會", dt.Rows(0)("OulName"))
+        Assert.Equal(20000D, CDec(dt.Rows(0)("KeepMoney")))
+        Assert.Equal(#6/30/2024#, dt.Rows(0)("markdate"))
+        Assert.Equal("Y", DAL.ficSubsidyData.UpdateData(113, 28011, parOulName:="丙協會", parPayMoney:="90000", parReturnMoney:="1500"))
+        dt = DAL.ficSubsidyData.GetSelectDT(113, 28011)
+        Assert.Equal(90000D, CDec(dt.Rows(0)("PayMoney")))
+        Assert.Equal(1500D, CDec(dt.Rows(0)("ReturnMoney")))
+        Assert.True(IsDBNull(dt.Rows(0)("KeepMoney")))
+        Assert.Equal("Y", DAL.ficSubsidyData.DeleteData(113, 28011))
+        Assert.Equal(0, DAL.ficSubsidyData.GetSelectDT(113, 28011).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub EntrustAndSubsidyMemosAreInsertedReadMovedAndDeleted()
+        Assert.Equal("Y", DAL.ficEntrustMemo.InsertData(113, 28001, "契約未完成", 7, parMemoShowFlag:="1"))
+        Dim dt As DataTable = DAL.ficEntrustMemo.GetSelectDT(113, 28001)
+        Assert.Equal("契約未完成", dt.Rows(0)("Memo"))
+        Assert.Equal(7, CInt(dt.Rows(0)("memoAliasNo")))
+        Assert.Equal("Y", DAL.ficEntrustMemo.UpdateData(113, 28002, "展延履約", 8, parOldMemoYear:=113, parOldMemoNo:=28001))
+        Assert.Equal(0, DAL.ficEntrustMemo.GetSelectDT(113, 28001).Rows.Count)
+        dt = DAL.ficEntrustMemo.GetSelectDT(113, 28002)
+        Assert.Equal("展延履約", dt.Rows(0)("Memo"))
+        Assert.True(IsDBNull(dt.Rows(0)("memoShowFlag")))
+        Assert.Equal("Y", DAL.ficEntrustMemo.DeleteData(113, 28002))
+        Assert.Equal(0, DAL.ficEntrustMemo.GetSelectDT(113, 28002).Rows.Count)
+
+        Assert.Equal("Y", DAL.ficSubsidyMemo.InsertData(113, 28011, "已繳回結餘", 9))
+        Assert.Equal("已繳回結餘", DAL.ficSubsidyMemo.GetSelectDT(113, 28011).Rows(0)("Memo"))
+        Assert.Equal("Y", DAL.ficSubsidyMemo.UpdateData(113, 28011, "尚未結案", 9))
+        Assert.Equal("尚未結案", DAL.ficSubsidyMemo.GetSelectDT(113, 28011).Rows(0)("Memo"))
+        Assert.Equal("Y", DAL.ficSubsidyMemo.DeleteData(113, 28011))
+        Assert.Equal(0, DAL.ficSubsidyMemo.GetSelectDT(113, 28011).Rows.Count)
+    End Sub
+
+    ' ---------- 2. activity links ----------
+
+    <Fact>
+    Public Sub ActivityCaseLinksAreInsertedPassedAndDeleted()
+        Dim act As String = BeltaLor.GetActKeys(Activity(28021))
+        DAL.ficEntrustData.InsertData(113, 28021, parPayName:="丁顧問社")
+        DAL.ficSubsidyData.InsertData(113, 28022, parOulName:="戊協會", parPayMoney:="5000")
+
+        Assert.Equal("Y", DAL.RelActEntrustDtl.InsertData(act, "113:28021", parCreateUser:="u28", parPassFlag:="0"))
+        Dim dt As DataTable = DAL.RelActEntrustDtl.GetSelectDT(act)
+        Assert.Equal("丁顧問社", dt.Rows(0)("PayName"))
+        Assert.Equal("0", dt.Rows(0)("PassFlag"))
+        Assert.Equal("Y", DAL.RelActEntrustDtl.UpdatePassFlag(act, "113:28021", parModifyUser:="u28", parPassFlag:="1", parPassDate:="2024/07/01"))
+        dt = DAL.RelActEntrustDtl.GetSelectDT(act, "113:28021")
+        Assert.Equal("1", dt.Rows(0)("PassFlag"))
+        Assert.Equal("u28", dt.Rows(0)("CreateUser"))
+        Assert.Equal(act, DAL.RelActEntrustDtl.GetSelectDataForDDL(act).Rows(0)("ActKeys"))
+        Assert.Equal("Y", DAL.RelActEntrustDtl.DeleteData(act, "113:28021"))
+        Assert.Equal(0, DAL.RelActEntrustDtl.GetSelectDT(act).Rows.Count)
+
+        Assert.Equal("Y", DAL.RelActSubSidyDtl.InsertData(act, "113:28022", parCreateUser:="u28"))
+        dt = DAL.RelActSubSidyDtl.GetSelectDT(act)
+        Assert.Equal("戊協會", dt.Rows(0)("OulName"))
+        Assert.Equal(5000D, CDec(dt.Rows(0)("PayMoney")))
+        Assert.Equal("Y", DAL.RelActSubSidyDtl.UpdatePassFlag(act, "113:28022", parPassFlag:="1"))
+        Assert.Equal("1", DAL.RelActSubSidyDtl.GetSelectDT(act, "113:28022").Rows(0)("PassFlag"))
+        Assert.Equal(1, DAL.RelActSubSidyDtl.GetSelectDataForDDL(act).Rows.Count)
+        Assert.Equal("Y", DAL.RelActSubSidyDtl.DeleteData(act, "113:28022"))
+        Assert.Equal(0, DAL.RelActSubSidyDtl.GetSelectDT(act).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ActivityMemoLinksAreInsertedMovedAndDeleted()
+        Dim act As String = BeltaLor.GetActKeys(Activity(28031))
+        DAL.ficEntrustMemo.InsertData(113, 28031, "分年付款", 31)
+        DAL.ficEntrustMemo.InsertData(113, 28032, "尚未驗收", 32)
+        DAL.ficSubsidyMemo.InsertData(113, 28033, "補助款已撥付", 33)
+
+        Assert.Equal("Y", DAL.RelEntrustMemo.InsertData(act, "113:28031", "113:28031"))
+        Assert.Equal("分年付款", DAL.RelEntrustMemo.GetSelectDT(act).Rows(0)("Memo"))
+        Assert.Equal("Y", DAL.RelEntrustMemo.UpdateData(act, "113:28031", "113:28032", parOldMemoKeys:="113:28031"))
+        Dim dt As DataTable = DAL.RelEntrustMemo.GetSelectDT(act, "113:28031")
+        Assert.Equal("113:28032", dt.Rows(0)("MemoKeys"))
+        Assert.Equal("尚未驗收", dt.Rows(0)("Memo"))
+        Assert.Equal("Y", DAL.RelEntrustMemo.DeleteData(act, "113:28031", "113:28032"))
+        Assert.Equal(0, DAL.RelEntrustMemo.GetSelectDT(act).Rows.Count)
+
+        Assert.Equal("Y", DAL.RelSubSidyMemo.InsertData(act, "113:28034", "113:28033"))
+        dt = DAL.RelSubSidyMemo.GetSelectDT(act)
+        Assert.Equal("補助款已撥付", dt.Rows(0)("Memo"))
+        Assert.Equal("Y", DAL.RelSubSidyMemo.UpdateData(act, "113:28035", "113:28033", parOldPrjCaseKeys:="113:28034"))
+        Assert.Equal("113:28035", DAL.RelSubSidyMemo.GetSelectDT(act).Rows(0)("PrjCaseKeys"))
+        Assert.Equal("Y", DAL.RelSubSidyMemo.DeleteData(act, "113:28035", "113:28033"))
+        Assert.Equal(0, DAL.RelSubSidyMemo.GetSelectDT(act).Rows.Count)
+    End Sub
+
+    ' ---------- 3. activity key ----------
+
+    <Fact>
+    Public Sub ActivityKeyJoinsTheThirteenNumbersWithZeroForTheMissingOnes()
+        Assert.Equal("113:28041:1:2:1:0:0:113:5:2:0:0:28041", BeltaLor.GetActKeys(Activity(28041, acmNo1:=2, acpPayNo:=5)))
+    End Sub
+
+    ' ---------- 8. flag converters ----------
+
+    <Fact>
+    Public Sub ReportFlagsConvertBetweenCheckMarksAndBooleans()
+        Assert.Equal({"V", "V", "", ""}, {BeltaLor.ConvetBoolenToRptString("1"), BeltaLor.ConvetBoolenToRptString("True"),
+                                          BeltaLor.ConvetBoolenToRptString("0"), BeltaLor.ConvetBoolenToRptString(Nothing)})
+        Assert.Equal({True, False, False}, {BeltaLor.ConvetRptStringToBoolen("V"), BeltaLor.ConvetRptStringToBoolen(""), BeltaLor.ConvetRptStringToBoolen("1")})
+    End Sub
+End Class
