@@ -142,6 +142,86 @@ Public Class BeltaLorTests
         Assert.Equal("113:28041:1:2:1:0:0:113:5:2:0:0:28041", BeltaLor.GetActKeys(Activity(28041, acmNo1:=2, acpPayNo:=5)))
     End Sub
 
+    ' ---------- 4. payee and memo of an activity ----------
+
+    <Fact>
+    Public Sub ActivityPayeeAndMemoComeFromTheDeepestLevelGiven()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmPayName, acmMemo) VALUES (113, 28041, N'案件廠商', N'案件摘要')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvOutlayCode) VALUES (113, 28041, 1, '0201')")
+        Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmPayName, acmMemo) VALUES (113, 28041, 2, N'支出廠商', N'支出摘要')")
+        Db.Exec("INSERT INTO actVisa1 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acvOutlayCode) VALUES (113, 28041, 1, 2, 1, '0202')")
+        Db.Exec("INSERT INTO actmain2 (acmYear, acmNo, acmNo1, acmNo2, acmPayName, acmMemo) VALUES (113, 28041, 2, 3, N'決標廠商', N'決標摘要')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayName, acpMemo) VALUES (113, 28041, 113, 5, N'請款廠商', N'請款摘要')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvOutlayCode) VALUES (113, 28041, 113, 5, 1, 2, 1, 3, 1, 2, '0203')")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayName, acpMemo) VALUES (113, 28041, 113, 5, 4, N'細項廠商', N'細項摘要')")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1) " &
+                "VALUES (113, 28041, 113, 5, 1, 2, 1, 3, 1, 2, 4, 3)")
+
+        Dim caseRow As DataRow = BeltaLor.GetActDefData(Activity(28041)).Rows(0)
+        Assert.Equal({"案件廠商", "案件摘要", "0201"}, {caseRow("PayName"), caseRow("Memo"), caseRow("acvOutlayCode")})
+        Dim itemRow As DataRow = BeltaLor.GetActDefData(Activity(28041, acmNo1:=2)).Rows(0)
+        Assert.Equal({"支出廠商", "支出摘要", "0202"}, {itemRow("PayName"), itemRow("Memo"), itemRow("acvOutlayCode")})
+        Assert.Equal("決標廠商", BeltaLor.GetActDefData(Activity(28041, 2, 3)).Rows(0)("PayName"))
+        Assert.Equal("請款摘要", BeltaLor.GetActDefData(Activity(28041, 2, 3, 5)).Rows(0)("Memo"))
+        ' The payment line has no outlay code of its own and takes its payment's line's.
+        Dim lineRow As DataRow = BeltaLor.GetActDefData(Activity(28041, 2, 3, 5, 4)).Rows(0)
+        Assert.Equal({"細項廠商", "細項摘要", "0203"}, {lineRow("PayName"), lineRow("Memo"), lineRow("acvOutlayCode")})
+    End Sub
+
+    ' ---------- 5. report tables ----------
+
+    <Fact>
+    Public Sub PassedLinksAreCopiedToTheReportTablesAndRemoved()
+        Dim act As String = BeltaLor.GetActKeys(Activity(28051, acpPayNo:=6))
+        DAL.ficEntrustData.InsertData(113, 28051, parPayName:="己顧問社", parAcmMemo:="調查案", parV2Money:="400000", parGov_y:="V", parMemo1:="分年")
+        DAL.ficEntrustData.InsertData(113, 28052, parPayName:="庚顧問社")
+        DAL.ficSubsidyData.InsertData(113, 28053, parOulName:="辛協會", parPayMoney:="70000", parFinish_y:="V")
+        DAL.RelActEntrustDtl.InsertData(act, "113:28051", parCreateUser:="u28", parPassFlag:="1")
+        DAL.RelActEntrustDtl.InsertData(act, "113:28052", parPassFlag:="0")
+        DAL.RelActSubSidyDtl.InsertData(act, "113:28053", parPassFlag:="1")
+
+        ' As the approval page does: both copies on its connection, inside its transaction; twice.
+        For i As Integer = 1 To 2
+            Using cn As SqlConnection = Db.Connection()
+                cn.Open()
+                Dim trans As SqlTransaction = cn.BeginTransaction()
+                BeltaLor.AutoSavePassDataToReport6(act, "113:28051", cn, trans)
+                BeltaLor.AutoSavePassDataToReport6(act, "113:28052", cn, trans)
+                BeltaLor.AutoSavePassDataToReport7(act, "113:28053", cn, trans)
+                trans.Commit()
+            End Using
+        Next
+
+        Assert.Equal("1", CStr(Db.Value("SELECT COUNT(*) FROM Report6 WHERE ActKeys = @p0", act)))
+        Assert.Equal("113|28051|1|0|113|6|2|28051|己顧問社|400000|V|分年|u28|113:28051|1",
+                     Db.Value("SELECT LTRIM(acmYear) + '|' + LTRIM(acmNo) + '|' + LTRIM(acvNo) + '|' + LTRIM(acmNo1) + '|' + LTRIM(acpPayYear) + '|' + LTRIM(acpPayNo) + '|' + LTRIM(acvSubNo) + '|' + LTRIM(acmNoPrv) " &
+                              "+ '|' + PayName + '|' + LTRIM(CAST(V2Money AS int)) + '|' + gov_y + '|' + memo1 + '|' + CreateUser + '|' + PrjCaseKeys + '|' + AutoSaveFlag FROM Report6 WHERE ActKeys = @p0", act))
+        Assert.Equal("辛協會|70000|V", Db.Value("SELECT OulName + '|' + LTRIM(CAST(PayMoney AS int)) + '|' + finish_y FROM Report7 WHERE ActKeys = @p0 AND PrjCaseKeys = '113:28053'", act))
+
+        BeltaLor.AutoDelReport6Data(act, "113:28051")
+        BeltaLor.AutoDelReport7Data(act, "113:28053")
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM Report6 WHERE ActKeys = @p0", act)) + CInt(Db.Value("SELECT COUNT(*) FROM Report7 WHERE ActKeys = @p0", act)))
+    End Sub
+
+    ' ---------- 7. report 06 footnotes ----------
+
+    <Fact>
+    Public Sub Report06FootnotesFoldTheYearsMemosInAliasOrder()
+        DAL.ficEntrustMemo.InsertData(128, 28071, "分年付款", 2)
+        DAL.ficEntrustMemo.InsertData(128, 28072, "尚未結案", 1)
+
+        Dim dt As DataTable = Report6.GetAllMemoDT(128)
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(1, CInt(dt.Rows(0)("memoNo")))
+        Assert.Equal("註1：尚未結案" & vbCrLf & "註2：分年付款" & vbCrLf, dt.Rows(0)("Memo"))
+
+        ' Stored twice: the year keeps one footnote row for report 06.
+        Report6.UpdateCodReportMemo(128)
+        Report6.UpdateCodReportMemo(128)
+        Assert.Equal("1|註1：尚未結案" & vbCrLf & "註2：分年付款" & vbCrLf,
+                     Db.Value("SELECT LTRIM(COUNT(*)) + '|' + MAX(RptMemo) FROM codReportMemo WHERE RptYear = 128 AND RptCode = '06'"))
+    End Sub
+
     ' ---------- 8. flag converters ----------
 
     <Fact>
