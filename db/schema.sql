@@ -495,6 +495,7 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -545,6 +546,7 @@ CREATE TABLE [actPay1] (
     [acpEtcPayment] varchar(200) NULL,
     [acpEtcPayWordNum] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO

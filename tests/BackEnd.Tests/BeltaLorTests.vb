@@ -203,6 +203,71 @@ Public Class BeltaLorTests
         Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM Report6 WHERE ActKeys = @p0", act)) + CInt(Db.Value("SELECT COUNT(*) FROM Report7 WHERE ActKeys = @p0", act)))
     End Sub
 
+    ' ---------- 6. report 06 ----------
+
+    ''' <summary>Case AcmNo of word number 28-R6: visa line 1 (plan Plan, outlay 0251) and payment 1 on it, paid 113/4/10.</summary>
+    Private Shared Sub PaidCase(ByVal acmNo As Integer, ByVal payName As String, ByVal memo As String, ByVal plan As String, ByVal visaMoney As Decimal, ByVal payMoney As Decimal)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmBgtYear, acmPayName, acmMemo, acmMarkDate) VALUES (113, @p0, '28-R6', 113, @p1, @p2, '2024-03-05')", acmNo, payName, memo)
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, @p0, 1, @p1, 113, '0251', @p2)", acmNo, plan, visaMoney)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayKind, acpMarkDate) VALUES (113, @p0, 113, 1, '1', '2024-04-10')", acmNo)
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) " &
+                "VALUES (113, @p0, 113, 1, 1, 0, 0, 0, 0, 1, @p1, 113, '0251', @p2)", acmNo, plan, payMoney)
+    End Sub
+
+    ''' <summary>Two paid cases of plan 28A01 under word number 28-R6; the first is linked to entrusted case 113:28061 and keeps 100000 for next year, the second carries 50000 payable.</summary>
+    Private Shared Sub AddReport06Cases()
+        If DAL.ficEntrustData.GetSelectDT(113, 28061).Rows.Count > 0 Then Exit Sub
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('113', '28A01', N'委辦計畫乙', 3)")
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtMoney, bgtDate) VALUES (113, 28061, 113, '28A01', '0251', 3000000, '2024-01-02')")
+        PaidCase(28061, "甲廠商", "甲摘要", "28A0101", 500000, 400000)
+        PaidCase(28062, "乙廠商", "乙摘要", "28A0102", 650000, 600000)
+        ' The year-end carry-over payments (kind 2): a reserve of case 28061, a payable of case 28062.
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayKind) VALUES (113, 28061, 113, 9, '2'), (113, 28062, 113, 9, '2')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvDesc) " &
+                "VALUES (113, 28061, 113, 9, 1, 0, 0, 0, 0, 1, '28A0101', 113, '0251', 100000, N'保留數準備結轉'), " &
+                "(113, 28062, 113, 9, 1, 0, 0, 0, 0, 1, '28A0102', 113, '0251', 50000, N'歲出應付款結轉')")
+        DAL.ficEntrustData.InsertData(113, 28061, parPayName:="A顧問社", parAcmMemo:="研究案A", parV2Money:="1000000", parContractDate:="2024/03/01",
+                                      parGov_y:="V", parMemo1:="分年")
+        DAL.RelActEntrustDtl.InsertData("113:28061:1:0:0:0:0:113:1:1:0:0:28061", "113:28061", parPassFlag:="1", parAttachFilesCode:="F28061")
+        Db.Exec("INSERT INTO fileDetail (fimPK, fidName, fidExtension) VALUES ('F28061', N'契約書', '.pdf')")
+    End Sub
+
+    <Fact>
+    Public Sub Report06ListsThePaidCasesWithTheirEntrustedValuesAndTotals()
+        AddReport06Cases()
+
+        Dim dt As DataTable = Report6.ShowRpt06(EDateStr:="113/12/31", SDateStr:="113/01/01", acmYear:=113, acmWordNum:="28-R6")
+
+        Assert.Equal({"研究案A", "乙摘要", "小計", "113年度總計", "總計"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("AcmMemo"))).ToArray())
+        ' The linked payment shows the entrusted case's payee, award, contract date, flags and memo with its file.
+        Dim a As DataRow = dt.Rows(0)
+        Assert.Equal({"A顧問社", "113年03月01日", "113年04月10日", "委辦計畫乙", "V", "分年、契約書.pdf", "28-R6-0-0-1-0"},
+                     {a("PayName"), a("ContractDate"), a("ContractEDate"), a("PlanName"), a("gov_y"), a("memo1"), a("acmWordNum")})
+        Assert.Equal({1000000.0, 400000.0, 100000.0, 500000.0}, {Val(a("Visa2Money")), Val(a("AcpPayMoney")), Val(a("ReserveMoney")), Val(a("TotalMoney"))})
+        Assert.Equal(Db.Value("SELECT RptMemo FROM codReportMemo WHERE RptYear = 113 AND RptCode = '06'") & "", a("FootMemo"))
+        ' The unlinked payment keeps its case's payee; its payable carried over shows in VisaMoney.
+        Dim b As DataRow = dt.Rows(1)
+        Assert.Equal("乙廠商", b("PayName"))
+        Assert.Equal({0.0, 600000.0, 50000.0, 650000.0}, {Val(b("Visa2Money")), Val(b("AcpPayMoney")), Val(b("VisaMoney")), Val(b("TotalMoney"))})
+        Dim subtotal As DataRow = dt.Rows(2)
+        Assert.Equal({1000000.0, 1000000.0, 50000.0, 100000.0, 1150000.0},
+                     {Val(subtotal("Visa2Money")), Val(subtotal("AcpPayMoney")), Val(subtotal("VisaMoney")), Val(subtotal("ReserveMoney")), Val(subtotal("TotalMoney"))})
+        Assert.Equal("委辦計畫乙(預算總數 3,000千元)", subtotal("PlanName"))
+        Assert.Equal(1150000.0, Val(dt.Rows(4)("TotalMoney")))
+        Assert.Equal("預算總數 3,000千元", dt.Rows(4)("MyField1"))
+    End Sub
+
+    <Fact>
+    Public Sub Report06PassFlagAndPayeeFiltersNarrowTheList()
+        AddReport06Cases()
+        ' Only unpassed links count: the payment keeps its own payee and has no award.
+        Dim dt As DataTable = Report6.ShowRpt06(acmYear:=113, acmWordNum:="28-R6", parPassFlag:="0")
+        Dim a As DataRow = dt.Rows.Cast(Of DataRow).Single(Function(r) r("AcmMemo").Equals("甲摘要"))
+        Assert.Equal({"甲廠商", "0"}, {a("PayName"), CStr(Val(a("Visa2Money")))})
+        dt = Report6.ShowRpt06(acmYear:=113, acmWordNum:="28-R6", parPayName:="乙")
+        Assert.Equal({"乙摘要", "小計", "113年度總計", "總計"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("AcmMemo"))).ToArray())
+    End Sub
+
     ' ---------- 7. report 06 footnotes ----------
 
     <Fact>
