@@ -175,9 +175,13 @@ sealed class Engine
         return script;
     }
 
-    /// <summary>Runs a batch (all its GO-separated parts) with the given parameter values; results go to the list.</summary>
-    public void Execute(Session s, string sql, Dictionary<string, (SqlType Type, object Value)> parameters, List<ExecResult> results)
+    /// <summary>
+    /// Runs a batch (all its GO-separated parts) with the given parameter values; results go to the list. A scoped batch
+    /// (sp_executesql, EXEC of a string) drops the local #tables it made when it ends.
+    /// </summary>
+    public void Execute(Session s, string sql, Dictionary<string, (SqlType Type, object Value)> parameters, List<ExecResult> results, bool scoped = false)
     {
+        var before = scoped ? s.TempTables.ToList() : null;
         var script = Parse(sql);
         var c = new Context { S = s, Results = results };
         if (parameters != null)
@@ -196,6 +200,17 @@ sealed class Engine
         finally
         {
             foreach (var t in c.TableVars.Values) DropTemp(t);
+            if (before != null) DropTempsSince(s, before);
+        }
+    }
+
+    /// <summary>Drops the local #tables (not ##) the session made since the list was taken.</summary>
+    void DropTempsSince(Session s, List<string> before)
+    {
+        foreach (var t in s.TempTables.Except(before).Where(t => !t.StartsWith("##")).ToList())
+        {
+            DropTemp(t);
+            s.TempTables.Remove(t);
         }
     }
 
@@ -437,8 +452,9 @@ sealed class Engine
                 string name = r.GetName(i);
                 if (name.StartsWith("__c")) name = "";
                 SqlType t = IsStorageName(decl[i]) ? null : SqlType.Parse(decl[i]);
-                if (t == null && known != null)
-                    t = aligned ? known[i].Type : known.FirstOrDefault(k => k.Name.Equals(name, StringComparison.OrdinalIgnoreCase))?.Type;
+                var k = known == null ? null : aligned ? known[i].Type : known.FirstOrDefault(x => x.Name.Equals(name, StringComparison.OrdinalIgnoreCase))?.Type;
+                // SQLite declares a compound query's column by one member; the query's own type (int over smallint) wins.
+                if (t == null || t.IsNumeric && k is { IsNumeric: true } && k.Precedence > t.Precedence) t = k;
                 t ??= FromValues(rs.Rows, i);
                 rs.Columns.Add(new OutColumn { Name = name, Type = Fit(t, rs.Rows, i) });
             }
@@ -524,7 +540,23 @@ sealed class Engine
         }
         var text = new StringBuilder();
         tr.RegisterCtes(sel.WithCtesAndXmlNamespaces, text);
-        text.Append(tr.Query(sel.QueryExpression, out var outCols, true));
+        List<OutColumn> outCols;
+        int identityAt = sel.Into != null && qs != null && (qs.UniqueRowFilter == UniqueRowFilter.Distinct || qs.GroupByClause != null)
+            ? qs.SelectElements.ToList().FindIndex(e => e is SelectScalarExpression { Expression: IdentityFunctionCall }) : -1;
+        if (identityAt >= 0)
+        {
+            // IDENTITY() numbers the rows that DISTINCT / GROUP BY leave: the query without it first, numbered around it.
+            var copy = new QuerySpecification { UniqueRowFilter = qs.UniqueRowFilter, FromClause = qs.FromClause, WhereClause = qs.WhereClause, GroupByClause = qs.GroupByClause, HavingClause = qs.HavingClause, OrderByClause = qs.OrderByClause, TopRowFilter = qs.TopRowFilter };
+            foreach (var e in qs.SelectElements) if (copy.SelectElements.Count != identityAt || e is not SelectScalarExpression { Expression: IdentityFunctionCall }) copy.SelectElements.Add(e);
+            string inner = tr.Query(copy, out outCols, true);
+            var idSel = (SelectScalarExpression)qs.SelectElements[identityAt];
+            var f = (IdentityFunctionCall)idSel.Expression;
+            var items = outCols.Select(x => Q(x.Name)).ToList();
+            items.Insert(identityAt, "(" + (f.Seed == null ? "1" : tr.Expr(f.Seed)) + " + (row_number() OVER () - 1) * " + (f.Increment == null ? "1" : tr.Expr(f.Increment)) + ") AS " + Q(idSel.ColumnName.Value));
+            outCols.Insert(identityAt, new OutColumn { Name = idSel.ColumnName.Value, Type = Translator.TypeRef(f.DataType) });
+            text.Append("SELECT " + string.Join(", ", items) + " FROM (" + inner + ")");
+        }
+        else text.Append(tr.Query(sel.QueryExpression, out outCols, true));
         if (sel.Into != null)
         {
             SelectInto(sel.Into, text.ToString(), outCols, sel.QueryExpression as QuerySpecification, c);
@@ -582,7 +614,7 @@ sealed class Engine
         foreach (var k in col.Constraints)
         {
             if (k is NullableConstraintDefinition nc && !nc.Nullable) sb.Append(" NOT NULL");
-            if (k is UniqueConstraintDefinition u) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
+            if (k is UniqueConstraintDefinition u && u.Columns.Count == 0) sb.Append(u.IsPrimaryKey ? " PRIMARY KEY" : " UNIQUE");
         }
         if (col.DefaultConstraint != null)
         {
@@ -597,8 +629,9 @@ sealed class Engine
         if (TableDef(cat, table) != null) throw new SqlError(2714, $"There is already an object named '{table}' in the database.");
         var def = new TableDef { Catalog = cat, Name = table };
         var parts = d.ColumnDefinitions.Select(col => ColumnSql(col, def, c)).ToList();
-        foreach (var k in d.TableConstraints)
-            if (k is UniqueConstraintDefinition u)
+        // A key with a column list is the table's, also when it is written after a column without a comma.
+        foreach (var k in d.TableConstraints.Concat(d.ColumnDefinitions.SelectMany(x => x.Constraints)))
+            if (k is UniqueConstraintDefinition u && u.Columns.Count > 0)
                 parts.Add((u.IsPrimaryKey ? "PRIMARY KEY (" : "UNIQUE (") + string.Join(", ", u.Columns.Select(x => Q(x.Column.MultiPartIdentifier.Identifiers.Last().Value))) + ")");
         string prefix = cat == "temp" ? "temp." : Q(cat) + ".";
         NonQuery("CREATE TABLE " + prefix + Q(table) + " (" + string.Join(", ", parts) + ")", c);
@@ -755,6 +788,7 @@ sealed class Engine
         string from = spec.FromClause == null ? null : fromTr.FromClause(spec.FromClause);
         if (from == null) tr.PushTarget(def);
         else if (instance == null) fromTr.AddSource(def);   // the target, not named in the FROM, is joined by its name
+        else fromTr.QualifyBareNames();
         var sets = new List<string>();
         foreach (var sc in spec.SetClauses)
         {
@@ -931,7 +965,7 @@ sealed class Engine
                         var t = decls.FirstOrDefault(d => d.Name.Equals(pname, StringComparison.OrdinalIgnoreCase)).Type;
                         vars[pname] = (t, Assignable(Scalar(p.ParameterValue, c), t));
                     }
-                    Execute(c.S, text, vars, c.Results);
+                    Execute(c.S, text, vars, c.Results, scoped: true);
                     Current = c.S;
                     return;
                 }
@@ -949,11 +983,12 @@ sealed class Engine
                 }
                 var saved = c.S.VariableType;
                 c.S.VariableType = n => pc.Vars.TryGetValue(n, out var v) ? v.Type : null;
+                var temps = c.S.TempTables.ToList();
                 try
                 {
                     foreach (var st in proc.Body.Statements) { Run(st, pc); if (pc.Returned) break; }
                 }
-                finally { c.S.VariableType = saved; foreach (var t in pc.TableVars.Values) DropTemp(t); }
+                finally { c.S.VariableType = saved; foreach (var t in pc.TableVars.Values) DropTemp(t); DropTempsSince(c.S, temps); }
                 foreach (var (p, v) in outputs) c.Vars[v].Value = Assignable(pc.Vars[p].Value, c.Vars[v].Type);
                 if (spec.Variable != null && c.Vars.TryGetValue(spec.Variable.Name, out var rv)) rv.Value = pc.ReturnValue ?? 0L;
                 c.RowCount = pc.RowCount;
@@ -962,7 +997,7 @@ sealed class Engine
             case ExecutableStringList sl:
             {
                 string text = string.Concat(sl.Strings.Select(s => Convert2.ToText(Scalar(s, c))));
-                Execute(c.S, text, null, c.Results);
+                Execute(c.S, text, null, c.Results, scoped: true);
                 Current = c.S;
                 break;
             }
@@ -992,7 +1027,7 @@ sealed class Engine
         Match x;
         if ((x = Regex.Match(m, @"no such table: (?:[^.'\s]+\.)?([^'\s]+)")).Success) return new SqlError(208, $"Invalid object name '{x.Groups[1].Value.Trim('\'', '"')}'.");
         if ((x = Regex.Match(m, @"no such column: ([^'\s]+)")).Success) return new SqlError(207, $"Invalid column name '{x.Groups[1].Value.Split('.').Last().Trim('"')}'.");
-        if ((x = Regex.Match(m, @"UNIQUE constraint failed: (?:\w+\.)?(\w+)")).Success) return new SqlError(2627, $"Violation of PRIMARY KEY constraint 'PK_{x.Groups[1].Value}'. Cannot insert duplicate key in object 'dbo.{x.Groups[1].Value}'.", 14);
+        if ((x = Regex.Match(m, @"UNIQUE constraint failed: ([^.\s]+)\.")).Success) return new SqlError(2627, $"Violation of PRIMARY KEY constraint 'PK_{x.Groups[1].Value}'. Cannot insert duplicate key in object 'dbo.{x.Groups[1].Value}'.", 14);
         if ((x = Regex.Match(m, @"NOT NULL constraint failed: (?:\w+\.)?(\w+)\.(\w+)")).Success) return new SqlError(515, $"Cannot insert the value NULL into column '{x.Groups[2].Value}', table '{x.Groups[1].Value}'; column does not allow nulls. INSERT fails.");
         if ((x = Regex.Match(m, @"Must add values for the following parameters: (@\w+)")).Success) return new SqlError(137, $"Must declare the scalar variable \"{x.Groups[1].Value}\".", 15);
         if ((x = Regex.Match(m, @"no such function: (\w+)")).Success) return new SqlError(195, $"'{x.Groups[1].Value}' is not a recognized built-in function name.", 15);

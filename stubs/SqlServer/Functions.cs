@@ -33,6 +33,7 @@ static class Functions
         cn.CreateFunction("tsql_len", (object s) => s == null ? (object)null : (long)Text(s).TrimEnd(' ').Length, isDeterministic: true);
         cn.CreateFunction("tsql_datalength", (object s) => s switch { null => null, byte[] b => (object)(long)b.Length, string t => (long)t.Length, _ => (long)Text(s).Length }, isDeterministic: true);
         cn.CreateFunction("tsql_replicate", (object s, object n) => s == null || n == null ? null : string.Concat(Enumerable.Repeat(Text(s), Math.Max(0, System.Convert.ToInt32(n, Inv)))), isDeterministic: true);
+        cn.CreateFunction("tsql_char", (object n, long max) => n == null || System.Convert.ToInt64(n, Inv) is var k && (k < 0 || k > max) ? null : ((char)System.Convert.ToInt64(n, Inv)).ToString(), isDeterministic: true);
         cn.CreateFunction("tsql_space", (object n) => n == null ? null : new string(' ', Math.Max(0, System.Convert.ToInt32(n, Inv))), isDeterministic: true);
         cn.CreateFunction("tsql_str", (object v, object len, object dec) => Str(v, len, dec), isDeterministic: true);
         cn.CreateFunction("tsql_num", (object v) => v is string s ? (s.Trim().Length == 0 ? 0L : double.TryParse(s.Trim(), NumberStyles.Float, Inv, out _) ? Number(v) : v) : v, isDeterministic: true);

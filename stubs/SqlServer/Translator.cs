@@ -86,7 +86,8 @@ sealed class Translator
             {
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
-                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type ??= rc[i].Type;
+                // Each column has the type of highest precedence of its members (int over smallint).
+                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type = Highest(new[] { cols[i].Type, rc[i].Type });
                 string op = b.BinaryQueryExpressionType switch
                 {
                     BinaryQueryExpressionType.Union => b.All ? " UNION ALL " : " UNION ",
@@ -134,6 +135,8 @@ sealed class Translator
             var elems = new List<string>();
             var lift = FindLift(s);
             var outerElems = new List<string>();
+            var outerSpec = _selectSpec;
+            _selectSpec = s;
             int n = 0;
             foreach (var e in s.SelectElements)
             {
@@ -164,6 +167,7 @@ sealed class Translator
                 }
                 n++;
             }
+            _selectSpec = outerSpec;
             if (lift != null)
             {
                 if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Length -= "DISTINCT ".Length;
@@ -437,6 +441,27 @@ sealed class Translator
     }
 
     HashSet<string> _rolledUp;
+    QuerySpecification _selectSpec;           // while reading a select list: its query
+
+    /// <summary>
+    /// The ORDER BY of the query whose select list is being read, for a window over its rows: a position or a bare
+    /// name of the select list stands for that item's expression (the window sees no select-list names).
+    /// </summary>
+    string SelectOrderForWindow()
+    {
+        var o = _selectSpec?.OrderByClause;
+        if (o == null) return "";
+        var items = _selectSpec.SelectElements.OfType<SelectScalarExpression>().ToList();
+        return "ORDER BY " + string.Join(", ", o.OrderByElements.Select(e =>
+        {
+            var item = e.Expression is IntegerLiteral il && int.TryParse(il.Value, out int n) && n >= 1 && n <= items.Count ? items[n - 1]
+                : e.Expression is ColumnReferenceExpression { MultiPartIdentifier.Identifiers.Count: 1 } c
+                    ? items.FirstOrDefault(x => x.ColumnName != null && x.ColumnName.Value.Equals(c.MultiPartIdentifier.Identifiers[0].Value, StringComparison.OrdinalIgnoreCase))
+                    : null;
+            string x = item != null && item.Expression is not IdentityFunctionCall ? Expr(item.Expression) : Expr(e.Expression);
+            return x + (e.SortOrder == SortOrder.Descending ? " DESC" : "");
+        }));
+    }
     QuerySpecification _rollupMember;         // the level of a rollup about to be read
     List<Source> _rollupScope;                // the sources of the level being read
 
@@ -646,8 +671,8 @@ sealed class Translator
                     _ => Lit(_session.User)
                 };
             case DefaultLiteral: return "DEFAULT";
-            case IdentityFunctionCall idf:   // SELECT ... INTO: the rows numbered as they come
-                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER () - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
+            case IdentityFunctionCall idf:   // SELECT ... INTO: the rows numbered in the statement's ORDER BY order
+                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER (" + SelectOrderForWindow() + ") - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
             default:
                 throw new SqlError(102, "Unsupported expression " + e.GetType().Name);
         }
@@ -661,6 +686,13 @@ sealed class Translator
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
+            // (also inside its subqueries, for a name that none of the subqueries' own sources has)
+            if (_qualifyScope != null && _scopes.Contains(_qualifyScope)
+                && _scopes.TakeWhile(sc => !ReferenceEquals(sc, _qualifyScope)).SelectMany(sc => sc).Where(x => !_qualifyScope.Contains(x)).All(x => x.Columns.Count > 0 && !x.Has(name)))
+            {
+                var having = _qualifyScope.Where(x => x.Has(name)).ToList();
+                if (having.Count == 1 && !string.IsNullOrEmpty(having[0].Alias)) return Q(having[0].Alias) + "." + Q(name);
+            }
             if (_selectAliases != null && _selectAliases.Contains(name) && _scopes.All(sc => sc.All(x => x.Columns.Count > 0 && !x.Has(name))))
                 throw new SqlError(207, $"Invalid column name '{name}'.");
             // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
@@ -756,6 +788,8 @@ sealed class Translator
             case "UPPER": case "LOWER": return name.ToLowerInvariant() + "(" + A(0) + ")";
             case "REPLACE": return "replace(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
             case "REPLICATE": return "tsql_replicate(" + A(0) + ", " + A(1) + ")";
+            case "CHAR": return "tsql_char(" + A(0) + ", 255)";
+            case "NCHAR": return "tsql_char(" + A(0) + ", 65535)";
             case "SPACE": return "tsql_space(" + A(0) + ")";
             case "REVERSE": return "tsql_reverse(" + A(0) + ")";
             case "STR": return "tsql_str(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
@@ -916,6 +950,14 @@ sealed class Translator
         return string.Join(", ", f.TableReferences.Select(TableRef));
     }
 
+    /// <summary>
+    /// In the FROM's SET values and WHERE, a bare column name is written with the one FROM source that has it (the UPDATE
+    /// target then also stands in SQLite's statement, so the bare name would be ambiguous there).
+    /// </summary>
+    public void QualifyBareNames() => _qualifyScope = _scopes.Peek();
+
+    List<Source> _qualifyScope;
+
     /// <summary>Adds the UPDATE target that its FROM does not name to the FROM's sources.</summary>
     public void AddSource(TableDef def) =>
         _scopes.Peek().Add(new Source { Alias = def.Name, Catalog = def.Catalog, Table = def.Name, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
@@ -931,9 +973,8 @@ sealed class Translator
     /// <summary>The type of highest precedence (dates, float, decimal and money, integers, text); the first of equals; null when none is known.</summary>
     static SqlType Highest(IEnumerable<SqlType> types)
     {
-        static int Rank(SqlType t) => t.IsDate ? 5 : t.IsFloat ? 4 : t.IsExact ? 3 : t.IsInteger ? 2 : 1;
         SqlType best = null;
-        foreach (var t in types) if (t != null && (best == null || Rank(t) > Rank(best))) best = t;
+        foreach (var t in types) if (t != null && (best == null || t.Precedence > best.Precedence)) best = t;
         return best;
     }
 
@@ -1019,7 +1060,7 @@ sealed class Translator
                     case "AVG": return TypeOf(f.Parameters[0]) is { IsInteger: false } at ? at : SqlType.Int;
                     case "GETDATE": case "SYSDATETIME": case "GETUTCDATE": case "DATEADD": case "EOMONTH": return SqlType.DateTime;
                     case "SUBSTRING": case "LTRIM": case "RTRIM": case "TRIM": case "UPPER": case "LOWER": case "REPLACE": case "REPLICATE": case "SPACE":
-                    case "REVERSE": case "STR": case "STUFF": case "CONCAT": case "DATENAME": case "NEWID": case "DB_NAME": case "USER_NAME": case "SUSER_SNAME":
+                    case "REVERSE": case "STR": case "STUFF": case "CHAR": case "NCHAR": case "CONCAT": case "DATENAME": case "NEWID": case "DB_NAME": case "USER_NAME": case "SUSER_SNAME":
                         return SqlType.NVarChar;
                     case "POWER": case "SQRT": return SqlType.Float;
                     case "SCOPE_IDENTITY": case "IDENT_CURRENT": return new SqlType("numeric", 0, 38, 0);
