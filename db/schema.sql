@@ -3497,6 +3497,8 @@ CREATE TABLE [RelActTrlData] (
     [acvPlanCode] varchar(200) NOT NULL,
     [acvOutlayYear] smallint NULL,
     PRIMARY KEY ([Absence_No], [ActKeys], [acvOutlayCode], [acvPlanCode])
+)
+GO
 CREATE TABLE [RelEntrustMemo] (
     [ActKeys] varchar(200) NOT NULL,
     [PrjCaseKeys] varchar(200) NOT NULL,
