@@ -221,6 +221,8 @@ BEGIN
     IF @pos > LEN(@s)
         RETURN ''
     RETURN SUBSTRING(@s, LEN(@s) - @pos + 1, 1)
+END
+GO
 -- The money carried over to the next year from a case of year @acmYear, as report 06 (028
 -- Report6.GetRpt06DT) shows it: the carry-over lines of actPayVisa that the year-end carry-over
 -- writes (acvDesc N'歲出應付款結轉' for payables, @Kind '1'; N'保留數準備結轉' for reserves,
