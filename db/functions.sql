@@ -223,3 +223,17 @@ BEGIN
     RETURN SUBSTRING(@s, LEN(@s) - @pos + 1, 1)
 END
 GO
+-- A date of the GBA records, the ROC date text yyyMMdd (year - 1911), as a Gregorian date for the
+-- exchange dates of the vouchers (039 ActFun.UpdateAcvExchNoV1); e.g. 1130515 gives 2024-05-15.
+-- NULL or blank gives NULL.
+CREATE FUNCTION dbo.fn_GBACDateToWDate (@parCDate varchar(20))
+RETURNS datetime
+AS
+BEGIN
+    SET @parCDate = LTRIM(RTRIM(@parCDate))
+    IF ISNULL(@parCDate, '') = ''
+        RETURN NULL
+    RETURN CONVERT(datetime, CONVERT(varchar(4), CONVERT(int, LEFT(@parCDate, LEN(@parCDate) - 4)) + 1911)
+        + '-' + SUBSTRING(@parCDate, LEN(@parCDate) - 3, 2) + '-' + RIGHT(@parCDate, 2))
+END
+GO

@@ -1443,6 +1443,18 @@ CREATE TABLE [agtcglmasteracc] (
     [gb_entryno] int NULL
 )
 GO
+CREATE TABLE [agtmvoucher] (
+    [ge_fiscalyear] smallint NULL,
+    [ge_agenno] varchar(200) NULL,
+    [ge_agentype] varchar(200) NULL,
+    [ge_accounttype] varchar(200) NULL,
+    [ge_voucherno] int NULL,
+    [ge_entrydate] varchar(200) NULL,
+    [ge_postflag] varchar(200) NULL,
+    [ge_cashdate] varchar(200) NULL,
+    [ge_autodate] varchar(200) NULL
+)
+GO
 CREATE TABLE [AttDtlData] (
     [atdName] nvarchar(400) NULL,
     [atdNameHtml] varchar(200) NULL,
@@ -3566,6 +3578,19 @@ CREATE TABLE [sysUserPower] (
     [PK_usrNo] int NULL,
     [powEditDTime] datetime NULL,
     [powEditName] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [Tagtmvoucherrec] (
+    [gd_fiscalyear] smallint NULL,
+    [gd_agenno] varchar(200) NULL,
+    [gd_agentype] varchar(200) NULL,
+    [gd_accounttype] varchar(200) NULL,
+    [gd_processdate] varchar(200) NULL,
+    [gd_processno] varchar(200) NULL,
+    [gd_importrecno] int NULL,
+    [gd_voucherno] int NULL,
+    [gd_upduserno] varchar(200) NULL,
+    [gd_upddatetime] varchar(200) NULL
 )
 GO
 CREATE TABLE [tsbficEntrustPara] (

@@ -45,11 +45,12 @@ Public Class ActFun
         Return GetDBTable(sb.ToString, pc, parSqlCn, parSqlTrans)
     End Function
 
-    Private Sub SaveGBADataToActDB(ByRef parGBADT As DataTable)
+    Public Function SaveGBADataToActDB(ByRef parGBADT As DataTable) As String
         Dim strTempTableName As String = DBCreateTempDT.GetTempTableNameByDateTime("GBA_")
 
         DBSqlBulkCopy.InsertData(parGBADT, strTempTableName)
-    End Sub
+        Return strTempTableName
+    End Function
 
     ''' <summary>
     ''' Creates the staging table for imported records. Its column names and types must match the
