@@ -263,6 +263,8 @@ BEGIN
       JOIN fileDetail F ON F.fimPK = R.attachFilesCode
      WHERE R.ActKeys = @ActKeys AND R.PrjCaseKeys = @PrjCaseKeys
     RETURN @memo
+END
+GO
 -- A date of the GBA records, the ROC date text yyyMMdd (year - 1911), as a Gregorian date for the
 -- exchange dates of the vouchers (039 ActFun.UpdateAcvExchNoV1); e.g. 1130515 gives 2024-05-15.
 -- NULL or blank gives NULL.
