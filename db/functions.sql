@@ -223,3 +223,348 @@ BEGIN
     RETURN SUBSTRING(@s, LEN(@s) - @pos + 1, 1)
 END
 GO
+-- The code ('code') or the name (any other @Kind) of the plan at level @Level above (or at) the plan
+-- @PlanCode in the code version of @Year: the plan of that level whose code begins @PlanCode.
+CREATE FUNCTION dbo.fn_GetLevelPlan (@Year smallint, @PlanCode varchar(200), @Kind varchar(10), @Level int)
+RETURNS nvarchar(400)
+AS
+BEGIN
+    DECLARE @r nvarchar(400)
+    SELECT TOP 1 @r = CASE WHEN @Kind = 'code' THEN plnPlanCode ELSE plnPlanName END
+      FROM codPlanCode
+     WHERE codCodeVer = @Year AND @PlanCode LIKE plnPlanCode + '%' AND plnLevel = @Level
+    RETURN @r
+END
+GO
+-- A number of 0 to 99 (as text) in Chinese numerals, as plan headings number their items: 1 gives
+-- 一, 10 gives 十, 12 gives 十二, 20 gives 二十, 0 gives 零; text that is no such number is given back.
+CREATE FUNCTION dbo.fn_NumToCNum (@Num varchar(10))
+RETURNS nvarchar(20)
+AS
+BEGIN
+    DECLARE @n int, @d nvarchar(10)
+    SET @d = N'零一二三四五六七八九'
+    IF ISNUMERIC(@Num) = 0 OR LEN(@Num) > 2 OR @Num LIKE '%[^0-9]%'
+        RETURN @Num
+    SET @n = CONVERT(int, @Num)
+    IF @n < 10
+        RETURN SUBSTRING(@d, @n + 1, 1)
+    RETURN CASE WHEN @n / 10 = 1 THEN N'' ELSE SUBSTRING(@d, @n / 10 + 1, 1) END + N'十'
+        + CASE WHEN @n % 10 = 0 THEN N'' ELSE SUBSTRING(@d, @n % 10 + 1, 1) END
+END
+GO
+-- A date given as text (e.g. 2024/03/05, as CONVERT(varchar, d, 111) writes it) as the ROC date
+-- 113/03/05; '' or NULL gives ''.
+CREATE FUNCTION dbo.fn_GetDateStr (@Date varchar(30))
+RETURNS varchar(10)
+AS
+BEGIN
+    IF ISNULL(@Date, '') = ''
+        RETURN ''
+    RETURN dbo.WDateToCDate(CONVERT(datetime, @Date))
+END
+GO
+-- The decided grant items of year @cysalinYear whose decision's pass flag is @cysalinPassFlag ('1'
+-- passed): the case (word number, name, marker), the decision (date, pass time, unit, worker), the
+-- item (payee with its role, city and area, outlay, amounts, contract, host, case kind, inspect
+-- kind) and its plan: the decided plan (else the applied one) in the code version of its outlay
+-- year, with the business (level 2), work (level 3) and branch (level 4) plans above it; the
+-- branch plan's name numbered by the last character of its code (e.g. 2.研究).
+CREATE FUNCTION dbo.fn_GetCysalinDecideDT (@cysalinYear smallint, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT X.*
+    , dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'code', 2) AS 業務計畫代碼
+    , dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'name', 2) AS 業務計畫名稱
+    , dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'code', 3) AS 工作計畫代碼
+    , dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'name', 3) AS 工作計畫名稱
+    , dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'code', 4) AS 分支計畫代碼
+    , dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'name', 4) AS 分支計畫名稱
+    , RIGHT(dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'code', 4), 1) + '.'
+        + dbo.fn_GetLevelPlan(X.cysalinOutlayYear, X.plnPlanCode, 'name', 4) AS 有編號的分支計畫名稱
+  FROM (
+    SELECT A.cysalinApplyWordNum, DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo, DD.cysalinDecideSeq
+        , DD.briraViaNo, ISNULL(BV.briraViaName, DD.briraViaName) AS briraViaName, BV.briraViaRoleNo, BR.briraViaRoleName
+        , C.cysalinCityName, CA.cysalinCityAreaName
+        , COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode) AS plnPlanCode, PC.plnPlanName
+        , DD.cysalinOutlayYear, DD.cysalinBgtYear, OC.oulOutlayCode, OC.oulOutlayName, DD.cysalinCaseKind, DD.inspect
+        , A.cysalinTrustSubsidyName, A.cysalinMarkUserNo, DD.cysalinMemo
+        , D.cysalinWorkUnitNo AS dptCode, DN.dptName, D.cysalinWorkUserNo, D.cysalinPassDTime, D.cysalinDecideDate
+        , DD.cysalinMoney, DD.cysalinContractMoney, DD.cysalinContractDTime, DD.cysalinHostName
+      FROM cysalinDecideDtl DD
+      JOIN cysalinDecide D ON D.cysalinYear = DD.cysalinYear AND D.cysalinApplyNo = DD.cysalinApplyNo AND D.cysalinDecideNo = DD.cysalinDecideNo
+      JOIN cysalinApply A ON A.cysalinYear = DD.cysalinYear AND A.cysalinApplyNo = DD.cysalinApplyNo
+      LEFT JOIN cysalinApplyDtl AD ON AD.cysalinYear = DD.cysalinYear AND AD.cysalinApplyNo = DD.cysalinApplyNo AND AD.cysalinApplySeq = DD.cysalinApplySeq
+      LEFT JOIN briraVia BV ON BV.briraViaNo = DD.briraViaNo
+      LEFT JOIN briraViaRole BR ON BR.briraViaRoleNo = BV.briraViaRoleNo
+      LEFT JOIN cysalinCity C ON C.cysalinCityID = BV.cysalinCityID
+      LEFT JOIN cysalinCityArea CA ON CA.cysalinCityID = BV.cysalinCityID AND CA.cysalinCityAreaNo = BV.cysalinCityAreaNo
+      LEFT JOIN codPlanCode PC ON PC.codCodeVer = DD.cysalinOutlayYear AND PC.plnPlanCode = COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode)
+      LEFT JOIN codOutlayCode OC ON OC.codCodeVer = DD.cysalinOutlayYear AND OC.oulOutlayCode = DD.cysalinOutlayCode
+      LEFT JOIN codDepartName DN ON DN.dptCode = D.cysalinWorkUnitNo
+     WHERE DD.cysalinYear = @cysalinYear AND ISNULL(D.cysalinPassFlag, '0') = @cysalinPassFlag
+  ) X
+GO
+-- The payments (write-offs) of the grant items of year @cysalinYear whose pass flag is
+-- @cysalinPassFlag, one row a payment line: the amount written off (cysalinMoney), the parts of it
+-- that offset an estimate (cysalinEstimateMoney) and a prepayment (cysalinPreMoney), the cash paid,
+-- and the expense it adds (cysalinFee: the amount less the estimate it offsets, which was counted
+-- when estimated); with the payment's mark and pass times and its vouchers.
+CREATE FUNCTION dbo.fn_GetCysalinPayDT (@cysalinYear smallint, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT PD.cysalinYear, PD.cysalinApplyNo, PD.cysalinApplySeq, PD.cysalinDecideNo, PD.cysalinDecideSeq, PD.cysalinPayYear, PD.cysalinPayNo
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode, DD.cysalinBgtYear, DD.cysalinCaseKind, DD.briraViaNo, DD.briraViaName
+    , ISNULL(PD.cysalinMoney, 0) AS cysalinMoney, ISNULL(PD.cysalinEstimateMoney, 0) AS cysalinEstimateMoney
+    , ISNULL(PD.cysalinMoney, 0) - ISNULL(PD.cysalinEstimateMoney, 0) AS cysalinFee
+    , ISNULL(PD.cysalinPreMoney, 0) AS cysalinPreMoney, ISNULL(PD.cysalinCash, 0) AS cysalinCash
+    , P.cysalinMarkDate, P.cysalinPassDTime, PD.cysalinExchNo, PD.cysalinExchPassDate, PD.cysalinExchPassDate1
+  FROM cysalinPayDtl PD
+  JOIN cysalinPay P ON P.cysalinYear = PD.cysalinYear AND P.cysalinApplyNo = PD.cysalinApplyNo AND P.cysalinDecideNo = PD.cysalinDecideNo
+       AND P.cysalinPayYear = PD.cysalinPayYear AND P.cysalinPayNo = PD.cysalinPayNo
+  JOIN cysalinDecideDtl DD ON DD.cysalinYear = PD.cysalinYear AND DD.cysalinApplyNo = PD.cysalinApplyNo AND DD.cysalinApplySeq = PD.cysalinApplySeq
+       AND DD.cysalinDecideNo = PD.cysalinDecideNo AND DD.cysalinDecideSeq = PD.cysalinDecideSeq
+ WHERE PD.cysalinYear = @cysalinYear AND ISNULL(P.cysalinPassFlag, '0') = @cysalinPassFlag
+GO
+-- The prepayments of the grant items of year @cysalinYear whose pass flag is @cysalinPassFlag, one
+-- row a prepayment line (預撥金額合計), with the prepayment's mark time and its voucher.
+CREATE FUNCTION dbo.fn_GetCysalinPrePayDT (@cysalinYear smallint, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT PD.cysalinYear, PD.cysalinApplyNo, PD.cysalinApplySeq, PD.cysalinDecideNo, PD.cysalinDecideSeq, PD.cysalinPrePayYear, PD.cysalinPrePayNo
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode, DD.cysalinBgtYear, DD.cysalinCaseKind, DD.briraViaNo, DD.briraViaName
+    , ISNULL(PD.cysalinMoney, 0) AS 預撥金額合計, P.cysalinMarkDate, PD.cysalinExchNo, PD.cysalinExchPassDate
+  FROM cysalinPrePayDtl PD
+  JOIN cysalinPrePay P ON P.cysalinYear = PD.cysalinYear AND P.cysalinApplyNo = PD.cysalinApplyNo AND P.cysalinDecideNo = PD.cysalinDecideNo
+       AND P.cysalinPrePayYear = PD.cysalinPrePayYear AND P.cysalinPrePayNo = PD.cysalinPrePayNo
+  JOIN cysalinDecideDtl DD ON DD.cysalinYear = PD.cysalinYear AND DD.cysalinApplyNo = PD.cysalinApplyNo AND DD.cysalinApplySeq = PD.cysalinApplySeq
+       AND DD.cysalinDecideNo = PD.cysalinDecideNo AND DD.cysalinDecideSeq = PD.cysalinDecideSeq
+ WHERE PD.cysalinYear = @cysalinYear AND ISNULL(P.cysalinPassFlag, '0') = @cysalinPassFlag
+GO
+-- The refunds (cysalinReceipt) of money paid out on the payments of year @cysalinYear whose pass
+-- flag is @cysalinPassFlag: the receipts that name a payment.
+CREATE FUNCTION dbo.fn_GetCysalinReceiptForPayDT (@cysalinYear smallint, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT R.cysalinYear, R.cysalinApplyNo, R.cysalinApplySeq, R.cysalinDecideNo, R.cysalinDecideSeq, R.cysalinPayYear, R.cysalinPayNo
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode AS oulOutlayCode, DD.cysalinBgtYear, DD.cysalinCaseKind, DD.briraViaNo, DD.briraViaName
+    , ISNULL(R.cysalinReceiveMoney, 0) AS cysalinReceiveMoney, R.cysalinReceiveDate, R.cysalinExchPassDate
+  FROM cysalinReceipt R
+  JOIN cysalinPay P ON P.cysalinYear = R.cysalinYear AND P.cysalinApplyNo = R.cysalinApplyNo AND P.cysalinDecideNo = R.cysalinDecideNo
+       AND P.cysalinPayYear = R.cysalinPayYear AND P.cysalinPayNo = R.cysalinPayNo
+  JOIN cysalinDecideDtl DD ON DD.cysalinYear = R.cysalinYear AND DD.cysalinApplyNo = R.cysalinApplyNo AND DD.cysalinApplySeq = R.cysalinApplySeq
+       AND DD.cysalinDecideNo = R.cysalinDecideNo AND DD.cysalinDecideSeq = R.cysalinDecideSeq
+ WHERE R.cysalinYear = @cysalinYear AND ISNULL(P.cysalinPassFlag, '0') = @cysalinPassFlag
+GO
+-- The refunds (cysalinReceipt) of prepaid money left over, on the prepayments of year @cysalinYear
+-- whose pass flag is @cysalinPassFlag: the receipts that name a prepayment.
+CREATE FUNCTION dbo.fn_GetCysalinReceiptForPrePayDT (@cysalinYear smallint, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT R.cysalinYear, R.cysalinApplyNo, R.cysalinApplySeq, R.cysalinDecideNo, R.cysalinDecideSeq, R.cysalinPrePayYear, R.cysalinPrePayNo
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode AS oulOutlayCode, DD.cysalinBgtYear, DD.cysalinCaseKind, DD.briraViaNo, DD.briraViaName
+    , ISNULL(R.cysalinReceiveMoney, 0) AS cysalinReceiveMoney, R.cysalinReceiveDate, R.cysalinExchPassDate
+  FROM cysalinReceipt R
+  JOIN cysalinPrePay P ON P.cysalinYear = R.cysalinYear AND P.cysalinApplyNo = R.cysalinApplyNo AND P.cysalinDecideNo = R.cysalinDecideNo
+       AND P.cysalinPrePayYear = R.cysalinPrePayYear AND P.cysalinPrePayNo = R.cysalinPrePayNo
+  JOIN cysalinDecideDtl DD ON DD.cysalinYear = R.cysalinYear AND DD.cysalinApplyNo = R.cysalinApplyNo AND DD.cysalinApplySeq = R.cysalinApplySeq
+       AND DD.cysalinDecideNo = R.cysalinDecideNo AND DD.cysalinDecideSeq = R.cysalinDecideSeq
+ WHERE R.cysalinYear = @cysalinYear AND ISNULL(P.cysalinPassFlag, '0') = @cysalinPassFlag
+GO
+-- The estimates (accrued expenses, 估列金額) of the grant items of year @cysalinYear whose pass
+-- flag is @cysalinPassFlag, of the estimate period @cysalinEstimateType ('0' mid-year, '1' year
+-- end; NULL both), with their dates and vouchers.
+CREATE FUNCTION dbo.fn_GetCysalinEstimateDT (@cysalinYear smallint, @cysalinEstimateType nvarchar(2) = NULL, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT E.cysalinYear, E.cysalinApplyNo, E.cysalinApplySeq, E.cysalinDecideNo, E.cysalinDecideSeq, E.cysalinEstimateNo, E.cysalinEstimateType
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode, DD.cysalinBgtYear, DD.cysalinCaseKind, DD.briraViaNo, DD.briraViaName
+    , ISNULL(E.cysalinEstimateMoney, 0) AS 估列金額, E.cysalinEstimateDate, E.cysalinPassDTime, E.cysalinExchNo, E.cysalinExchPassDate
+  FROM cysalinEstimate E
+  JOIN cysalinDecideDtl DD ON DD.cysalinYear = E.cysalinYear AND DD.cysalinApplyNo = E.cysalinApplyNo AND DD.cysalinApplySeq = E.cysalinApplySeq
+       AND DD.cysalinDecideNo = E.cysalinDecideNo AND DD.cysalinDecideSeq = E.cysalinDecideSeq
+ WHERE E.cysalinYear = @cysalinYear AND ISNULL(E.cysalinPassFlag, '0') = @cysalinPassFlag
+   AND (E.cysalinEstimateType = @cysalinEstimateType OR @cysalinEstimateType IS NULL)
+GO
+-- The write-backs of overestimates (估列高估沖銷) on the estimates that fn_GetCysalinEstimateDT gives
+-- for the same year, period and pass flag; the write-back's own date and its voucher's pass date
+-- (tran_F_PassDate).
+CREATE FUNCTION dbo.fn_GetCysalinEstimateOverAgainstDT (@cysalinYear smallint, @cysalinEstimateType nvarchar(2) = NULL, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT O.cysalinYear, O.cysalinApplyNo, O.cysalinApplySeq, O.cysalinDecideNo, O.cysalinDecideSeq, O.cysalinEstimateNo
+    , E.cysalinOutlayYear, E.cysalinOutlayCode, E.cysalinBgtYear, E.cysalinCaseKind, E.briraViaNo, E.briraViaName
+    , ISNULL(O.cysalinEstiOverAgainstMoney, 0) AS cysalinEstiOverAgainstMoney, O.cysalinEstiOverAgainstDate, O.cysalinExchPassDate AS tran_F_PassDate
+  FROM cysalinEstiOverAgainst O
+  JOIN dbo.fn_GetCysalinEstimateDT(@cysalinYear, @cysalinEstimateType, @cysalinPassFlag) E
+       ON E.cysalinYear = O.cysalinYear AND E.cysalinApplyNo = O.cysalinApplyNo AND E.cysalinApplySeq = O.cysalinApplySeq
+       AND E.cysalinDecideNo = O.cysalinDecideNo AND E.cysalinDecideSeq = O.cysalinDecideSeq AND E.cysalinEstimateNo = O.cysalinEstimateNo
+ WHERE ISNULL(O.cysalinPassFlag, '0') = @cysalinPassFlag
+GO
+-- The decided grant items (fn_GetCysalinDecideDT) that have an estimate of the period
+-- @cysalinEstimateType (fn_GetCysalinEstimateDT).
+CREATE FUNCTION dbo.fn_GetCysalinDecideJoinEstimateDT (@cysalinYear smallint, @cysalinEstimateType nvarchar(2) = NULL, @cysalinPassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT GTD.*
+  FROM dbo.fn_GetCysalinDecideDT(@cysalinYear, @cysalinPassFlag) GTD
+ WHERE EXISTS (SELECT 1 FROM dbo.fn_GetCysalinEstimateDT(@cysalinYear, @cysalinEstimateType, @cysalinPassFlag) E
+                WHERE E.cysalinYear = GTD.cysalinYear AND E.cysalinApplyNo = GTD.cysalinApplyNo AND E.cysalinApplySeq = GTD.cysalinApplySeq
+                  AND E.cysalinDecideNo = GTD.cysalinDecideNo AND E.cysalinDecideSeq = GTD.cysalinDecideSeq)
+GO
+-- The money movements of each grant item of year @cysalinYear, summed: expense (費用), refunds of
+-- payments (核銷繳回金額) and of prepayments (預撥繳回金額) and both (繳回金額), estimates (估列金額),
+-- the estimates offset by payments (估列沖銷金額) or written back as overestimated (估列高估沖銷金額),
+-- prepayments (預撥金額) and the prepayments offset by payments (預撥沖銷金額); of passed records only.
+-- A movement counts on its voucher's pass date when @isExchNo is '1' (then only movements with a
+-- voucher count), else on its own date (the payment's or prepayment's mark date, the receipt,
+-- estimate or write-back date), between @SDate and @EDate (NULL: open). The items are narrowed to
+-- the outlay year @cysalinOutlayYear, the plans under @PlanCode, the outlay codes under
+-- @OutlayCode and the case kind @CaseKind (NULL keeps all); @cysalinIsAudit other than '1' leaves
+-- out the items whose inspection is audited (cysalinAuditFlag '1').
+CREATE FUNCTION dbo.fn_GetMixDT (@cysalinYear smallint, @cysalinOutlayYear smallint, @PlanCode varchar(200), @OutlayCode varchar(200)
+    , @SDate datetime, @EDate datetime, @CaseKind varchar(1), @isExchNo varchar(1), @cysalinIsAudit varchar(1))
+RETURNS TABLE
+AS
+RETURN
+SELECT DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo, DD.cysalinDecideSeq
+    , DD.cysalinOutlayYear, COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode) AS cysalinPlanCode, DD.cysalinOutlayCode
+    , DD.briraViaNo, DD.briraViaName
+    , SUM(M.費用) AS 費用, SUM(M.核銷繳回金額) AS 核銷繳回金額, SUM(M.預撥繳回金額) AS 預撥繳回金額
+    , SUM(M.核銷繳回金額 + M.預撥繳回金額) AS 繳回金額
+    , SUM(M.估列金額) AS 估列金額, SUM(M.估列沖銷金額) AS 估列沖銷金額, SUM(M.估列高估沖銷金額) AS 估列高估沖銷金額
+    , SUM(M.預撥金額) AS 預撥金額, SUM(M.預撥沖銷金額) AS 預撥沖銷金額
+  FROM (
+        SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
+            , cysalinFee AS 費用, 0 AS 核銷繳回金額, 0 AS 預撥繳回金額, 0 AS 估列金額, cysalinEstimateMoney AS 估列沖銷金額
+            , 0 AS 估列高估沖銷金額, 0 AS 預撥金額, cysalinPreMoney AS 預撥沖銷金額
+            , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END AS 日期
+          FROM dbo.fn_GetCysalinPayDT(@cysalinYear, '1')
+        UNION ALL
+        SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
+            , 0, cysalinReceiveMoney, 0, 0, 0, 0, 0, 0
+            , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinReceiveDate END
+          FROM dbo.fn_GetCysalinReceiptForPayDT(@cysalinYear, '1')
+        UNION ALL
+        SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
+            , 0, 0, cysalinReceiveMoney, 0, 0, 0, 0, 0
+            , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinReceiveDate END
+          FROM dbo.fn_GetCysalinReceiptForPrePayDT(@cysalinYear, '1')
+        UNION ALL
+        SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
+            , 0, 0, 0, 估列金額, 0, 0, 0, 0
+            , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinEstimateDate END
+          FROM dbo.fn_GetCysalinEstimateDT(@cysalinYear, NULL, '1')
+        UNION ALL
+        SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
+            , 0, 0, 0, 0, 0, cysalinEstiOverAgainstMoney, 0, 0
+            , CASE WHEN @isExchNo = '1' THEN tran_F_PassDate ELSE cysalinEstiOverAgainstDate END
+          FROM dbo.fn_GetCysalinEstimateOverAgainstDT(@cysalinYear, NULL, '1')
+        UNION ALL
+        SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
+            , 0, 0, 0, 0, 0, 0, 預撥金額合計, 0
+            , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END
+          FROM dbo.fn_GetCysalinPrePayDT(@cysalinYear, '1')
+       ) M
+  JOIN cysalinDecideDtl DD ON DD.cysalinYear = M.cysalinYear AND DD.cysalinApplyNo = M.cysalinApplyNo AND DD.cysalinApplySeq = M.cysalinApplySeq
+       AND DD.cysalinDecideNo = M.cysalinDecideNo AND DD.cysalinDecideSeq = M.cysalinDecideSeq
+  JOIN cysalinApply A ON A.cysalinYear = DD.cysalinYear AND A.cysalinApplyNo = DD.cysalinApplyNo
+  LEFT JOIN cysalinApplyDtl AD ON AD.cysalinYear = DD.cysalinYear AND AD.cysalinApplyNo = DD.cysalinApplyNo AND AD.cysalinApplySeq = DD.cysalinApplySeq
+  LEFT JOIN cysalinInspect I ON I.cysalinYear = DD.cysalinYear AND I.cysalinApplyNo = DD.cysalinApplyNo AND I.cysalinApplySeq = DD.cysalinApplySeq
+       AND I.cysalinDecideNo = DD.cysalinDecideNo AND I.cysalinDecideSeq = DD.cysalinDecideSeq
+ WHERE M.日期 IS NOT NULL AND (M.日期 >= @SDate OR @SDate IS NULL) AND (M.日期 <= @EDate OR @EDate IS NULL)
+   AND (DD.cysalinOutlayYear = @cysalinOutlayYear OR @cysalinOutlayYear IS NULL)
+   AND (COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode) LIKE @PlanCode + '%' OR @PlanCode IS NULL)
+   AND (DD.cysalinOutlayCode LIKE @OutlayCode + '%' OR @OutlayCode IS NULL)
+   AND (DD.cysalinCaseKind = @CaseKind OR @CaseKind IS NULL)
+   AND (@cysalinIsAudit = '1' OR ISNULL(I.cysalinAuditFlag, '') <> '1')
+ GROUP BY DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo, DD.cysalinDecideSeq
+    , DD.cysalinOutlayYear, COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode), DD.cysalinOutlayCode, DD.briraViaNo, DD.briraViaName
+GO
+-- The vouchers of one grant item's passed (@cysalinPassFlag) payments, and with @Kind
+-- 'PayAndEstimate' also of its estimates: their numbers (@Field 'cysalinExchNo') or their pass
+-- dates as ROC dates (@Field 'cysalinExchPassDate'), each once, in order, joined by ','; NULL when
+-- there are none.
+CREATE FUNCTION dbo.fn_GettsbPayExchNoOrExchPassDate (@cysalinYear smallint, @cysalinApplyNo int, @cysalinApplySeq smallint
+    , @cysalinDecideNo int, @cysalinDecideSeq smallint, @Field varchar(50), @cysalinPassFlag varchar(1), @Kind varchar(20))
+RETURNS nvarchar(4000)
+AS
+BEGIN
+    RETURN STUFF((
+        SELECT ',' + T.V
+          FROM (SELECT DISTINCT CASE WHEN @Field = 'cysalinExchNo' THEN CONVERT(varchar(20), S.ExchNo) ELSE dbo.WDateToCDate(S.ExchPassDate) END AS V
+                     , CASE WHEN @Field = 'cysalinExchNo' THEN S.ExchNo END AS N, S.ExchPassDate
+                  FROM (SELECT PD.cysalinExchNo AS ExchNo, PD.cysalinExchPassDate AS ExchPassDate
+                          FROM cysalinPayDtl PD
+                          JOIN cysalinPay P ON P.cysalinYear = PD.cysalinYear AND P.cysalinApplyNo = PD.cysalinApplyNo
+                               AND P.cysalinDecideNo = PD.cysalinDecideNo AND P.cysalinPayYear = PD.cysalinPayYear AND P.cysalinPayNo = PD.cysalinPayNo
+                         WHERE PD.cysalinYear = @cysalinYear AND PD.cysalinApplyNo = @cysalinApplyNo AND PD.cysalinApplySeq = @cysalinApplySeq
+                           AND PD.cysalinDecideNo = @cysalinDecideNo AND PD.cysalinDecideSeq = @cysalinDecideSeq
+                           AND ISNULL(P.cysalinPassFlag, '0') = @cysalinPassFlag
+                        UNION ALL
+                        SELECT E.cysalinExchNo, E.cysalinExchPassDate
+                          FROM cysalinEstimate E
+                         WHERE @Kind = 'PayAndEstimate'
+                           AND E.cysalinYear = @cysalinYear AND E.cysalinApplyNo = @cysalinApplyNo AND E.cysalinApplySeq = @cysalinApplySeq
+                           AND E.cysalinDecideNo = @cysalinDecideNo AND E.cysalinDecideSeq = @cysalinDecideSeq
+                           AND ISNULL(E.cysalinPassFlag, '0') = @cysalinPassFlag
+                       ) S
+               ) T
+         WHERE T.V IS NOT NULL
+         ORDER BY T.N, T.ExchPassDate
+           FOR XML PATH('')), 1, 1, '')
+END
+GO
+-- The estimates of the fund's general cases (actEstimate on actMain) of year @acmYear, of the
+-- period @EstimateType (NULL both) and pass flag @PassFlag, in the columns of the estimate offset
+-- report: the case's plan levels, unit, payee, memo, outlay, voucher and word number; the estimate,
+-- what was paid against it (支出金額) and what was written back as overestimated (應付費用高估), and
+-- the balances the report works out from them (no prepayment on a general case). An estimate counts
+-- when its date (the estimate date with @ReportType 1, else its voucher's pass date) falls in ROC
+-- year @acmYear up to month @ExchPassMonth, or before that year (an estimate carried into the year:
+-- month 0 gives these alone).
+CREATE FUNCTION dbo.fn_GetActEstimateAbateDT (@acmYear int = NULL, @EstimateType nvarchar(2) = '1', @ExchPassMonth int = 0
+    , @ReportType int = 1, @PassFlag varchar(1) = '1')
+RETURNS TABLE
+AS
+RETURN
+SELECT dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'code', 2) AS 業務計畫代碼
+    , dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'name', 2) AS 業務計畫名稱
+    , dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'code', 3) AS 工作計畫代碼
+    , dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'name', 3) AS 工作計畫名稱
+    , dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'code', 4) AS 分支計畫代碼
+    , RIGHT(dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'code', 4), 1) + '.'
+        + dbo.fn_GetLevelPlan(X.aceOutlayYear, X.acePlanCode, 'name', 4) AS 子計畫名稱
+    , X.dptName AS 組室別, X.acmPayName AS 債權人或支付對象, X.acmMemo AS 摘要
+    , X.aceOutlayCode + X.oulOutlayName AS 用途別科目
+    , ISNULL(dbo.WDateToCDate(X.aceExchPassDate), '') AS 傳票日期, ISNULL(CONVERT(varchar(20), X.aceExchNo), '') AS 傳票號碼
+    , X.acmWordNum AS 動支編號
+    , X.估列 AS 估列應付費用金額, CONVERT(decimal, 0) AS 預付費用金額, CONVERT(decimal, 0) AS 預付費用沖銷金額
+    , CONVERT(decimal, 0) AS 預付費用賸餘款繳回, CONVERT(decimal, 0) AS 預付費用沖銷情形_餘額
+    , X.估列 AS 應付未付金額, X.支出 AS 支出金額, X.高估 AS 應付費用高估
+    , X.估列 - X.支出 - X.高估 AS 應付未付沖銷情形_餘額
+    , X.估列 - (X.估列 - X.支出 - X.高估) AS 估列應付費用餘額
+    , X.acePlanCode AS plnPlanCode
+  FROM (
+    SELECT E.aceOutlayYear, E.acePlanCode, E.aceOutlayCode, OC.oulOutlayName, DN.dptName, M.acmPayName, M.acmMemo, M.acmWordNum
+        , E.aceExchNo, E.aceExchPassDate
+        , CONVERT(decimal, ISNULL(E.aceEstimateMoney, 0)) AS 估列, CONVERT(decimal, ISNULL(E.aceAbateMoney, 0)) AS 支出
+        , CONVERT(decimal, ISNULL(E.aceOverMoney, 0)) AS 高估
+        , CASE WHEN @ReportType = 1 THEN E.aceEstimateDate ELSE E.aceExchPassDate END AS 日期
+      FROM actEstimate E
+      JOIN actMain M ON M.acmYear = E.acmYear AND M.acmNo = E.acmNo
+      LEFT JOIN codOutlayCode OC ON OC.codCodeVer = E.aceOutlayYear AND OC.oulOutlayCode = E.aceOutlayCode
+      LEFT JOIN codDepartName DN ON DN.dptCode = M.acmWorkUnitNo
+     WHERE E.acmYear = @acmYear AND ISNULL(E.acePassFlag, '0') = @PassFlag
+       AND (E.aceEstimateType = @EstimateType OR @EstimateType IS NULL)
+  ) X
+ WHERE YEAR(X.日期) - 1911 < @acmYear OR (YEAR(X.日期) - 1911 = @acmYear AND MONTH(X.日期) <= @ExchPassMonth)
+GO

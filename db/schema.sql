@@ -61,6 +61,23 @@ CREATE TABLE [actDtlTrl] (
     [acmYear] smallint NULL
 )
 GO
+CREATE TABLE [actEstimate] (
+    [aceAbateMoney] money NULL,
+    [aceEstimateDate] datetime NULL,
+    [aceEstimateMoney] money NULL,
+    [aceEstimateType] varchar(200) NULL,
+    [aceExchNo] int NULL,
+    [aceExchPassDate] datetime NULL,
+    [aceNo] int NULL,
+    [aceOutlayCode] varchar(200) NULL,
+    [aceOutlayYear] smallint NULL,
+    [aceOverMoney] money NULL,
+    [acePassFlag] varchar(200) NULL,
+    [acePlanCode] varchar(200) NULL,
+    [acmNo] int NULL,
+    [acmYear] smallint NULL
+)
+GO
 CREATE TABLE [actExtraDtl] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -1698,14 +1715,14 @@ CREATE TABLE [briraVia] (
     [briraViaKind] varchar(200) NULL,
     [briraViaName] nvarchar(400) NULL,
     [briraViaNo] int NULL,
-    [briraViaRoleNo] int NULL,
+    [briraViaRoleNo] varchar(200) NULL,
     [cysalinCityAreaNo] int NULL,
     [cysalinCityID] varchar(200) NULL
 )
 GO
 CREATE TABLE [briraViaRole] (
     [briraViaRoleName] nvarchar(400) NULL,
-    [briraViaRoleNo] int NULL
+    [briraViaRoleNo] varchar(200) NULL
 )
 GO
 CREATE TABLE [BWKM] (
@@ -2547,6 +2564,7 @@ CREATE TABLE [cysalinApply] (
     [cysalinDecideSeq] smallint NULL,
     [cysalinMarkDate] datetime NULL,
     [cysalinMarkUnitNo] varchar(200) NULL,
+    [cysalinMarkUserNo] varchar(200) NULL,
     [cysalinMemo] nvarchar(400) NULL,
     [cysalinOutlayCode] varchar(200) NULL,
     [cysalinPlanCode] varchar(200) NULL,
@@ -2580,6 +2598,7 @@ CREATE TABLE [cysalinDecide] (
     [cysalinDecideDate] datetime NULL,
     [cysalinDecideNo] int NULL,
     [cysalinMemo] nvarchar(400) NULL,
+    [cysalinPassDTime] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinWorkUnitNo] varchar(200) NULL,
     [cysalinWorkUserNo] varchar(200) NULL,
@@ -2621,8 +2640,25 @@ CREATE TABLE [cysalinEstimate] (
     [cysalinEstimateDate] datetime NULL,
     [cysalinEstimateMoney] money NULL,
     [cysalinEstimateNo] int NULL,
+    [cysalinEstimateType] varchar(200) NULL,
+    [cysalinExchNo] int NULL,
+    [cysalinExchPassDate] datetime NULL,
     [cysalinModifyDTime] datetime NULL,
     [cysalinModifyUser] nvarchar(400) NULL,
+    [cysalinPassDTime] datetime NULL,
+    [cysalinPassFlag] varchar(200) NULL,
+    [cysalinYear] smallint NULL
+)
+GO
+CREATE TABLE [cysalinEstiOverAgainst] (
+    [cysalinApplyNo] int NULL,
+    [cysalinApplySeq] smallint NULL,
+    [cysalinDecideNo] int NULL,
+    [cysalinDecideSeq] smallint NULL,
+    [cysalinEstiOverAgainstDate] datetime NULL,
+    [cysalinEstiOverAgainstMoney] money NULL,
+    [cysalinEstimateNo] int NULL,
+    [cysalinExchPassDate] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinYear] smallint NULL
 )
@@ -2648,6 +2684,8 @@ CREATE TABLE [cysalinPay] (
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
     [cysalinDecideSeq] smallint NULL,
+    [cysalinMarkDate] datetime NULL,
+    [cysalinPassDTime] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinPayNo] int NULL,
     [cysalinPayYear] smallint NULL,
@@ -2657,11 +2695,13 @@ GO
 CREATE TABLE [cysalinPayDtl] (
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
-    [cysalinCash] varchar(200) NULL,
+    [cysalinCash] money NULL,
     [cysalinDecideNo] int NULL,
     [cysalinDecideSeq] smallint NULL,
+    [cysalinEstimateMoney] money NULL,
     [cysalinExchNo] int NULL,
     [cysalinExchPassDate] datetime NULL,
+    [cysalinExchPassDate1] datetime NULL,
     [cysalinMoney] money NULL,
     [cysalinPayNo] int NULL,
     [cysalinPayYear] smallint NULL,
@@ -2673,6 +2713,7 @@ CREATE TABLE [cysalinPrePay] (
     [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinDecideNo] int NULL,
+    [cysalinMarkDate] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinPrePayNo] int NULL,
     [cysalinPrePayYear] smallint NULL,
@@ -2697,6 +2738,7 @@ CREATE TABLE [cysalinReceipt] (
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
     [cysalinDecideSeq] smallint NULL,
+    [cysalinExchPassDate] datetime NULL,
     [cysalinPayNo] int NULL,
     [cysalinPayYear] smallint NULL,
     [cysalinPrePayNo] int NULL,
@@ -3605,20 +3647,20 @@ CREATE TABLE [vw_basPayBank] (
     [paydDepositorNo] int NULL
 )
 GO
-CREATE TABLE [vw_InspectData] (
-    [briraViaName] nvarchar(400) NULL,
-    [cysalinApplyNo] int NULL,
-    [cysalinApplySeq] smallint NULL,
-    [cysalinApplyWordNum] varchar(200) NULL,
-    [cysalinDecideNo] int NULL,
-    [cysalinDecideSeq] smallint NULL,
-    [cysalinOutlayCode] varchar(200) NULL,
-    [cysalinOutlayYear] smallint NULL,
-    [cysalinPlanCode] varchar(200) NULL,
-    [cysalinTrustSubsidyName] nvarchar(400) NULL,
-    [cysalinWorkUnitNo] varchar(200) NULL,
-    [cysalinYear] smallint NULL
-)
+-- The decided grant items (approved decisions) with what the inspection lists show of them: the
+-- case's word number and name, the payee, the decided plan (else the applied one), outlay and
+-- approved amount (核定金額), and the decision's working unit.
+CREATE VIEW [vw_InspectData] AS
+SELECT A.cysalinApplyWordNum, DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo, DD.cysalinDecideSeq
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode, COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode) AS cysalinPlanCode
+    , ISNULL(BV.briraViaName, DD.briraViaName) AS briraViaName, A.cysalinTrustSubsidyName, D.cysalinWorkUnitNo
+    , DD.cysalinMoney AS 核定金額
+  FROM cysalinDecideDtl DD
+  JOIN cysalinDecide D ON D.cysalinYear = DD.cysalinYear AND D.cysalinApplyNo = DD.cysalinApplyNo AND D.cysalinDecideNo = DD.cysalinDecideNo
+  JOIN cysalinApply A ON A.cysalinYear = DD.cysalinYear AND A.cysalinApplyNo = DD.cysalinApplyNo
+  LEFT JOIN cysalinApplyDtl AD ON AD.cysalinYear = DD.cysalinYear AND AD.cysalinApplyNo = DD.cysalinApplyNo AND AD.cysalinApplySeq = DD.cysalinApplySeq
+  LEFT JOIN briraVia BV ON BV.briraViaNo = DD.briraViaNo
+ WHERE D.cysalinPassFlag = '1'
 GO
 CREATE TABLE [VZClass] (
     [classname] nvarchar(400) NULL,

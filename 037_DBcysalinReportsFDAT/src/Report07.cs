@@ -47,9 +47,9 @@ from
 					convert(varchar,cysalinDecideDtl.cysalinApplySeq) +'-'+ convert(varchar,cysalinDecideDtl.cysalinDecideNo) +'-'+ 
 					convert(varchar,cysalinDecideDtl.cysalinDecideSeq) as 會簽編號,
 					codDepartName.dptName,   
-					fn_GetLevelPlan(cysalinApplyDtl.cysalinOutlayYear, cysalinApplyDtl.cysalinPlanCode, 'code' , 2) AS 業務計畫代碼,
-					fn_GetLevelPlan(cysalinApplyDtl.cysalinOutlayYear, cysalinApplyDtl.cysalinPlanCode, 'name' , 2) AS 業務計畫名稱,
-					fn_GetLevelPlan(cysalinApplyDtl.cysalinOutlayYear, cysalinApplyDtl.cysalinPlanCode, 'code' , 3) AS 工作計畫代碼,
+					dbo.fn_GetLevelPlan(cysalinApplyDtl.cysalinOutlayYear, cysalinApplyDtl.cysalinPlanCode, 'code' , 2) AS 業務計畫代碼,
+					dbo.fn_GetLevelPlan(cysalinApplyDtl.cysalinOutlayYear, cysalinApplyDtl.cysalinPlanCode, 'name' , 2) AS 業務計畫名稱,
+					dbo.fn_GetLevelPlan(cysalinApplyDtl.cysalinOutlayYear, cysalinApplyDtl.cysalinPlanCode, 'code' , 3) AS 工作計畫代碼,
 					(SELECT  plnAliasNo+char(13)+char(10)+plnPlanName
 						FROM codPlanCode
 						WHERE (codCodeVer = cysalinApplyDtl.cysalinBgtYear) AND (cysalinApplyDtl.cysalinPlanCode LIKE plnPlanCode + '%') 

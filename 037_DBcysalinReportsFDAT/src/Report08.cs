@@ -21,7 +21,7 @@ namespace DB.cysalinReportsF.DAT
         /// expenses minus refunds plus estimates minus estimate write-backs. Payable is always 0
         /// because estimates are already counted in spent. Executed amounts split into 納入預算 when
         /// inspect is '2' and 代收代付 otherwise. Outlay code 723 applies up to year 105 and 721 after
-        /// it, while fn_GetMixDT is still passed '723'.
+        /// it, so fn_GetMixDT is passed their common prefix '72'.
         /// </summary>
         protected string SelectAnySQL(string pSELECT, string pWHERE, string pORDER)
         {
@@ -98,7 +98,7 @@ FROM
 			-- 因為估列金額併入實支數內所以應付數為0，實支數為2者相加
 			B.費用 - B.核銷繳回金額 + B.估列金額 - B.估列高估沖銷金額 as 實支數 ,
 			0 AS 應付數
-		FROM dbo.fn_GetMixDT(@cysalinYear, @cysalinYear, NULL, '723', @cysalinSDate, @cysalinEDate, NULL, @isExchNo, '0') B
+		FROM dbo.fn_GetMixDT(@cysalinYear, @cysalinYear, NULL, '72', @cysalinSDate, @cysalinEDate, NULL, @isExchNo, '0') B
 	) B
 	ON A.cysalinYear = B.cysalinYear AND A.cysalinApplyNo = B.cysalinApplyNo AND A.cysalinApplySeq = B.cysalinApplySeq 
     AND A.cysalinDecideNo = B.cysalinDecideNo AND A.cysalinDecideSeq = B.cysalinDecideSeq
