@@ -50,6 +50,15 @@ sealed class SqlType
     public bool IsDate => Name is "datetime" or "smalldatetime" or "date" or "datetime2" or "datetimeoffset";
     public bool IsBinary => Name is "binary" or "varbinary" or "image" or "timestamp" or "rowversion";
 
+    /// <summary>Data type precedence: the higher one wins when two types meet (UNION, CASE, comparisons).</summary>
+    public int Precedence => Name switch
+    {
+        "datetimeoffset" => 40, "datetime2" => 39, "datetime" => 38, "smalldatetime" => 37, "date" => 36, "time" => 35,
+        "float" => 34, "real" => 33, "decimal" or "numeric" => 32, "money" => 31, "smallmoney" => 30, "bigint" => 29,
+        "int" => 28, "smallint" => 27, "tinyint" => 26, "bit" => 25, "ntext" => 24, "text" => 23, "image" => 22,
+        "uniqueidentifier" => 20, "nvarchar" or "sysname" => 19, "nchar" => 18, "varchar" => 17, "char" => 16, _ => 10
+    };
+
     public override string ToString() =>
         Name is "decimal" or "numeric" ? $"{Name}({Precision},{Scale})"
         : Length == -1 ? $"{Name}(max)" : Length > 0 ? $"{Name}({Length})" : Name;

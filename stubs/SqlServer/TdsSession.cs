@@ -188,7 +188,7 @@ sealed class TdsSession
         SqlError error = null;
         lock (_engine.Lock)
         {
-            try { _engine.Execute(_s, sql, values, results); }
+            try { _engine.Execute(_s, sql, values, results, scoped: rpc); }
             catch (Exception ex) when (ex is SqlError or Microsoft.Data.Sqlite.SqliteException)
             {
                 error = Engine.ToSqlError(ex);

@@ -86,7 +86,8 @@ sealed class Translator
             {
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
-                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type ??= rc[i].Type;
+                // Each column has the type of highest precedence of its members (int over smallint).
+                for (int i = 0; i < cols.Count && i < rc.Count; i++) cols[i].Type = Highest(new[] { cols[i].Type, rc[i].Type });
                 string op = b.BinaryQueryExpressionType switch
                 {
                     BinaryQueryExpressionType.Union => b.All ? " UNION ALL " : " UNION ",
@@ -134,8 +135,8 @@ sealed class Translator
             var elems = new List<string>();
             var lift = FindLift(s);
             var outerElems = new List<string>();
-            var outerOrder = _selectOrder;
-            _selectOrder = s.OrderByClause;
+            var outerSpec = _selectSpec;
+            _selectSpec = s;
             int n = 0;
             foreach (var e in s.SelectElements)
             {
@@ -166,7 +167,7 @@ sealed class Translator
                 }
                 n++;
             }
-            _selectOrder = outerOrder;
+            _selectSpec = outerSpec;
             if (lift != null)
             {
                 if (s.UniqueRowFilter == UniqueRowFilter.Distinct) sb.Length -= "DISTINCT ".Length;
@@ -440,7 +441,27 @@ sealed class Translator
     }
 
     HashSet<string> _rolledUp;
-    OrderByClause _selectOrder;               // while reading a select list: its query's ORDER BY
+    QuerySpecification _selectSpec;           // while reading a select list: its query
+
+    /// <summary>
+    /// The ORDER BY of the query whose select list is being read, for a window over its rows: a position or a bare
+    /// name of the select list stands for that item's expression (the window sees no select-list names).
+    /// </summary>
+    string SelectOrderForWindow()
+    {
+        var o = _selectSpec?.OrderByClause;
+        if (o == null) return "";
+        var items = _selectSpec.SelectElements.OfType<SelectScalarExpression>().ToList();
+        return "ORDER BY " + string.Join(", ", o.OrderByElements.Select(e =>
+        {
+            var item = e.Expression is IntegerLiteral il && int.TryParse(il.Value, out int n) && n >= 1 && n <= items.Count ? items[n - 1]
+                : e.Expression is ColumnReferenceExpression { MultiPartIdentifier.Identifiers.Count: 1 } c
+                    ? items.FirstOrDefault(x => x.ColumnName != null && x.ColumnName.Value.Equals(c.MultiPartIdentifier.Identifiers[0].Value, StringComparison.OrdinalIgnoreCase))
+                    : null;
+            string x = item != null && item.Expression is not IdentityFunctionCall ? Expr(item.Expression) : Expr(e.Expression);
+            return x + (e.SortOrder == SortOrder.Descending ? " DESC" : "");
+        }));
+    }
     QuerySpecification _rollupMember;         // the level of a rollup about to be read
     List<Source> _rollupScope;                // the sources of the level being read
 
@@ -651,7 +672,7 @@ sealed class Translator
                 };
             case DefaultLiteral: return "DEFAULT";
             case IdentityFunctionCall idf:   // SELECT ... INTO: the rows numbered in the statement's ORDER BY order
-                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER (" + OrderBy(_selectOrder, false).Trim() + ") - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
+                return "(" + (idf.Seed == null ? "1" : Expr(idf.Seed)) + " + (row_number() OVER (" + SelectOrderForWindow() + ") - 1) * " + (idf.Increment == null ? "1" : Expr(idf.Increment)) + ")";
             default:
                 throw new SqlError(102, "Unsupported expression " + e.GetType().Name);
         }
@@ -665,6 +686,13 @@ sealed class Translator
         if (ids.Count == 1)
         {
             string name = ids[0].Value;
+            // (also inside its subqueries, for a name that none of the subqueries' own sources has)
+            if (_qualifyScope != null && _scopes.Contains(_qualifyScope)
+                && _scopes.TakeWhile(sc => !ReferenceEquals(sc, _qualifyScope)).SelectMany(sc => sc).Where(x => !_qualifyScope.Contains(x)).All(x => x.Columns.Count > 0 && !x.Has(name)))
+            {
+                var having = _qualifyScope.Where(x => x.Has(name)).ToList();
+                if (having.Count == 1 && !string.IsNullOrEmpty(having[0].Alias)) return Q(having[0].Alias) + "." + Q(name);
+            }
             if (_selectAliases != null && _selectAliases.Contains(name) && _scopes.All(sc => sc.All(x => x.Columns.Count > 0 && !x.Has(name))))
                 throw new SqlError(207, $"Invalid column name '{name}'.");
             // A bare name that is no column of the sources in scope may be an output alias (ORDER BY) - SQLite resolves those too.
@@ -748,7 +776,14 @@ sealed class Translator
         }
         switch (name)
         {
-            case "ISNULL": return "IFNULL(" + A(0) + ", " + A(1) + ")";
+            case "ISNULL":
+            {
+                // ISNULL has its first argument's type: the replacement is converted to it ('' as a date is 1900-01-01, as a number 0).
+                var t0 = TypeOf(a[0]); var t1 = TypeOf(a[1]);
+                string b = A(1);
+                if (t0 is { IsDate: true } && t1 is not { IsDate: true } || t0 is { IsNumeric: true } && t1 is { IsString: true }) b = "tsql_convert('" + t0 + "', " + b + ", NULL, 0)";
+                return "IFNULL(" + A(0) + ", " + b + ")";
+            }
             case "LEN": return "tsql_len(" + A(0) + ")";
             case "DATALENGTH": return "tsql_datalength(" + A(0) + ")";
             case "SUBSTRING": return "substr(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
@@ -922,6 +957,14 @@ sealed class Translator
         return string.Join(", ", f.TableReferences.Select(TableRef));
     }
 
+    /// <summary>
+    /// In the FROM's SET values and WHERE, a bare column name is written with the one FROM source that has it (the UPDATE
+    /// target then also stands in SQLite's statement, so the bare name would be ambiguous there).
+    /// </summary>
+    public void QualifyBareNames() => _qualifyScope = _scopes.Peek();
+
+    List<Source> _qualifyScope;
+
     /// <summary>Adds the UPDATE target that its FROM does not name to the FROM's sources.</summary>
     public void AddSource(TableDef def) =>
         _scopes.Peek().Add(new Source { Alias = def.Name, Catalog = def.Catalog, Table = def.Name, Columns = def.Columns.Select(c => (c.Name, c.Type)).ToList() });
@@ -937,9 +980,8 @@ sealed class Translator
     /// <summary>The type of highest precedence (dates, float, decimal and money, integers, text); the first of equals; null when none is known.</summary>
     static SqlType Highest(IEnumerable<SqlType> types)
     {
-        static int Rank(SqlType t) => t.IsDate ? 5 : t.IsFloat ? 4 : t.IsExact ? 3 : t.IsInteger ? 2 : 1;
         SqlType best = null;
-        foreach (var t in types) if (t != null && (best == null || Rank(t) > Rank(best))) best = t;
+        foreach (var t in types) if (t != null && (best == null || t.Precedence > best.Precedence)) best = t;
         return best;
     }
 
