@@ -20,25 +20,24 @@ namespace DB.TrlBudgetTransfer.DAT
             listSqlPara.Add(new SqlParameter("@tmpYear", tmpYear));
 
             string tmpkey = "";
-            // The two filter parameters are added only when the dictionary has entries. A null or
-            // empty dictionary leaves @bgtTrlPlanCode and @bgtTrlAppCode undeclared in the SQL
-            // below.
-            if (pSearchValue != null && pSearchValue.Count > 0)
-            {
-                tmpkey = "bgtTrlPlanCode"; // 流入 流出
-                // An empty value is sent as NULL. The SQL treats NULL as "no filter": the plan
-                // code becomes a prefix match on '' + '%', and the app code test is skipped.
-                if (pSearchValue.ContainsKey(tmpkey) && (!(string.IsNullOrEmpty(pSearchValue[tmpkey]))))
-                    listSqlPara.Add(new SqlParameter("@bgtTrlPlanCode", pSearchValue[tmpkey]));
-                else
-                    listSqlPara.Add(new SqlParameter("@bgtTrlPlanCode", DBNull.Value));
+            // Both filter parameters are always sent, since the SQL below always reads them. A null
+            // or empty dictionary, like a missing or empty value, means "no filter".
+            if (pSearchValue == null)
+                pSearchValue = new Dictionary<string, string>();
 
-                tmpkey = "bgtTrlAppCode"; // 流入 流出
-                if (pSearchValue.ContainsKey(tmpkey) && (!(string.IsNullOrEmpty(pSearchValue[tmpkey]))))
-                    listSqlPara.Add(new SqlParameter("@bgtTrlAppCode", pSearchValue[tmpkey]));
-                else
-                    listSqlPara.Add(new SqlParameter("@bgtTrlAppCode", DBNull.Value));
-            }
+            tmpkey = "bgtTrlPlanCode"; // 流入 流出
+            // An empty value is sent as NULL. The SQL treats NULL as "no filter": the plan
+            // code becomes a prefix match on '' + '%', and the app code test is skipped.
+            if (pSearchValue.ContainsKey(tmpkey) && (!(string.IsNullOrEmpty(pSearchValue[tmpkey]))))
+                listSqlPara.Add(new SqlParameter("@bgtTrlPlanCode", pSearchValue[tmpkey]));
+            else
+                listSqlPara.Add(new SqlParameter("@bgtTrlPlanCode", DBNull.Value));
+
+            tmpkey = "bgtTrlAppCode"; // 流入 流出
+            if (pSearchValue.ContainsKey(tmpkey) && (!(string.IsNullOrEmpty(pSearchValue[tmpkey]))))
+                listSqlPara.Add(new SqlParameter("@bgtTrlAppCode", pSearchValue[tmpkey]));
+            else
+                listSqlPara.Add(new SqlParameter("@bgtTrlAppCode", DBNull.Value));
 
             // The outflow and inflow columns each take TOP 1 with no ORDER BY. If a transfer has
             // several lines on one side, which line is shown is not fixed. MemoSub joins the
