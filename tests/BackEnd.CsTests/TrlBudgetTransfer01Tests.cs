@@ -139,7 +139,7 @@ namespace BackEnd.CsTests
             MakeRows();
             var dal = new TrlBudgetTransfer01();
 
-            Assert.Contains("超過預算", dal.Get_fn_GetTrlPlanAppOverCheckBudget(113, "4801", 113, 48011));
+            Assert.Equal("出國計畫已動支 80000.00 元，超過預算 70000.00 元", dal.Get_fn_GetTrlPlanAppOverCheckBudget(113, "4801", 113, 48011));
             Assert.Equal("", dal.Get_fn_GetTrlPlanAppOverCheckBudget(113, "4801", 113, 0));
         }
 
