@@ -208,12 +208,12 @@ namespace DB.Base.BIZ
 			ten = ten - 10 * one;
 			if (hun > 0)
 				strReturn = strCNum[hun] + "百";
-			// A zero tens digit writes ○ before a nonzero unit. A zero units digit writes nothing,
-			// so 300 gives 三百 and 0 gives "".
+			// After a hundreds digit, a zero tens digit writes ○ before a nonzero unit. A zero units
+			// digit writes nothing, so 300 gives 三百, 5 gives 五 and 0 gives "".
 			if (one == 0)
 			{
 				if (ten != 0)
-					strReturn = strReturn + strCNum[one] + strCNum[ten];
+					strReturn = strReturn + (hun > 0 ? strCNum[one] : "") + strCNum[ten];
 			}
 			else
 			{
