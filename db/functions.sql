@@ -223,3 +223,17 @@ BEGIN
     RETURN SUBSTRING(@s, LEN(@s) - @pos + 1, 1)
 END
 GO
+-- The first ('S') or last ('E') day of the budget month that holds @Date ('yyyy/m/01') of the
+-- budget year @Year (Gregorian, as text); the budget reports bound bgtMonth.bgtmMonth by its month
+-- (044 GetBudgetSQL). E.g. '2024', '2024/2/01', 'E' gives 2024-02-29.
+CREATE FUNCTION dbo.fn_GetBudgetDate (@Year varchar(10), @Date varchar(20), @Kind varchar(1))
+RETURNS datetime
+AS
+BEGIN
+    DECLARE @d datetime
+    SET @d = CONVERT(datetime, @Date)
+    IF @Kind = 'E'
+        RETURN DATEADD(dd, -1, DATEADD(mm, 1, @d))
+    RETURN @d
+END
+GO

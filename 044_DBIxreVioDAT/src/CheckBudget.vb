@@ -1552,6 +1552,16 @@ Public Class CheckBudget
                     "      JOIN  ActMain M ON EV.acmYear=@acmYear And M.acmYear=EV.acmYear AND M.acmNo=EV.acmNo " & vbCrLf
         End If
 
+        Dim BgtYear As Integer
+        If acvBgtSourceCode <> Nothing Then
+            ' In "year:code" form, the leading number overrides acvOutlayYear when atoi gives
+            ' more than 0, and only the code part is kept.
+            If acvBgtSourceCode.IndexOf(":") >= 0 Then
+                BgtYear = ToolsFun.StrFun.atoi(acvBgtSourceCode)
+                If BgtYear > 0 Then acvOutlayYear = BgtYear
+                acvBgtSourceCode = acvBgtSourceCode.Split(":")(1)
+            End If
+        End If
         ' These filter texts name parameters that are created further down, so the two lists
         ' must be kept in step.
         If acmTeaCode <> Nothing Then SQL &= " And M.acmTeaCode Like @acmTeaCode  " & vbCrLf
@@ -1595,16 +1605,6 @@ Public Class CheckBudget
             ' "A10".
             cm.Value = acmTeaCode & "%"
             Params.Add(cm)
-        End If
-        Dim BgtYear As Integer
-        If acvBgtSourceCode <> Nothing Then
-            ' In "year:code" form, the leading number overrides acvOutlayYear when atoi gives
-            ' more than 0, and only the code part is kept.
-            If acvBgtSourceCode.IndexOf(":") >= 0 Then
-                BgtYear = ToolsFun.StrFun.atoi(acvBgtSourceCode)
-                If BgtYear > 0 Then acvOutlayYear = BgtYear
-                acvBgtSourceCode = acvBgtSourceCode.Split(":")(1)
-            End If
         End If
         If acvAccKind <> Nothing Then
             cm = New SqlParameter("@acvAccKind", SqlDbType.VarChar, 0)
@@ -1850,7 +1850,7 @@ Public Class CheckBudget
                 acvOutlayYear = ToolsFun.WebDateFun.GetWorkCYear(EDate, 0)
             End If
         End If
-        If acvOutlayYear > 0 Then
+        If acvOutlayYear > 0 OrElse acvBizCode <> Nothing OrElse plnPlanCode <> Nothing OrElse oulOutlayCode <> Nothing Then
             cm = New SqlParameter("@acvOutlayYear", SqlDbType.SmallInt, 0)
             cm.Value = acvOutlayYear
             Params.Add(cm)
@@ -1871,7 +1871,7 @@ Public Class CheckBudget
         SQL = GetBudgetSQL(EDate:=EDate, SDate:=SDate, EMonth:=EMonth, SMonth:=SMonth, acmYear:=acmYear, acmTeaCode:=acmTeaCode, acvOutlayYear:=acvOutlayYear, _
         acvBgtSourceCode:=acvBgtSourceCode, _
           acvAccKind:=acvAccKind, acmBgtUnitNo:=acmBgtUnitNo, acmWorkUnitNo:=acmWorkUnitNo, acvBizCode:=acvBizCode, plnPlanCode:=plnPlanCode, oulOutlayCode:=oulOutlayCode, _
-          SelectField:=SelectField, JoinMainSetFlag:=JoinMainFlag, OwnDataKind:=OwnDataKind)
+          SelectField:=SelectField, JoinMainSetFlag:=JoinMainFlag, OwnDataKind:=OwnDataKind, plnLevel:=plnLevel, oulLevel:=oulLevel, teaLevel:=teaLevel)
         If Filter <> Nothing Then
             ' A filter starting with ORDER BY is appended as it is; anything else is ANDed
             ' onto the WHERE. The Text compare ignores case.
@@ -1919,7 +1919,7 @@ Public Class CheckBudget
             bgtSelect = "SUM(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN bgtMoney ELSE 0 END) AS Val "
         End If
         Dim bgtDT = GetBudgetDT(EDateStr, SDateStr, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, _
-        acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, bgtSelect, False, Filter, OwnDataKind:=OwnDataKind)
+        acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, bgtSelect, False, Filter, OwnDataKind:=OwnDataKind, plnLevel:=plnLevel, oulLevel:=oulLevel, teaLevel:=teaLevel)
         ' The Object value is converted to Double on return under Option Strict Off.
         If bgtDT IsNot Nothing AndAlso bgtDT.Rows.Count > 0 AndAlso Not IsDBNull(bgtDT.Rows(0).Item(0)) Then Return bgtDT.Rows(0).Item(0)
         Return 0

@@ -219,7 +219,7 @@ Partial Public Class ReportFun
             End If
         End If
 
-        If acvOutlayYear > 0 Then
+        If acvOutlayYear > 0 OrElse acvBizCode <> Nothing OrElse plnPlanCode <> Nothing OrElse oulOutlayCode <> Nothing Then
             Param = New SqlParameter("@acvOutlayYear", SqlDbType.SmallInt)
             Param.Value = acvOutlayYear
             Params.Add(Param)
@@ -233,7 +233,7 @@ Partial Public Class ReportFun
             SelectField &= ",MAX((CASE WHEN bgtKind='4' AND ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') THEN ISNULL(B.bgtMemo,BS.bgsMemo) END)) AS 流用說明欄" & vbCrLf
             JoinMainFlag = True
         End If
-        SQL = GetBudgetSQL(EDate, SDate, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, SelectField, JoinMainFlag, OwnDataKind, 0, 0, 0)
+        SQL = GetBudgetSQL(EDate, SDate, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, SelectField, JoinMainFlag, OwnDataKind, plnLevel, oulLevel, teaLevel)
         If Filter <> Nothing Then
             If InStr(LTrim(Filter), "ORDER BY ", CompareMethod.Text) = 1 Then
                 SQL &= " " & Filter
@@ -256,7 +256,7 @@ Partial Public Class ReportFun
         Else
             SelectField = "SUM(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN bgtMoney ELSE 0 END) AS Val "
         End If
-        Dim DT As DataTable = GetBudgetDT(EDateStr, SDateStr, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, SelectField, False, Filter, , , OwnDataKind, 0, 0, 0)
+        Dim DT As DataTable = GetBudgetDT(EDateStr, SDateStr, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, SelectField, False, Filter, , , OwnDataKind, plnLevel, oulLevel, teaLevel)
         If DT IsNot Nothing AndAlso DT.Rows.Count > 0 AndAlso Not IsDBNull(DT.Rows(0).Item(0)) Then
             Return CDbl(DT.Rows(0).Item(0))
         End If
