@@ -514,6 +514,7 @@ CREATE TABLE [actPay] (
     [acmTrlAppCode] varchar(200) NULL,
     [acpAutoShouldPayFlag] varchar(200) NULL,
     [acpDirectPay] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
@@ -566,6 +567,7 @@ CREATE TABLE [actPay1] (
     [acmNo1] int NULL,
     [acpEtcPayment] varchar(200) NULL,
     [acpEtcPayWordNum] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
@@ -583,6 +585,7 @@ CREATE TABLE [ActPayAllDetail] (
     [acpPayYear1] smallint NULL,
     [acvAccKind] varchar(200) NULL,
     [acvAdjustMoney] money NULL,
+    [acvBgtDepCode] varchar(200) NULL,
     [acvBgtSourceCode] varchar(200) NULL,
     [acvBizCode] varchar(200) NULL,
     [acvMoney] money NULL,

@@ -419,7 +419,7 @@ Public Class CheckBudget
         Rv &= "E.acvMoney<>(ISNULL(E.acvMoney_Out_V1,0)+ISNULL(E.acvMoney_Out_V2,0)+ISNULL(E.acvMoney_Out_P,0)) AND (E.acvMoney_Out_V1 IS NOT NULL OR E.acvMoney_Out_V2 IS NOT NULL OR E.acvMoney_Out_P IS NOT NULL )" & vbCrLf
 
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum "
+            Rv = Rv & " And E.acmWordNum =@parAcmWordNum "
         End If
 
         Rv &= "UNION ALL" & vbCrLf
@@ -468,7 +468,7 @@ Public Class CheckBudget
         End If
         Rv &= ") E WHERE E.acvMoney<>(ISNULL(E.acvMoney_Out_V2,0)+ISNULL(E.acvMoney_Out_P,0)) AND (E.acvMoney_Out_V2 IS NOT NULL OR E.acvMoney_Out_P IS NOT NULL)" & vbCrLf
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And  IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum  "
+            Rv = Rv & " And  E.acmWordNum =@parAcmWordNum  "
         End If
         Rv &= "UNION ALL" & vbCrLf
         Rv &= " Select " & vbCrLf
@@ -515,7 +515,7 @@ Public Class CheckBudget
         End If
         Rv &= ") E WHERE E.acvMoney<>ISNULL(E.acvMoney_Out,0) AND (E.acvMoney_Out IS NOT NULL) " & vbCrLf
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And  IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum  "
+            Rv = Rv & " And  E.acmWordNum =@parAcmWordNum  "
         End If
         Rv &= "UNION ALL" & vbCrLf
         Rv &= " Select " & vbCrLf
@@ -573,7 +573,7 @@ Public Class CheckBudget
         End If
         Rv &= ") E WHERE E.acvMoney<>ISNULL(E.acvMoney_Out,0) AND (E.acvMoney_Out IS NOT NULL) " & vbCrLf
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And  IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum  "
+            Rv = Rv & " And  E.acmWordNum =@parAcmWordNum  "
         End If
 
         Return Rv
@@ -727,7 +727,7 @@ Public Class CheckBudget
                         "                   acmWordNum, acmYear, acmNo, acvNo, acmNoPrv, acmNo1, acvNo1, acmNo2 " & vbCrLf &
                         "               , acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayYear1, acpPayNo1  " & vbCrLf &
                         "               , acvSubNo1, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode  " & vbCrLf &
-                        "               , acvAccKind, acvBizCode, acvPrePayFlag, acvMoney, acvMoney_Kind, acvMoney_ResFlag, acvAdjustMoney  " & vbCrLf &
+                        "               , acvAccKind, acvBizCode, acvBgtDepCode, acvPrePayFlag, acvMoney, acvMoney_Kind, acvMoney_ResFlag, acvAdjustMoney  " & vbCrLf &
                         " ) " & vbCrLf
         ' INSERT matches by position: acmWordNum comes first, then EV.* in the column order of
         ' GetPayDetailSQL.

@@ -194,13 +194,17 @@ Partial Public Class ReportFun
                 Catch ex3 As Exception
                 End Try
 
-                SQL_Identify = " Select tmpTableName From Cache_PayDetail Where " & _
+                SQL_Identify = " Select tmpTableName From Cache_PayDetail Where (" & _
                  "IsNull(UseDTime, CreateDTime)=CreateDTime Or " & _
-                 "IsNull(UseDTime, CreateDTime) <= DATEADD(hh, - 1, GETDATE())  "
+                 "IsNull(UseDTime, CreateDTime) <= DATEADD(hh, - 1, GETDATE()) ) And tmpTableName<>@tmpTableName "
+                Dim keepParam As IDataParameterCollection = New ParameterCollection()
+                pa = New SqlParameter("@tmpTableName", SqlDbType.VarChar)
+                pa.Value = temTmpTableName
+                keepParam.Add(pa)
 
-                ' Each table is dropped and unregistered in its own Try, so one failure does not
-                ' stop the rest of the loop.
-                Dim TmpTab As DataTable = GetDbTable(SQL_Identify, Nothing, Conn)
+                ' Each table other than the one just made is dropped and unregistered in its own
+                ' Try, so one failure does not stop the rest of the loop.
+                Dim TmpTab As DataTable = GetDbTable(SQL_Identify, keepParam, Conn)
                 For i As Integer = 0 To TmpTab.Rows.Count - 1
                     Try
                         Dim delParam As IDataParameterCollection = New ParameterCollection()

@@ -162,11 +162,13 @@ ALTER TABLE [dbo].[Cache_PayDetail] ADD
 
 
                 ' Picks entries never touched by a reuse (UseDTime NULL or equal to CreateDTime)
-                ' and entries idle for an hour or more. Each picked table is dropped with its
-                ' cache row.
-                SQL = " Select tmpTableName From Cache_PayDetail Where IsNull(UseDTime, CreateDTime)=CreateDTime Or IsNull(UseDTime, CreateDTime) <= DATEADD(hh, - 1, GETDATE())  "
+                ' and entries idle for an hour or more, other than the table just made. Each
+                ' picked table is dropped with its cache row.
+                SQL = " Select tmpTableName From Cache_PayDetail Where (IsNull(UseDTime, CreateDTime)=CreateDTime Or IsNull(UseDTime, CreateDTime) <= DATEADD(hh, - 1, GETDATE()) ) And tmpTableName<>@tmpTableName "
+                Dim keepParams As System.Data.IDataParameterCollection = New ToolsFun.DbClass.ParameterCollection
+                keepParams.Add(New SqlParameter("@tmpTableName", rTmpTableName))
                 Dim dt As DataTable
-                dt = GetDbTable(SQL, Nothing, Conn)
+                dt = GetDbTable(SQL, keepParams, Conn)
 
                 For index As Integer = 0 To dt.Rows.Count - 1
                     ' Each drop runs on its own, so one failing table does not stop the rest.

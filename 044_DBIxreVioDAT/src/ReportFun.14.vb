@@ -253,7 +253,7 @@ Partial Public Class ReportFun
         ' built.
         If RetKind = 0 Then
             Return GetPayDtlBaseSQL(acmYear, SumResFlag, M_Filter & MFilter, M1_Filter & M1Filter, M2_Filter & M2Filter, P_Filter & PFilter, P1_Filter & P1Filter, _
-                                            True, True, True, True, _
+                                            Kind1Res2_3_11Flag, Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag, _
                                             "V", "V1", "V2", "PV", "PV1", M, M1, M2, P, P1)
         Else
             ' For any other RetKind, the ByRef arguments are overwritten with the generated

@@ -40,6 +40,26 @@ Public Class CheckBudgetTests
         Next
     End Sub
 
+    ''' <summary>An award (actMain2/actVisa2 1) of Money under visa line 1, and a payment of Paid against it.</summary>
+    Private Shared Sub AwardAndPay(ByVal acmNo As Integer, ByVal plan As String, ByVal outlay As String, ByVal money As Decimal, ByVal paid As Decimal)
+        Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, @p0, 0, 1, 3, 20)", acmNo)
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, @p0, 1, 0, 0, 1, 1, @p1, 113, @p2)", acmNo, plan, money)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth, acpPayDay, acpMarkDate) VALUES (113, @p0, 113, 1, 4, 10, '2024-04-10')", acmNo)
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode, acvAccKind, acvMoney) " &
+                "VALUES (113, @p0, 113, 1, 1, 0, 0, 1, 1, 1, @p1, 113, @p2, '0', 'A', @p3)", acmNo, plan, outlay, paid)
+    End Sub
+
+    ''' <summary>"kind:resFlag:money" of the rows of a pay-detail query for one case, deepest stage first.</summary>
+    Private Shared Function Lines(ByVal acmNo As Integer, ByVal sql As String, Optional ByVal wordNum As String = "") As String()
+        Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable("SELECT acvMoney_Kind, acvMoney_ResFlag, acvMoney FROM (" & sql & ") EV WHERE EV.acmNo=" & acmNo,
+                                                          {New SqlParameter("@acmYear", CObj(113)), New SqlParameter("@parAcmWordNum", wordNum)})
+        Dim rows As New List(Of String)
+        For Each r As DataRow In dt.Select("", "acvMoney_Kind DESC")
+            rows.Add(r(0) & ":" & r(1) & ":" & CDec(r(2)).ToString("0"))
+        Next
+        Return rows.ToArray()
+    End Function
+
     Private Shared Function Query(ByVal sql As String, ParamArray ByVal values As Object()) As DataTable
         Dim prms As New List(Of SqlParameter)
         For i As Integer = 0 To values.Length - 1
@@ -52,83 +72,160 @@ Public Class CheckBudgetTests
 
     <Fact>
     Public Sub VisaCheckRefusesWhatTheBudgetLeftAfterFreezingCannotHold()
-        Budget(44001, "K441", "Q44P1", "Q44O1", 1000, freeze:=100)
-        Visa(44001, "K441", "Q44P1", "Q44O1", 600)
+        Budget(44001, "K441", "Q44PA", "Q44OA", 1000, freeze:=100)
+        Visa(44001, "K441", "Q44PA", "Q44OA", 600)
 
         ' 900 left after freezing, 600 signed: 300 fits, 400 does not.
-        Assert.Null(CheckBudget.FrieActCheckOverVisaBudget(parAcmYear:=113, parPlanCode:="113:Q44P1", parOulCode:="Q44O1", parMoney:=300))
-        Dim msg As String = CheckBudget.FrieActCheckOverVisaBudget(parAcmYear:=113, parPlanCode:="113:Q44P1", parOulCode:="Q44O1", parMoney:=400)
-        Assert.StartsWith("計畫代碼：Q44P1 ;用途別：Q44O1(不分經費單位)=>超出總預算 (-100) 元", msg)
+        Assert.Null(CheckBudget.FrieActCheckOverVisaBudget(parAcmYear:=113, parPlanCode:="113:Q44PA", parOulCode:="Q44OA", parMoney:=300))
+        Dim msg As String = CheckBudget.FrieActCheckOverVisaBudget(parAcmYear:=113, parPlanCode:="113:Q44PA", parOulCode:="Q44OA", parMoney:=400)
+        Assert.StartsWith("計畫代碼：Q44PA ;用途別：Q44OA(不分經費單位)=>超出總預算 (-100) 元", msg)
         Assert.Contains("預算數：900", msg)
         Assert.Contains("會簽數：600", msg)
     End Sub
 
     <Fact>
     Public Sub PayCheckWeighsPaymentsAgainstTheMonthlyAllocation()
-        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44O2', 1, N'用途二')")
-        Budget(44011, "K442", "Q44P2", "Q44O2", 1000)
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44OB', 1, N'用途二')")
+        Budget(44011, "K442", "Q44PB", "Q44OB", 1000)
         Months(44011, 100, 100, 100)
-        Visa(44011, "K442", "Q44P2", "Q44O2", 500)
-        Pay(44011, 1, "Q44P2", "Q44O2", 150)
+        Visa(44011, "K442", "Q44PB", "Q44OB", 500)
+        Pay(44011, 1, "Q44PB", "Q44OB", 150)
 
         ' Allocation to February 200, paid 150: 40 more fits it, 60 more does not.
-        Assert.Equal("OK", CheckBudget.FrieActCheckOverPayBudget(parEMonth:=2, parAcmYear:=113, parPlanCode:="Q44P2", parOulCode:="Q44O201", parMoney:=40))
-        Assert.StartsWith("計畫代碼：Q44P2 ;用途別：Q44O2(不分經費單位)=>超出累計分配數 (-10) 元",
-                          CheckBudget.FrieActCheckOverPayBudget(parEMonth:=2, parAcmYear:=113, parPlanCode:="Q44P2", parOulCode:="Q44O201", parMoney:=60))
+        Assert.Equal("OK", CheckBudget.FrieActCheckOverPayBudget(parEMonth:=2, parAcmYear:=113, parPlanCode:="Q44PB", parOulCode:="Q44OB01", parMoney:=40))
+        Assert.StartsWith("計畫代碼：Q44PB ;用途別：Q44OB(不分經費單位)=>超出累計分配數 (-10) 元",
+                          CheckBudget.FrieActCheckOverPayBudget(parEMonth:=2, parAcmYear:=113, parPlanCode:="Q44PB", parOulCode:="Q44OB01", parMoney:=60))
         ' The signing check to December: 500 signed of 1000, within the total and the allocation of 300 only up to 300 - 500.
-        Assert.StartsWith("計畫代碼：Q44P2 ;用途別：Q44O2=>超出累計分配數 (-201) 元", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parPlanCode:="Q44P2", parOulCode:="Q44O2", parMoney:=1))
+        Assert.StartsWith("計畫代碼：Q44PB ;用途別：Q44OB=>超出累計分配數 (-201) 元", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parPlanCode:="Q44PB", parOulCode:="Q44OB", parMoney:=1))
         Db.Exec("DELETE FROM bgtMonth WHERE bgtYear=113 AND bgtNo=44011")
-        Assert.Equal("OK", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parPlanCode:="Q44P2", parOulCode:="Q44O2", parMoney:=500))
-        Assert.StartsWith("計畫代碼：Q44P2 ;用途別：Q44O2=>超出總預算 (-1) 元", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parPlanCode:="Q44P2", parOulCode:="Q44O2", parMoney:=501))
+        Assert.Equal("OK", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parPlanCode:="Q44PB", parOulCode:="Q44OB", parMoney:=500))
+        Assert.StartsWith("計畫代碼：Q44PB ;用途別：Q44OB=>超出總預算 (-1) 元", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parPlanCode:="Q44PB", parOulCode:="Q44OB", parMoney:=501))
     End Sub
 
     ' ---------- 2. month-budget helpers ----------
 
     <Fact>
     Public Sub MonthHelpersFindTheAllocatedBudgetAndTheTopOutlay()
-        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44O3', 1, N'用途三')")
-        Budget(44021, "K443", "Q44P3", "Q44O3", 1000)
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44OC', 1, N'用途三')")
+        Budget(44021, "K443", "Q44PC", "Q44OC", 1000)
         Months(44021, 100, 100)
-        Budget(44022, "K443", "Q44P4", "Q44O3", 1000)
+        Budget(44022, "K443", "Q44PD", "Q44OC", 1000)
 
-        Assert.Equal(2, CheckBudget.CheckBgtMonth(113, "K443", "Q44P3", 113, "Q44O3"))
-        Assert.Equal(0, CheckBudget.CheckBgtMonth(113, "K443", "Q44P4", 113, "Q44O3"))
-        Assert.Equal("Q44P3", CheckBudget.GetMonthBudgetPlan(113, "113:Q44P301"))
-        Assert.Equal("Q44O3", CheckBudget.GetLevel1OulCode(113, "Q44O301"))
-        Assert.Equal(2, BudgetDAT.CheckBgtMonth(113, Nothing, "Q44P3", 113, "113:Q44O3"))
-        Assert.Equal("Q44P3", BudgetDAT.GetMonthBudgetPlan(113, "Q44P3A"))
+        Assert.Equal(2, CheckBudget.CheckBgtMonth(113, "K443", "Q44PC", 113, "Q44OC"))
+        Assert.Equal(0, CheckBudget.CheckBgtMonth(113, "K443", "Q44PD", 113, "Q44OC"))
+        Assert.Equal("Q44PC", CheckBudget.GetMonthBudgetPlan(113, "113:Q44PC01"))
+        Assert.Equal("Q44OC", CheckBudget.GetLevel1OulCode(113, "Q44OC01"))
+        Assert.Equal(2, BudgetDAT.CheckBgtMonth(113, Nothing, "Q44PC", 113, "113:Q44OC"))
+        Assert.Equal("Q44PC", BudgetDAT.GetMonthBudgetPlan(113, "Q44PCA"))
     End Sub
 
     ' ---------- 6. visa totals ----------
 
     <Fact>
     Public Sub VisaTotalsSplitPaidPrepaidAndSigned()
-        Visa(44031, "K444", "Q44P5", "Q44O5", 1000, wordNum:="W44031")
-        Pay(44031, 1, "Q44P5", "Q44O5", 300)
-        Pay(44031, 2, "Q44P5", "Q44O5", 100, prePay:="1")
-        Visa(44032, "K444", "Q44P5", "Q44O5", 50, wordNum:="W44032")
+        Visa(44031, "K444", "Q44PE", "Q44OE", 1000, wordNum:="W44031")
+        Pay(44031, 1, "Q44PE", "Q44OE", 300)
+        Pay(44031, 2, "Q44PE", "Q44OE", 100, prePay:="1")
+        Visa(44032, "K444", "Q44PE", "Q44OE", 50, wordNum:="W44032")
 
-        Dim r As DataRow = CheckBudget.GetVisaMoneyDT(113, "K444", 113, "113:0", "A", plnPlanCode:="Q44P5").Rows(0)
+        Dim r As DataRow = CheckBudget.GetVisaMoneyDT(113, "K444", 113, "113:0", "A", plnPlanCode:="Q44PE").Rows(0)
         Assert.Equal({300D, 100D, 1050D, 0D}, {CDec(r("實支數")), CDec(r("暫付數")), CDec(r("會簽數")), CDec(r("標餘款"))})
         ' Leaving out a word number drops its case.
-        Assert.Equal(1000D, CDec(CheckBudget.GetVisaMoneyDT(113, "K444", plnPlanCode:="Q44P5", parNotAcmWordNum:="W44032").Rows(0)("會簽數")))
+        Assert.Equal(1000D, CDec(CheckBudget.GetVisaMoneyDT(113, "K444", plnPlanCode:="Q44PE", parNotAcmWordNum:="W44032").Rows(0)("會簽數")))
     End Sub
 
     ' ---------- 7. budget amounts ----------
 
     <Fact>
     Public Sub BudgetAmountsSumTheLinesOfAPlan()
-        Budget(44041, "K445", "Q44P6", "Q44O6", 1200)
-        Budget(44042, "K445", "Q44P6", "Q44O6", 300, source:="20")
-        Budget(44043, "K445", "Q44P6", "Q44O6", 80, kind:="4")
-        Budget(44044, "K445", "Q44P7", "Q44O6", 999)
+        Budget(44041, "K445", "Q44PF", "Q44OF", 1200)
+        Budget(44042, "K445", "Q44PF", "Q44OF", 300, source:="20")
+        Budget(44043, "K445", "Q44PF", "Q44OF", 80, kind:="4")
+        Budget(44044, "K445", "Q44PG", "Q44OF", 999)
         Months(44041, 100, 100, 100)
 
-        Dim dt As DataTable = CheckBudget.GetBudgetDT(Nothing, Nothing, -1, -1, 113, "K445", 0, plnPlanCode:="Q44P6")
+        Dim dt As DataTable = CheckBudget.GetBudgetDT(Nothing, Nothing, -1, -1, 113, "K445", 0, plnPlanCode:="Q44PF")
         Assert.Equal({1200D, 80D}, {CDec(dt.Rows(0)("原預算")), CDec(dt.Rows(0)("原預算之流入"))})
-        Assert.Equal(1580.0, CheckBudget.GetBudgetVal(Nothing, Nothing, -1, -1, 113, "K445", 0, plnPlanCode:="Q44P6"))
-        Assert.Equal(200.0, CheckBudget.GetBudgetVal(Nothing, Nothing, 2, 1, 113, "K445", 113, plnPlanCode:="Q44P6"))
-        Assert.Equal(1580.0, ReportFun.GetBudgetVal(Nothing, Nothing, -1, -1, 113, "K445", 0, plnPlanCode:="Q44P6"))
-        Assert.Equal(200.0, ReportFun.GetBudgetVal(Nothing, Nothing, 2, 1, 113, "K445", 113, plnPlanCode:="Q44P6"))
+        Assert.Equal(1580.0, CheckBudget.GetBudgetVal(Nothing, Nothing, -1, -1, 113, "K445", 0, plnPlanCode:="Q44PF"))
+        Assert.Equal(200.0, CheckBudget.GetBudgetVal(Nothing, Nothing, 2, 1, 113, "K445", 113, plnPlanCode:="Q44PF"))
+        Assert.Equal(1580.0, ReportFun.GetBudgetVal(Nothing, Nothing, -1, -1, 113, "K445", 0, plnPlanCode:="Q44PF"))
+        Assert.Equal(200.0, ReportFun.GetBudgetVal(Nothing, Nothing, 2, 1, 113, "K445", 113, plnPlanCode:="Q44PF"))
+    End Sub
+
+    ' ---------- 3. pay-detail SQL ----------
+
+    <Fact>
+    Public Sub PayDetailSqlSplitsACaseIntoThePaymentAndWhatIsLeftAtEachStage()
+        Visa(44051, "K446", "Q44PH", "Q44OH", 1000, wordNum:="113044051")
+        AwardAndPay(44051, "Q44PH", "Q44OH", 800, 300)
+        Visa(44052, "K446", "Q44PH", "Q44OH", 70, wordNum:="113044052")
+        Dim expected As String() = {"11:1:300", "3:11:500", "1:3:200"}
+
+        ' The payment (11), the award less the payment (3, used by 11), the visa less the award (1, used by 3).
+        Assert.Equal(expected, Lines(44051, CheckBudget.GetPayDetailSQL(, , 113, "113044051"), "113044051"))
+        Assert.Equal(expected, Lines(44051, CheckBudget.GetPayDetailSQLV2(, , 113, "113044051"), "113044051"))
+        Assert.Empty(Lines(44052, CheckBudget.GetPayDetailSQLV2(, , 113, "113044051"), "113044051"))
+        Assert.Equal(expected, Lines(44051, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 113)))
+        Assert.Equal(expected, Lines(44051, ReportFun._GetPayDetailSQL(Nothing, Nothing, 0, 113)))
+        ' Without the award's left-over rows.
+        Assert.Equal({"11:1:300", "1:3:200"}, Lines(44051, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 113, Kind3Res11Flag:=False)))
+    End Sub
+
+    ' ---------- 4. temp / cache tables ----------
+
+    <Fact>
+    Public Sub PayDetailAndBudgetTablesAreWrittenForTheYear()
+        Visa(44061, "K447", "Q44PI", "Q44OI", 600)
+        Pay(44061, 1, "Q44PI", "Q44OI", 250)
+        Budget(44061, "K447", "Q44PI", "Q44OI", 2000)
+
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim sessionTable As String = CheckBudget.SaveToTmpTable(Nothing, Nothing, 113, cn)
+            Dim local As String = CheckBudget.CreatePayDetailTmpDT(acmYear:=113, TmpTableName:="##PD44", Conn:=cn)
+            Assert.StartsWith("##_TC", sessionTable)
+            Assert.StartsWith("##PD44_", local)
+            For Each t As String In {sessionTable, local}
+                Using cm As New SqlCommand("SELECT SUM(acvMoney) FROM " & t & " WHERE acmNo=44061", cn)
+                    Assert.Equal(600D, CDec(cm.ExecuteScalar()))
+                End Using
+            Next
+        End Using
+
+        Dim cached As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD44")
+        Assert.Equal(cached, ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD44"))
+        Dim cachedV1 As String = ReportFun.CreatePayDetailTmpDTV1("113/12/31", Nothing, 2, 113, TmpTableName:="PV44")
+        Assert.Equal(cachedV1, ReportFun.CreatePayDetailTmpDTV1("113/12/31", Nothing, 2, 113, TmpTableName:="PV44"))
+        Dim budgetTable As String = ReportFun.CreateBudgetTmpDT(113, "113/12/31", Nothing, -1, -1, 1, False, "BT44")
+        Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & cached & "] WHERE acmNo=44061")))
+        Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & cachedV1 & "] WHERE acmNo=44061")))
+        Assert.Equal(2000D, CDec(Db.Value("SELECT SUM(預算金額) FROM [" & budgetTable & "] WHERE bgtTeaCode='K447'")))
+
+        For Each t As String In {cached, cachedV1, budgetTable}
+            Assert.True(ReportFun.DelPayDetailTmpDT(t))
+            Assert.Null(t)
+        Next
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM Cache_PayDetail WHERE tmpTableName LIKE 'P_44%'")))
+    End Sub
+
+    ' ---------- 5. pay-detail snapshot ----------
+
+    <Fact>
+    Public Sub SnapshotOfAWordNumberIsWrittenReadAndDeleted()
+        Visa(44071, "K448", "Q44PJ", "Q44OJ", 1000, wordNum:="113044071")
+        Pay(44071, 1, "Q44PJ", "Q44OJ", 400)
+        Visa(44072, "K448", "Q44PJ", "Q44OJ", 90, wordNum:="113044072")
+        Dim snapshot = Function() Query("SELECT acvMoney_Kind, acvMoney FROM ActPayAllDetail WHERE acmYear=113 AND acmWordNum=@p0 ORDER BY acvMoney_Kind DESC", "113044071").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & CDec(r(1)).ToString("0")).ToArray()
+
+        CheckBudget.UpdateActPayAllDetail(Nothing, Nothing, 113, "113044071")
+        CheckBudget.UpdateActPayAllDetail(Nothing, Nothing, 113, "113044071")
+        Assert.Equal({"11:400", "1:600"}, snapshot())
+        ' The visa totals read from the snapshot.
+        Dim totals As DataRow = CheckBudget.GetVisaMoneyDT(113, "K448", acmWordNum:="113044071", parTableFlag:=True).Rows(0)
+        Assert.Equal({400D, 1000D}, {CDec(totals("實支數")), CDec(totals("會簽數"))})
+        Assert.Equal(2, CheckBudget.GetBaseDT(Nothing, Nothing, 113, "113044071").Rows.Count)
+
+        CheckBudget.DeleteActPayAllDetail(Nothing, Nothing, 113, "113044071")
+        Assert.Empty(snapshot())
     End Sub
 End Class
