@@ -1203,10 +1203,10 @@ Partial Public Class ReportFun
                                 SQL &= ",(CASE "
                                 If GroupOrder2 Then
                                     SQL &= "WHEN GROUPING(CP.plnPlanCode) = 1 AND GROUPING(CU.oulOutlayCode) = 1 THEN SUM((CASE WHEN ISNULL(CU.oulOutlayCode,'') = ISNULL(EV.acvOutlayCode,'') AND ISNULL(CP.plnPlanCode,'') = ISNULL(EV.acvPlanCode,'') "
-                                    SQL &= "AND M.acmBgtKind=1' THEN EV.acvMoney ELSE 0 END))" & vbCrLf
+                                    SQL &= "AND EV.acmBgtKind='1' THEN EV.acvMoney ELSE 0 END))" & vbCrLf
                                 End If
-                                SQL &= " WHEN GROUPING(CU.oulOutlayCode) = 1 THEN SUM((CASE WHEN M.acmBgtKind=1' AND ISNULL(CU.oulOutlayCode,'') = ISNULL(EV.acvOutlayCode,'')   THEN EV.acvMoney ELSE 0 END))" & vbCrLf
-                                SQL &= "       ELSE SUM((CASE WHEN M.acmBgtKind=1' THEN EV.acvMoney ELSE 0 END)) END) AS 決標數" & vbCrLf
+                                SQL &= " WHEN GROUPING(CU.oulOutlayCode) = 1 THEN SUM((CASE WHEN EV.acmBgtKind='1' AND ISNULL(CU.oulOutlayCode,'') = ISNULL(EV.acvOutlayCode,'')   THEN EV.acvMoney ELSE 0 END))" & vbCrLf
+                                SQL &= "       ELSE SUM((CASE WHEN EV.acmBgtKind='1' THEN EV.acvMoney ELSE 0 END)) END) AS 決標數" & vbCrLf
                             End If
 
                         Case 0
@@ -1376,7 +1376,7 @@ Partial Public Class ReportFun
                 If parAccNoFlag = "1" Then
                     SQL &= " And ( IsNull(EV.acvExchNoPV,'')<>'' Or IsNull(Ev.acvExchNoPV1,'') <>'' Or IsNull(EV.acvExchNo1PV1,'')<>'' ) "
                 ElseIf parAccNoFlag = "2" Then
-                    SQL &= " And ( IsNull(EV.acvExchNoPV,'')='' Or IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
+                    SQL &= " And ( IsNull(EV.acvExchNoPV,'')='' And IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
                 End If
 
                 If Filter <> Nothing Then SQL &= " AND " & Filter

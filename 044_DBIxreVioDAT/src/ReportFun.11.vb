@@ -301,7 +301,7 @@ ALTER TABLE [dbo].[Cache_PayDetail] ADD
         ' Kind 1 adds the reserve/adjustment and transfer columns, and Kind 2 adds the
         ' inflow/outflow split. Kind 3 or more adds both, and 0 or less adds neither.
         If Kind = 1 OrElse Kind >= 3 Then
-            SQL = SQL & " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額" & vbCrLf & " ,(CASE WHEN bgtKind='4' THEN bgtMoney ELSE 0 END) AS 流入流出金額" & vbCrLf
+            SQL = SQL & " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') NOT IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額" & vbCrLf & " ,(CASE WHEN bgtKind='4' THEN bgtMoney ELSE 0 END) AS 流入流出金額" & vbCrLf
         End If
         If Kind = 2 OrElse Kind >= 3 Then
             ' Outflows are negated so both columns are positive. An empty bgtMemo falls back to

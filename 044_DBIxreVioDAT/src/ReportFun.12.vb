@@ -157,7 +157,7 @@ Partial Public Class ReportFun
         ' both. Kind 0 or below adds neither. The outer query at 205 and 208 must test the same
         ' conditions, or it will sum columns that do not exist.
         If Kind = 1 Or Kind >= 3 Then
-            ST &= " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額" & vbCrLf & _
+            ST &= " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') NOT IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額" & vbCrLf & _
                 " ,(CASE WHEN bgtKind='4' THEN bgtMoney ELSE 0 END) AS 流入流出金額" & vbCrLf
         End If
         If Kind = 2 Or Kind >= 3 Then

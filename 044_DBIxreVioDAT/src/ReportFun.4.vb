@@ -393,7 +393,7 @@ Partial Public Class ReportFun
         ElseIf parAccNoFlag = "2" Then
 
             '沖銷 Or 沖付 date20191108
-            SQL &= " And ( IsNull(EV.acvExchNoPV,'')='' Or IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
+            SQL &= " And ( IsNull(EV.acvExchNoPV,'')='' And IsNull(Ev.acvExchNoPV1,'') ='' And IsNull(EV.acvExchNo1PV1,'')='' ) "
         End If
 
 

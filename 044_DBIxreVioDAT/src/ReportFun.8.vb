@@ -61,28 +61,28 @@ Partial Public Class ReportFun
                 For iii = 0 To ColumnCount - 1
                     ' A blank key cell in the incoming row acts as a wildcard, so a subtotal row
                     ' with empty leading keys matches any earlier row on the filled ones.
-                    If (DT.Rows(i)(iii) & "") = "" OrElse DT.Rows(ii)(iii) = DT.Rows(i)(iii) Then
+                    If (DT.Rows(i)(iii) & "") = "" OrElse DT.Rows(DeleteList(ii))(iii) = DT.Rows(i)(iii) Then
                         count_ += 1
                     End If
                 Next
                 ' The row is merged only when every key column before ColumnCount matched.
                 If count_ >= ColumnCount Then
                     If strMoney = "預算金額" Then
-                        DT.Rows(ii).Item("預算金額") += DT.Rows(i).Item("預算金額")
-                        DT.Rows(ii).Item("預備金或追加減預算金額") += DT.Rows(i).Item("預備金或追加減預算金額")
-                        DT.Rows(ii).Item("流入流出金額") += DT.Rows(i).Item("流入流出金額")
-                        DT.Rows(ii).Item("累計分配數") += DT.Rows(i).Item("累計分配數")
+                        DT.Rows(DeleteList(ii)).Item("預算金額") += DT.Rows(i).Item("預算金額")
+                        DT.Rows(DeleteList(ii)).Item("預備金或追加減預算金額") += DT.Rows(i).Item("預備金或追加減預算金額")
+                        DT.Rows(DeleteList(ii)).Item("流入流出金額") += DT.Rows(i).Item("流入流出金額")
+                        DT.Rows(DeleteList(ii)).Item("累計分配數") += DT.Rows(i).Item("累計分配數")
                     Else
-                        DT.Rows(ii).Item("原分配預算數") += DT.Rows(i).Item("原分配預算數")
-                        DT.Rows(ii).Item("流入金額") += DT.Rows(i).Item("流入金額")
+                        DT.Rows(DeleteList(ii)).Item("原分配預算數") += DT.Rows(i).Item("原分配預算數")
+                        DT.Rows(DeleteList(ii)).Item("流入金額") += DT.Rows(i).Item("流入金額")
                         ' Percentages are recomputed from the summed amounts, not added together.
-                        DT.Rows(ii).Item("流入百分比") = (DT.Rows(ii).Item("流入金額") * 100) / DT.Rows(ii).Item("原分配預算數")
-                        DT.Rows(ii).Item("流出金額") += DT.Rows(i).Item("流出金額")
-                        DT.Rows(ii).Item("流出百分比") = (DT.Rows(ii).Item("流出金額") * 100) / DT.Rows(ii).Item("原分配預算數")
-                        DT.Rows(ii).Item("流用後分配預算數") = DT.Rows(ii).Item("原分配預算數") + DT.Rows(ii).Item("流入金額") - DT.Rows(ii).Item("流出金額")
+                        DT.Rows(DeleteList(ii)).Item("流入百分比") = (DT.Rows(DeleteList(ii)).Item("流入金額") * 100) / DT.Rows(DeleteList(ii)).Item("原分配預算數")
+                        DT.Rows(DeleteList(ii)).Item("流出金額") += DT.Rows(i).Item("流出金額")
+                        DT.Rows(DeleteList(ii)).Item("流出百分比") = (DT.Rows(DeleteList(ii)).Item("流出金額") * 100) / DT.Rows(DeleteList(ii)).Item("原分配預算數")
+                        DT.Rows(DeleteList(ii)).Item("流用後分配預算數") = DT.Rows(DeleteList(ii)).Item("原分配預算數") + DT.Rows(DeleteList(ii)).Item("流入金額") - DT.Rows(DeleteList(ii)).Item("流出金額")
                     End If
                 Else
-                    DeleteList.Remove(ii)
+                    DeleteList.RemoveAt(ii)
                 End If
             Next
         Next
@@ -152,7 +152,7 @@ Partial Public Class ReportFun
             SDate = WebDateFun.StrToDate(SDateStr, 1)
         End If
         If EDateStr IsNot Nothing Then
-            EDate = WebDateFun.StrToDate(EDateStr, 1)
+            EDate = WebDateFun.StrToDate(EDateStr, 31)
         End If
 
         ' When a payment-voucher line's plan code differs from its voucher's, or no voucher row
@@ -169,11 +169,12 @@ Partial Public Class ReportFun
 
         strSQL = strSQL & " SELECT " & strSQL2p & " FROM ActPayVisa1 V " & vbCrLf
 
+        ' The pay header is always joined, as the pass flag is read from it. When acmNoPrv is
+        ' set, it replaces acmNo when matching the pay header.
+        strSQL = strSQL & "JOIN ActPay1 P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv, V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
+        strSQL = strSQL & " AND P.acpPayNo1=V.acpPayNo1 " & vbCrLf
         '日期
         If (EDate <> Nothing OrElse SDate <> Nothing) Then
-            ' When acmNoPrv is set, it replaces acmNo when matching the pay header.
-            strSQL = strSQL & "JOIN ActPay1 P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv, V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
-            strSQL = strSQL & " AND P.acpPayNo1=V.acpPayNo1 " & vbCrLf
             ' The ROC year plus 1911 gives the Gregorian year, e.g. year 98, month 8, day NULL
             ' gives '2009/08/01'. This is a text comparison, so it orders correctly only when
             ' SDate and EDate use the same zero-padded yyyy/MM/dd form.
@@ -212,9 +213,9 @@ Partial Public Class ReportFun
         If acpPayNo1 = 0 AndAlso ((Not NextFlag) OrElse acpPayNo = 0) Then
             strSQL = strSQL & vbCrLf & " UNION ALL " & vbCrLf
             strSQL = strSQL & "SELECT " & strSQL2 & " FROM ActPayVisa V " & vbCrLf
+            strSQL = strSQL & "JOIN ActPay P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
             '日期
             If (EDate <> Nothing OrElse SDate <> Nothing) Then
-                strSQL = strSQL & "JOIN ActPay P ON P.acmYear=V.acmYear AND P.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND P.acpPayYear=V.acpPayYear AND P.acpPayNo=V.acpPayNo " & vbCrLf
                 If SDate <> Nothing Then strSQL = strSQL & "AND (LTRIM(P.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(P.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(P.acpPayDay,1)),2))>='" & SDate & "' " & vbCrLf
                 If EDate <> Nothing Then strSQL = strSQL & "AND (LTRIM(P.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(P.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(P.acpPayDay,1)),2))<='" & EDate & "' " & vbCrLf
             End If
@@ -242,10 +243,10 @@ Partial Public Class ReportFun
         ((Not NextFlag) OrElse acmNo2 = 0) Then
             strSQL = strSQL & vbCrLf & " UNION ALL " & vbCrLf
             strSQL = strSQL & "SELECT " & strSQL1 & " FROM ActVisa2 V " & vbCrLf
+            strSQL = strSQL & "JOIN ActMain2 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
+            strSQL = strSQL & " AND M.acmNo2=V.acmNo2" & vbCrLf
             '日期
             If (EDate <> Nothing OrElse SDate <> Nothing) Then
-                strSQL = strSQL & "JOIN ActMain2 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
-                strSQL = strSQL & " AND M.acmNo2=V.acmNo2" & vbCrLf
                 If SDate <> Nothing Then strSQL = strSQL & "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>='" & SDate & "' " & vbCrLf
                 If EDate <> Nothing Then strSQL = strSQL & "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<='" & EDate & "' " & vbCrLf
             End If
@@ -264,9 +265,9 @@ Partial Public Class ReportFun
         ((Not NextFlag) OrElse acmNo1 = 0) Then
             strSQL = strSQL & vbCrLf & " UNION ALL " & vbCrLf
             strSQL = strSQL & "SELECT " & strSQL1 & " FROM ActVisa1 V " & vbCrLf
+            strSQL = strSQL & "JOIN ActMain1 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv ,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
             '日期
             If (EDate <> Nothing OrElse SDate <> Nothing) Then
-                strSQL = strSQL & "JOIN ActMain1 M ON M.acmYear=V.acmYear AND M.acmNo=IsNull(V.acmNoPrv ,V.acmNo) AND M.acmNo1=V.acmNo1" & vbCrLf
                 If SDate <> Nothing Then strSQL = strSQL & "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>='" & SDate & "' " & vbCrLf
                 If EDate <> Nothing Then strSQL = strSQL & "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<='" & EDate & "' " & vbCrLf
             End If

@@ -228,4 +228,107 @@ Public Class CheckBudgetTests
         CheckBudget.DeleteActPayAllDetail(Nothing, Nothing, 113, "113044071")
         Assert.Empty(snapshot())
     End Sub
+
+    <Fact>
+    Public Sub OlderChecksReadTheTotalsOfTheGroupedReport()
+        Budget(44091, "K449", "Q44PK", "Q44OK", 1000)
+        Visa(44091, "K449", "Q44PK", "Q44OK", 700)
+
+        ' Budget 1000 less 700 signed leaves 300: the request is added to what is left.
+        Assert.Equal("OK", BudgetDAT.CheckOverBudget(parEDate:="113/12/31", parAcmYear:=113, parPlanCode:="Q44PK", parOulYear:=113, parOulCode:="Q44OK", parMoney:=100))
+        Assert.Equal("OK", BudgetDAT.CheckOverBudgetSelf(parEDate:="113/12/31", parAcmYear:=113, parTeamCode:="K449", parPlanCode:="Q44PK", parOulYear:=113, parOulCode:="Q44OK"))
+        Visa(44092, "K449", "Q44PK", "Q44OK", 500)
+        Assert.Equal("0;超出總預算 (-200) 元", BudgetDAT.CheckOverBudgetV1(parEDate:="113/12/31", parAcmYear:=113, parPlanCode:="Q44PK", parOulYear:=113, parOulCode:="Q44OK"))
+    End Sub
+
+    ' ---------- 7. budget lookups ----------
+
+    <Fact>
+    Public Sub BudgetLookupsClimbToTheNearestPlanLevelWithBudget()
+        Db.Exec("INSERT INTO codTeamName (teaCode, teaName) VALUES ('K44L', N'第四十四組')")
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', 'Q44L', 1, N'計畫'), ('113', 'Q44LA', 2, N'計畫甲'), ('113', 'Q44LB', 2, N'計畫乙')")
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtTeaCode, bgtIndepFlag, bgtDate, bgtMoney) VALUES (113, 44101, 113, 'Q44L', 'K44L', '0', '2024-01-01', 6000), (113, 44102, 113, 'Q44LB', 'K44L', '0', '2024-01-01', 1000)")
+
+        Dim plan As String = "Q44LA"
+        Dim found As Double = ReportFun.GetHaveBgtVal("113/12/31", Nothing, -1, -1, 113, "K44L", 0, Nothing, Nothing, Nothing, Nothing, Nothing, plan)
+        Dim planV1 As String = "Q44LA"
+        Dim foundV1 As Double = ReportFun.GetHaveBgtValV1("113/12/31", Nothing, -1, -1, 113, "K44L", 0, Nothing, Nothing, Nothing, Nothing, Nothing, planV1)
+        Dim parentVal, childVal As Double, childCnt As Integer
+        Dim leftOver As Double = ReportFun.ChkParentSumVal("K44L", 0, Nothing, Nothing, Nothing, Nothing, Nothing, "Q44L", Nothing, 113, "113/12/31",
+                                                           ParentVal:=parentVal, ChildVal:=childVal, ChildCnt:=childCnt)
+
+        ' Q44LA has no budget of its own: its parent Q44L holds 6000, and Q44LB 1000 below it.
+        Assert.Equal({7000.0, 7000.0}, {found, foundV1})
+        Assert.Equal({"113:Q44LA", "113:Q44L"}, {plan, planV1})
+        Assert.Equal({7000.0, 1000.0, 6000.0}, {parentVal, childVal, leftOver})
+        Assert.Equal(1, childCnt)
+    End Sub
+
+    <Fact>
+    Public Sub AdjustmentsOfEveryStageAddUpAndAwardedSigningIsSummed()
+        ' Adjustments of the transfer (passed: its approved amount), the payment, the award and the settlement.
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayMonth, acpPayDay, acpPassFlag) VALUES (113, 44111, 113, 1, 1, 5, 20, '1')")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvPlanCode, acvAdjustMoney, acvPassAdjustMoney) " &
+                "VALUES (113, 44111, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 'Q44PM', -20, -15)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth, acpPayDay) VALUES (113, 44111, 113, 1, 4, 10)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvAdjustMoney) VALUES (113, 44111, 113, 1, 1, 0, 0, 0, 0, 1, 'Q44PM', -30)")
+        Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 44111, 0, 1, 3, 1)")
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvAdjustMoney) VALUES (113, 44111, 1, 0, 0, 1, 1, -40)")
+        Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmMonth, acmDay) VALUES (113, 44111, 1, 2, 1)")
+        Db.Exec("INSERT INTO actVisa1 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acvAdjustMoney) VALUES (113, 44111, 1, 1, 1, -50)")
+
+        ' The end date 113/5/1 stands for the whole of May, so the transfer of 113/5/20 counts.
+        Assert.Equal(-135.0, ReportFun.GetSumAdjustMoney("113/05/01", "113/01/01", 113, 44111))
+        Assert.Equal(-135.0, ReportFun.GetSumAdjustMoney(Nothing, Nothing, 113, 44111))
+        Assert.Equal(-120.0, ReportFun.GetSumAdjustMoney("113/04/30", Nothing, 113, 44111))
+
+        ' The signing of the year's cases of budget kind 1.
+        Visa(44112, "K44U", "Q44PU", "Q44OU", 250)
+        Visa(44113, "K44U", "Q44PU", "Q44OU", 90)
+        Db.Exec("UPDATE actMain SET acmBgtKind='1' WHERE acmYear=113 AND acmNo=44112")
+        Assert.Equal(250.0, ReportFun.GetUpYearVal(113, "K44U"))
+    End Sub
+
+    ' ---------- 8. grouped report ----------
+
+    <Fact>
+    Public Sub GroupedReportSetsBudgetBesideSpendingPerPlanAndOutlay()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', 'Q44R', 1, N'計畫一')")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44RA', 1, N'用途一'), ('113', 'Q44RZ', 1, N'用途二')")
+        Visa(44121, "K44R", "Q44R", "Q44RA", 1000, wordNum:="113044121")
+        Db.Exec("UPDATE actMain SET acmBgtKind='1' WHERE acmYear=113 AND acmNo=44121")
+        Pay(44121, 1, "Q44R", "Q44RA", 300)
+        Budget(44121, "K44R", "Q44R", "Q44RA", 5000)
+        Budget(44122, "K44R", "Q44R", "Q44RA", 200, source:="5")
+        Budget(44123, "K44R", "Q44R", "Q44RZ", 1000)
+
+        Dim dt As DataTable = ReportFun.GetPayGroupDT("計用決", "113/12/31", Nothing, 113, "K44R")
+
+        Assert.Equal({"4R計畫一", "　　　　　RA用途一", "　　　　　RZ用途二"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("項目"))).ToArray())
+        Assert.Equal({"6000;200;0", "5000;200;0", "1000;0;0"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(";", CStr(r("預算金額")).Split(";"c).Select(Function(x) Decimal.Parse(x, Globalization.CultureInfo.InvariantCulture).ToString("0")))).ToArray())
+        Assert.Equal({300D, 300D, 0D}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("實支數"))).ToArray())
+        Assert.Equal({1000D, 1000D, 0D}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("會簽數"))).ToArray())
+        ' The case is of budget kind 1, so its signing is an award too.
+        Assert.Equal({1000D, 1000D, 0D}, dt.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("決標數"))).ToArray())
+
+        ' The expense register lists the payment against what is left of its visa.
+        Dim book As DataRow = ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K44R").Rows(0)
+        Assert.Equal({"113044121", "1000", "300", "700"}, {book("動支編號"), CDec(book("簽證金額")).ToString("0"), CDec(book("實支金額")).ToString("0"), CDec(book("動支餘額")).ToString("0")})
+    End Sub
+
+    <Fact>
+    Public Sub LevelSumMovesTheFollowingBudgetIntoAnEmptySubtotalRow()
+        Dim dt As New DataTable
+        For Each c As String In {"計畫", "項目", "預算金額", "預備金或追加減預算金額", "流入流出金額", "累計分配數"}
+            dt.Columns.Add(c, If(c = "計畫" OrElse c = "項目", GetType(String), GetType(Object)))
+        Next
+        dt.Rows.Add("X", "x", "1;1;1", 0, 0, 1)
+        dt.Rows.Add("A", "a", "", 0, 0, 5)
+        dt.Rows.Add("A", "a1", "100;20;5", 0, 0, 40)
+
+        ReportFun.LevelSumPayGroupDT(dt)
+
+        Assert.Equal({"1", "1", "1"}, {CStr(dt.Rows(0)("預算金額")), CStr(dt.Rows(0)("預備金或追加減預算金額")), CStr(dt.Rows(0)("流入流出金額"))})
+        Assert.Equal({100.0, 20.0, 5.0, 40.0}, {CDbl(dt.Rows(1)("預算金額")), CDbl(dt.Rows(1)("預備金或追加減預算金額")), CDbl(dt.Rows(1)("流入流出金額")), CDbl(dt.Rows(1)("累計分配數"))})
+    End Sub
 End Class
