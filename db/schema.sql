@@ -3576,6 +3576,22 @@ CREATE TABLE [rmtMediaFileMain] (
     PRIMARY KEY ([rmfNo])
 )
 GO
+CREATE TABLE [RptDtl08] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [inspect] varchar(200) NULL
+)
+GO
 CREATE TABLE [seaBaseFieldData] (
     [seaCateCode] varchar(200) NULL,
     [seaFieldName] varchar(100) NULL,
@@ -3839,6 +3855,8 @@ CREATE TABLE [計畫科目] (
 )
 GO
 CREATE TABLE [部門名稱] (
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL,
     [建立日期] datetime NULL,
     [部門代碼] varchar(200) NULL,
     [部門代號] varchar(200) NULL,

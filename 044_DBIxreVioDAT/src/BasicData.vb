@@ -281,7 +281,7 @@ Public Class BasicData
         ' the actAccCode join and its plan and date conditions, so only the expense-item
         ' conditions remain.
         selSql = GetOutlayFrmPlanSql(parField, parYear, parDate, parPlanCode, parOulYear, parOulCode, _
-                              parOulName, parLevel, parJoinFlag, True, parFullName, parWhereTxt, parOrderBy)
+                              parOulName, parLevel, parJoinFlag, parFullName, True, parWhereTxt, parOrderBy)
         GetOutlayDT = SqlDbHelper.GetDbTable(selSql, Nothing, Nothing, Nothing, -1)
 
         '假如以計畫代號篩選時，程式會自動以科目的篩選條件降低條件， 

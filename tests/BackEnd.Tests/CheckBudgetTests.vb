@@ -331,4 +331,104 @@ Public Class CheckBudgetTests
         Assert.Equal({"1", "1", "1"}, {CStr(dt.Rows(0)("預算金額")), CStr(dt.Rows(0)("預備金或追加減預算金額")), CStr(dt.Rows(0)("流入流出金額"))})
         Assert.Equal({100.0, 20.0, 5.0, 40.0}, {CDbl(dt.Rows(1)("預算金額")), CDbl(dt.Rows(1)("預備金或追加減預算金額")), CDbl(dt.Rows(1)("流入流出金額")), CDbl(dt.Rows(1)("累計分配數"))})
     End Sub
+
+    ' ---------- 9. code lists ----------
+
+    <Fact>
+    Public Sub CodeListsNameTheOutlaysDepartmentsAndBudgetsOfAPlan()
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44XO', 1, N'設備'), ('113', 'Q44XO1', 2, N'電腦')")
+        Db.Exec("INSERT INTO actAccCode (accCodeVer, accDepCode, accPlanCode, accOutlayCode) VALUES ('113', 'D44X', 'Q44X', 'Q44XO1')")
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', 'Q44X', 1, N'計畫叉')")
+        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱, 建立日期) VALUES ('D44X', N'總務處', '2020-01-01')")
+        Budget(44131, "K44X", "Q44X", "Q44XO1", 800)
+
+        ' The outlays set for the plan, first without and then with their parent's name.
+        Assert.Equal({"113-Q44XO1"}, BasicData.GetOutlayDT(parYear:=113, parPlanCode:="Q44X", parJoinFlag:="-", parFullName:=False).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("OulCode"))).ToArray())
+        Assert.Equal("設備─電腦", BasicData.GetOutlayDT(parYear:=113, parPlanCode:="Q44X", parJoinFlag:="-").Rows(0)("oulName"))
+        Dim acc As DataRow = BasicData.GetactAccCodeDT(parDepCode:="D44X", parOulYear:=113).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"計畫叉", "設備---電腦"}, {acc("plnPlanName"), acc("oulOutlayName")})
+        Dim dep As DataRow = BasicData.GetDepDataDT("1", "113", Nothing, Nothing, "D44X").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"D44X", "總務處"}, {dep("Code"), dep("Name")})
+        Dim bgt As DataRow = BudgetDAT.GetBudgetDT("1", Nothing, "113", "113:Q44X").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"44131", "計畫叉", "電腦", "800"}, {CStr(bgt("bgtNo")), bgt("PlanName"), bgt("OulName"), CDec(bgt("bgtMoney")).ToString("0")})
+    End Sub
+
+    ' ---------- 10. misc utilities ----------
+
+    Public Class FakeResponse
+        Public Property RedirectedTo As String
+        Public Sub Redirect(ByVal url As String)
+            RedirectedTo = url
+        End Sub
+    End Class
+
+    ''' <summary>What CheckSession reaches of the page: its Response.</summary>
+    Public Class FakePage
+        Public ReadOnly Property Response As New FakeResponse
+    End Class
+
+    <Fact>
+    Public Sub UtilitiesWriteAmountsInWordsNameADepartmentAndClearAReportLine()
+        Assert.Equal("壹拾貳萬參仟肆佰伍拾陸元", BasicData.CChtNum(123456))
+        Assert.Equal("壹拾萬元", BasicData.CChtNum(100000))
+        Assert.Equal("三百○五", BasicData.NumberToBigNum("305"))
+
+        Db.Exec("INSERT INTO RptDtl08 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayNo1, acvSubNo1) VALUES " &
+                "(113, 44141, 1, 0, 0, 0, 0, 0, 0, 0, 0, 0), (113, 44141, 1, 0, 1, 0, 0, 0, 0, 0, 0, 0)")
+        Using cn As SqlConnection = Db.Connection(), cm As New SqlCommand("", cn)
+            cn.Open()
+            BasicData.UpdateDelRptDtl08(cm, 113, 44141, 1)
+        End Using
+        Assert.Equal(1, CInt(Db.Value("SELECT acvNo1 FROM RptDtl08 WHERE acmYear=113 AND acmNo=44141")))
+
+        ' Without a user the page is sent to the sign-in page, of its own folder or the one above.
+        Dim page As New FakePage
+        BasicData.CheckSession(page, Nothing)
+        Assert.Equal("Default.aspx", page.Response.RedirectedTo)
+        BasicData.CheckSession(page, "", "1")
+        Assert.Equal("../Default.aspx", page.Response.RedirectedTo)
+        Dim signedIn As New FakePage
+        BasicData.CheckSession(signedIn, "U44")
+        Assert.Null(signedIn.Response.RedirectedTo)
+
+        ' The department name comes back through an output parameter.
+        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱) VALUES ('D44T', N'會計室')")
+        Assert.Equal("會計室", BasicData.GetTableName("D44T"))
+        Assert.Equal("", BasicData.GetTableName("D44?"))
+    End Sub
+
+    ' ---------- 11. GBA transfer file ----------
+
+    <Fact>
+    Public Sub TransferFileCarriesTheStagedVoucherOfABatch()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnAliasNo, plnAliasNo1, plnLevel) VALUES ('113', 'Q44G', N'一般行政', '4404401', NULL, 3), ('113', 'Q44G01', N'基本行政', '4404401', '01', 4)")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWorkUnitNo, acmWorkUserNo, acmBgtKind, acmPayName) VALUES (113, 44151, '113044151', 'D44', 'U44', '0', N'丙廠商')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpMemo, acpPayCnt, acpProdVisaKind) VALUES (113, 44151, 113, 1, N'文具費', 2, '0')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode, acvAccKind, acvPrePayFlag, acvMoney, acvMemo, acvTranBNo) " &
+                "VALUES (113, 44151, 113, 1, 1, 0, 0, 0, 0, 1, 'Q44G01', 113, 'Q44GO1', '0', '2', '0', 1000, N'購置文具', '113033101')")
+        Db.Exec("INSERT INTO GBA_ActTran (trnYear, trnPlanCode, trnBgtKind, trnProdVisaKind, trnExchKind, trnAccountType, trnEntryNo, trnDcId, trnTranKind) VALUES (113, 'Q44G', '', '', '', 'E', 44001, '1', '0')")
+        Db.Exec("INSERT INTO agtcglmasteracc (gb_accounttype, gb_entryno, gb_dcid, gb_accountno, gb_autodetailid) VALUES ('E', 44001, '1', '510000', '1'), ('E', 44001, '2', '211400', '1')")
+
+        ' As the export page does: the batch's SQL with its parameters, on its connection.
+        Using cn As SqlConnection = Db.Connection(), cm As New SqlCommand(CStr(GBAFun.getSQL("1130331", "01", , "U44")), cn)
+            cm.Parameters.AddWithValue("@acmYear", 113)
+            cm.Parameters.AddWithValue("@AcvTranBNo", "113033101")
+            cm.Parameters.AddWithValue("@Processdate", "1130331")
+            cm.Parameters.AddWithValue("@ProcessNo", "01")
+            cn.Open()
+            cm.ExecuteNonQuery()
+        End Using
+
+        ' Both sides of the entry were staged under import record 1; the budget fields only on the rule's (debit) side.
+        Dim file As SortedList = GBAFun.GetTranData("113033101")
+        Dim t As String = vbTab
+        Assert.Equal("113" & t & "E" & t & "1" & t & "1130331" & t & "44001" & t & "1000.0000" & t & "文具費" & t & vbCrLf, file("GE"))
+        Assert.Equal({"113" & t & "E" & t & "1" & t & "211400" & t & "2" & t & "113" & t & "10" & t & "00000000000" & t & "1" & t & t & "0000" & t & t & t & t & "購置文具" & t & "1000.0000",
+                      "113" & t & "E" & t & "1" & t & "510000" & t & "1" & t & "113" & t & "0" & t & "44044010000" & t & "2" & t & "01" & t & "Q44GO1" & t & t & t & t & "購置文具" & t & "1000.0000"},
+                     CStr(file("GF")).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
+        Assert.Equal("113" & t & "E" & t & "1" & t & "1" & t & t & t & t & t & vbCrLf, file("GJ"))
+        Assert.Equal("113" & t & "E" & t & "1" & t & "1" & t & t & "?" & t & t & t & t & t & "1000.0000" & t & t & "0" & t & t & vbCrLf, file("GK"))
+        Assert.Null(file("GG"))
+        Assert.Null(file("GH"))
+    End Sub
 End Class
