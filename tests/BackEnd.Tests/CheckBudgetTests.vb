@@ -81,6 +81,8 @@ Public Class CheckBudgetTests
         Assert.StartsWith("計畫代碼：Q44PA ;用途別：Q44OA(不分經費單位)=>超出總預算 (-100) 元", msg)
         Assert.Contains("預算數：900", msg)
         Assert.Contains("會簽數：600", msg)
+        ' A plan without budget refuses any amount.
+        Assert.StartsWith("計畫代碼：Q44PZ ;用途別：Q44OA(不分經費單位)=>預算數為 0 元。", CheckBudget.FrieActCheckOverVisaBudget(parAcmYear:=113, parPlanCode:="Q44PZ", parOulCode:="Q44OA", parMoney:=1))
     End Sub
 
     <Fact>
