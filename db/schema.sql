@@ -537,6 +537,7 @@ CREATE TABLE [actPay] (
     [acmTrlAppCode] varchar(200) NULL,
     [acpAutoShouldPayFlag] varchar(200) NULL,
     [acpDirectPay] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
@@ -590,6 +591,7 @@ CREATE TABLE [actPay1] (
     [acmNo1] int NULL,
     [acpEtcPayment] varchar(200) NULL,
     [acpEtcPayWordNum] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
     [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
@@ -608,6 +610,7 @@ CREATE TABLE [ActPayAllDetail] (
     [acpPayYear1] smallint NULL,
     [acvAccKind] varchar(200) NULL,
     [acvAdjustMoney] money NULL,
+    [acvBgtDepCode] varchar(200) NULL,
     [acvBgtSourceCode] varchar(200) NULL,
     [acvBizCode] varchar(200) NULL,
     [acvMoney] money NULL,
@@ -1489,7 +1492,9 @@ CREATE TABLE [actVisaMore] (
 )
 GO
 CREATE TABLE [agtcglmasteracc] (
+    [gb_accountno] varchar(200) NULL,
     [gb_accounttype] varchar(200) NULL,
+    [gb_autodetailid] varchar(200) NULL,
     [gb_dcid] varchar(200) NULL,
     [gb_entryno] int NULL
 )
@@ -3250,7 +3255,7 @@ CREATE TABLE [GBA_ActTran] (
 )
 GO
 CREATE TABLE [GBA_tagtmbudgetdetail] (
-    [GBAFlag] varchar(200) NULL,
+    [GBAFlag] int NULL,
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmNo2] smallint NULL,
@@ -3260,41 +3265,41 @@ CREATE TABLE [GBA_tagtmbudgetdetail] (
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
-    [actGroupNo] int NULL,
+    [actGroupNo] varchar(200) NULL,
     [acvNo] smallint NULL,
     [acvNo1] smallint NULL,
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
     [acvSubNo1] smallint NULL,
     [ge_amount] money NULL,
-    [ge_entrydate] datetime NULL,
+    [ge_entrydate] varchar(200) NULL,
     [ge_entryno] int NULL,
-    [ge_receptcnt] smallint NULL,
-    [ge_summarization] varchar(200) NULL,
-    [gf_accountno] int NULL,
+    [ge_receptcnt] int NULL,
+    [ge_summarization] nvarchar(400) NULL,
+    [gf_accountno] varchar(200) NULL,
     [gf_accounttype] varchar(200) NULL,
-    [gf_agenno] int NULL,
+    [gf_agenno] varchar(200) NULL,
     [gf_agentype] varchar(200) NULL,
     [gf_amount] money NULL,
-    [gf_budgetno] int NULL,
+    [gf_budgetno] varchar(200) NULL,
     [gf_budgetsource] varchar(200) NULL,
     [gf_budgetyear] smallint NULL,
     [gf_customername] nvarchar(400) NULL,
-    [gf_customeruniversalno] int NULL,
+    [gf_customeruniversalno] varchar(200) NULL,
     [gf_dcid] varchar(200) NULL,
-    [gf_expanlno] int NULL,
+    [gf_expanlno] varchar(200) NULL,
     [gf_fiscalyear] smallint NULL,
     [gf_importrecno] int NULL,
-    [gf_objectno] int NULL,
+    [gf_objectno] varchar(200) NULL,
     [gf_ordinaryid] varchar(200) NULL,
-    [gf_processdate] datetime NULL,
-    [gf_processno] int NULL,
-    [gf_subprojectno] int NULL,
-    [gf_summarization] varchar(200) NULL,
-    [gf_upddatetime] varchar(200) NULL,
+    [gf_processdate] varchar(200) NULL,
+    [gf_processno] varchar(200) NULL,
+    [gf_subprojectno] varchar(200) NULL,
+    [gf_summarization] nvarchar(400) NULL,
+    [gf_upddatetime] datetime NULL,
     [gf_upduserno] varchar(200) NULL,
     [gh_deducamt] money NULL,
-    [gh_deducvoucherno] int NULL,
+    [gh_deducvoucherno] varchar(200) NULL,
     [gh_deducyear] smallint NULL,
     [trnExchKind] varchar(200) NULL,
     [trnTranKind] varchar(200) NULL
@@ -3743,6 +3748,22 @@ CREATE TABLE [rmtMediaFileMain] (
     PRIMARY KEY ([rmfNo])
 )
 GO
+CREATE TABLE [RptDtl08] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [inspect] varchar(200) NULL
+)
+GO
 CREATE TABLE [rptGroupWordNum] (
     [acmYear] smallint NULL,
     [acmWordNum] varchar(200) NULL,
@@ -4025,6 +4046,8 @@ CREATE TABLE [計畫科目] (
 )
 GO
 CREATE TABLE [部門名稱] (
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL,
     [建立日期] datetime NULL,
     [部門代碼] varchar(200) NULL,
     [部門代號] varchar(200) NULL,

@@ -419,7 +419,7 @@ Public Class CheckBudget
         Rv &= "E.acvMoney<>(ISNULL(E.acvMoney_Out_V1,0)+ISNULL(E.acvMoney_Out_V2,0)+ISNULL(E.acvMoney_Out_P,0)) AND (E.acvMoney_Out_V1 IS NOT NULL OR E.acvMoney_Out_V2 IS NOT NULL OR E.acvMoney_Out_P IS NOT NULL )" & vbCrLf
 
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum "
+            Rv = Rv & " And E.acmWordNum =@parAcmWordNum "
         End If
 
         Rv &= "UNION ALL" & vbCrLf
@@ -468,7 +468,7 @@ Public Class CheckBudget
         End If
         Rv &= ") E WHERE E.acvMoney<>(ISNULL(E.acvMoney_Out_V2,0)+ISNULL(E.acvMoney_Out_P,0)) AND (E.acvMoney_Out_V2 IS NOT NULL OR E.acvMoney_Out_P IS NOT NULL)" & vbCrLf
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And  IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum  "
+            Rv = Rv & " And  E.acmWordNum =@parAcmWordNum  "
         End If
         Rv &= "UNION ALL" & vbCrLf
         Rv &= " Select " & vbCrLf
@@ -515,7 +515,7 @@ Public Class CheckBudget
         End If
         Rv &= ") E WHERE E.acvMoney<>ISNULL(E.acvMoney_Out,0) AND (E.acvMoney_Out IS NOT NULL) " & vbCrLf
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And  IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum  "
+            Rv = Rv & " And  E.acmWordNum =@parAcmWordNum  "
         End If
         Rv &= "UNION ALL" & vbCrLf
         Rv &= " Select " & vbCrLf
@@ -573,7 +573,7 @@ Public Class CheckBudget
         End If
         Rv &= ") E WHERE E.acvMoney<>ISNULL(E.acvMoney_Out,0) AND (E.acvMoney_Out IS NOT NULL) " & vbCrLf
         If parAcmWordNum <> Nothing Then
-            Rv = Rv & " And  IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) =@parAcmWordNum  "
+            Rv = Rv & " And  E.acmWordNum =@parAcmWordNum  "
         End If
 
         Return Rv
@@ -727,7 +727,7 @@ Public Class CheckBudget
                         "                   acmWordNum, acmYear, acmNo, acvNo, acmNoPrv, acmNo1, acvNo1, acmNo2 " & vbCrLf &
                         "               , acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayYear1, acpPayNo1  " & vbCrLf &
                         "               , acvSubNo1, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode  " & vbCrLf &
-                        "               , acvAccKind, acvBizCode, acvPrePayFlag, acvMoney, acvMoney_Kind, acvMoney_ResFlag, acvAdjustMoney  " & vbCrLf &
+                        "               , acvAccKind, acvBizCode, acvBgtDepCode, acvPrePayFlag, acvMoney, acvMoney_Kind, acvMoney_ResFlag, acvAdjustMoney  " & vbCrLf &
                         " ) " & vbCrLf
         ' INSERT matches by position: acmWordNum comes first, then EV.* in the column order of
         ' GetPayDetailSQL.
@@ -1552,6 +1552,16 @@ Public Class CheckBudget
                     "      JOIN  ActMain M ON EV.acmYear=@acmYear And M.acmYear=EV.acmYear AND M.acmNo=EV.acmNo " & vbCrLf
         End If
 
+        Dim BgtYear As Integer
+        If acvBgtSourceCode <> Nothing Then
+            ' In "year:code" form, the leading number overrides acvOutlayYear when atoi gives
+            ' more than 0, and only the code part is kept.
+            If acvBgtSourceCode.IndexOf(":") >= 0 Then
+                BgtYear = ToolsFun.StrFun.atoi(acvBgtSourceCode)
+                If BgtYear > 0 Then acvOutlayYear = BgtYear
+                acvBgtSourceCode = acvBgtSourceCode.Split(":")(1)
+            End If
+        End If
         ' These filter texts name parameters that are created further down, so the two lists
         ' must be kept in step.
         If acmTeaCode <> Nothing Then SQL &= " And M.acmTeaCode Like @acmTeaCode  " & vbCrLf
@@ -1595,16 +1605,6 @@ Public Class CheckBudget
             ' "A10".
             cm.Value = acmTeaCode & "%"
             Params.Add(cm)
-        End If
-        Dim BgtYear As Integer
-        If acvBgtSourceCode <> Nothing Then
-            ' In "year:code" form, the leading number overrides acvOutlayYear when atoi gives
-            ' more than 0, and only the code part is kept.
-            If acvBgtSourceCode.IndexOf(":") >= 0 Then
-                BgtYear = ToolsFun.StrFun.atoi(acvBgtSourceCode)
-                If BgtYear > 0 Then acvOutlayYear = BgtYear
-                acvBgtSourceCode = acvBgtSourceCode.Split(":")(1)
-            End If
         End If
         If acvAccKind <> Nothing Then
             cm = New SqlParameter("@acvAccKind", SqlDbType.VarChar, 0)
@@ -1850,7 +1850,7 @@ Public Class CheckBudget
                 acvOutlayYear = ToolsFun.WebDateFun.GetWorkCYear(EDate, 0)
             End If
         End If
-        If acvOutlayYear > 0 Then
+        If acvOutlayYear > 0 OrElse acvBizCode <> Nothing OrElse plnPlanCode <> Nothing OrElse oulOutlayCode <> Nothing Then
             cm = New SqlParameter("@acvOutlayYear", SqlDbType.SmallInt, 0)
             cm.Value = acvOutlayYear
             Params.Add(cm)
@@ -1871,7 +1871,7 @@ Public Class CheckBudget
         SQL = GetBudgetSQL(EDate:=EDate, SDate:=SDate, EMonth:=EMonth, SMonth:=SMonth, acmYear:=acmYear, acmTeaCode:=acmTeaCode, acvOutlayYear:=acvOutlayYear, _
         acvBgtSourceCode:=acvBgtSourceCode, _
           acvAccKind:=acvAccKind, acmBgtUnitNo:=acmBgtUnitNo, acmWorkUnitNo:=acmWorkUnitNo, acvBizCode:=acvBizCode, plnPlanCode:=plnPlanCode, oulOutlayCode:=oulOutlayCode, _
-          SelectField:=SelectField, JoinMainSetFlag:=JoinMainFlag, OwnDataKind:=OwnDataKind)
+          SelectField:=SelectField, JoinMainSetFlag:=JoinMainFlag, OwnDataKind:=OwnDataKind, plnLevel:=plnLevel, oulLevel:=oulLevel, teaLevel:=teaLevel)
         If Filter <> Nothing Then
             ' A filter starting with ORDER BY is appended as it is; anything else is ANDed
             ' onto the WHERE. The Text compare ignores case.
@@ -1919,7 +1919,7 @@ Public Class CheckBudget
             bgtSelect = "SUM(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN bgtMoney ELSE 0 END) AS Val "
         End If
         Dim bgtDT = GetBudgetDT(EDateStr, SDateStr, EMonth, SMonth, acmYear, acmTeaCode, acvOutlayYear, acvBgtSourceCode, acvAccKind, _
-        acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, bgtSelect, False, Filter, OwnDataKind:=OwnDataKind)
+        acmBgtUnitNo, acmWorkUnitNo, acvBizCode, plnPlanCode, oulOutlayCode, bgtSelect, False, Filter, OwnDataKind:=OwnDataKind, plnLevel:=plnLevel, oulLevel:=oulLevel, teaLevel:=teaLevel)
         ' The Object value is converted to Double on return under Option Strict Off.
         If bgtDT IsNot Nothing AndAlso bgtDT.Rows.Count > 0 AndAlso Not IsDBNull(bgtDT.Rows(0).Item(0)) Then Return bgtDT.Rows(0).Item(0)
         Return 0
