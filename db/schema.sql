@@ -541,7 +541,6 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
-    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -593,7 +592,6 @@ CREATE TABLE [actPay1] (
     [acpEtcPayWordNum] varchar(200) NULL,
     [acpIsAudit] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
-    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
