@@ -624,3 +624,51 @@ BEGIN
         + '-' + SUBSTRING(@parCDate, LEN(@parCDate) - 3, 2) + '-' + RIGHT(@parCDate, 2))
 END
 GO
+-- The lines of the payee batches of year @aceYear with their batch, for the payment notices by
+-- e-mail (051 actPayeeSqlFun): one row per line, under the names the notices read; the amount
+-- remitted is the line's transfer amount, the remittance date the batch's transfer date.
+CREATE FUNCTION dbo.fn_GetActPayeeDataDT (@aceYear smallint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT PM.aceYear AS [年度], PM.aceNo AS [系統號], PD.acdNo AS [明細號]
+         , MONTH(PM.aceSDate) AS [月份], PM.aceWordNum AS [批號]
+         , PM.aceKind AS [費用種類代碼], K.pekName AS [費用種類名稱]
+         , PD.acnSubKind AS [費用子類代碼], KD.pekName AS [費用子類名稱]
+         , PD.acnDepCode AS [部門代碼], PD.acnDepName AS [部門名稱]
+         , PD.acnEmpCode AS [員工代碼], PD.acnEmpName AS [員工姓名], PD.acnEMail AS [電子郵件]
+         , PM.aceTransferDate AS [匯款日期], PD.acnMoney AS [應付金額], PD.acnTransferMoney AS [匯款金額]
+         , PD.acnMemo AS [匯款備註], PD.acnRejectFlag AS [退件旗標]
+      FROM actPayeeMain PM
+      JOIN actPayeeDtl PD ON PD.aceYear = PM.aceYear AND PD.aceNo = PM.aceNo
+      LEFT JOIN codActPayeeKind K ON K.pekCode = PM.aceKind
+      LEFT JOIN codActPayeeKind KD ON KD.pekCode = PD.acnSubKind
+     WHERE PM.aceYear = @aceYear
+)
+GO
+-- The trip days of employee @empCode paid by line @acdNo of payee batch @aceYear/@aceNo, or by all
+-- the employee's lines of the batch when @acdNo is NULL, for the payment notices (051
+-- actPayeeSqlFun): each day as M/D, in date order, joined with ',', e.g. 3/5,3/12. A line reaches
+-- its payment through its source key (the 13-part key of its actPayVisa line), the payment its
+-- trips (actPayTrl of the employee, on the previous voucher number when one is set). NULL when
+-- there is no trip day.
+CREATE FUNCTION dbo.fn_GetTrlDateMemoByAceWordNum (@aceYear smallint, @aceNo int, @acdNo int, @empCode varchar(200))
+RETURNS nvarchar(4000)
+AS
+BEGIN
+    RETURN STUFF((
+        SELECT ',' + CONVERT(varchar, MONTH(D.acdTrlDate)) + '/' + CONVERT(varchar, DAY(D.acdTrlDate))
+          FROM (SELECT DISTINCT T.acdTrlDate
+                  FROM actPayeeDtl PD
+                  JOIN actPayVisa PV ON PD.acnSourKeys = LTRIM(ISNULL(PV.acmYear, 0)) + ':' + LTRIM(ISNULL(PV.acmNo, 0))
+                           + ':' + LTRIM(ISNULL(PV.acvNo, 0)) + ':' + LTRIM(ISNULL(PV.acmNo1, 0)) + ':' + LTRIM(ISNULL(PV.acvNo1, 0))
+                           + ':' + LTRIM(ISNULL(PV.acmNo2, 0)) + ':' + LTRIM(ISNULL(PV.acvNo2, 0)) + ':' + LTRIM(ISNULL(PV.acpPayYear, 0))
+                           + ':' + LTRIM(ISNULL(PV.acpPayNo, 0)) + ':' + LTRIM(ISNULL(PV.acvSubNo, 0)) + ':0:0:' + LTRIM(ISNULL(PV.acmNoPrv, 0))
+                  JOIN actPayTrl P ON P.acmYear = PV.acmYear AND P.acmNo = ISNULL(PV.acmNoPrv, PV.acmNo) AND P.acpTrlEmpCode = @empCode
+                  JOIN actPayDtlTrl T ON T.acmYear = P.acmYear AND T.acpTrlNo = P.acpTrlNo AND T.acmTrlNo = P.acmTrlNo
+                 WHERE PD.aceYear = @aceYear AND PD.aceNo = @aceNo AND PD.acnEmpCode = @empCode
+                   AND (@acdNo IS NULL OR PD.acdNo = @acdNo)) D
+         ORDER BY D.acdTrlDate
+           FOR XML PATH('')), 1, 1, '')
+END
+GO

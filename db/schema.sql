@@ -835,6 +835,7 @@ CREATE TABLE [actPayeeDtl] (
     [acnRejectFlag] varchar(200) NULL,
     [acnRejectMemo] nvarchar(400) NULL,
     [acnSubKind] varchar(200) NULL,
+    [acnInputSourFlag] varchar(200) NULL,
     PRIMARY KEY ([aceYear], [aceNo], [acdNo])
 )
 GO
@@ -1568,10 +1569,10 @@ CREATE TABLE [basPayBank] (
     [payCode] varchar(200) NULL,
     [paydBankName] nvarchar(400) NULL,
     [paydBankNo] varchar(200) NULL,
-    [paydBankSubNo] int NULL,
+    [paydBankSubNo] varchar(200) NULL,
     [paydDepOfID] varchar(200) NULL,
     [paydDepositor] varchar(200) NULL,
-    [paydDepositorNo] int NULL
+    [paydDepositorNo] varchar(200) NULL
 )
 GO
 CREATE TABLE [basPayName] (
@@ -3973,6 +3974,102 @@ CREATE TABLE [z_trlforeigndtl] (
     [acdtrltrail] money NULL,
     [acptrlabsenceno] varchar(20) NULL,
     [acptrlseq] smallint NULL
+)
+GO
+-- The editing work tables of the payee lines (051 actPayeeDtlTemp), under the default base name
+-- ZTempActPayeeDtl: the lines of actPayeeDtl with the staging number AutoDataNo.
+CREATE TABLE [ZTempActPayeeDtlSelect] (
+    [AutoDataNo] int NULL,
+    [aceYear] smallint NULL,
+    [aceNo] int NULL,
+    [acdNo] int NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankCode] varchar(200) NULL,
+    [acnBranchCode] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL,
+    [acnMoney] money NULL,
+    [acnTransferMoney] money NULL,
+    [acnPayFeeFlag] varchar(200) NULL,
+    [acnPayFeeMoney] money NULL,
+    [acnPayTaxMoney] money NULL,
+    [acnDepositorType] varchar(200) NULL,
+    [acnPayCode] varchar(200) NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayID] varchar(200) NULL,
+    [acnPayKind] varchar(200) NULL,
+    [acnInvoiceNo] varchar(200) NULL,
+    [acnEMail] varchar(200) NULL,
+    [acnAddress] nvarchar(400) NULL,
+    [acnAreaCode] varchar(200) NULL,
+    [acnTel] varchar(200) NULL,
+    [acnDepCode] varchar(200) NULL,
+    [acnDepName] nvarchar(400) NULL,
+    [acnEmpCode] varchar(200) NULL,
+    [acnEmpName] nvarchar(400) NULL,
+    [acnMemo] nvarchar(400) NULL,
+    [acnDesc] nvarchar(400) NULL,
+    [acvPlanCode] varchar(200) NULL,
+    [acvOutlayCode] varchar(200) NULL,
+    [acvPlanCodePN] varchar(200) NULL,
+    [acvOutlayCodePN] varchar(200) NULL,
+    [acvOutlayYear] smallint NULL,
+    [acnCateCode] varchar(200) NULL,
+    [mmsMailCode] varchar(200) NULL,
+    [acnSourKeys] varchar(200) NULL,
+    [acnSortNo] smallint NULL,
+    [acnRejectFlag] varchar(200) NULL,
+    [acnRejectMemo] nvarchar(400) NULL,
+    [acnSubKind] varchar(200) NULL,
+    [acnInputSourFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [ZTempActPayeeDtlUnSelect] (
+    [AutoDataNo] int NULL,
+    [aceYear] smallint NULL,
+    [aceNo] int NULL,
+    [acdNo] int NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankCode] varchar(200) NULL,
+    [acnBranchCode] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL,
+    [acnMoney] money NULL,
+    [acnTransferMoney] money NULL,
+    [acnPayFeeFlag] varchar(200) NULL,
+    [acnPayFeeMoney] money NULL,
+    [acnPayTaxMoney] money NULL,
+    [acnDepositorType] varchar(200) NULL,
+    [acnPayCode] varchar(200) NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayID] varchar(200) NULL,
+    [acnPayKind] varchar(200) NULL,
+    [acnInvoiceNo] varchar(200) NULL,
+    [acnEMail] varchar(200) NULL,
+    [acnAddress] nvarchar(400) NULL,
+    [acnAreaCode] varchar(200) NULL,
+    [acnTel] varchar(200) NULL,
+    [acnDepCode] varchar(200) NULL,
+    [acnDepName] nvarchar(400) NULL,
+    [acnEmpCode] varchar(200) NULL,
+    [acnEmpName] nvarchar(400) NULL,
+    [acnMemo] nvarchar(400) NULL,
+    [acnDesc] nvarchar(400) NULL,
+    [acvPlanCode] varchar(200) NULL,
+    [acvOutlayCode] varchar(200) NULL,
+    [acvPlanCodePN] varchar(200) NULL,
+    [acvOutlayCodePN] varchar(200) NULL,
+    [acvOutlayYear] smallint NULL,
+    [acnCateCode] varchar(200) NULL,
+    [mmsMailCode] varchar(200) NULL,
+    [acnSourKeys] varchar(200) NULL,
+    [acnSortNo] smallint NULL,
+    [acnRejectFlag] varchar(200) NULL,
+    [acnRejectMemo] nvarchar(400) NULL,
+    [acnSubKind] varchar(200) NULL,
+    [acnInputSourFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [員工基本資料] (

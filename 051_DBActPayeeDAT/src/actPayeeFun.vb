@@ -16,7 +16,7 @@ Public Class actPayeeFun
         ' The CAST to int makes the maximum numeric, so "10" ranks above "9". It requires
         ' every stored aceWordNum of the year to be convertible to int.
         Dim strSQL As String = "SELECT MAX(CAST(aceWordNum As int)) From actPayeeMain A WHERE aceYear=" & parAceYear
-        Dim strRetVal As String = GetDBVal(strSQL) & ""
+        Dim strRetVal As String = GetDBVal(strSQL, Nothing, Conn, Transaction) & ""
         ' When the year has no batches yet, MAX returns NULL, which arrives here as an empty
         ' string. The seed of "000", or the year followed by "000", makes the first number 1
         ' or year*1000+1.
