@@ -460,6 +460,66 @@ Public Class BaseCash
       Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcvSubNo As Integer = 0, _
       Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parTrans As System.Data.SqlClient.SqlTransaction = Nothing, _
       Optional ByVal parCn As Data.SqlClient.SqlConnection = Nothing) As String
+        ' The detail line named by its payment keys is moved to batch csmYear/csmNo. A key left at
+        ' -1 is not given and does not narrow the update.
+        Dim TransFlag As Boolean = BaseSql.DAT.BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
+
+        With parSqlCm
+            .CommandText = "Update cashDtl Set csmYear = @parCsmYear , csmNo = @parCsmNo "
+            .CommandText &= " Where acmYear = @parAcmYear And acmNo = @parAcmNo And acvNo = @parAcvNo "
+            If parAcmNo1 <> -1 Then .CommandText &= " And acmNo1 = @parAcmNo1 "
+            If parAcvNo1 <> -1 Then .CommandText &= " And acvNo1 = @parAcvNo1 "
+            If parAcmNo2 <> -1 Then .CommandText &= " And acmNo2 = @parAcmNo2 "
+            If parAcvNo2 <> -1 Then .CommandText &= " And acvNo2 = @parAcvNo2 "
+            .CommandText &= " And acpPayYear = @parAcpPayYear And acpPayNo = @parAcpPayNo And acvSubNo = @parAcvSubNo "
+            With .Parameters
+                .Add(New SqlClient.SqlParameter("@parCsmYear", parCsmYear))
+                .Add(New SqlClient.SqlParameter("@parCsmNo", parCsmNo))
+                .Add(New SqlClient.SqlParameter("@parAcmYear", parAcmYear))
+                .Add(New SqlClient.SqlParameter("@parAcmNo", parAcmNo))
+                .Add(New SqlClient.SqlParameter("@parAcvNo", parAcvNo))
+                .Add(New SqlClient.SqlParameter("@parAcmNo1", parAcmNo1))
+                .Add(New SqlClient.SqlParameter("@parAcvNo1", parAcvNo1))
+                .Add(New SqlClient.SqlParameter("@parAcmNo2", parAcmNo2))
+                .Add(New SqlClient.SqlParameter("@parAcvNo2", parAcvNo2))
+                .Add(New SqlClient.SqlParameter("@parAcpPayYear", parAcpPayYear))
+                .Add(New SqlClient.SqlParameter("@parAcpPayNo", parAcpPayNo))
+                .Add(New SqlClient.SqlParameter("@parAcvSubNo", parAcvSubNo))
+            End With
+        End With
+
+        Try
+
+            parSqlCm.ExecuteNonQuery()
+            parSqlCm.Parameters.Clear()
+
+            If TransFlag = True Then
+                parTrans.Commit()
+            End If
+
+            Return "Y"
+
+
+        Catch ex As Exception
+
+            If TransFlag = True Then
+                parTrans.Rollback()
+                ToolsFun.WebMsgFun.Show(ex.Message)
+            Else
+                Throw ex
+            End If
+
+            Return "N"
+
+        Finally
+
+            If TransFlag Then
+                parSqlCm.Dispose()
+                parCn.Close()
+                parCn.Dispose()
+            End If
+
+        End Try
 
     End Function
     ''' <summary>
@@ -1089,6 +1149,70 @@ Optional ByVal parModFlag As String = "4") As String
      Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcvSubNo As Integer = 0, _
      Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parTrans As System.Data.SqlClient.SqlTransaction = Nothing, _
      Optional ByVal parCn As Data.SqlClient.SqlConnection = Nothing) As String
+        ' The detail line named by its payment keys is moved to batch csmYear/csmNo. A key left at
+        ' -1 is not given and does not narrow the update.
+        Dim TransFlag As Boolean = BaseSql.DAT.BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
+
+        With parSqlCm
+            .CommandText = "Update cashDtl1 Set csmYear = @parCsmYear , csmNo = @parCsmNo "
+            .CommandText &= " Where acmYear = @parAcmYear And acmNo = @parAcmNo And acvNo = @parAcvNo "
+            If parAcmNo1 <> -1 Then .CommandText &= " And acmNo1 = @parAcmNo1 "
+            If parAcvNo1 <> -1 Then .CommandText &= " And acvNo1 = @parAcvNo1 "
+            If parAcmNo2 <> -1 Then .CommandText &= " And acmNo2 = @parAcmNo2 "
+            If parAcvNo2 <> -1 Then .CommandText &= " And acvNo2 = @parAcvNo2 "
+            .CommandText &= " And acpPayYear = @parAcpPayYear And acpPayNo = @parAcpPayNo And acvSubNo = @parAcvSubNo "
+            With .Parameters
+                If .Count > 0 Then
+                    .Clear()
+                End If
+
+                .Add(New SqlClient.SqlParameter("@parCsmYear", parCsmYear))
+                .Add(New SqlClient.SqlParameter("@parCsmNo", parCsmNo))
+                .Add(New SqlClient.SqlParameter("@parAcmYear", parAcmYear))
+                .Add(New SqlClient.SqlParameter("@parAcmNo", parAcmNo))
+                .Add(New SqlClient.SqlParameter("@parAcvNo", parAcvNo))
+                .Add(New SqlClient.SqlParameter("@parAcmNo1", parAcmNo1))
+                .Add(New SqlClient.SqlParameter("@parAcvNo1", parAcvNo1))
+                .Add(New SqlClient.SqlParameter("@parAcmNo2", parAcmNo2))
+                .Add(New SqlClient.SqlParameter("@parAcvNo2", parAcvNo2))
+                .Add(New SqlClient.SqlParameter("@parAcpPayYear", parAcpPayYear))
+                .Add(New SqlClient.SqlParameter("@parAcpPayNo", parAcpPayNo))
+                .Add(New SqlClient.SqlParameter("@parAcvSubNo", parAcvSubNo))
+            End With
+        End With
+
+        Try
+
+            parSqlCm.ExecuteNonQuery()
+            parSqlCm.Parameters.Clear()
+
+            If TransFlag = True Then
+                parTrans.Commit()
+            End If
+
+            Return "Y"
+
+
+        Catch ex As Exception
+
+            If TransFlag = True Then
+                parTrans.Rollback()
+                ToolsFun.WebMsgFun.Show(ex.Message)
+            Else
+                Throw ex
+            End If
+
+            Return "N"
+
+        Finally
+
+            If TransFlag Then
+                parSqlCm.Dispose()
+                parCn.Close()
+                parCn.Dispose()
+            End If
+
+        End Try
 
     End Function
     ''' <summary>
@@ -1251,7 +1375,7 @@ Optional ByVal parModFlag As String = "4") As String
 
 
         With parSqlCm
-            .CommandText &= "Delete From  CashIn "
+            .CommandText = "Delete From  CashIn "
             .CommandText &= " Where cinYear = @parCinYear and cinNo=@parCinNo "
             With .Parameters
                 ' Any parameters left on a reused command are cleared first, so the two keys can

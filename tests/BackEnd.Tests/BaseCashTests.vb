@@ -1,0 +1,206 @@
+Imports System.IO
+Imports DB.Cash.DAT
+
+''' <summary>
+''' Part 046 (DB.Cash.DAT): petty-cash, e-payment and vendor-payment batches. Keys: acmNo and cinNo
+''' 46001.., csmNo 4601.. (csmNo is a smallint; no other part that touches the cash tables uses that
+''' range), csmYear 113; the batch-number test numbers in year 146, which no other part uses, as
+''' its numbers run over the whole year.
+''' </summary>
+<Collection("Database")>
+Public Class BaseCashTests
+    Private Shared Function Rows(ByVal sql As String, ParamArray ByVal values As Object()) As DataTable
+        Using cn = Db.Connection(), cm As New SqlCommand(sql, cn)
+            For i As Integer = 0 To values.Length - 1
+                cm.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+            Next
+            Dim dt As New DataTable
+            Call New SqlDataAdapter(cm).Fill(dt)
+            Return dt
+        End Using
+    End Function
+
+    Private Shared Sub AddPayLine(ByVal acmNo As Integer, ByVal payNo As Integer, ByVal acvNo As Integer, ByVal money As Decimal, Optional ByVal memo As String = Nothing)
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvOutlayYear, acvPlanCode, acvOutlayCode, acvMoney, acvMemo) VALUES (113, @p0, 113, @p1, @p2, 0, 0, 0, 0, 1, 113, 'P46A', 'O46A', @p3, @p4)", acmNo, payNo, acvNo, money, memo)
+    End Sub
+
+    Private Shared Sub AddPay(ByVal acmNo As Integer, ByVal payNo As Integer, Optional ByVal payName As String = Nothing)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMemo, acpPayName, acpPassFlag, acpBgtUnitNo) VALUES (113, @p0, 113, @p1, 0, N'付款', @p2, '1', 'U46A')", acmNo, payNo, payName)
+    End Sub
+
+    <Fact>
+    Public Sub BatchHeadersDetailLinesAndCashInInsertEditDelete()
+        WebContext.Open()
+        Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4601, "113/03/01", "113/03/15", "三月零用金", 2, 1500, parCreateUser:="E46A", parModifyUser:="E46A", parCsmBatchNo:="007", parCsmPayDate:="113/03/20"))
+        Dim head As DataRow = Rows("SELECT * FROM cashMain WHERE csmYear=113 AND csmNo=4601").Rows(0)
+        Assert.Equal({"三月零用金", "007", "E46A"}, {head("csmMemo"), head("csmBatchNo"), head("CreateUser")})
+        Assert.Equal({New Date(2024, 3, 1), New Date(2024, 3, 15), New Date(2024, 3, 20)}, {CDate(head("csmSDate")), CDate(head("csmEDate")), CDate(head("csmPayDate"))})
+        Assert.Equal({2D, 1500D}, {CDec(head("csmCnt")), CDec(head("csmMoney"))})
+        ' A zero count is stored as NULL.
+        Assert.Equal("Y", BaseCash.EditCashMainData(113, 4601, "113/03/02", "113/03/16", "三月零用金(改)", 0, 1800.5, "1", "113/03/20", 1800.5, parModifyUser:="E46B"))
+        head = Rows("SELECT * FROM cashMain WHERE csmYear=113 AND csmNo=4601").Rows(0)
+        Assert.Equal({"三月零用金(改)", "1", "E46B"}, {head("csmMemo"), head("csmInFlag"), head("ModifyUser")})
+        Assert.Equal(DBNull.Value, head("csmCnt"))
+        Assert.Equal({1800.5D, 1800.5D}, {CDec(head("csmMoney")), CDec(head("csmInMoney"))})
+        Assert.Equal(New Date(2024, 3, 20), CDate(head("csmInDate")))
+
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4601, 113, 46001, 1, 0, 0, 0, 0, 113, 1, 1, parAcmNoPrv:=46001, parCsmOrderFlag:=3))
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4601, 113, 46001, 2, 0, 0, 0, 0, 113, 1, 1))
+        Assert.Equal({"1:46001:3", "2:0:0"}, Rows("SELECT acvNo, acmNoPrv, csmOrderFlag FROM cashDtl WHERE csmYear=113 AND csmNo=4601 ORDER BY acvNo").Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}:{r(1)}:{r(2)}"))
+        Assert.Equal("Y", BaseCash.DeleteCashDtlData(113, 4601))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM cashDtl WHERE csmYear=113 AND csmNo=4601")))
+        Assert.Equal("Y", BaseCash.DeleteCashMainData(113, 4601, parModifyUser:="E46B"))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM cashMain WHERE csmYear=113 AND csmNo=4601")))
+
+        ' Phase 1: mode "2" writes the approval columns, the unit approver marked as standing in.
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(113, 4602, "0", "113/04/01", "113/04/30", "012", "四月撥還", 3, 2400, parCreateUser:="E46A"))
+        Assert.Equal("Y", BaseCash.EditCashMain1Data(113, 4602, "1", "113/04/01", "113/04/28", "013", "四月撥還(改)", 3, 2600, parModifyUser:="E46B",
+                                                     parCsmPassFlag:="1", parCsmPassDate:="2024/05/02", parCsmPassUser:="E46C",
+                                                     parCsmUnitPassFlag:="1", parCsmUnitPassDate:="2024/05/01", parCsmUnitPassUser:="E46D", parModFlag:="2"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4602").Rows(0)
+        Assert.Equal({"1", "012", "四月撥還(改)", "1", "E46C", "1", "E46D(代)"}, {head("csmKind"), head("csmBatchNo"), head("csmMemo"), head("csmPassFlag"), head("csmPassUser"), head("csmUnitPassFlag"), head("csmUnitPassUser")})
+        Assert.Equal({New Date(2024, 4, 28), New Date(2024, 5, 2), New Date(2024, 5, 1)}, {CDate(head("csmEDate")), CDate(head("csmPassDate")), CDate(head("csmUnitPassDate"))})
+        Assert.Equal(2600D, CDec(head("csmMoney")))
+        ' The default mode "4" leaves the approval columns as they are.
+        Assert.Equal("Y", BaseCash.EditCashMain1Data(113, 4602, "1", "113/04/01", "113/04/28", "013", "四月撥還", 3, 2600, parModifyUser:="E46B"))
+        Assert.Equal("E46D(代)", Db.Value("SELECT csmUnitPassUser FROM cashMain1 WHERE csmYear=113 AND csmNo=4602"))
+
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4602, 113, 46001, 1, 0, 0, 0, 0, 113, 1, 1, parcsmPassFlag:="1", parcsmRejectCause:="", parAcpPayNo1:=2))
+        Dim line As DataRow = Rows("SELECT * FROM cashDtl1 WHERE csmYear=113 AND csmNo=4602").Rows(0)
+        Assert.Equal({"1", "2"}, {line("csmPassFlag").ToString, line("acpPayNo1").ToString})
+        Assert.Equal({DBNull.Value, DBNull.Value}, {line("csmRejectCause"), line("csmOrderFlag")})
+        Assert.Equal("Y", BaseCash.DeleteCashDtl1Data(113, 4602))
+        Assert.Equal("Y", BaseCash.DeleteCashMain1Data(113, 4602))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM cashMain1 WHERE csmYear=113 AND csmNo=4602") + Db.Value("SELECT COUNT(*) FROM cashDtl1 WHERE csmYear=113 AND csmNo=4602")))
+
+        ' Cash-in: a zero batch is stored as NULL, a zero amount as 0.
+        Assert.Equal("Y", BaseCash.InsertCashInData(113, 46001, 113, 4602, "113/05/03", 300.5, "退回", parModifyUser:="E46A"))
+        Dim cin As DataRow = Rows("SELECT * FROM cashIn WHERE cinYear=113 AND cinNo=46001").Rows(0)
+        Assert.Equal({"4602", "退回", "E46A"}, {cin("csmNo").ToString, cin("cinMemo"), cin("CreateUser")})
+        Assert.Equal(300.5D, CDec(cin("cinMoney")))
+        Assert.Equal("Y", BaseCash.EditCashInData(113, 46001, 0, 0, "113/05/04", 0, "改為期初", parModifyUser:="E46B"))
+        cin = Rows("SELECT * FROM cashIn WHERE cinYear=113 AND cinNo=46001").Rows(0)
+        Assert.Equal({DBNull.Value, DBNull.Value}, {cin("csmYear"), cin("csmNo")})
+        Assert.Equal({"改為期初", "E46B"}, {cin("cinMemo"), cin("ModifyUser")})
+        Assert.Equal(0D, CDec(cin("cinMoney")))
+        Assert.Equal(New Date(2024, 5, 4), CDate(cin("cinDate")))
+        Assert.Equal("Y", BaseCash.DeleteCashInData(113, 46001))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM cashIn WHERE cinYear=113 AND cinNo=46001")))
+    End Sub
+
+    <Fact>
+    Public Sub CallsInTheCallersTransactionShareItsCommand()
+        ' A later call on the same command replaces the text of the earlier one.
+        Using cn = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Dim cm As SqlCommand = cn.CreateCommand()
+            cm.Transaction = trans
+            Assert.Equal("Y", BaseCash.InsertCashInData(113, 46002, parCinDate:="113/06/01", parCinMoney:=50, parSqlCm:=cm, parTrans:=trans, parCn:=cn))
+            Assert.Equal("Y", BaseCash.DeleteCashInData(113, 46002, parSqlCm:=cm, parTrans:=trans, parCn:=cn))
+            Assert.Equal("Y", BaseCash.InsertCashInData(113, 46003, parCinDate:="113/06/02", parCinMoney:=70, parSqlCm:=cm, parTrans:=trans, parCn:=cn))
+            trans.Commit()
+        End Using
+        Assert.Equal({46003}, Rows("SELECT cinNo FROM cashIn WHERE cinYear=113 AND cinNo IN (46002, 46003)").Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))))
+
+    End Sub
+
+    <Fact>
+    Public Sub ThePaymentGroupNumberIsSetAndChangedOnlyFromTheOldNumberGiven()
+        AddPay(46002, 1)
+        Assert.Equal("Y", BaseCash.UpdateActPayGroupNoData(113, 46002, 113, 1, "G46A"))
+        Assert.Equal("Y", BaseCash.UpdateActPayGroupNoData(113, 46002, 113, 1, "G46B", "G46X"))
+        Assert.Equal("G46A", Db.Value("SELECT acpGroupNo FROM actPay WHERE acmYear=113 AND acmNo=46002"))
+        Assert.Equal("Y", BaseCash.UpdateActPayGroupNoData(113, 46002, 113, 1, "G46B", "G46A"))
+        Assert.Equal("G46B", Db.Value("SELECT acpGroupNo FROM actPay WHERE acmYear=113 AND acmNo=46002"))
+    End Sub
+
+    <Fact>
+    Public Sub EditingADetailLineMovesItToTheBatchGiven()
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4604, 113, 46003, 1, 0, 0, 0, 0, 113, 1, 1))
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4604, 113, 46003, 2, 0, 0, 0, 0, 113, 1, 1))
+        Assert.Equal("Y", BaseCash.EditCashDtlData(113, 4605, 113, 46003, 2, parAcpPayYear:=113, parAcpPayNo:=1, parAcvSubNo:=1))
+        Assert.Equal({"1:4604", "2:4605"}, Rows("SELECT acvNo, csmNo FROM cashDtl WHERE acmYear=113 AND acmNo=46003 ORDER BY acvNo").Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}:{r(1)}"))
+
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4604, 113, 46003, 1, 0, 0, 0, 0, 113, 1, 1))
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4604, 113, 46003, 1, 1, 0, 0, 0, 113, 1, 1))
+        Assert.Equal("Y", BaseCash.EditCashDtl1Data(113, 4605, 113, 46003, 1, 1, 0, 0, 0, 113, 1, 1))
+        Assert.Equal({"0:4604", "1:4605"}, Rows("SELECT acmNo1, csmNo FROM cashDtl1 WHERE acmYear=113 AND acmNo=46003 ORDER BY acmNo1").Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}:{r(1)}"))
+    End Sub
+    <Fact>
+    Public Sub ANewBatchNumberFollowsTheHighestOfTheYearAndATakenNumberIsReplaced()
+        Assert.Equal({"001", "146001"}, {BaseFun.GetNewCsmBatchNo(146), BaseFun.GetNewCsmBatchNo(146, True)})
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(146, 4610, "0", "146/01/01", "146/01/31", "004"))
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(146, 4611, "0", "146/02/01", "146/02/28", "003"))
+        Assert.Equal("005", BaseFun.GetNewCsmBatchNo(146))
+        Assert.Equal(4610, CInt(BaseFun.ChkExistCsmBatchNo("004", 4611, 146)))
+        Assert.Null(BaseFun.ChkExistCsmBatchNo("004", 4610, 146))
+
+        ' Batch 4611 asks for the number 4610 holds: it gets the next free one, saved at once.
+        Dim batchNo As String = "004"
+        Assert.Equal("1", BaseFun.ChkCsmBatchNo(batchNo, 146, 4611))
+        Assert.Equal("005", batchNo)
+        Assert.Equal("005", Db.Value("SELECT csmBatchNo FROM cashMain1 WHERE csmYear=146 AND csmNo=4611"))
+        Assert.Equal("0", BaseFun.ChkCsmBatchNo(batchNo, 146, 4611))
+    End Sub
+
+    <Fact>
+    Public Sub ApprovalsSetTheBatchAndItsLinesAndTheAutomaticPassAlsoPassesTheUnit()
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(113, 4612, "0", "113/07/01", "113/07/31", "020"))
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4612, 113, 46012, 1, 0, 0, 0, 0, 113, 1, 1))
+        Dim head As DataRow
+
+        Assert.Equal("Y", BaseFun.UpdateAccPassFlag(113, 4612, "1", "2024/08/01", "E46C", "核准"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"1", "E46C", "核准", ""}, {head("csmPassFlag"), head("csmPassUser"), head("csmPassMemo"), head("csmUnitPassFlag").ToString})
+        Assert.Equal(New Date(2024, 8, 1), CDate(head("csmPassDate")))
+        Assert.Equal("Y", BaseFun.UpdateAccPassFlag(113, 4612, "1", "2024/08/02", "E46C", "自動", parAutoPass:="1"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"1", "E46C(代)", "自動"}, {head("csmUnitPassFlag"), head("csmUnitPassUser"), head("csmUnitPassMemo")})
+        Assert.Equal(New Date(2024, 8, 2), CDate(head("csmUnitPassDate")))
+
+        Assert.Equal("Y", BaseFun.UpdateAccUnitPassFlag(113, 4612, "0", "2024/08/03", "E46D", "退回"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"0", "E46D", "退回"}, {head("csmUnitPassFlag"), head("csmUnitPassUser"), head("csmUnitPassMemo")})
+
+        ' The verify step writes the unit columns only when the unit passes (or on a rejection).
+        Assert.Equal("Y", BaseFun.UpdateVerifyAccPassFlag(113, 4612, "0", "0", "E46E", "2024/08/04", parcsmPassMemo:="補件"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"0", "E46E", "補件", "E46D"}, {head("csmPassFlag"), head("csmPassUser"), head("csmPassMemo"), head("csmUnitPassUser")})
+        Assert.Equal("Y", BaseFun.UpdateVerifyAccPassFlag(113, 4612, "1", "1", "E46E", "2024/08/05"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"1", "1", "E46E(代)"}, {head("csmPassFlag"), head("csmUnitPassFlag"), head("csmUnitPassUser")})
+        Assert.Equal(New Date(2024, 8, 5), CDate(head("csmUnitPassDate")))
+        Assert.Equal("Y", BaseFun.UpdateVerifyAccUnitPassFlag(113, 4612, "1", "E46F", Nothing, parcsmUnitPassMemo:="放行"))
+        head = Rows("SELECT * FROM cashMain1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"E46F", "放行"}, {head("csmUnitPassUser"), head("csmUnitPassMemo")})
+        Assert.Equal(Today, CDate(head("csmUnitPassDate")))
+
+        Dim line As DataRow
+        Assert.Equal("Y", BaseFun.UpdateVerifyAccPassFlag_Dtl1(113, 4612, "0", "0", parcsmRejectCause:="缺收據"))
+        line = Rows("SELECT * FROM cashDtl1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"0", "0", "缺收據", ""}, {line("csmPassFlag"), line("csmReturnFlag"), line("csmRejectCause"), line("csmUnitPassFlag").ToString})
+        Assert.Equal("Y", BaseFun.UpdateVerifyAccPassFlag_Dtl1(113, 4612, "1", "1", parcsmRejectCause:="補齊"))
+        line = Rows("SELECT * FROM cashDtl1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"1", "1", "補齊", "1"}, {line("csmPassFlag"), line("csmUnitPassFlag"), line("csmUnitRejectCause"), line("csmUnitReturnFlag")})
+        Assert.Equal("Y", BaseFun.UpdateVerifyAccUnitPassFlag_Dtl1(113, 4612, "0", "單位退回"))
+        line = Rows("SELECT * FROM cashDtl1 WHERE csmYear=113 AND csmNo=4612").Rows(0)
+        Assert.Equal({"1", "0", "單位退回", "0"}, {line("csmPassFlag"), line("csmUnitPassFlag"), line("csmUnitRejectCause"), line("csmUnitReturnFlag")})
+    End Sub
+
+    <Fact>
+    Public Sub ALineDecisionSetsThePassOrUnitColumnsByModeAndTheAutomaticPassSetsBoth()
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4613, 113, 46013, 1, 0, 0, 0, 0, 113, 1, 1))
+        Dim line = Function() Rows("SELECT csmPassFlag, csmUnitPassFlag, csmRejectCause, csmUnitRejectCause, csmReturnFlag, csmUnitReturnFlag FROM cashDtl1 WHERE csmYear=113 AND csmNo=4613").Rows(0).ItemArray.Select(Function(v) v.ToString).ToArray()
+        Dim keys = Sub(flag As String, unitFlag As String, mode As String, auto As String, unitPass As String, cause As String)
+                       Assert.Equal("Y", Cash1.GetUpdateData(flag, unitFlag, flag, unitFlag, 113, 4613, 113, 46013, 1, 0, 0, 0, 0, 113, 1, 1, cause, cause,
+                                                             parModFlag:=mode, parAutoPassFlag:=auto, parUnitPassFlag:=unitPass))
+                   End Sub
+        keys("0", "1", "2", "0", "1", "缺")
+        Assert.Equal({"0", "", "缺", "", "0", ""}, line())
+        keys("1", "0", "5", "0", "1", "單位缺")
+        Assert.Equal({"0", "0", "缺", "單位缺", "0", "0"}, line())
+        keys("1", "1", "2", "1", "0", Nothing)
+        Assert.Equal({"1", "1", "", "", "1", "1"}, line())
+    End Sub
+End Class
