@@ -1835,6 +1835,27 @@ CREATE TABLE [cashIn] (
     [csmYear] smallint NULL
 )
 GO
+CREATE TABLE [cashKindUnit] (
+    [csuKind] varchar(200) NULL,
+    [csuUnit] varchar(200) NULL,
+    [csuUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashKindUser] (
+    [crCode] varchar(200) NULL,
+    [csCode] varchar(200) NULL,
+    [cskKind] varchar(200) NULL,
+    [cskStatus] varchar(200) NULL,
+    [cskUnitPassFlag] varchar(200) NULL,
+    [cskUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashKindUserPass] (
+    [cupCskUser] nvarchar(400) NULL,
+    [cupKind] varchar(200) NULL,
+    [cupPassUser] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [cashMain] (
     [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
@@ -1920,6 +1941,8 @@ CREATE TABLE [cashMain2] (
 )
 GO
 CREATE TABLE [cashOrderNo] (
+    [cnOrderBatchNo] varchar(200) NULL,
+    [cnOrderNo] int NULL,
     [cnPhase] varchar(200) NULL,
     [cnYear] smallint NULL,
     [csCode] varchar(200) NULL,
@@ -2017,10 +2040,28 @@ CREATE TABLE [cashPayNameList1] (
     [payCode] varchar(200) NULL
 )
 GO
+CREATE TABLE [cashRoster] (
+    [crCode] varchar(200) NULL,
+    [crName] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashRosterList] (
+    [crCode] varchar(200) NULL,
+    [crlDeptCode] varchar(200) NULL,
+    [crlInFlag] varchar(200) NULL,
+    [crlUserName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [cashSort] (
     [csCode] varchar(200) NULL,
     [csName] nvarchar(400) NULL,
     [csNote] varchar(200) NULL
+)
+GO
+CREATE TABLE [cashSortUser] (
+    [csCode] varchar(200) NULL,
+    [csuKind] varchar(200) NULL,
+    [csuPassUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [chkActBgtCode] (

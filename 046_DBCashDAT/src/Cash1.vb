@@ -255,7 +255,7 @@ Public Class CashKind
             GetCashKindSql += " AND cskUser=@parcskUser "
         End If
         If parcsCode <> Nothing Then
-            GetCashKindSql += " AND csCode=@parcsCode " & vbCrLf
+            GetCashKindSql += " AND KU.csCode=@parcsCode " & vbCrLf
         End If
         If parCsmKind <> Nothing Then
             GetCashKindSql += " AND cskKind= @parCsmKind " & vbCrLf

@@ -203,4 +203,51 @@ Public Class BaseCashTests
         keys("1", "1", "2", "1", "0", Nothing)
         Assert.Equal({"1", "1", "", "", "1", "1"}, line())
     End Sub
+    <Fact>
+    Public Sub SortCodesRostersKindUsersUnitsAndOrderNumbersAreKeptUp()
+        Assert.Equal("Y", CtrlSet.InsertCashSortData("S46A", "總務科"))
+        Assert.Equal("Y", CtrlSet.UpdateCashSortData("S46A", "總務組"))
+        Assert.Equal("總務組", CtrlSet.GetCashSortDT("S46A").Rows(0)("csName"))
+        Assert.Equal("Y", CtrlSet.InsertCashRosterData("R46A", "出納名冊"))
+        Assert.Equal("Y", CtrlSet.InsertCashRosterListData("R46A", "0", "U46A", "E46A"))
+        Assert.Equal("Y", CtrlSet.InsertCashKindUserData("0", "E46A", "S46A", "R46A"))
+        Dim user As DataRow = CtrlSet.GetCashKindUserDT("0", "E46A").Rows(0)
+        Assert.Equal({"零用金", "總務組", "出納名冊"}, {user("cskKindName"), user("csName"), user("crName")})
+        Dim kind As DataRow = CashKind.GetCashKindDT("0", "S46A", "E46A").Rows(0)
+        Assert.Equal({"R46A", "U46A", "E46A", "0"}, {kind("crCode"), kind("crlDeptCode"), kind("crlUserName"), kind("crlInFlag")})
+
+        ' A kind user is listed in the settings only with a unit.
+        Assert.Empty(CashKind.GetCashKindSetDT("0").Select("cskUser='E46A'"))
+        Assert.Equal("Y", CtrlSet.InsertUnitData("0", "U46A", "E46A"))
+        Dim kindSet As DataRow = CashKind.GetCashKindSetDT("0").Select("cskUser='E46A'").Single()
+        Assert.Equal({"零用金", "否"}, {kindSet("cskKindName"), kindSet("cskUnitPass")})
+        Assert.Equal("U46A", CtrlSet.GetSelectUnitData("0", "E46A").Rows(0)("csuUnit"))
+
+        ' Order numbers count per phase, kind and year.
+        Assert.Equal(1, CtrlSet.GetMaxCnOrderNoData("1", "0", "", 146, "S46A"))
+        Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46A", "1", "0", 4620, 146, 1, "B46A"))
+        Assert.Equal(2, CtrlSet.GetMaxCnOrderNoData("1", "0", "", 146, "S46A"))
+        Assert.Equal(1, CtrlSet.GetMaxCnOrderNoData("0", "0", "", 146, "S46A"))
+        Dim order As DataRow = CtrlSet.GetCashOrderNoDT("S46A", "1", "0", 146).Rows(0)
+        Assert.Equal({"4620", "1", "B46A"}, {order("csmNo").ToString, order("cnOrderNo").ToString, order("cnOrderBatchNo")})
+        Assert.Equal("Y", CtrlSet.DeleteCashOrderNoData("S46A", "1", "0", 146, 4620))
+        Assert.Equal(0, CtrlSet.GetCashOrderNoDT("S46A", "1", "0", 146).Rows.Count)
+
+        Assert.Equal("Y", CtrlSet.DeleteCashKindUserData("0", "E46A", "S46A"))
+        Assert.Equal(0, CtrlSet.GetCashKindUserDT("0", "E46A").Rows.Count)
+        Assert.Equal("Y", CtrlSet.DeleteCashSortData("S46A"))
+        Assert.Equal(0, CtrlSet.GetCashSortDT("S46A").Rows.Count)
+
+        ' The sort table's own upkeep takes its values from the first row of a table.
+        Dim sortRow As New DataTable
+        sortRow.Columns.Add("csCode") : sortRow.Columns.Add("csName") : sortRow.Columns.Add("csNote")
+        sortRow.Rows.Add("S46B", "會計科", "")
+        cashSort.InsertCashSortDT(sortRow)
+        Assert.Equal(DBNull.Value, cashSort.SelectCashSortDT("S46B").Rows(0)("csNote"))
+        sortRow.Rows(0)("csName") = "會計組" : sortRow.Rows(0)("csNote") = "備註"
+        cashSort.UpdateCashSortDT(sortRow)
+        Assert.Equal({"會計組", "備註"}, cashSort.SelectCashSortDT("S46B").Rows(0).ItemArray.Skip(1).Select(Function(v) v.ToString))
+        cashSort.DeleteCashSortDT("S46B")
+        Assert.Equal(0, cashSort.SelectCashSortDT("S46B").Rows.Count)
+    End Sub
 End Class
