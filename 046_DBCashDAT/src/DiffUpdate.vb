@@ -430,7 +430,7 @@ Public Class DiffUpdate
                                "		WHERE D1.acvMoney>0 " & vbCrLf & _
                                "		GROUP BY acmYear,acmNo,acmNo1,acpPayYear,acpPayNo,acpPayNo1  " & vbCrLf & _
                                "	) D2 " & vbCrLf & _
-                               "	UNION  " & vbCrLf & _
+                               "	UNION ALL " & vbCrLf & _
                                "	SELECT ISNULL(SUM(totalMoney),0) AS totalMoney " & vbCrLf & _
                                "		   ,COUNT(*) AS CNT " & vbCrLf & _
                                "	FROM  " & vbCrLf & _

@@ -250,4 +250,48 @@ Public Class BaseCashTests
         cashSort.DeleteCashSortDT("S46B")
         Assert.Equal(0, cashSort.SelectCashSortDT("S46B").Rows.Count)
     End Sub
+    <Fact>
+    Public Sub BatchLinesFollowThePaymentLinesAndTheBatchTotalsAreCounted()
+        AddPay(46020, 1)
+        For Each acv In {1, 2, 3}
+            AddPayLine(46020, 1, acv, {1000D, 500D, 200D}(acv - 1))
+        Next
+        Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4630, "113/09/01", "113/09/30"))
+        Db.Exec("INSERT INTO cashDtl (csmYear, csmNo, acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayNo1, acvSubNo1, csmOrderFlag) VALUES (113, 4630, 113, 46020, 1, 0, 0, 0, 0, 113, 1, 1, 0, 0, 2)")
+        Dim lines = Function() String.Join(",", Rows("SELECT acvNo, csmOrderFlag FROM cashDtl WHERE csmYear=113 AND csmNo=4630 AND acpPayNo1=0 ORDER BY acvNo").Rows.Cast(Of DataRow).Select(Function(r) $"{r(0)}:{r(1)}"))
+
+        ' Lines added to a payment already in the batch join it, with the batch's order flag.
+        Assert.Equal("Y", DiffUpdate.InsertCashAddData(113, 4630))
+        Assert.Equal("1:2,2:2,3:2", lines())
+        Assert.Equal("Y", DiffUpdate.InsertCashAddData(113, 4630))
+        Assert.Equal("1:2,2:2,3:2", lines())
+        Db.Exec("DELETE FROM actPayVisa WHERE acmYear=113 AND acmNo=46020 AND acvNo=3")
+        Assert.Equal("Y", DiffUpdate.DeleteCashReduceData(113, 4630))
+        Assert.Equal("1:2,2:2", lines())
+
+        ' The count is of payments, the amount the one given.
+        Assert.Equal("Y", DiffUpdate.UpdateCashMainDT(113, 4630, "", parcsmMoney:=1500))
+        Dim head As DataRow = Rows("SELECT csmCnt, csmMoney FROM cashMain WHERE csmYear=113 AND csmNo=4630").Rows(0)
+        Assert.Equal({1D, 1500D}, {CDec(head(0)), CDec(head(1))})
+
+        ' A prepaid payment line in the same batch adds its own count and amount, even when they
+        ' equal those of the other lines.
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1) VALUES (113, 46021, 113, 1, 1)")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvMoney) VALUES (113, 46021, 113, 1, 1, 0, 0, 0, 0, 1, 1, 0, 1500)")
+        Db.Exec("INSERT INTO cashDtl (csmYear, csmNo, acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayNo1, acvSubNo1) VALUES (113, 4630, 113, 46021, 1, 0, 0, 0, 0, 113, 1, 1, 1, 0)")
+        Dim totals As DataTable = DiffUpdate.UpdateCashCntMoneyDT(113, 4630, "")
+        Assert.Equal({2D, 3000D}, {CDec(totals.Rows(0)("CNT")), CDec(totals.Rows(0)("totalMoney"))})
+        head = Rows("SELECT csmCnt, csmMoney FROM cashMain WHERE csmYear=113 AND csmNo=4630").Rows(0)
+        Assert.Equal({2D, 3000D}, {CDec(head(0)), CDec(head(1))})
+    End Sub
+
+    <Fact>
+    Public Sub ThePassedCountOfAPhaseOneBatchCountsItsPassedLines()
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(113, 4631, "0", "113/09/01", "113/09/30", "031"))
+        For Each acv In {1, 2, 3}
+            Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4631, 113, 46022, acv, 0, 0, 0, 0, 113, 1, 1, parcsmPassFlag:=If(acv = 3, "0", "1")))
+        Next
+        Assert.Equal("Y", DiffUpdate.UpdateCashMainPassDT(113, 4631, "1"))
+        Assert.Equal(2, CInt(Db.Value("SELECT csmCnt FROM cashMain1 WHERE csmYear=113 AND csmNo=4631")))
+    End Sub
 End Class
