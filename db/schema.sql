@@ -1530,6 +1530,7 @@ CREATE TABLE [basEmployee] (
     [empBirthday] smallint NULL,
     [empEMail] varchar(200) NULL,
     [empID] varchar(200) NULL,
+    [empName] nvarchar(400) NULL,
     [empNum] varchar(200) NULL
 )
 GO
@@ -1961,11 +1962,24 @@ CREATE TABLE [cashPayName] (
 GO
 CREATE TABLE [cashPayName1] (
     [CreateDTime] datetime NULL,
+    [CreateUser] nvarchar(400) NULL,
     [acmKidNum] varchar(200) NULL,
     [acmNo] int NULL,
     [acmYear] smallint NULL,
+    [csmAccNo] varchar(200) NULL,
+    [csmAmount] money NULL,
     [csmBatchNo] varchar(200) NULL,
+    [csmBillAmount] money NULL,
+    [csmBillDate] datetime NULL,
+    [csmBillFlag] varchar(200) NULL,
+    [csmCount] smallint NULL,
+    [csmDate] datetime NULL,
+    [csmFee] money NULL,
     [csmMainNo] int NULL,
+    [csmNo] smallint NULL,
+    [csmPayNameDesc] nvarchar(400) NULL,
+    [csmPayNameKind] varchar(200) NULL,
+    [csmUser] nvarchar(400) NULL,
     [csmYear] smallint NULL
 )
 GO
@@ -2028,6 +2042,7 @@ CREATE TABLE [cashPayNameList1] (
     [csmCheckNo] int NULL,
     [csmDNo] int NULL,
     [csmEMail] varchar(200) NULL,
+    [csmEMailSendDate] datetime NULL,
     [csmEmpNum] varchar(200) NULL,
     [csmFee] varchar(200) NULL,
     [csmMainNo] int NULL,
@@ -2038,6 +2053,26 @@ CREATE TABLE [cashPayNameList1] (
     [csmPayName] nvarchar(400) NULL,
     [csmYear] smallint NULL,
     [payCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [cashRePay] (
+    [crpDate] datetime NULL,
+    [crpExpectReturnDate] datetime NULL,
+    [crpMemo] nvarchar(400) NULL,
+    [crpMoney] money NULL,
+    [crpNo] smallint NULL,
+    [crpRpDate] datetime NULL,
+    [crpRpMemo] nvarchar(400) NULL,
+    [crpRpMoney] money NULL,
+    [crpUserNo] varchar(200) NULL,
+    [crpYear] smallint NULL
+)
+GO
+CREATE TABLE [cashRePayDtl] (
+    [crdMemo] nvarchar(400) NULL,
+    [crdMoney] money NULL,
+    [crpNo] smallint NULL,
+    [crpYear] smallint NULL
 )
 GO
 CREATE TABLE [cashRoster] (

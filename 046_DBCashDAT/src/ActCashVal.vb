@@ -24,7 +24,7 @@ Public Class ActCashVal
         '2014.05.12：不應於XX批號中判斷，只需單純判斷是否已建立清單，否則若於批號變更時，會有問題。
         Dim strCmd As String = " Select count(*) From actPayVisa PV Where PV.acmYear = " & parAcmYear & vbCrLf
         If parAcmTopWordNum <> Nothing Then
-            strCmd += " And PV.acmNo In (Select acmNo From actMain M Where M.acmYear=PV.acmYear And IsNull(IsNull(acmTopWordNum, acmSourWord), acmWordNum)=@parAcmTopWordNum)" & vbCrLf
+            strCmd += " And PV.acmNo In (Select acmNo From actMain M Where M.acmYear=PV.acmYear And IsNull(IsNull(acmTopWordNum, acmSourWordNum), acmWordNum)=@parAcmTopWordNum)" & vbCrLf
         End If
         If parAcmWordNum <> Nothing Then
             strCmd += " And PV.acmNo In (Select acmNo From actMain M Where M.acmYear=PV.acmYear And acmWordNum =@parAcmWordNum)" & vbCrLf

@@ -294,4 +294,35 @@ Public Class BaseCashTests
         Assert.Equal("Y", DiffUpdate.UpdateCashMainPassDT(113, 4631, "1"))
         Assert.Equal(2, CInt(Db.Value("SELECT csmCnt FROM cashMain1 WHERE csmYear=113 AND csmNo=4631")))
     End Sub
+    <Fact>
+    Public Sub BatchesPaymentLinesAndCashInAreBrowsed()
+        Db.Exec("INSERT INTO cashSort (csCode, csName) VALUES ('S46C', N'出納')")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmTopWordNum, acmKidNum, acmMemo, acmWorkUnitNo, acmWorkUserNo) VALUES (113, 46040, 'W46040', 'T46040', 'Gen', N'文具', 'U46A', 'E46A')")
+        AddPay(46040, 1)
+        AddPayLine(46040, 1, 1, 800, "文具一批")
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(113, 4640, "0", "113/09/01", "113/09/30", "040", "九月撥還"))
+        Assert.Equal("Y", BaseFun.UpdateAccPassFlag(113, 4640, "1", "2024/10/01", "E46C"))
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4640, 113, 46040, 1, 0, 0, 0, 0, 113, 1, 1, parcsmPassFlag:="1"))
+        Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46C", "1", "0", 4640, 113, 1, "B040"))
+        Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4641, "113/09/01", "113/09/30"))
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4641, 113, 46040, 1, 0, 0, 0, 0, 113, 1, 1))
+        Assert.Equal("Y", BaseCash.InsertCashInData(113, 4640, 113, 4640, "113/09/15", 300, "繳回"))
+
+        Dim batch As DataRow = ActCashDT.GetCashMain1DT(113, "0", 4640).Rows(0)
+        Assert.Equal({"B040", "1", "出納", "零用金", "撥還", "1"}, {batch("BatchNo"), batch("CICount").ToString, batch("csName"), batch("種類"), batch("階段"), batch("csmPassFlag")})
+        Dim pick As DataRow = ActCashDT.GetCashNoValDT(113, "0", "cashMain1", "0", parcnPhase:="1").Select("csmNo=4640").Single()
+        Assert.Equal({"B040 (9/1－9/30 )", "B040 (9/1－9/30 )"}, {pick("CsmNoName"), pick("CsmNoName1")})
+
+        ' The payment lines of a batch, named by the top word number.
+        Dim line As DataRow = ActCashDT.GetCashDtlDT(113, 4641).Rows(0)
+        Assert.Equal({"T46040-0-1", "文具一批", "1", "U46A"}, {line("acmWordNum"), line("acvMemo"), line("OrderFlag"), line("UnitNo")})
+        Assert.Equal(800D, CDec(line("acvPassMoney")))
+        Assert.Equal(1, ActCashVal.CheckPVInCashTableCnt(113, parAcmTopWordNum:="T46040"))
+        Assert.Equal(0, ActCashVal.CheckPVInCashTableCnt(113, parAcmWordNum:="W46041"))
+
+        Dim cin As DataRow = ActCashDT.GetCashInDT(113, parStatus:="2", parCsCode:="'S46C'").Select("cinNo=4640").Single()
+        Assert.Equal({"九月撥還", "S46C", "出納", "B040"}, {cin("csmMemo"), cin("csCode"), cin("csName"), cin("BatchNo")})
+        Dim shown As DataRow = ActCashDT.GetShowCashDT(113, Nothing, "1", "'S46C'").Rows(0)
+        Assert.Equal(800D, CDec(shown("TotalPay")))
+    End Sub
 End Class
