@@ -1505,7 +1505,14 @@ CREATE TABLE [AttMain] (
     [atmStopFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [basBankDFDetail] (
+    [BankNo] varchar(200) NULL,
+    [FieldSize] int NULL,
+    [VariableName] varchar(200) NULL
+)
+GO
 CREATE TABLE [basBankDFTop] (
+    [BankNo] varchar(200) NULL,
     [UseFlag] varchar(200) NULL
 )
 GO
@@ -1541,7 +1548,7 @@ CREATE TABLE [basPayBank] (
     [paydBankSubNo] int NULL,
     [paydDepOfID] varchar(200) NULL,
     [paydDepositor] varchar(200) NULL,
-    [paydDepositorNo] int NULL
+    [paydDepositorNo] varchar(200) NULL
 )
 GO
 CREATE TABLE [basPayName] (
@@ -1778,6 +1785,7 @@ CREATE TABLE [cashDtl] (
     [acvSubNo1] smallint NULL,
     [csmNo] smallint NULL,
     [csmOrderFlag] smallint NULL,
+    [csmPayKind] varchar(200) NULL,
     [csmYear] smallint NULL
 )
 GO
@@ -1798,6 +1806,7 @@ CREATE TABLE [cashDtl1] (
     [csmNo] smallint NULL,
     [csmOrderFlag] smallint NULL,
     [csmPassFlag] varchar(200) NULL,
+    [csmPayKind] varchar(200) NULL,
     [csmRejectCause] nvarchar(400) NULL,
     [csmReturnFlag] varchar(200) NULL,
     [csmUnitPassFlag] varchar(200) NULL,
@@ -1963,9 +1972,6 @@ GO
 CREATE TABLE [cashPayName1] (
     [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
-    [acmKidNum] varchar(200) NULL,
-    [acmNo] int NULL,
-    [acmYear] smallint NULL,
     [csmAccNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBatchNo] varchar(200) NULL,
@@ -1998,7 +2004,7 @@ CREATE TABLE [cashPayNameList] (
     [acvSubNo1] smallint NULL,
     [csmAccountID] varchar(200) NULL,
     [csmAccountName] nvarchar(400) NULL,
-    [csmAccountNo] int NULL,
+    [csmAccountNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBankName] nvarchar(400) NULL,
     [csmBankNo] varchar(200) NULL,
@@ -2031,9 +2037,13 @@ CREATE TABLE [cashPayNameList1] (
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
     [acvSubNo1] smallint NULL,
+    [csmAccMainNo] int NULL,
+    [csmAccPayeeOrderNo] int NULL,
+    [csmAccVouKind] varchar(200) NULL,
+    [csmAccYear] smallint NULL,
     [csmAccountID] varchar(200) NULL,
     [csmAccountName] nvarchar(400) NULL,
-    [csmAccountNo] int NULL,
+    [csmAccountNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBankName] nvarchar(400) NULL,
     [csmBankNo] varchar(200) NULL,
@@ -2051,6 +2061,7 @@ CREATE TABLE [cashPayNameList1] (
     [csmPayKind] varchar(200) NULL,
     [csmPayMemo] nvarchar(400) NULL,
     [csmPayName] nvarchar(400) NULL,
+    [csmPaySubMemo] nvarchar(400) NULL,
     [csmYear] smallint NULL,
     [payCode] varchar(200) NULL
 )
@@ -3820,7 +3831,13 @@ CREATE TABLE [vw_basPayBank] (
     [paydBankSubNo] int NULL,
     [paydDepOfID] varchar(200) NULL,
     [paydDepositor] varchar(200) NULL,
-    [paydDepositorNo] int NULL
+    [paydDepositorNo] varchar(200) NULL
+)
+GO
+CREATE TABLE [vw_basPayName] (
+    [PayName] nvarchar(400) NULL,
+    [payCode] varchar(200) NULL,
+    [payEMail] varchar(200) NULL
 )
 GO
 CREATE TABLE [vw_InspectData] (

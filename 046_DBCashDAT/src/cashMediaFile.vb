@@ -100,6 +100,7 @@ Public Class cashMediaFile
                 newRow.Item("個人分行") = If(postFlag = True, dr.Item("個人分行(郵局)"), dr.Item("個人分行"))
                 newRow.Item("個人行名") = dr.Item("個人行名")
                 newRow.Item("個人戶名") = dr.Item("個人戶名")
+                newRow.Item("入帳日期") = dr.Item("入帳日期")
                 newRow.Item("備註") = dr.Item("備註")
                 regDT.Rows.Add(newRow)
             Next

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports DB.Cash.DAT
 
 ''' <summary>
@@ -27,6 +28,23 @@ Public Class BaseCashTests
     Private Shared Sub AddPay(ByVal acmNo As Integer, ByVal payNo As Integer, Optional ByVal payName As String = Nothing)
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMemo, acpPayName, acpPassFlag, acpBgtUnitNo) VALUES (113, @p0, 113, @p1, 0, N'付款', @p2, '1', 'U46A')", acmNo, payNo, payName)
     End Sub
+
+    ''' <summary>The mails to this address that the MyEMailTools stand-in dropped in the pickup folder, removed from it, with their base64 parts decoded.</summary>
+    Private Shared Function TakeMails(ByVal address As String) As List(Of String)
+        Dim folder As String = Path.GetFullPath(Configuration.ConfigurationManager.AppSettings("MailPickupDirectory"))
+        Dim mails As New List(Of String)
+        If Not Directory.Exists(folder) Then Return mails
+        For Each file As String In Directory.GetFiles(folder, "*.eml")
+            Dim text As String = IO.File.ReadAllText(file)
+            If Not text.Contains(address) Then Continue For
+            For Each m As Match In Regex.Matches(text, "content-transfer-encoding: base64\r\n(?:[\w-]+: [^\r\n]*\r\n)*\r\n([A-Za-z0-9+/=\r\n]+?)(?:\r\n\r\n|\s*$)", RegexOptions.IgnoreCase)
+                text &= vbLf & System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)).TrimStart(ChrW(&HFEFF))
+            Next
+            mails.Add(text)
+            IO.File.Delete(file)
+        Next
+        Return mails
+    End Function
 
     <Fact>
     Public Sub BatchHeadersDetailLinesAndCashInInsertEditDelete()
@@ -324,5 +342,68 @@ Public Class BaseCashTests
         Assert.Equal({"九月撥還", "S46C", "出納", "B040"}, {cin("csmMemo"), cin("csCode"), cin("csName"), cin("BatchNo")})
         Dim shown As DataRow = ActCashDT.GetShowCashDT(113, Nothing, "1", "'S46C'").Rows(0)
         Assert.Equal(800D, CDec(shown("TotalPay")))
+    End Sub
+    <Fact>
+    Public Sub PayeeListsAreBuiltAndPayeesAreNotifiedOnceTheBatchIsBilled()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmKidNum) VALUES (113, 46050, 'W46050', 'Taxi')")
+        AddPay(46050, 1, "王小明")
+        AddPayLine(46050, 1, 1, 1200, "計程車費")
+        Db.Exec("UPDATE actPayVisa SET acvPassMoney=1000 WHERE acmYear=113 AND acmNo=46050")
+        Db.Exec("INSERT INTO actTaxi (acmYear, acmNo, acpPayYear, acpPayNo, sPersonalNo) VALUES (113, 46050, 113, 1, 46050)")
+        Db.Exec("INSERT INTO vw_basPayName (payCode, PayName, payEMail) VALUES ('46050', N'王小明', 'payee46050@example.org')")
+        Db.Exec("INSERT INTO vw_basPayBank (payCode, paydBankNo, paydBankSubNo, paydBankName, paydDepositorNo, paydDepositor, paydDepOfID) VALUES ('46050', '700', 21, N'郵局', '00012340567890', N'王小明', 'A100046050')")
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(113, 4650, "1", "113/10/01", "113/10/31", "050", "十月電子支付", parCreateUser:="E46A"))
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4650, 113, 46050, 1, 0, 0, 0, 0, 113, 1, 1, parCsmOrderFlag:=1))
+
+        Using cn = Db.Connection()
+            cn.Open()
+            Dim tran As SqlTransaction = cn.BeginTransaction()
+            cashPayNameList1.AutoInsertCashPayNameList1DT(113, 4650, 46050, "1", cn, tran)
+            ' A rebuild keeps one summary row and refreshes it.
+            cashPayNameList1.AutoInsertCashPayNameList1DT(113, 4650, 46050, "2", cn, tran)
+            Assert.Equal(46050, cashPayNameList1.SelectCsmMainNoVal(113, 4650, cn, tran))
+            tran.Commit()
+        End Using
+        Dim payee As DataRow = cashPayNameList1.SelectCashPayNameList1DT(" AND csmYear=113 AND csmNo=4650").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"46050", "王小明", "計程車費", "payee46050@example.org", "00012340567890", "A100046050", "1"}, {payee("payCode"), payee("csmPayName"), payee("csmPayMemo"), payee("csmEMail"), payee("csmAccountNo"), payee("csmAccountID"), payee("csmDNo").ToString})
+        Assert.Equal({1000D, 1000D}, {CDec(payee("csmAmount")), CDec(payee("csmBillAmount"))})
+        Dim summary As DataRow = cashPayName1.SelectCashPayName1DT(113, 46050, 0).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"050", "2", "十月電子支付", "1"}, {summary("csmBatchNo"), summary("csmPayNameKind"), summary("csmPayNameDesc"), summary("csmCount").ToString})
+        Assert.Equal(1000D, CDec(summary("csmAmount")))
+
+        ' No notice before the batch is billed.
+        Assert.Equal("", cashPayName1.CheckBillFlag(113, 4650))
+        Assert.Equal("尚未完成入帳，無法發入帳通知。請先打勾「已完成入帳」。", cashPayNameList1.EmailSendBill(113, 46050, "0"))
+        Assert.Empty(TakeMails("payee46050@example.org"))
+        Dim bill As DataTable = cashPayName1.SelectCashPayName1DT(113, 46050, 0)
+        bill.Rows(0)("csmAccNo") = "A01" : bill.Rows(0)("csmDate") = "2024/10/04" : bill.Rows(0)("csmUser") = "E46B"
+        bill.Rows(0)("csmBillFlag") = "1" : bill.Rows(0)("csmBillDate") = New Date(2024, 10, 5)
+        cashPayName1.UpdateCashPayName1DT(bill)
+        Assert.Equal("本批已入帳。入帳日期：113/10/05。無法修改或刪除。", cashPayName1.CheckBillFlag(113, 4650))
+
+        WebContext.Open()
+        Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46050, "0"))
+        Dim mail As String = TakeMails("payee46050@example.org").Single()
+        Assert.Contains("總計：1,000元", mail)
+        Assert.Contains("撥存日期：113/10/05", mail)
+        Assert.Equal("1", cashPayNameList.GetCashPayNameListDT(113, "050", "", "", "46050").Rows(0)("sendFlag"))
+        ' A payee already told is told again only on a resend.
+        Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46050, "0"))
+        Assert.Empty(TakeMails("payee46050@example.org"))
+        Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46050, "1"))
+        Assert.Single(TakeMails("payee46050@example.org"))
+
+        ' The bank media rows: a post-office bank splits the account into office and account numbers.
+        Db.Exec("INSERT INTO basBankDFTop (BankNo, UseFlag) VALUES ('7000046', '0')")
+        Db.Exec("INSERT INTO basBankDFDetail (BankNo, VariableName, FieldSize) VALUES ('7000046', '01', 4)")
+        basBankDFTop.UpdateUseFlagValDT("7000046")
+        Assert.Equal("7000046", basBankDFTop.SelectBasBankDFTopDT(" AND UseFlag='1'").Rows(0)("BankNo"))
+        Dim media As DataRow = cashMediaFile.GetPayNameList1ToMedia(113, 46050).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"0001", "0567890", "1234", "王小明", "A100046050", "113/10/5", "十月電子支付"},
+                     {media("資料流水號"), media("個人帳號"), media("個人分行").ToString, media("個人姓名"), media("個人身份證號"), media("入帳日期"), media("備註")})
+        Assert.Equal({1000D, 1D}, {CDec(media("轉帳總金額")), CDec(media("轉帳總筆數"))})
+
+        cashPayNameList1.AutoDeleteCashPayNameList1DT(113, 4650, Nothing, Nothing)
+        Assert.Equal(0, cashPayName1.SelectCashPayName1DT(113, 46050, 0).Rows.Count + cashPayNameList1.SelectCashPayNameList1DT(" AND csmYear=113 AND csmNo=4650").Rows.Count)
     End Sub
 End Class
