@@ -152,7 +152,7 @@ Public Class ReportCash
             ' In VB, comparing a String with Nothing treats Nothing as "", so both Nothing and an
             ' empty string leave the filter out.
             If parBgtDepNo <> Nothing Then
-                strSql1 &= " And IsNull(P.acpBgtUnitNo, P.acmMarkUnitNo) = @parBgtDepNo " & vbCrLf
+                strSql1 &= " And IsNull(P.acpBgtUnitNo, P.acpMarkUnitNo) = @parBgtDepNo " & vbCrLf
             End If
 
             If parWorkUnitNo <> Nothing Then
@@ -221,7 +221,7 @@ Public Class ReportCash
                     strSql2 &= " And CM.csmSDate >=@parSDate And CM.csmSDate<=@parEDate  " & vbCrLf
 
                     If parBgtDepNo <> Nothing Then
-                        strSql2 &= " And IsNull(P.acpBgtUnitNo, P.acmMarkUnitNo) = @parBgtDepNo " & vbCrLf
+                        strSql2 &= " And IsNull(P.acpBgtUnitNo, P.acpMarkUnitNo) = @parBgtDepNo " & vbCrLf
                     End If
 
                     If parWorkUnitNo <> Nothing Then

@@ -406,4 +406,52 @@ Public Class BaseCashTests
         cashPayNameList1.AutoDeleteCashPayNameList1DT(113, 4650, Nothing, Nothing)
         Assert.Equal(0, cashPayName1.SelectCashPayName1DT(113, 46050, 0).Rows.Count + cashPayNameList1.SelectCashPayNameList1DT(" AND csmYear=113 AND csmNo=4650").Rows.Count)
     End Sub
+    <Fact>
+    Public Sub AdvancesGetOrderNumbersAndTheBorrowTotalsRunBetweenTheLastTwoBatches()
+        Db.Exec("INSERT INTO cashRePay (crpYear, crpNo, crpDate, crpMoney, crpRpDate, crpRpMoney, crpMemo) VALUES (146, 4660, '2024-03-10', 5000, '2024-03-15', 2000, N'出差預借')")
+        Db.Exec("INSERT INTO cashRePay (crpYear, crpNo, crpDate, crpMoney, crpMemo) VALUES (146, 4661, '2024-03-01', 1000, N'會議預借')")
+        cashRePay.InsertCashRePayToCashOrderNo("3", "0", 146, "S46D", 4660)
+        cashRePay.InsertCashRePayToCashOrderNo("3", "0", 146, "S46D", 4661)
+        Assert.Equal({"4660:1", "4661:2"}, CtrlSet.GetCashOrderNoDT("S46D", "3", "0", 146, parOrderTxt:="csmNo").Rows.Cast(Of DataRow).Select(Function(r) $"{r("csmNo")}:{r("cnOrderNo")}"))
+
+        Dim advance As DataRow = cashRePay.SelectCashRePayDT(" AND RP.crpYear=146 AND RP.crpNo=4660").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"113/3/10", "113/3/15", "出差預借", "S46D"}, {advance("預借日期"), advance("還款日"), advance("crpMemo"), advance("csCode")})
+        Assert.Equal(3000D, CDec(advance("未歸還金額")))
+
+        ' This batch was made on 3/20 and the one before on 3/5: this period runs after 3/5 up to 3/20.
+        For Each b In {New With {.No = 4662, .Made = "2024-03-05 10:00"}, New With {.No = 4663, .Made = "2024-03-20 10:00"}}
+            Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmKind, CreateDTime) VALUES (146, @p0, '0', @p1)", b.No, b.Made)
+            Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46D", "1", "0", b.No, 146, b.No - 4661))
+        Next
+        Dim totals As DataRow = cashRePay.GetCashBorrowData(146, 4663, "S46D").Rows(0)
+        Assert.Equal({5000D, 2000D, 1000D, 0D}, {CDec(totals("TotalCrpMoney")), CDec(totals("TotalCrpRpMoney")), CDec(totals("TotalBfCrpMoney")), CDec(totals("TotalBfCrpRpMoney"))})
+    End Sub
+
+    <Fact>
+    Public Sub ThePaymentListGoesToTheResponseAsExcelAndTheLedgerFiltersByBudgetUnit()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmWorkUnitNo) VALUES (113, 46070, 'W46070', 'Gen', 'U46A')")
+        AddPay(46070, 1, "李四")
+        AddPayLine(46070, 1, 1, 600, "文具")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('113', 'O46A', N'文具費')")
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmKind, csmBatchNo, csmSDate, csmEDate) VALUES (113, 4670, '0', '070', '2024-11-01', '2024-11-30')")
+        Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4670, 113, 46070, 1, 0, 0, 0, 0, 113, 1, 1))
+        Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46E", "1", "0", 4670, 113, 1, "B070"))
+        Assert.Equal("Y", BaseCash.InsertCashInData(113, 4670, parCinDate:="113/11/10", parCinMoney:=300, parCinMemo:="撥補"))
+        Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46E", "2", "0", 4670, 113, 1))
+
+        WebContext.Open()
+        Assert.Equal(0, ShowReport.PrintExcel("Cash02", 113, 4670, parCsmKind:="0", parCsCode:="S46E").Tables.Count)
+        Dim xls As String = WebContext.Output.ToString()
+        Assert.Contains("零用金支用清單", xls)
+        Assert.Contains("支用清單編號:B070", xls)
+        ' Opening 0, income 300, spent 600: closing -300.
+        Assert.Contains("<td>B070</td><td>113/11/01</td><td>113/11/01</td><td>P46A-O46A</td><td>-文具費</td><td>李四</td><td>付款</td><td>1</td><td>600.0000</td><td>0</td><td>300</td><td>600</td><td>-300</td><td>零用金支用清單</td><td>零用金</td><td>W46070-0-1</td>", xls)
+
+        ' The petty-cash ledger of phase 0, narrowed to one budget unit.
+        Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4671, "113/11/05", "113/11/05"))
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4671, 113, 46070, 1, 0, 0, 0, 0, 113, 1, 1))
+        Dim ledger As DataTable = ReportCash.GetCash01DT(113, "2024/11/01", "2024/11/30", "U46A")
+        Assert.Equal({"11/10:撥補:", "11/5:文具:600"}, ledger.Select("MoneyOut IS NOT NULL OR CashMemo='撥補'").Select(Function(r) $"{r("CashDate")}:{r("CashMemo")}:{If(IsDBNull(r("MoneyOut")), "", CDec(r("MoneyOut")).ToString("0"))}").OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
+        Assert.Empty(ReportCash.GetCash01DT(113, "2024/11/01", "2024/11/30", "U46B").Select("MoneyOut IS NOT NULL"))
+    End Sub
 End Class
