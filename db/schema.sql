@@ -1540,7 +1540,14 @@ CREATE TABLE [AttMain] (
     [atmStopFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [basBankDFDetail] (
+    [BankNo] varchar(200) NULL,
+    [FieldSize] int NULL,
+    [VariableName] varchar(200) NULL
+)
+GO
 CREATE TABLE [basBankDFTop] (
+    [BankNo] varchar(200) NULL,
     [UseFlag] varchar(200) NULL
 )
 GO
@@ -1565,6 +1572,7 @@ CREATE TABLE [basEmployee] (
     [empBirthday] smallint NULL,
     [empEMail] varchar(200) NULL,
     [empID] varchar(200) NULL,
+    [empName] nvarchar(400) NULL,
     [empNum] varchar(200) NULL
 )
 GO
@@ -1812,6 +1820,7 @@ CREATE TABLE [cashDtl] (
     [acvSubNo1] smallint NULL,
     [csmNo] smallint NULL,
     [csmOrderFlag] smallint NULL,
+    [csmPayKind] varchar(200) NULL,
     [csmYear] smallint NULL
 )
 GO
@@ -1819,15 +1828,20 @@ CREATE TABLE [cashDtl1] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmNo2] smallint NULL,
+    [acmNoPrv] int NULL,
     [acmYear] smallint NULL,
     [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
     [acvNo] smallint NULL,
     [acvNo1] smallint NULL,
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
     [csmNo] smallint NULL,
+    [csmOrderFlag] smallint NULL,
     [csmPassFlag] varchar(200) NULL,
+    [csmPayKind] varchar(200) NULL,
     [csmRejectCause] nvarchar(400) NULL,
     [csmReturnFlag] varchar(200) NULL,
     [csmUnitPassFlag] varchar(200) NULL,
@@ -1853,7 +1867,10 @@ CREATE TABLE [cashDtl2] (
 )
 GO
 CREATE TABLE [cashIn] (
+    [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL,
     [cinDate] datetime NULL,
     [cinMemo] nvarchar(400) NULL,
     [cinMoney] money NULL,
@@ -1863,11 +1880,33 @@ CREATE TABLE [cashIn] (
     [csmYear] smallint NULL
 )
 GO
+CREATE TABLE [cashKindUnit] (
+    [csuKind] varchar(200) NULL,
+    [csuUnit] varchar(200) NULL,
+    [csuUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashKindUser] (
+    [crCode] varchar(200) NULL,
+    [csCode] varchar(200) NULL,
+    [cskKind] varchar(200) NULL,
+    [cskStatus] varchar(200) NULL,
+    [cskUnitPassFlag] varchar(200) NULL,
+    [cskUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashKindUserPass] (
+    [cupCskUser] nvarchar(400) NULL,
+    [cupKind] varchar(200) NULL,
+    [cupPassUser] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [cashMain] (
     [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
     [ModifyDTime] datetime NULL,
     [ModifyUser] nvarchar(400) NULL,
+    [csmBatchNo] varchar(200) NULL,
     [csmCnt] smallint NULL,
     [csmEDate] datetime NULL,
     [csmInDate] datetime NULL,
@@ -1876,14 +1915,23 @@ CREATE TABLE [cashMain] (
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
+    [csmPayDate] datetime NULL,
     [csmSDate] datetime NULL,
     [csmYear] smallint NULL
 )
 GO
 CREATE TABLE [cashMain1] (
+    [CreateDTime] datetime NULL,
+    [CreateUser] nvarchar(400) NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL,
     [csmBatchNo] varchar(200) NULL,
+    [csmCnt] smallint NULL,
     [csmEDate] datetime NULL,
+    [csmInDate] datetime NULL,
     [csmInFlag] varchar(200) NULL,
+    [csmInMoney] money NULL,
+    [csmKind] varchar(200) NULL,
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
@@ -1938,6 +1986,8 @@ CREATE TABLE [cashMain2] (
 )
 GO
 CREATE TABLE [cashOrderNo] (
+    [cnOrderBatchNo] varchar(200) NULL,
+    [cnOrderNo] int NULL,
     [cnPhase] varchar(200) NULL,
     [cnYear] smallint NULL,
     [csCode] varchar(200) NULL,
@@ -1956,11 +2006,21 @@ CREATE TABLE [cashPayName] (
 GO
 CREATE TABLE [cashPayName1] (
     [CreateDTime] datetime NULL,
-    [acmKidNum] varchar(200) NULL,
-    [acmNo] int NULL,
-    [acmYear] smallint NULL,
+    [CreateUser] nvarchar(400) NULL,
+    [csmAccNo] varchar(200) NULL,
+    [csmAmount] money NULL,
     [csmBatchNo] varchar(200) NULL,
+    [csmBillAmount] money NULL,
+    [csmBillDate] datetime NULL,
+    [csmBillFlag] varchar(200) NULL,
+    [csmCount] smallint NULL,
+    [csmDate] datetime NULL,
+    [csmFee] money NULL,
     [csmMainNo] int NULL,
+    [csmNo] smallint NULL,
+    [csmPayNameDesc] nvarchar(400) NULL,
+    [csmPayNameKind] varchar(200) NULL,
+    [csmUser] nvarchar(400) NULL,
     [csmYear] smallint NULL
 )
 GO
@@ -1979,7 +2039,7 @@ CREATE TABLE [cashPayNameList] (
     [acvSubNo1] smallint NULL,
     [csmAccountID] varchar(200) NULL,
     [csmAccountName] nvarchar(400) NULL,
-    [csmAccountNo] int NULL,
+    [csmAccountNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBankName] nvarchar(400) NULL,
     [csmBankNo] varchar(200) NULL,
@@ -2012,9 +2072,13 @@ CREATE TABLE [cashPayNameList1] (
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
     [acvSubNo1] smallint NULL,
+    [csmAccMainNo] int NULL,
+    [csmAccPayeeOrderNo] int NULL,
+    [csmAccVouKind] varchar(200) NULL,
+    [csmAccYear] smallint NULL,
     [csmAccountID] varchar(200) NULL,
     [csmAccountName] nvarchar(400) NULL,
-    [csmAccountNo] int NULL,
+    [csmAccountNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBankName] nvarchar(400) NULL,
     [csmBankNo] varchar(200) NULL,
@@ -2023,6 +2087,7 @@ CREATE TABLE [cashPayNameList1] (
     [csmCheckNo] int NULL,
     [csmDNo] int NULL,
     [csmEMail] varchar(200) NULL,
+    [csmEMailSendDate] datetime NULL,
     [csmEmpNum] varchar(200) NULL,
     [csmFee] varchar(200) NULL,
     [csmMainNo] int NULL,
@@ -2031,14 +2096,53 @@ CREATE TABLE [cashPayNameList1] (
     [csmPayKind] varchar(200) NULL,
     [csmPayMemo] nvarchar(400) NULL,
     [csmPayName] nvarchar(400) NULL,
+    [csmPaySubMemo] nvarchar(400) NULL,
     [csmYear] smallint NULL,
     [payCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [cashRePay] (
+    [crpDate] datetime NULL,
+    [crpExpectReturnDate] datetime NULL,
+    [crpMemo] nvarchar(400) NULL,
+    [crpMoney] money NULL,
+    [crpNo] smallint NULL,
+    [crpRpDate] datetime NULL,
+    [crpRpMemo] nvarchar(400) NULL,
+    [crpRpMoney] money NULL,
+    [crpUserNo] varchar(200) NULL,
+    [crpYear] smallint NULL
+)
+GO
+CREATE TABLE [cashRePayDtl] (
+    [crdMemo] nvarchar(400) NULL,
+    [crdMoney] money NULL,
+    [crpNo] smallint NULL,
+    [crpYear] smallint NULL
+)
+GO
+CREATE TABLE [cashRoster] (
+    [crCode] varchar(200) NULL,
+    [crName] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashRosterList] (
+    [crCode] varchar(200) NULL,
+    [crlDeptCode] varchar(200) NULL,
+    [crlInFlag] varchar(200) NULL,
+    [crlUserName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [cashSort] (
     [csCode] varchar(200) NULL,
     [csName] nvarchar(400) NULL,
     [csNote] varchar(200) NULL
+)
+GO
+CREATE TABLE [cashSortUser] (
+    [csCode] varchar(200) NULL,
+    [csuKind] varchar(200) NULL,
+    [csuPassUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [chkActBgtCode] (
@@ -3916,7 +4020,13 @@ CREATE TABLE [vw_basPayBank] (
     [paydBankSubNo] int NULL,
     [paydDepOfID] varchar(200) NULL,
     [paydDepositor] varchar(200) NULL,
-    [paydDepositorNo] int NULL
+    [paydDepositorNo] varchar(200) NULL
+)
+GO
+CREATE TABLE [vw_basPayName] (
+    [PayName] nvarchar(400) NULL,
+    [payCode] varchar(200) NULL,
+    [payEMail] varchar(200) NULL
 )
 GO
 -- The decided grant items (approved decisions) with what the inspection lists show of them: the
