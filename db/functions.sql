@@ -95,6 +95,44 @@ BEGIN
     RETURN ''
 END
 GO
+-- The budget of travel-plan approvals (056 TrlCodeMaintain01, "original budget + transfers"): the
+-- sum of the bgtTrlBudget lines of kind 3 (original budget) and 4 (transfer) of trip plan
+-- @plnTrlPlanCode and approval @plnTrlAppCode (NULL keeps every value) whose outlay year (the
+-- budget year where none is set) is @codCodeVer, else @acmYear, plus @parMoney.
+CREATE FUNCTION dbo.fn_GetTrlPlanAppBudgetDTSum (@acmYear int = NULL, @plnTrlAppCode int = NULL, @codCodeVer int = NULL, @plnTrlPlanCode varchar(200) = NULL, @parMoney money = 0)
+RETURNS money
+AS
+BEGIN
+    DECLARE @year int, @budget money
+    SET @year = ISNULL(@codCodeVer, @acmYear)
+    SELECT @budget = ISNULL(SUM(B.bgtMoney), 0) + ISNULL(@parMoney, 0)
+      FROM bgtTrlBudget B
+     WHERE B.bgtKind IN ('3', '4')
+       AND ISNULL(B.bgtOutlayYear, B.bgtYear) = @year
+       AND (B.bgtTrlPlanCode = @plnTrlPlanCode OR @plnTrlPlanCode IS NULL)
+       AND (B.bgtTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+    RETURN @budget
+END
+GO
+-- The money drawn on travel-plan approvals (056 TrlCodeMaintain01, "countersigned"): the sum of
+-- the cases (actMain) of year @acmYear drawn on the approvals (actPlanApproval) of that year with
+-- code @plnTrlAppCode, code version @codCodeVer (the year where none is set) and trip plan
+-- @plnTrlPlanCode, plus @parMoney (an amount about to be drawn). A NULL argument keeps every value.
+CREATE FUNCTION dbo.fn_GetTrlPlanAppPayDTSum (@acmYear int = NULL, @plnTrlAppCode int = NULL, @codCodeVer int = NULL, @plnTrlPlanCode varchar(200) = NULL, @parMoney money = 0)
+RETURNS money
+AS
+BEGIN
+    DECLARE @used money
+    SELECT @used = ISNULL(SUM(M.acmMoney), 0) + ISNULL(@parMoney, 0)
+      FROM actMain M
+      JOIN actPlanApproval A ON A.acmYear = M.acmYear AND A.plnTrlAppCode = M.acmTrlAppCode
+     WHERE (M.acmYear = @acmYear OR @acmYear IS NULL)
+       AND (A.plnTrlAppCode = CONVERT(varchar(200), @plnTrlAppCode) OR @plnTrlAppCode IS NULL)
+       AND (ISNULL(A.codCodeVer, A.acmYear) = @codCodeVer OR @codCodeVer IS NULL)
+       AND (A.plnTrlPlanCode = @plnTrlPlanCode OR @plnTrlPlanCode IS NULL)
+    RETURN @used
+END
+GO
 -- The pieces of @str between the separators @sep, numbered from 1 in sno; an empty last piece (a
 -- trailing separator) is left out, and a NULL string gives no rows.
 CREATE FUNCTION dbo.fn_slip_str (@str nvarchar(4000), @sep nvarchar(10))
