@@ -423,13 +423,15 @@ GO
 -- The money movements of each grant item of year @cysalinYear, summed: expense (費用), refunds of
 -- payments (核銷繳回金額) and of prepayments (預撥繳回金額) and both (繳回金額), estimates (估列金額),
 -- the estimates offset by payments (估列沖銷金額) or written back as overestimated (估列高估沖銷金額),
--- prepayments (預撥金額) and the prepayments offset by payments (預撥沖銷金額); of passed records only.
--- A movement counts on its voucher's pass date when @isExchNo is '1' (then only movements with a
--- voucher count), else on its own date (the payment's or prepayment's mark date, the receipt,
--- estimate or write-back date), between @SDate and @EDate (NULL: open). The items are narrowed to
--- the outlay year @cysalinOutlayYear, the plans under @PlanCode, the outlay codes under
--- @OutlayCode and the case kind @CaseKind (NULL keeps all); @cysalinIsAudit other than '1' leaves
--- out the items whose inspection is audited (cysalinAuditFlag '1').
+-- prepayments (預撥金額), the prepayments offset by payments (預撥沖銷金額) and the cash paid (付現);
+-- of passed records only. A movement counts on its voucher's pass date when @isExchNo is '1' (then
+-- only movements with a voucher count), else on its own date (the payment's or prepayment's mark
+-- date, the receipt, estimate or write-back date). The sums take the movements up to @EDate (NULL:
+-- open); the period's prepayments, cash and refunds (期間預撥金額, 期間付現, 期間繳回金額) those from
+-- @SDate on (NULL: open) as well; 日期 is the latest movement's date, 繳回日期 the latest refund's.
+-- The items are narrowed to the outlay year @cysalinOutlayYear, the plans under @PlanCode, the
+-- outlay codes under @OutlayCode and the case kind @CaseKind (NULL keeps all); @cysalinIsAudit
+-- other than '1' leaves out the items whose inspection is audited (cysalinAuditFlag '1').
 CREATE FUNCTION dbo.fn_GetMixDT (@cysalinYear smallint, @cysalinOutlayYear smallint, @PlanCode varchar(200), @OutlayCode varchar(200)
     , @SDate datetime, @EDate datetime, @CaseKind varchar(1), @isExchNo varchar(1), @cysalinIsAudit varchar(1))
 RETURNS TABLE
@@ -441,36 +443,41 @@ SELECT DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo
     , SUM(M.費用) AS 費用, SUM(M.核銷繳回金額) AS 核銷繳回金額, SUM(M.預撥繳回金額) AS 預撥繳回金額
     , SUM(M.核銷繳回金額 + M.預撥繳回金額) AS 繳回金額
     , SUM(M.估列金額) AS 估列金額, SUM(M.估列沖銷金額) AS 估列沖銷金額, SUM(M.估列高估沖銷金額) AS 估列高估沖銷金額
-    , SUM(M.預撥金額) AS 預撥金額, SUM(M.預撥沖銷金額) AS 預撥沖銷金額
+    , SUM(M.預撥金額) AS 預撥金額, SUM(M.預撥沖銷金額) AS 預撥沖銷金額, SUM(M.付現) AS 付現
+    , SUM(CASE WHEN M.日期 >= @SDate OR @SDate IS NULL THEN M.預撥金額 ELSE 0 END) AS 期間預撥金額
+    , SUM(CASE WHEN M.日期 >= @SDate OR @SDate IS NULL THEN M.付現 ELSE 0 END) AS 期間付現
+    , SUM(CASE WHEN M.日期 >= @SDate OR @SDate IS NULL THEN M.核銷繳回金額 + M.預撥繳回金額 ELSE 0 END) AS 期間繳回金額
+    , MAX(M.日期) AS 日期
+    , MAX(CASE WHEN M.核銷繳回金額 + M.預撥繳回金額 <> 0 THEN M.日期 END) AS 繳回日期
   FROM (
         SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
             , cysalinFee AS 費用, 0 AS 核銷繳回金額, 0 AS 預撥繳回金額, 0 AS 估列金額, cysalinEstimateMoney AS 估列沖銷金額
-            , 0 AS 估列高估沖銷金額, 0 AS 預撥金額, cysalinPreMoney AS 預撥沖銷金額
+            , 0 AS 估列高估沖銷金額, 0 AS 預撥金額, cysalinPreMoney AS 預撥沖銷金額, cysalinCash AS 付現
             , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END AS 日期
           FROM dbo.fn_GetCysalinPayDT(@cysalinYear, '1')
         UNION ALL
         SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
-            , 0, cysalinReceiveMoney, 0, 0, 0, 0, 0, 0
+            , 0, cysalinReceiveMoney, 0, 0, 0, 0, 0, 0, 0
             , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinReceiveDate END
           FROM dbo.fn_GetCysalinReceiptForPayDT(@cysalinYear, '1')
         UNION ALL
         SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
-            , 0, 0, cysalinReceiveMoney, 0, 0, 0, 0, 0
+            , 0, 0, cysalinReceiveMoney, 0, 0, 0, 0, 0, 0
             , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinReceiveDate END
           FROM dbo.fn_GetCysalinReceiptForPrePayDT(@cysalinYear, '1')
         UNION ALL
         SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
-            , 0, 0, 0, 估列金額, 0, 0, 0, 0
+            , 0, 0, 0, 估列金額, 0, 0, 0, 0, 0
             , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinEstimateDate END
           FROM dbo.fn_GetCysalinEstimateDT(@cysalinYear, NULL, '1')
         UNION ALL
         SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
-            , 0, 0, 0, 0, 0, cysalinEstiOverAgainstMoney, 0, 0
+            , 0, 0, 0, 0, 0, cysalinEstiOverAgainstMoney, 0, 0, 0
             , CASE WHEN @isExchNo = '1' THEN tran_F_PassDate ELSE cysalinEstiOverAgainstDate END
           FROM dbo.fn_GetCysalinEstimateOverAgainstDT(@cysalinYear, NULL, '1')
         UNION ALL
         SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq
-            , 0, 0, 0, 0, 0, 0, 預撥金額合計, 0
+            , 0, 0, 0, 0, 0, 0, 預撥金額合計, 0, 0
             , CASE WHEN @isExchNo = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END
           FROM dbo.fn_GetCysalinPrePayDT(@cysalinYear, '1')
        ) M
@@ -480,7 +487,7 @@ SELECT DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo
   LEFT JOIN cysalinApplyDtl AD ON AD.cysalinYear = DD.cysalinYear AND AD.cysalinApplyNo = DD.cysalinApplyNo AND AD.cysalinApplySeq = DD.cysalinApplySeq
   LEFT JOIN cysalinInspect I ON I.cysalinYear = DD.cysalinYear AND I.cysalinApplyNo = DD.cysalinApplyNo AND I.cysalinApplySeq = DD.cysalinApplySeq
        AND I.cysalinDecideNo = DD.cysalinDecideNo AND I.cysalinDecideSeq = DD.cysalinDecideSeq
- WHERE M.日期 IS NOT NULL AND (M.日期 >= @SDate OR @SDate IS NULL) AND (M.日期 <= @EDate OR @EDate IS NULL)
+ WHERE M.日期 IS NOT NULL AND (M.日期 <= @EDate OR @EDate IS NULL)
    AND (DD.cysalinOutlayYear = @cysalinOutlayYear OR @cysalinOutlayYear IS NULL)
    AND (COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode) LIKE @PlanCode + '%' OR @PlanCode IS NULL)
    AND (DD.cysalinOutlayCode LIKE @OutlayCode + '%' OR @OutlayCode IS NULL)
@@ -488,6 +495,62 @@ SELECT DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo
    AND (@cysalinIsAudit = '1' OR ISNULL(I.cysalinAuditFlag, '') <> '1')
  GROUP BY DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo, DD.cysalinDecideSeq
     , DD.cysalinOutlayYear, COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode), DD.cysalinOutlayCode, DD.briraViaNo, DD.briraViaName
+GO
+-- The vouchers of each grant item that fn_GetMixDT gives for the same arguments (its case kind
+-- left open; @PassFlag as its @isExchNo): the dates (ROC yyy/MM/dd, cysalinMarkDate) and numbers
+-- (cysalinExchNo) of the vouchers of its passed prepayments and payments dated (as fn_GetMixDT
+-- dates them) from @SDate to @EDate, and the numbers of the vouchers of the payments that offset a
+-- prepayment (沖轉, cysalinExchNo1); each list in voucher order, every entry followed by ',';
+-- NULL when there is none.
+CREATE FUNCTION dbo.fn_GetVoucherMergeDT (@cysalinYear smallint, @cysalinOutlayYear smallint, @PlanCode varchar(200), @OutlayCode varchar(200)
+    , @SDate datetime, @EDate datetime, @PassFlag varchar(1), @cysalinIsAudit varchar(1))
+RETURNS TABLE
+AS
+RETURN
+WITH V AS (
+    SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinExchNo, 0 AS 沖轉
+        , CASE WHEN @PassFlag = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END AS 日期
+      FROM dbo.fn_GetCysalinPrePayDT(@cysalinYear, '1')
+    UNION ALL
+    SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinExchNo
+        , CASE WHEN cysalinPreMoney <> 0 THEN 1 ELSE 0 END
+        , CASE WHEN @PassFlag = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END
+      FROM dbo.fn_GetCysalinPayDT(@cysalinYear, '1')
+)
+SELECT I.cysalinYear, I.cysalinApplyNo, I.cysalinApplySeq, I.cysalinDecideNo, I.cysalinDecideSeq
+    , I.cysalinOutlayYear, I.cysalinPlanCode, I.cysalinOutlayCode, I.briraViaNo, I.briraViaName
+    , (SELECT dbo.WDateToCDate(V.日期) + ',' FROM V
+        WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
+          AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
+          AND V.cysalinExchNo IS NOT NULL AND (V.日期 >= @SDate OR @SDate IS NULL) AND (V.日期 <= @EDate OR @EDate IS NULL)
+        ORDER BY V.cysalinExchNo FOR XML PATH('')) AS cysalinMarkDate
+    , (SELECT CONVERT(varchar(20), V.cysalinExchNo) + ',' FROM V
+        WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
+          AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
+          AND V.cysalinExchNo IS NOT NULL AND (V.日期 >= @SDate OR @SDate IS NULL) AND (V.日期 <= @EDate OR @EDate IS NULL)
+        ORDER BY V.cysalinExchNo FOR XML PATH('')) AS cysalinExchNo
+    , (SELECT CONVERT(varchar(20), V.cysalinExchNo) + ',' FROM V
+        WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
+          AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
+          AND V.cysalinExchNo IS NOT NULL AND V.沖轉 = 1 AND (V.日期 >= @SDate OR @SDate IS NULL) AND (V.日期 <= @EDate OR @EDate IS NULL)
+        ORDER BY V.cysalinExchNo FOR XML PATH('')) AS cysalinExchNo1
+  FROM dbo.fn_GetMixDT(@cysalinYear, @cysalinOutlayYear, @PlanCode, @OutlayCode, @SDate, @EDate, NULL, @PassFlag, @cysalinIsAudit) I
+GO
+-- The money kept (保留數) from grant item @cysalinDecideSeq of case @cysalinApplyWordNum of year
+-- @cysalinYear: what the next year decided on the items carried over from it (cysalinTransfer);
+-- 0 when none was.
+CREATE FUNCTION dbo.fn_GetReserveMoney (@cysalinYear smallint, @cysalinApplyWordNum varchar(200), @cysalinDecideSeq smallint)
+RETURNS money
+AS
+BEGIN
+    DECLARE @money money
+    SELECT @money = ISNULL(SUM(DD.cysalinMoney), 0)
+      FROM cysalinTransfer T
+      JOIN cysalinDecideDtl DD ON DD.cysalinYear = T.cysalinNewYear AND DD.cysalinApplyNo = T.cysalinNewApplyNo
+           AND DD.cysalinApplySeq = T.cysalinNewApplySeq AND DD.cysalinDecideNo = T.cysalinNewDecideNo AND DD.cysalinDecideSeq = T.cysalinNewDecideSeq
+     WHERE T.cysalinOldYear = @cysalinYear AND T.cysalinOldApplyWordNum = @cysalinApplyWordNum AND T.cysalinOldDecideSeq = @cysalinDecideSeq
+    RETURN @money
+END
 GO
 -- The vouchers of one grant item's passed (@cysalinPassFlag) payments, and with @Kind
 -- 'PayAndEstimate' also of its estimates: their numbers (@Field 'cysalinExchNo') or their pass

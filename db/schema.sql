@@ -2731,6 +2731,14 @@ CREATE TABLE [cysalinInspect] (
     [cysalinYear] smallint NULL
 )
 GO
+CREATE TABLE [cysalinMemo] (
+    [cysalinAliasNo] varchar(200) NULL,
+    [cysalinMemoName] nvarchar(400) NULL,
+    [cysalinMemoNo] int NULL,
+    [cysalinType] varchar(200) NULL,
+    [cysalinYear] smallint NULL
+)
+GO
 CREATE TABLE [cysalinPay] (
     [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
@@ -3148,7 +3156,10 @@ GO
 CREATE TABLE [fileDetail] (
     [fimPK] varchar(200) NULL,
     [fidName] nvarchar(400) NULL,
-    [fidExtension] varchar(200) NULL
+    [fidExtension] varchar(200) NULL,
+    [fidCreateDTime] datetime NULL,
+    [fidDNo] varchar(200) NULL,
+    [fidLength] int NULL
 )
 GO
 CREATE TABLE [GBA2_ActTran] (
@@ -3863,11 +3874,27 @@ CREATE TABLE [Tagtmvoucherrec] (
 )
 GO
 CREATE TABLE [tsbficEntrustPara] (
+    [AbroadMoney] money NULL,
+    [BeforeLastYSubMoney] money NULL,
+    [CloseDate] datetime NULL,
+    [ContinuteCause] nvarchar(400) NULL,
     [ContractBDate] datetime NULL,
     [ContractDate] datetime NULL,
     [ContractEDate] datetime NULL,
     [ContractMoney] money NULL,
+    [DirectEntrustCause] nvarchar(400) NULL,
+    [EntrustSelectMode] varchar(200) NULL,
+    [ExcuteEffects] nvarchar(400) NULL,
+    [ExpenseDocKind] varchar(200) NULL,
+    [LastYSubMoney] money NULL,
+    [MutiPlanMode] varchar(200) NULL,
+    [OverContractDateCause] nvarchar(400) NULL,
+    [OverFinishDateCause] nvarchar(400) NULL,
     [PlanBDate] datetime NULL,
+    [PlanEDate] datetime NULL,
+    [SelectProcessMode] nvarchar(400) NULL,
+    [UnContractCause] nvarchar(400) NULL,
+    [attachFilesCode] varchar(200) NULL,
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
@@ -3875,10 +3902,51 @@ CREATE TABLE [tsbficEntrustPara] (
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinYear] smallint NULL,
     [inspect] varchar(200) NULL,
-    [isCheckattachFilesCode] varchar(200) NULL
+    [isAbroadExcutePlan] varchar(200) NULL,
+    [isAbroadReport] varchar(200) NULL,
+    [isApplyInspect] varchar(200) NULL,
+    [isAuth] varchar(200) NULL,
+    [isBenefitFlag] varchar(200) NULL,
+    [isCheck] varchar(200) NULL,
+    [isCheckMemo] nvarchar(400) NULL,
+    [isCheckattachFilesCode] varchar(200) NULL,
+    [isClose] varchar(200) NULL,
+    [isFinishMutiPlan] varchar(200) NULL,
+    [isGov] varchar(200) NULL,
+    [isGovCause] nvarchar(400) NULL,
+    [isJudge] varchar(200) NULL,
+    [isJudgeCause] nvarchar(400) NULL,
+    [isMutiPlan] varchar(200) NULL,
+    [isPayAbroadExpenses] varchar(200) NULL,
+    [isProc] varchar(200) NULL,
+    [isProcCause] nvarchar(400) NULL,
+    [isReachBenefit] varchar(200) NULL,
+    [isReport] varchar(200) NULL,
+    [isReportCause] nvarchar(400) NULL,
+    [isThreeYSamePlan] varchar(200) NULL,
+    [isUnContractMoney] varchar(200) NULL,
+    [unfinishCause] nvarchar(400) NULL,
+    [unfinishMemo] nvarchar(400) NULL,
+    [unfinishMoney] money NULL
 )
 GO
 CREATE TABLE [tsbficSubisdyPara] (
+    [AbroadMoney] money NULL,
+    [BeforeLastYSubMoney] money NULL,
+    [BgtSubisdyCause] nvarchar(400) NULL,
+    [CloseDate] datetime NULL,
+    [ContinuteCause] nvarchar(400) NULL,
+    [ContractBDate] datetime NULL,
+    [ContractDate] datetime NULL,
+    [ContractEDate] datetime NULL,
+    [ContractMoney] money NULL,
+    [ExcuteEffects] nvarchar(400) NULL,
+    [ExpenseDocCancelMode] varchar(200) NULL,
+    [ExpenseDocKind] varchar(200) NULL,
+    [LastYSubMoney] money NULL,
+    [MutiPlanMode] varchar(200) NULL,
+    [SelectProcessMode] nvarchar(400) NULL,
+    [SubisdySelectMode] varchar(200) NULL,
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
@@ -3886,7 +3954,27 @@ CREATE TABLE [tsbficSubisdyPara] (
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinYear] smallint NULL,
     [inspect] varchar(200) NULL,
-    [isCheckattachFilesCode] varchar(200) NULL
+    [isAbroadExcutePlan] varchar(200) NULL,
+    [isAbroadReport] varchar(200) NULL,
+    [isAssess] varchar(200) NULL,
+    [isBenefitFlag] varchar(200) NULL,
+    [isBgt] varchar(200) NULL,
+    [isBgtMemo] nvarchar(400) NULL,
+    [isBgtProved] varchar(200) NULL,
+    [isCheck] varchar(200) NULL,
+    [isCheckMemo] nvarchar(400) NULL,
+    [isCheckattachFilesCode] varchar(200) NULL,
+    [isClose] varchar(200) NULL,
+    [isFinish] varchar(200) NULL,
+    [isFinishMutiPlan] varchar(200) NULL,
+    [isMutiPlan] varchar(200) NULL,
+    [isPayAbroadExpenses] varchar(200) NULL,
+    [isReachBenefit] varchar(200) NULL,
+    [isStandard] varchar(200) NULL,
+    [isThreeYSamePlan] varchar(200) NULL,
+    [unfinishCause] nvarchar(400) NULL,
+    [unfinishMemo] nvarchar(400) NULL,
+    [unfinishMoney] money NULL
 )
 GO
 CREATE TABLE [vw_basPayBank] (
@@ -4033,12 +4121,3 @@ CREATE TABLE [部門名稱] (
 )
 
 GO
--- The workflow server's database, reached as BPMDB.dbo.X.
-CREATE DATABASE BPMDB
-GO
-USE BPMDB
-GO
-CREATE TABLE [BPMSysUsers] (
-    [Account] varchar(200) NULL,
-    [Office] nvarchar(400) NULL
-)

@@ -256,7 +256,7 @@ LEFT JOIN
 				T.cysalinMarkDate,
 				T.cysalinExchNo,
 				T.cysalinExchNo1
-		FROM dbo.fn_GetMixDT(@cysalinYear, NULL, '3', '0251', @SDate, @EDate, @PassFlag, @cysalinIsAudit) A
+		FROM dbo.fn_GetMixDT(@cysalinYear, NULL, '3', '0251', @SDate, @EDate, NULL, @PassFlag, @cysalinIsAudit) A
             INNER JOIN @tmpExch T 
             ON T.cysalinYear = A.cysalinYear
 			    AND T.cysalinApplyNo = A.cysalinApplyNo AND T.cysalinApplySeq = A.cysalinApplySeq

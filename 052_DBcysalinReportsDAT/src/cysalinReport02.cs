@@ -339,7 +339,7 @@ left join
 						T.cysalinExchNo,
 						T.cysalinExchNo1
 				FROM
-					dbo.fn_GetMixDT(@cysalinYear, NULL, '3', '04', @SDate, @EDate, @PassFlag, @cysalinIsAudit) A
+					dbo.fn_GetMixDT(@cysalinYear, NULL, '3', '04', @SDate, @EDate, NULL, @PassFlag, @cysalinIsAudit) A
 					INNER JOIN @tmpExch T
 						ON T.cysalinYear = A.cysalinYear
 							AND T.cysalinApplyNo = A.cysalinApplyNo AND T.cysalinApplySeq = A.cysalinApplySeq
@@ -654,7 +654,7 @@ from
 							T.cysalinExchNo,
 							T.cysalinExchNo1
 					FROM
-						dbo.fn_GetMixDT(@cysalinYear, NULL, '3', '04', @SDate, @EDate, @PassFlag, @cysalinIsAudit) A
+						dbo.fn_GetMixDT(@cysalinYear, NULL, '3', '04', @SDate, @EDate, NULL, @PassFlag, @cysalinIsAudit) A
 						INNER JOIN @tmpExch T
 							ON T.cysalinYear = A.cysalinYear
 								AND T.cysalinApplyNo = A.cysalinApplyNo AND T.cysalinApplySeq = A.cysalinApplySeq

@@ -111,7 +111,7 @@ FROM
             B.cysalinExchNo,
             B.cysalinExchNo1,
             A.*
-		FROM [dbo].[fn_GetMixDT](@cysalinYear, NULL, '3', '04', @cysalinSDate, @cysalinEDate, '1', @cysalinIsAudit) A
+		FROM [dbo].[fn_GetMixDT](@cysalinYear, NULL, '3', '04', @cysalinSDate, @cysalinEDate, NULL, '1', @cysalinIsAudit) A
             INNER JOIN @tmpExch B
                 ON B.cysalinYear = A.cysalinYear
                 AND B.cysalinApplyNo = A.cysalinApplyNo AND B.cysalinApplySeq = A.cysalinApplySeq
