@@ -500,41 +500,46 @@ GO
 -- left open; @PassFlag as its @isExchNo): the dates (ROC yyy/MM/dd, cysalinMarkDate) and numbers
 -- (cysalinExchNo) of the vouchers of its passed prepayments and payments dated (as fn_GetMixDT
 -- dates them) from @SDate to @EDate, and the numbers of the vouchers of the payments that offset a
--- prepayment (沖轉, cysalinExchNo1); each list in voucher order, every entry followed by ',';
--- NULL when there is none.
+-- prepayment (沖轉, cysalinExchNo1); each list in date order, every entry followed by ','; NULL
+-- when there is none.
 CREATE FUNCTION dbo.fn_GetVoucherMergeDT (@cysalinYear smallint, @cysalinOutlayYear smallint, @PlanCode varchar(200), @OutlayCode varchar(200)
     , @SDate datetime, @EDate datetime, @PassFlag varchar(1), @cysalinIsAudit varchar(1))
-RETURNS TABLE
+RETURNS @Exch TABLE (cysalinYear smallint, cysalinApplyNo int, cysalinApplySeq int, cysalinDecideNo int, cysalinDecideSeq smallint
+    , cysalinOutlayYear smallint, cysalinPlanCode varchar(30), cysalinOutlayCode nvarchar(30), briraViaNo varchar(30), briraViaName nvarchar(50)
+    , cysalinMarkDate varchar(500), cysalinExchNo varchar(500), cysalinExchNo1 varchar(500))
 AS
-RETURN
-WITH V AS (
-    SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinExchNo, 0 AS 沖轉
-        , CASE WHEN @PassFlag = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END AS 日期
+BEGIN
+    DECLARE @V TABLE (cysalinYear smallint, cysalinApplyNo int, cysalinApplySeq smallint, cysalinDecideNo int, cysalinDecideSeq smallint
+        , cysalinExchNo int, 沖轉 int, 日期 datetime)
+    INSERT INTO @V
+    SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinExchNo, 0
+        , CASE WHEN @PassFlag = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END
       FROM dbo.fn_GetCysalinPrePayDT(@cysalinYear, '1')
     UNION ALL
     SELECT cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinExchNo
         , CASE WHEN cysalinPreMoney <> 0 THEN 1 ELSE 0 END
         , CASE WHEN @PassFlag = '1' THEN cysalinExchPassDate ELSE cysalinMarkDate END
       FROM dbo.fn_GetCysalinPayDT(@cysalinYear, '1')
-)
-SELECT I.cysalinYear, I.cysalinApplyNo, I.cysalinApplySeq, I.cysalinDecideNo, I.cysalinDecideSeq
-    , I.cysalinOutlayYear, I.cysalinPlanCode, I.cysalinOutlayCode, I.briraViaNo, I.briraViaName
-    , (SELECT dbo.WDateToCDate(V.日期) + ',' FROM V
-        WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
-          AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
-          AND V.cysalinExchNo IS NOT NULL AND (V.日期 >= @SDate OR @SDate IS NULL) AND (V.日期 <= @EDate OR @EDate IS NULL)
-        ORDER BY V.cysalinExchNo FOR XML PATH('')) AS cysalinMarkDate
-    , (SELECT CONVERT(varchar(20), V.cysalinExchNo) + ',' FROM V
-        WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
-          AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
-          AND V.cysalinExchNo IS NOT NULL AND (V.日期 >= @SDate OR @SDate IS NULL) AND (V.日期 <= @EDate OR @EDate IS NULL)
-        ORDER BY V.cysalinExchNo FOR XML PATH('')) AS cysalinExchNo
-    , (SELECT CONVERT(varchar(20), V.cysalinExchNo) + ',' FROM V
-        WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
-          AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
-          AND V.cysalinExchNo IS NOT NULL AND V.沖轉 = 1 AND (V.日期 >= @SDate OR @SDate IS NULL) AND (V.日期 <= @EDate OR @EDate IS NULL)
-        ORDER BY V.cysalinExchNo FOR XML PATH('')) AS cysalinExchNo1
-  FROM dbo.fn_GetMixDT(@cysalinYear, @cysalinOutlayYear, @PlanCode, @OutlayCode, @SDate, @EDate, NULL, @PassFlag, @cysalinIsAudit) I
+    DELETE FROM @V WHERE cysalinExchNo IS NULL OR 日期 IS NULL OR 日期 < ISNULL(@SDate, 日期) OR 日期 > ISNULL(@EDate, 日期)
+
+    INSERT INTO @Exch
+    SELECT I.cysalinYear, I.cysalinApplyNo, I.cysalinApplySeq, I.cysalinDecideNo, I.cysalinDecideSeq
+        , I.cysalinOutlayYear, I.cysalinPlanCode, I.cysalinOutlayCode, I.briraViaNo, I.briraViaName
+        , (SELECT dbo.WDateToCDate(V.日期) + ',' FROM @V V
+            WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
+              AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
+            ORDER BY V.日期, V.cysalinExchNo FOR XML PATH(''))
+        , (SELECT CONVERT(varchar(20), V.cysalinExchNo) + ',' FROM @V V
+            WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
+              AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq
+            ORDER BY V.日期, V.cysalinExchNo FOR XML PATH(''))
+        , (SELECT CONVERT(varchar(20), V.cysalinExchNo) + ',' FROM @V V
+            WHERE V.cysalinYear = I.cysalinYear AND V.cysalinApplyNo = I.cysalinApplyNo AND V.cysalinApplySeq = I.cysalinApplySeq
+              AND V.cysalinDecideNo = I.cysalinDecideNo AND V.cysalinDecideSeq = I.cysalinDecideSeq AND V.沖轉 = 1
+            ORDER BY V.日期, V.cysalinExchNo FOR XML PATH(''))
+      FROM dbo.fn_GetMixDT(@cysalinYear, @cysalinOutlayYear, @PlanCode, @OutlayCode, @SDate, @EDate, NULL, @PassFlag, @cysalinIsAudit) I
+    RETURN
+END
 GO
 -- The money kept (保留數) from grant item @cysalinDecideSeq of case @cysalinApplyWordNum of year
 -- @cysalinYear: what the next year decided on the items carried over from it (cysalinTransfer);

@@ -313,7 +313,7 @@ group by G.科目分支, G.分支計畫代碼, G.受補助單位, G.摘要, G.br
                 if (pSearchValue.ContainsKey(keyName) && !string.IsNullOrEmpty(pSearchValue[keyName]))
                 {
                     // Substring match on the plan code.
-                    filterSQL += "AND A.分項計畫代碼 LIKE '%' + @cysalinPlanCode + '%' " + Environment.NewLine;
+                    filterSQL += "AND A.分支計畫代碼 LIKE '%' + @cysalinPlanCode + '%' " + Environment.NewLine;
                     pParas.Add(new SqlParameter("@cysalinPlanCode", pSearchValue[keyName]));
                 }
             }

@@ -308,12 +308,11 @@ group by G.科目分支, G.分支計畫代碼, G.受委辦單位, G.摘要, G.br
                     pParameters.Add(new SqlParameter("@cysalinCityName", pSearchValue[lit]));
                 }
 
-                // The key is cysalinPlanCode and the parameter keeps that name, but the condition is
-                // written against a different column name.
+                // The key is cysalinPlanCode; the condition is on the branch plan code.
                 lit = "cysalinPlanCode";
                 if (pSearchValue.ContainsKey(lit) && !string.IsNullOrEmpty(pSearchValue[lit]))
                 {
-                    strFilter += "AND A.分項計畫代碼 LIKE '%' + @cysalinPlanCode + '%' " + Environment.NewLine;
+                    strFilter += "AND A.分支計畫代碼 LIKE '%' + @cysalinPlanCode + '%' " + Environment.NewLine;
                     pParameters.Add(new SqlParameter("@cysalinPlanCode", pSearchValue[lit]));
                 }
             }

@@ -58,6 +58,75 @@ namespace BackEnd.CsTests
             }
         }
 
+        static void Grant(int applyNo, string name, int payee, string outlay, decimal money, decimal? contract, DateTime decided, DateTime contracted)
+        {
+            Db.Exec("INSERT INTO cysalinApply (cysalinYear, cysalinApplyNo, cysalinApplyWordNum, cysalinTrustSubsidyName, cysalinPlanCode, cysalinBgtYear) VALUES (114, @p0, @p1, @p2, '35201', 114)", applyNo, "C" + applyNo, name);
+            Db.Exec("INSERT INTO cysalinApplyDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinBgtYear, cysalinOutlayYear, cysalinPlanCode) VALUES (114, @p0, 1, 114, 114, '35201')", applyNo);
+            Db.Exec("INSERT INTO cysalinDecide (cysalinYear, cysalinApplyNo, cysalinDecideNo, cysalinPassFlag, cysalinDecideDate, cysalinWorkUnitNo, cysalinWorkUserNo) VALUES (114, @p0, 1, '1', @p1, 'D52', 'U52')", applyNo, decided);
+            Db.Exec("INSERT INTO cysalinDecideDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, briraViaNo, briraViaName, cysalinBgtDepCode, cysalinBgtYear, cysalinOutlayYear, cysalinOutlayCode, cysalinPlanCode, cysalinCaseKind, cysalinMoney, cysalinContractMoney, cysalinContractDTime, cysalinHostName, inspect) " +
+                    "VALUES (114, @p0, 1, 1, 1, @p1, (SELECT briraViaName FROM briraVia WHERE briraViaNo = @p1), 'D52B', 114, 114, @p2, '35201', '1', @p3, @p4, @p5, N'王教授', '1')", applyNo, payee, outlay, money, contract, contracted);
+        }
+
+        static void PrePay(int applyNo, DateTime mark, decimal money, int exchNo, DateTime exchPass)
+        {
+            Db.Exec("INSERT INTO cysalinPrePay (cysalinYear, cysalinApplyNo, cysalinDecideNo, cysalinPrePayYear, cysalinPrePayNo, cysalinPassFlag, cysalinMarkDate) VALUES (114, @p0, 1, 114, @p0, '1', @p1)", applyNo, mark);
+            Db.Exec("INSERT INTO cysalinPrePayDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinPrePayYear, cysalinPrePayNo, cysalinMoney, cysalinExchNo, cysalinExchPassDate) VALUES (114, @p0, 1, 1, 1, 114, @p0, @p1, @p2, @p3)", applyNo, money, exchNo, exchPass);
+        }
+
+        static void Pay(int applyNo, DateTime mark, decimal money, decimal pre, int exchNo, DateTime exchPass)
+        {
+            Db.Exec("INSERT INTO cysalinPay (cysalinYear, cysalinApplyNo, cysalinDecideNo, cysalinPayYear, cysalinPayNo, cysalinPassFlag, cysalinMarkDate) VALUES (114, @p0, 1, 114, @p0, '1', @p1)", applyNo, mark);
+            Db.Exec("INSERT INTO cysalinPayDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinPayYear, cysalinPayNo, cysalinMoney, cysalinEstimateMoney, cysalinPreMoney, cysalinCash, cysalinExchNo, cysalinExchPassDate) " +
+                    "VALUES (114, @p0, 1, 1, 1, 114, @p0, @p1, 0, @p2, @p3, @p4, @p5)", applyNo, money, pre, money - pre, exchNo, exchPass);
+        }
+
+        /// <summary>
+        /// C52021 (commission): prepaid 100000 (marked 03/01, voucher 52001 passed 03/05); paid 120000
+        /// (06/05, voucher 52002 passed 06/10) of which 100000 offsets the prepayment and 20000 is
+        /// cash; 5000 refunded on the payment (07/01, passed 07/02); 30000 of it kept for 115 (C52022).
+        /// C52031 (subsidy): prepaid 10000 (03/25, voucher 52012 passed 04/01); paid 30000 in cash
+        /// (05/01, voucher 52011 passed 05/05); 2000 of the prepayment refunded (07/28, passed 08/01).
+        /// Both are inspected on site (inspect 1).
+        /// </summary>
+        static void MakeGrantRows()
+        {
+            lock (Lock)
+            {
+                if (_grantRowsMade) return;
+                _grantRowsMade = true;
+                Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('114', '35', 2, N'青年事務'), ('114', '352', 3, N'青年培力'), ('114', '35201', 4, N'政策研究')");
+                Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('114', '02515', N'委辦費'), ('114', '04372', N'對團體之補助')");
+                Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D52', N'研考組'), ('D52B', N'綜計組')");
+                Db.Exec("INSERT INTO cysalinCity (cysalinCityID, cysalinCityName) VALUES ('C52', N'花蓮縣')");
+                Db.Exec("INSERT INTO cysalinCityArea (cysalinCityID, cysalinCityAreaNo, cysalinCityAreaName) VALUES ('C52', 1, N'吉安鄉')");
+                Db.Exec("INSERT INTO briraViaRole (briraViaRoleNo, briraViaRoleName) VALUES ('R52', N'民間團體')");
+                Db.Exec("INSERT INTO briraVia (briraViaNo, briraViaName, briraViaKind, briraViaRoleNo, cysalinCityID, cysalinCityAreaNo) VALUES (52021, N'研究學會', '1', 'R52', 'C52', 1), (52031, N'社區協會', '1', 'R52', 'C52', 1)");
+                Db.Exec("INSERT INTO codSubsidyCatName (codCodeVer, SubCatCode, SubCatLevel, SubCatName, SubStopFlag) VALUES ('114', 'S52', 1, N'對民間團體之補助', '0')");
+                Db.Exec("INSERT INTO codSubsidyOutlay (codCodeVer, OutlayCode, SubCatCode) VALUES ('114', '04372', 'S52')");
+
+                Grant(52021, "青年政策委託研究", 52021, "02515", 200000, 180000, new DateTime(2025, 2, 1), new DateTime(2025, 2, 10));
+                PrePay(52021, new DateTime(2025, 3, 1), 100000, 52001, new DateTime(2025, 3, 5));
+                Pay(52021, new DateTime(2025, 6, 5), 120000, 100000, 52002, new DateTime(2025, 6, 10));
+                Db.Exec("INSERT INTO cysalinReceipt (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinPayYear, cysalinPayNo, cysalinReceiveDate, cysalinReceiveMoney, cysalinExchPassDate) VALUES (114, 52021, 1, 1, 1, 114, 52021, @p0, 5000, @p1)", new DateTime(2025, 7, 1), new DateTime(2025, 7, 2));
+                Db.Exec("INSERT INTO cysalinDecideDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinMoney, cysalinCaseKind) VALUES (115, 52022, 1, 1, 1, 30000, '4')");
+                Db.Exec("INSERT INTO cysalinTransfer (cysalinOldYear, cysalinOldApplyNo, cysalinOldApplySeq, cysalinOldDecideNo, cysalinOldDecideSeq, cysalinOldApplyWordNum, cysalinNewYear, cysalinNewApplyNo, cysalinNewApplySeq, cysalinNewDecideNo, cysalinNewDecideSeq, cysalinNewApplyWordNum) VALUES (114, 52021, 1, 1, 1, 'C52021', 115, 52022, 1, 1, 1, 'C52022')");
+                Db.Exec("INSERT INTO tsbficEntrustPara (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, ContractMoney, isUnContractMoney, EntrustSelectMode, ContractDate, ContractBDate, ContractEDate, PlanBDate, PlanEDate, " +
+                        "isGov, isAuth, isReport, isJudge, isJudgeCause, isProc, isCheck, isCheckMemo, isCheckattachFilesCode, isThreeYSamePlan, ContinuteCause, isPayAbroadExpenses, isAbroadExcutePlan, isAbroadReport, AbroadMoney, cysalinPassFlag) " +
+                        "VALUES (114, 52021, 1, 1, 1, 180000, '0', '2', @p0, @p1, @p2, @p3, @p4, '1', '2', '1', '0', N'內部審查', '2', '1', N'抽查一次', 'F52021', '0', N'不需填', '1', '1', '0', 15000, '1')",
+                        new DateTime(2025, 2, 10), new DateTime(2025, 11, 30), new DateTime(2025, 12, 20), new DateTime(2025, 3, 1), new DateTime(2025, 11, 30));
+
+                Grant(52031, "社區營造補助", 52031, "04372", 50000, null, new DateTime(2025, 3, 1), new DateTime(2025, 3, 15));
+                PrePay(52031, new DateTime(2025, 3, 25), 10000, 52012, new DateTime(2025, 4, 1));
+                Pay(52031, new DateTime(2025, 5, 1), 30000, 0, 52011, new DateTime(2025, 5, 5));
+                Db.Exec("INSERT INTO cysalinReceipt (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinPrePayYear, cysalinPrePayNo, cysalinReceiveDate, cysalinReceiveMoney, cysalinExchPassDate) VALUES (114, 52031, 1, 1, 1, 114, 52031, @p0, 2000, @p1)", new DateTime(2025, 7, 28), new DateTime(2025, 8, 1));
+                Db.Exec("INSERT INTO tsbficSubisdyPara (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, ContractMoney, SubisdySelectMode, isFinish, isBgt, isBgtMemo, isCheck, isThreeYSamePlan, ContinuteCause, ExpenseDocCancelMode, isPayAbroadExpenses, cysalinPassFlag) " +
+                        "VALUES (114, 52031, 1, 1, 1, 50000, '3', '1', '0', N'協會自籌', '1', '1', N'長期合作', '2', '0', '1')");
+
+                Db.Exec("INSERT INTO cysalinMemo (cysalinYear, cysalinMemoNo, cysalinMemoName, cysalinAliasNo, cysalinType) VALUES (114, 52001, N'依合約辦理', 'M52A', '1'), (114, 52002, N'另案辦理', 'M52B', '1'), (114, 52003, N'補助依規定', 'M52A', '2')");
+                Db.Exec("INSERT INTO fileDetail (fimPK, fidDNo, fidName, fidExtension, fidCreateDTime, fidLength) VALUES ('F52021', 'ABCDEFGHIJKL0001', N'抽查紀錄', '.pdf', @p0, 512000)", new DateTime(2025, 9, 1));
+            }
+        }
+
         static string Amt(object v) => Convert.ToDecimal(v).ToString("0.##", System.Globalization.CultureInfo.InvariantCulture);
 
         [Fact]
@@ -105,6 +174,137 @@ namespace BackEnd.CsTests
             search["actBuyKind"] = "";
             search["EndDate"] = "2025/05/01";
             Assert.Equal(2, new actReport02().SelectData(search, 114).Rows.Count);
+        }
+        [Fact]
+        public void TheEntrustedExpenseReportGivesEachCommissionItsSpendingKeptMoneyAndVouchers()
+        {
+            MakeGrantRows();
+            var report = new cysalinReport01();
+            var search = new Dictionary<string, string> { { "cysalinIsAudit", "0" }, { "cysalinApplyWordNum", "C5202" } };
+
+            DataRow r = report.SelectData(search, 114, "2025/01/01", "2025/12/31", "1").Rows.Cast<DataRow>().Single();
+            Assert.Equal("花蓮縣|研究學會|C52021|研考組|綜計組|U52|02515委辦費|青年政策委託研究|王教授|青年培力|01政策研究|2025/02/10",
+                string.Join("|", new[] { "縣市", "接受委託單位或個人名稱", "動支編號", "組室", "經費單位", "承辦人", "用途別名稱", "委託辦理事項", "主持人", "科目", "分支計畫名稱", "訂約日期" }.Select(c => r[c] + "")));
+            // Paid 100000 + 20000 less 5000 refunded; 30000 kept for the next year.
+            Assert.Equal(new[] { "180000", "115000", "30000", "145000" }, new[] { "合約金額", "實現數", "保留數", "合計" }.Select(c => Amt(r[c])).ToArray());
+            Assert.Equal("V||V|V||V|V|1140301-1141130|2025/11/30|2025/12/20", string.Join("|", new[] { "按政府採購法辦理Y", "按政府採購法辦理N", "科學及技術類", "報告Y", "評審Y", "評審N", "納入計畫實施", "計畫執行期間", "預定完成時間", "實際完成時間" }.Select(c => r[c] + "")));
+            Assert.Equal("114/03/05,114/06/10|52001,52002|52002", r["日期"] + "|" + r["傳票號碼"] + "|" + r["沖轉號碼"]);
+
+            // Before the payment's voucher passed only the prepayment counts.
+            DataRow march = report.SelectData(search, 114, "2025/01/01", "2025/03/31", "1").Rows.Cast<DataRow>().Single();
+            Assert.Equal("100000|114/03/05|52001|", Amt(march["實現數"]) + "|" + march["日期"] + "|" + march["傳票號碼"] + "|" + march["沖轉號碼"]);
+
+            search["cysalinPlanCode"] = "114_35201";
+            search["briraViaName"] = "學會";
+            Assert.Single(report.SelectData(search, 114, "2025/01/01", "2025/12/31", "1").Rows.Cast<DataRow>());
+            search["briraViaName"] = "協會";
+            Assert.Empty(report.SelectData(search, 114, "2025/01/01", "2025/12/31", "1").Rows.Cast<DataRow>());
+        }
+
+        [Fact]
+        public void TheReportsFindTheirMemosAndTheFilesOfTheOnSiteChecks()
+        {
+            MakeGrantRows();
+            var entrusted = new cysalinReport01();
+            var keys = new Dictionary<string, string> { { "M52A", "" } };
+            Assert.Equal(new[] { "依合約辦理" }, entrusted.SelectMemoData(entrusted.Get_Memo_Sql(keys), 114).Rows.Cast<DataRow>().Select(r => r["cysalinMemoName"] + "").ToArray());
+            var subsidy = new cysalinReport02();
+            Assert.Equal(new[] { "補助依規定" }, subsidy.SelectMemoData(subsidy.Get_Memo_Sql(keys), 114).Rows.Cast<DataRow>().Select(r => r["cysalinMemoName"] + "").ToArray());
+
+            var files = new Dictionary<string, string> { { "F52021", "" } };
+            DataRow file = entrusted.SelectFileData(entrusted.Get_File_Sql(files)).Rows.Cast<DataRow>().Single();
+            Assert.Equal("ABCDEFGHIJKL0001|抽查紀錄|.pdf", file["fidDNo"] + "|" + file["fidName"] + "|" + file["fidExtension"]);
+            DataRow shown = entrusted.SelectShowFileData(entrusted.Show_File_Sql(files), "https://files/v?d=", "&k=").Rows.Cast<DataRow>().Single();
+            Assert.Equal("C52021|研究學會|https://files/v?d=ABCDEFGHIJKL&k=0001|抽查紀錄.pdf (0.50MB)", shown["cysalinApplyWordNum"] + "|" + shown["briraViaName"] + "|" + shown["Url"] + "|" + shown["FName"]);
+        }
+        [Fact]
+        public void TheSubsidyReportGivesEachGrantWhatWasPaidRefundedAndLeftUnderItsCategory()
+        {
+            MakeGrantRows();
+            var report = new cysalinReport02();
+            var search = new Dictionary<string, string> { { "cysalinIsAudit", "0" }, { "cysalinApplyWordNum", "C52031" }, { "briraViaName", "社區" } };
+            Func<string, string, DataRow[]> rows = (eDate, prePayCash) => report.SelectData(search, 114, "2025/01/01", eDate, "1", prePayCash).Rows.Cast<DataRow>().Where(x => x["動支編號"] + "" == "C52031").ToArray();
+
+            DataRow r = rows("2025/12/31", "3").Single();
+            Assert.Equal("114|對民間團體之補助|綜計組|花蓮縣|社區協會|U52|青年培力|社區營造補助|01政策研究|04372對團體之補助|民間團體",
+                string.Join("|", new[] { "年度", "SubCatName", "組室", "縣市", "受補捐獎助單位名稱", "承辦人", "列支科目名稱", "補捐獎助計畫名稱", "分支計畫名稱", "用途別名稱", "briraViaRoleName" }.Select(c => r[c] + "")));
+            // Prepaid 10000 and paid 30000 in cash, 2000 of the prepayment refunded on 08/01.
+            Assert.Equal(new[] { "50000", "10000", "30000", "38000", "0", "38000", "12000", "2000" },
+                new[] { "預算數", "預撥金額", "cysalinCashTot", "已撥數", "未撥數", "合計", "預決算比較增減數", "計畫完成結餘款_金額" }.Select(c => Amt(r[c])).ToArray());
+            Assert.Equal(new DateTime(2025, 8, 1), Convert.ToDateTime(r["收回繳庫日期"]));
+            Assert.Equal("V||V|V|協會自籌|114/04/01,114/05/05|52012,52011|", string.Join("|", new[] { "計畫執行情形Y", "計畫執行情形N", "是否納入受補助單位預算N", "是否派員就地抽查Y", "是否納入受補助單位預算選否之備註", "日期", "傳票號碼", "沖轉號碼" }.Select(c => r[c] + "")));
+
+            // By the end of April only the prepayment was made: a prepayment (1) but no cash (2).
+            Assert.Single(rows("2025/04/30", "1"));
+            Assert.Empty(rows("2025/04/30", "2"));
+        }
+
+        [Fact]
+        public void TheQuarterlyGrantReportGivesTheQuarterAndTheYearToDate()
+        {
+            MakeGrantRows();
+            Func<int, int, DataRow> grant = (sMonth, eMonth) => new cysalinReport05().SelectData(114, sMonth, eMonth, "0").Rows.Cast<DataRow>().Single(r => r["受補助單位"] + "" == "社區協會");
+
+            DataRow q2 = grant(4, 6);
+            Assert.Equal("社區營造補助|青年培力\r\n01政策研究\r\n04372對團體之補助|花蓮縣|研考組|1|團體|2025/03/15",
+                string.Join("|", new[] { "補助事項或支出用途", "列支科目名稱", "縣市別", "承辦單位", "受補助單位類別代碼", "受補助單位類別" }.Select(c => q2[c] + "")) + "|" + Convert.ToDateTime(q2["核准日期"]).ToString("yyyy/MM/dd"));
+            Assert.Equal("40000|40000|2025/05/05|52012,52011", Amt(q2["本季金額"]) + "|" + Amt(q2["累計金額"]) + "|" + q2["補助日期"] + "|" + q2["傳票號碼"]);
+
+            // In the third quarter 2000 of the prepayment came back, and no voucher was paid.
+            DataRow q3 = grant(7, 9);
+            Assert.Equal("-2000|38000|2025/08/01|", Amt(q3["本季金額"]) + "|" + Amt(q3["累計金額"]) + "|" + q3["補助日期"] + "|" + q3["傳票號碼"]);
+        }
+
+        [Fact]
+        public void TheExecutionReportsSumWhatSubsidiesAndCommissionsApprovedAndSpentByBranchAndRecipient()
+        {
+            MakeGrantRows();
+            var search = new Dictionary<string, string> { { "briraViaRoleType", "R52" }, { "cysalinCityName", "花蓮" }, { "cysalinPlanCode", "35201" } };
+
+            DataRow s = new cysalinReport07().SelectData(search, 114, 1, 6).Rows.Cast<DataRow>().Single(r => r["摘要"] + "" == "社區營造補助");
+            // 30000 paid less the 2000 of the prepayment refunded.
+            Assert.Equal("青年培力01|35201|社區協會|R52|花蓮縣|50000|28000", string.Join("|", new[] { "科目分支", "分支計畫代碼", "受補助單位", "briraViaRoleNo", "cysalinCityName" }.Select(x => s[x] + "")) + "|" + Amt(s["核定數"]) + "|" + Amt(s["執行數"]));
+
+            DataRow e = new cysalinReport08().SelectData(search, 114, 1, 6).Rows.Cast<DataRow>().Single(r => r["摘要"] + "" == "青年政策委託研究");
+            // 120000 paid less 5000 refunded.
+            Assert.Equal("青年培力01|35201|研究學會|200000|115000", e["科目分支"] + "|" + e["分支計畫代碼"] + "|" + e["受委辦單位"] + "|" + Amt(e["核定數"]) + "|" + Amt(e["執行數"]));
+
+            // Only the grants contracted in the months asked for, of the plans asked for.
+            Assert.DoesNotContain(new cysalinReport07().SelectData(search, 114, 4, 12).Rows.Cast<DataRow>(), r => r["摘要"] + "" == "社區營造補助");
+            search["cysalinPlanCode"] = "35202";
+            Assert.DoesNotContain(new cysalinReport08().SelectData(search, 114, 1, 6).Rows.Cast<DataRow>(), r => r["摘要"] + "" == "青年政策委託研究");
+        }
+
+        [Fact]
+        public void TheOnSiteAuditDetailGivesWhatWasPaidOutByTheCutOffDate()
+        {
+            MakeGrantRows();
+            Func<string, string[]> audit = eDate => new cysalinReport09().SelectData(eDate == null ? new Dictionary<string, string>() : new Dictionary<string, string> { { "cysalinEDate", eDate } }, 114).Rows.Cast<DataRow>()
+                .Where(r => r["cysalinApplyNo"] + "" == "52021" || r["cysalinApplyNo"] + "" == "52031")
+                .Select(r => r["cysalinApplyNo"] + "|" + r["類別"] + "|" + r["briraViaName"] + "|" + r["cysalinTrustSubsidyName"] + "|" + Amt(r["累計核撥金額"])).OrderBy(x => x).ToArray();
+
+            Assert.Equal(new[] { "52021|委辦|研究學會|青年政策委託研究|120000", "52031|補助|社區協會|社區營造補助|40000" }, audit(null));
+            Assert.Equal(new[] { "52021|委辦|研究學會|青年政策委託研究|100000", "52031|補助|社區協會|社區營造補助|10000" }, audit("2025/04/30"));
+            Assert.Equal(new[] { "52021|委辦|研究學會|青年政策委託研究|100000" }, audit("2025/03/31"));
+        }
+
+        [Fact]
+        public void TheSettlementParameterSheetsSpellOutTheCodesOfOneGrantItem()
+        {
+            MakeGrantRows();
+            DataRow e = new cysalinReportPara01().SelectData(114, 52021, 1, 1, 1).Rows.Cast<DataRow>().Single();
+            Assert.Equal("C52021|1|研究學會|青年政策委託研究|[35201] 政策研究|180000|0|公開徵選|科學及技術類|有|無|內部審查|是|納入計畫實施|是|有|否 (以下免填)|(免填)|有|是|否|15000|是",
+                string.Join("|", new[] { "動支編號", "子案號", "受委辦單位", "用途說明", "預算科目" }.Select(c => e[c] + "")) + "|" + Amt(e["合約金額"]) + "|"
+                + string.Join("|", new[] { "無合約金額", "徵選方式", "委託辦理事項類別", "有無報告", "有無評審", "有無評審原因", "是否按政府採購法辦理", "委託事項處理", "是否派員就地抽查", "檔案上傳",
+                    "是否為連續三年委辦同一單位之計畫", "連續委辦之原因", "計畫經費有無支出應出國旅費", "是否依計畫確實執行", "是否提交出國報告" }.Select(c => e[c] + "")) + "|" + Amt(e["出國旅費金額"]) + "|" + e["審核狀態"]);
+
+            DataRow s = new cysalinReportPara02().SelectData(114, 52031, 1, 1, 1).Rows.Cast<DataRow>().Single();
+            Assert.Equal("C52031|社區協會|來函申請|否|已完成|協會自籌|是|無|檢附原始憑證辦理核銷|是|長期合作|無 (以下免填)|(免填)|(免填)",
+                string.Join("|", new[] { "動支編號", "受補助單位", "徵選方式", "是否納入受補助單位預算", "計畫執行情形", "是否納入受補助單位預算選否之備註", "是否派員就地抽查", "檔案上傳", "支出憑證核銷方式",
+                    "是否為連續三年補助同一單位之計畫", "連續補助之原因", "計畫經費有無支出應出國旅費", "是否依計畫確實執行", "是否提交出國報告" }.Select(c => s[c] + "")));
+
+            // The subsidy item has no entrusted-project sheet: no row.
+            Assert.Empty(new cysalinReportPara01().SelectData(114, 52031, 1, 1, 1).Rows.Cast<DataRow>());
         }
     }
 }
