@@ -3311,7 +3311,9 @@ CREATE TABLE [logWhoRec] (
     [LogSys] varchar(200) NULL,
     [LogUser] nvarchar(400) NULL,
     [LogWork] varchar(200) NULL,
-    [LogWorkUser] nvarchar(400) NULL
+    [LogWorkUser] nvarchar(400) NULL,
+    [LogNo] int IDENTITY(1,1) NOT NULL,
+    PRIMARY KEY ([LogNo])
 )
 GO
 CREATE TABLE [lorveRel] (
@@ -3818,14 +3820,35 @@ CREATE TABLE [sysBaseUser] (
 GO
 CREATE TABLE [sysGroupData] (
     [PK_MnuNo] varchar(200) NULL,
-    [PK_grpNo] int NULL
+    [PK_grpNo] int NULL,
+    [grpdAdd] varchar(200) NULL,
+    [grpdDel] varchar(200) NULL,
+    [grpdMode] varchar(200) NULL,
+    [grpdModify] varchar(200) NULL,
+    [grpdPower1] varchar(200) NULL,
+    [grpdPower2] varchar(200) NULL,
+    [grpdPower3] varchar(200) NULL,
+    [grpdPower4] varchar(200) NULL,
+    [grpdPrn] varchar(200) NULL,
+    [grpdSeek] varchar(200) NULL
 )
 GO
 CREATE TABLE [sysGroupName] (
     [PK_grpNo] int NULL,
+    [grpAdd] varchar(200) NULL,
+    [grpDel] varchar(200) NULL,
     [grpEditDTime] datetime NULL,
     [grpEditName] nvarchar(400) NULL,
-    [grpName] nvarchar(400) NULL
+    [grpLevel] smallint NULL,
+    [grpMode] varchar(200) NULL,
+    [grpModify] varchar(200) NULL,
+    [grpName] nvarchar(400) NULL,
+    [grpPower1] varchar(200) NULL,
+    [grpPower2] varchar(200) NULL,
+    [grpPower3] varchar(200) NULL,
+    [grpPower4] varchar(200) NULL,
+    [grpPrn] varchar(200) NULL,
+    [grpSeek] varchar(200) NULL
 )
 GO
 CREATE TABLE [sysMenuBase] (

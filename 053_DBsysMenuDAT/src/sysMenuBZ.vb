@@ -243,8 +243,8 @@ Public Class sysMenuBZ
                 Return msg
             End If
         Else
-            ' StrDup repeats the first character of NullStr, so "*" gives "********".
-            If [PowerNo] > 0 Then Return [NullStr] Else Return StrDup(8, [NullStr])
+            ' StrDup repeats the first character of NullStr, one for each of the nine flags, so "*" gives "*********".
+            If [PowerNo] > 0 Then Return [NullStr] Else Return StrDup(9, [NullStr])
         End If
     End Function
 

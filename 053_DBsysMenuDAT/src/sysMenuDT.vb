@@ -179,13 +179,13 @@ Public Class sysMenuDT
         'Use sysBaseUser Column
         Select Case CheckIDKind
             Case ChkIDType.ChkID '帳號(usrUserID)
-                SQL &= "ISNULL(NULLIF(usrAgentUsrNo,0),PK_usrNo) IN (SELECT PK_usrNo FROM sysBaseUser B WHERE usrUserID=@UserID"
+                SQL &= "(ISNULL(NULLIF(usrAgentUsrNo,0),PK_usrNo) IN (SELECT PK_usrNo FROM sysBaseUser B WHERE usrUserID=@UserID)"
                 Par = New SqlClient.SqlParameter("@UserID", SqlDbType.VarChar)
                 Par.Value = User
                 ParCol.Add(Par)
 
             Case ChkIDType.ChkUserNo '以帳號+前置'$'判斷
-                SQL &= "ISNULL(NULLIF(usrAgentUsrNo,0),PK_usrNo) IN (SELECT PK_usrNo FROM sysBaseUser B WHERE "          '為了支援人員別名配送，將usrAgentUsrNo空白者視為空值null。
+                SQL &= "(ISNULL(NULLIF(usrAgentUsrNo,0),PK_usrNo) IN (SELECT PK_usrNo FROM sysBaseUser B WHERE "          '為了支援人員別名配送，將usrAgentUsrNo空白者視為空值null。
                 If User.IndexOf(":") > 0 Then
                     SQL &= "ISNULL(B.payKind,0)=@payKind AND "
                     Par = New SqlClient.SqlParameter("@payKind", SqlDbType.SmallInt)
@@ -194,7 +194,7 @@ Public Class sysMenuDT
                     ParCol.Add(Par)
                     User = SingleNo(1)
                 End If
-                SQL &= "B.payCode=@UserCode"
+                SQL &= "B.payCode=@UserCode)"
                 Par = New SqlClient.SqlParameter("@UserCode", SqlDbType.NVarChar)
                 Par.Value = User
                 ParCol.Add(Par)
@@ -206,7 +206,7 @@ Public Class sysMenuDT
                 ParCol.Add(Par)
 
             Case Else '別名(usrAlias)
-                SQL &= "ISNULL(NULLIF(usrAgentUsrNo,0),PK_usrNo) IN (SELECT PK_usrNo FROM sysBaseUser B WHERE B.usrAlias=@UserAlias"         '為了支援人員別名配送，將usrAgentUsrNo空白者視為空值null。
+                SQL &= "(ISNULL(NULLIF(usrAgentUsrNo,0),PK_usrNo) IN (SELECT PK_usrNo FROM sysBaseUser B WHERE B.usrAlias=@UserAlias)"         '為了支援人員別名配送，將usrAgentUsrNo空白者視為空值null。
                 Par = New SqlClient.SqlParameter("@UserAlias", SqlDbType.NVarChar)
                 Par.Value = User
                 ParCol.Add(Par)
