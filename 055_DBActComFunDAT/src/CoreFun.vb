@@ -155,7 +155,7 @@ Public Class CoreFun
                   & "                   , IsNull((Select Min(IsNull(M1.acmPassFlag, '0')) From actMain1 M1 Where M1.acmYear=M.acmYear and M1.acmNo=M.acmNo And M1.acmKidNum='" & SqlLiteral(parDefKidNum) & "' And IsNull(MA.assWorkUnitNo, M1.acmWorkUnitNo)=M1.acmWorkUnitNo),'') As PassFlag " & vbCrLf
         ElseIf parModFlag = "3" Then
             mySql = mySql _
-                  & "                   , IsNull((Select Min(IsNull(acmProdAssFlag,'0')) From actMainProd MP Where MP.acmYear=M1.acmYear And MP.acmNo=M1.acmNo And IsNull(MP.acmNo1,'0') <>'0'  And IsNull(MA.assWorkUnitNo, M1.acmWorkUnitNo)=M1.acmWorkUnitNo),'') As PassFlag " & vbCrLf
+                  & "                   , IsNull((Select Min(IsNull(acmProdAssFlag,'0')) From actMainProd MP Join actMain1 M1 On M1.acmYear=M.acmYear And M1.acmNo=M.acmNo And M1.acmNo1=MP.acmNo1 Where MP.acmYear=M1.acmYear And MP.acmNo=M1.acmNo And IsNull(MP.acmNo1,'0') <>'0'  And IsNull(MA.assWorkUnitNo, M1.acmWorkUnitNo)=M1.acmWorkUnitNo),'') As PassFlag " & vbCrLf
         ElseIf parModFlag = "5" Then
             mySql = mySql _
                   & "                   , IsNull((Select Min(IsNull(M1.acmUnitPassFlag, '0')) From actMain1 M1 Where M1.acmYear=M.acmYear And M1.acmNo=M.acmNo And M1.acmKidNum='" & SqlLiteral(parDefKidNum) & "' And IsNull(MA.assWorkUnitNo, M1.acmWorkUnitNo)=M1.acmWorkUnitNo),'') As PassFlag " & vbCrLf
@@ -215,7 +215,7 @@ Public Class CoreFun
                     End If
                     parSortMonth = Val(myPrvTb.Rows(0)("acmMonth") & "")
                     ' The flag is passed back as read, so it may be '', '0' or '1'.
-                    parSortPassFlag = myPrvTb.Rows(0)("PassFlag") & ""
+                    parSortPassFlag = myPrvTb.Rows(i)("PassFlag") & ""
                     ChkSearchAcmWordNumMsg = "OK"
                     Exit For
                 End If
@@ -392,7 +392,7 @@ Public Class CoreFun
                 & "           , IsNull(IsNull(M1.acmBgtUnitNo, M1.acmWorkUnitNo), IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)) AS acmBgtUnitNo " & vbCrLf _
                 & "        , IsNull(M.acmBgtKind ,'0') As acmBgtKind " & vbCrLf _
                 & "       , IsNull(M1.acmKidNum, M.acmKidNum) As acmKidNum " & vbCrLf _
-                & "       , (Select Top 1 kidName From actKind Where kidCode=IsNull(M1.acmKidNum, M.acmKidNum) ) As acmKidName" & vbCrLf _
+                & "       , (Select Top 1 kidName From actKind Where kidNum=IsNull(M1.acmKidNum, M.acmKidNum) ) As acmKidName" & vbCrLf _
                 & "       , IsNull(M1.acmReadyFlag, M.acmReadyFlag) As acmReadyFlag   " & vbCrLf
         If parModFlag = "3" Then
             mySql = mySql _
@@ -450,8 +450,8 @@ Public Class CoreFun
                     Else
                         parSortDepCode = myPrvTb.Rows(i)("acmBgtUnitNo") & ""
                     End If
-                    parSortMonth = Val(myPrvTb.Rows(0)("acmMonth") & "")
-                    parSortPassFlag = IIf(myPrvTb.Rows(0)("PassFlag") & "" = "1", "1", "0")
+                    parSortMonth = Val(myPrvTb.Rows(i)("acmMonth") & "")
+                    parSortPassFlag = IIf(myPrvTb.Rows(i)("PassFlag") & "" = "1", "1", "0")
                     ChkSearchAcmWordNumMsg = "OK"
                     Exit For
                 End If
@@ -558,8 +558,8 @@ Public Class CoreFun
                     Else
                         parSortDepCode = myPrvTb.Rows(i)("acmBgtUnitNo") & ""
                     End If
-                    parSortMonth = Val(myPrvTb.Rows(0)("acmMonth") & "")
-                    parSortPassFlag = IIf(myPrvTb.Rows(0)("PassFlag") & "" = "1", "1", "0")
+                    parSortMonth = Val(myPrvTb.Rows(i)("acmMonth") & "")
+                    parSortPassFlag = IIf(myPrvTb.Rows(i)("PassFlag") & "" = "1", "1", "0")
                     ChkSearchAcmWordNumMsg = "OK"
                     Exit For
                 End If
@@ -660,8 +660,8 @@ Public Class CoreFun
                     Else
                         parSortDepCode = myPrvTb.Rows(i)("acmBgtUnitNo") & ""
                     End If
-                    parSortMonth = Val(myPrvTb.Rows(0)("acmMonth") & "")
-                    parSortPassFlag = IIf(myPrvTb.Rows(0)("PassFlag") & "" = "1", "1", "0")
+                    parSortMonth = Val(myPrvTb.Rows(i)("acmMonth") & "")
+                    parSortPassFlag = IIf(myPrvTb.Rows(i)("PassFlag") & "" = "1", "1", "0")
                     ChkSearchAcmWordNumMsg = "OK"
                     Exit For
                 End If
@@ -780,8 +780,8 @@ Public Class CoreFun
                                           , Optional ByVal parSqlTrans As SqlTransaction = Nothing) As String
 
         ' Points actVisa.acmNoPrv of one record at the first main record whose root number equals
-        ' parAcmWordNum. parSqlCm must be supplied, because it is used directly with the caller's
-        ' connection and transaction.
+        ' parAcmWordNum. Without parSqlCm a new command runs on the caller's connection and
+        ' transaction, or on its own connection.
         Dim mySql As String, ErrMsg As String
 
         ' NullIF makes empty top and source numbers fall through like Null, so an empty
@@ -789,6 +789,7 @@ Public Class CoreFun
         mySql = "   Update actVisa Set acmNoPrv=(Select Top 1 acmNo From actMain M Where M.acmYear=" & parAcmYear & " And IsNull(IsNull(NullIF(M.acmTopWordNum, ''), NullIF(M.acmSourWordNum, '')), M.acmWordNum)=@parAcmWordNum)" & vbCrLf _
               & "           Where acmYear=" & parAcmYear & " And acmNo=@parAcmNo"
 
+        If parSqlCm Is Nothing Then parSqlCm = New SqlCommand
         parSqlCm.CommandText = mySql
         ' The caller may reuse this command, so earlier parameters are cleared before these two
         ' are added.
@@ -919,7 +920,7 @@ Public Class CoreFun
         End If
         ' All updates go out as one ';'-joined batch on the caller's connection and transaction.
         MsDbFun.GetDbExec(strSql, Nothing, parCn, parSqlTrans, -1)
-
+        Return "Y"
     End Function
 
     ''' <summary>
