@@ -595,6 +595,15 @@ CREATE TABLE [actPay1] (
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
+CREATE TABLE [actPay1Stage] (
+    [acmKidNum] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmProdKind] varchar(200) NULL,
+    [acmCateGrpFlag] varchar(200) NULL,
+    [acmAccPass] varchar(200) NULL,
+    [acmDepPass] varchar(200) NULL
+)
+GO
 CREATE TABLE [ActPayAllDetail] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -938,6 +947,17 @@ CREATE TABLE [actPayProd] (
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL
+)
+GO
+CREATE TABLE [actPayStage] (
+    [acmKidNum] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmEtcPayment] varchar(200) NULL,
+    [acmProdKind] varchar(200) NULL,
+    [acmProdVisaKind] varchar(200) NULL,
+    [acmCateGrpFlag] varchar(200) NULL,
+    [acmAccPass] varchar(200) NULL,
+    [acmDepPass] varchar(200) NULL
 )
 GO
 CREATE TABLE [actPayTrl] (

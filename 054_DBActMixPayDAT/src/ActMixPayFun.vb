@@ -32,7 +32,7 @@ Public Class ActMixPayFun
         Dim mySameConnFlag As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
         Dim myParameters As New ParameterCollection()
         myParameters.Add(GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
-        myParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.SmallInt))
+        myParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
         myParameters.Add(GetSqlParameter("@parAcmNo1", parAcmNo1, SqlDbType.SmallInt))
         myParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         myParameters.Add(GetSqlParameter("@parAcpPayNoPrv", parAcpPayNoPrv, SqlDbType.SmallInt))
@@ -78,12 +78,12 @@ Public Class ActMixPayFun
         mySql.Append(vbCrLf)
         mySql.Append(" Update actPay Set acpReadyFlag='0' " & vbCrLf)
         mySql.Append("   Where 1=1 " & vbCrLf)
-        mySql.Append("       And acmYear=@parAcmYear And acmNo=@parAcmNo And acmNo1=@parAcmNo1 " & vbCrLf)
+        mySql.Append("       And acmYear=@parAcmYear And acmNo=@parAcmNo And IsNull(acmNo1,0)=@parAcmNo1 " & vbCrLf)
         mySql.Append("       And acpPayYear=@parAcpPayYear And acpPayNoPrv=@parAcpPayNoPrv " & vbCrLf)
         mySql.Append("   ;" & vbCrLf)
         mySql.Append(" Update actPay1 Set acpReadyFlag='0' " & vbCrLf)
         mySql.Append("   Where 1=1 " & vbCrLf)
-        mySql.Append("       And acmYear=@parAcmYear And acmNo=@parAcmNo And acmNo1=@parAcmNo1 " & vbCrLf)
+        mySql.Append("       And acmYear=@parAcmYear And acmNo=@parAcmNo And IsNull(acmNo1,0)=@parAcmNo1 " & vbCrLf)
         mySql.Append("       And acpPayYear=@parAcpPayYear And acpPayNoPrv=@parAcpPayNoPrv " & vbCrLf)
         mySql.Append("   ;" & vbCrLf)
         mySql.Append(" Update actPay Set acpReadyFlag='1' " & vbCrLf)
@@ -120,13 +120,16 @@ Public Class ActMixPayFun
         Dim mySameConnFlag As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
         Dim myParameters As New ParameterCollection()
         myParameters.Add(GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
-        myParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.SmallInt))
+        myParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
         myParameters.Add(GetSqlParameter("@parAcmNo1", parAcmNo1, SqlDbType.SmallInt))
         myParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         myParameters.Add(GetSqlParameter("@parAcpPayNoPrv", parAcpPayNoPrv, SqlDbType.SmallInt))
 
         Try
             GetDBExec(mySql.ToString(), myParameters, parSqlCn, parSqlTrans)
+            If mySameConnFlag Then
+                parSqlTrans.Commit()
+            End If
         Catch ex As Exception
             If mySameConnFlag Then
                 parSqlTrans.Rollback()
@@ -194,7 +197,7 @@ Public Class ActMixPayFun
                     "              , IsNull(M1.acmCateGrpFlag, M.acmCateGrpFlag) As acmCateGrpFlag " & vbCrLf & _
                     "              , IsNull(M1.acmSelfProdFlag, M.acmSelfProdFlag) As acmSelfProdFlag " & vbCrLf
         End If
-        strSQL += "  FROM (actMain M Join actVisa V" & _
+        strSQL += "  FROM (actMain M Join actVisa" & parTableNameFlag & " V" & _
                     " ON M.acmYear = V.acmYear" & _
                     " AND IsNull(V.acmNoPrv, V.acmNo) = M.acmNo)  " & vbCrLf
         If Val(parVisaStageFlag) > 0 Then

@@ -114,4 +114,155 @@ Public Class ActMixPayFunTests
         Assert.Equal(1, MixDAL.actPayMix.GetNewAcpPayNoPrv(113, 54099))
         Assert.Equal(1, MixDAL.actPayMix.GetNewAcpPayNoMix(113, 54099))
     End Sub
+    ''' <summary>Case 54005: line 1 paid 300+20 in prior pay 1; line 2 prepaid 200 in pay 2, 150 of it settled in prior pay 3.</summary>
+    Private Shared Sub ReadyForPayCase()
+        If CInt(Db.Value("SELECT COUNT(*) FROM actMain WHERE acmYear = 113 AND acmNo = 54005")) > 0 Then Return
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmMonth, acmPassFlag, acmWorkUnitNo, acmBgtUnitNo) VALUES (113, 54005, 4, '1', 'D054W', 'D054B')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtYear, acvBgtMonth, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBgtSourceCode, acvAccKind, acvBizCode, acvMoney, acvMemo, acvBgtDepCode) " &
+                "VALUES (113, 54005, 1, 113, 3, 'P054', 113, 'O054', 'S054', 'K054', 'B054', 1000, N'文具', 'D054V')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney, acvPrePayFlag) VALUES (113, 54005, 2, 500, '1')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPassFlag, acpPayNoPrv) VALUES (113, 54005, 113, 1, '1', 1)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpReadyFlag, acpPayNoPrv, acpMarkUserNo) VALUES (113, 54005, 113, 2, '1', 2, N'陳會計')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvMoney, acvAdjustMoney, acpPayNoPrv) " &
+                "VALUES (113, 54005, 113, 1, 1, 0, 0, 0, 0, 1, 300, 20, 1)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvMoney, acvPrePayFlag, acvPlanCode, acvOutlayYear, acvBgtDepCode, acpPayNoPrv) " &
+                "VALUES (113, 54005, 113, 2, 2, 0, 0, 0, 0, 1, 200, '1', 'P054', 113, 'D054V', 2)")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvMoney, acpPayNoPrv) " &
+                "VALUES (113, 54005, 113, 2, 2, 0, 0, 0, 0, 1, 1, 1, 150, 3)")
+        Db.Exec("INSERT INTO codAccKindName (accKind, accKindName) VALUES ('K054', N'公務')")
+        Db.Exec("INSERT INTO codBgtOrigin (orgCode, orgName) VALUES ('S054', N'本年度')")
+        Db.Exec("INSERT INTO codPlanCode (plnPlanCode, codCodeVer, plnPlanName) VALUES ('P054', '113', N'一般行政')")
+        Db.Exec("INSERT INTO codOutlayCode (oulOutlayCode, codCodeVer, oulOutlayName) VALUES ('O054', '113', N'業務費')")
+        Db.Exec("INSERT INTO codBizName (BizCode, codCodeVer, bizName) VALUES ('B054', '113', N'行政業務')")
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D054V', N'會計室')")
+    End Sub
+
+    <Fact>
+    Public Sub VisaLinesReadyForPayWithPaidAndLeft()
+        ReadyForPayCase()
+        Dim dt As DataTable = MixDAL.actPayVisaMix.GetReadyForPayDT(113, 54005, 0, 113, 1)
+        Assert.Equal({1, 2}, Ints(dt, "acvNo"))
+        Dim line As DataRow = dt.Rows(0)
+        Assert.Equal({320D, 680D, 320D}, {CDec(line("TotalPaid")), CDec(line("VisaMoneyLeft")), CDec(line("TotalPayThisTime"))})
+        Assert.Equal({"公務", "本年度", "一般行政", "業務費", "行政業務", "會計室", "D054B"},
+                     {line("AccKindName"), line("orgName"), line("PlanName"), line("OulName"), line("BizName"), line("acvBgtDepName"), line("acmBgtUnitNo")})
+        Assert.Equal({113, 3}, {CInt(line("acvBgtYear")), CInt(line("acvBgtMonth"))})
+        ' Line 2 was paid in another pay, not this one, and takes the case's month.
+        line = dt.Rows(1)
+        Assert.Equal({200D, 300D, 0D}, {CDec(line("TotalPaid")), CDec(line("VisaMoneyLeft")), CDec(line("TotalPayThisTime"))})
+        Assert.Equal({113, 4}, {CInt(line("acvBgtYear")), CInt(line("acvBgtMonth"))})
+    End Sub
+
+    <Fact>
+    Public Sub ReadyForPayTakesPrepaidPayLinesByTypeAndUser()
+        ReadyForPayCase()
+        ' The prepaid pay lines, with what their settlements paid and left.
+        Dim prepaid As DataRow = MixDAL.actPayVisaMix.GetReadyForPayDT(113, 54005, 0, 113, 3, EnumFun.ReadyForPaySqlType.OffSetPayOnly).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({2, 2, 1}, {CInt(prepaid("acvNo")), CInt(prepaid("acpPayNo")), CInt(prepaid("acvSubNo"))})
+        Assert.Equal({150D, 50D, 150D}, {CDec(prepaid("TotalPaid")), CDec(prepaid("VisaMoneyLeft")), CDec(prepaid("TotalPayThisTime"))})
+        Assert.Equal({"一般行政", "會計室"}, {prepaid("PlanName"), prepaid("acvBgtDepName")})
+        ' Both kinds; the work user narrows only the pay lines.
+        Dim both As DataTable = MixDAL.actPayVisaMix.GetReadyForPayDT(113, 54005, 0, 113, 3, EnumFun.ReadyForPaySqlType.ActVisaAndTempPay, "陳會計")
+        Assert.Equal({1, 2, 2}, Ints(both, "acvNo"))
+        Assert.Equal({0, 0, 2}, Ints(both, "acpPayNo"))
+        Assert.Equal(2, MixDAL.actPayVisaMix.GetReadyForPayDT(113, 54005, 0, 113, 3, EnumFun.ReadyForPaySqlType.ActVisaAndTempPay, "林出納").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PayLinesOfOnePaymentByMixType()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMoney, acmWorkUnitNo) VALUES (113, 54006, 'W54006', 700, 'D054W')")
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D054W', N'秘書室')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpMoney, acpMemo) VALUES (113, 54006, 113, 1, 1, 500, N'五月付款')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acmNoPrv, acvPlanCode, acvMoney, acpPayNoPrv) VALUES (113, 54006, 113, 1, 1, 0, 0, 0, 0, 1, 54006, 'P054A', 300, 1)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acmNoPrv, acvPlanCode, acvMoney, acpPayNoPrv) VALUES (113, 54006, 113, 1, 2, 0, 0, 0, 0, 1, 54006, 'P054B', 200, 1)")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv, acpMoney) VALUES (113, 54006, 113, 1, 1, 1, 120)")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acmNoPrv, acvMoney, acvRePayNo, acpPayNoPrv) VALUES (113, 54006, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 54006, 120, 'R1', 1)")
+
+        Dim real As DataTable = MixDAL.actPayVisaMix.GetAllPayDataDT(113, 54006, 113, 1)
+        Assert.Equal({11, 11}, Ints(real, "DataFlag"))
+        Dim offset As DataRow = MixDAL.actPayVisaMix.GetAllPayDataDT(113, 54006, 113, 1, 0, EnumFun.ActMixPayType.OffSetPayOnly).Rows.Cast(Of DataRow).Single()
+        ' A settlement line takes its plan from the pay line it settles.
+        Assert.Equal({"P054A", "R1", "秘書室", "W54006"}, {offset("acvPlanCode"), offset("acvRePayNo"), offset("acmWorkDepName"), offset("acmWordNum")})
+        Assert.Equal({120D, 120D}, {CDec(offset("acvMoney")), CDec(offset("acpMoney"))})
+        Assert.Equal(12, CInt(offset("DataFlag")))
+
+        Dim rows = MixDAL.actPayVisaMix.GetAllPayDataDT(113, 54006, 113, 1, 0, EnumFun.ActMixPayType.ActVisaAndTempPay).Rows.Cast(Of DataRow) _
+            .OrderBy(Function(r) CInt(r("DataFlag"))).ThenBy(Function(r) CInt(r("acvNo"))).ToArray()
+        Assert.Equal({11, 11, 12}, rows.Select(Function(r) CInt(r("DataFlag"))))
+        Assert.Equal({300D, 200D, 120D}, rows.Select(Function(r) CDec(r("acvMoney"))))
+        Assert.Equal({"P054A", "P054B", "P054A"}, rows.Select(Function(r) CStr(r("acvPlanCode"))))
+        Assert.Equal({500D, 500D, 120D}, rows.Select(Function(r) CDec(r("acpMoney"))))
+    End Sub
+
+    <Fact>
+    Public Sub AccountantPassFlagOnPaysAndPartPaysOfOnePayment()
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpPassMoney, acpPassMemo, acpPassBat) VALUES (113, 54007, 113, 1, 1, 10, N'舊', 3)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 54007, 113, 2, 2)")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv) VALUES (113, 54007, 113, 1, 1, 1)")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayYear1, acpPayNoPrv) VALUES (113, 54007, 112, 1, 2, 113, 1)")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayYear1, acpPayNoPrv) VALUES (113, 54007, 113, 1, 3, 114, 1)")
+
+        Assert.Equal("Y", ActMixPayFun.UpdateAccPassFlag(113, 54007, 0, 113, 1, "1", Nothing, "王小明", "2024/05/21 10:30:00"))
+        Dim pay As DataRow = MixDAL.ActPay.GetSelectDT(113, 54007, 113, 1).Rows(0)
+        Assert.Equal({"1", "王小明", "王小明"}, {pay("acpPassFlag"), pay("acpPassUser"), pay("acpModifyUser")})
+        Assert.Equal(New Date(2024, 5, 21, 10, 30, 0), CDate(pay("acpPassDTime")))
+        Assert.Equal({DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value}, {pay("acpPassDate"), pay("acpPassMoney"), pay("acpPassMemo"), pay("acpPassBat")})
+        Assert.True(IsDBNull(MixDAL.ActPay.GetSelectDT(113, 54007, 113, 2).Rows(0)("acpPassFlag")))
+        ' A part pay counts under its own pay year when it has one.
+        Dim parts As DataTable = MixDAL.ActPay1.GetSelectDT(113, 54007, parOrderTxt:="acpPayNo1")
+        Assert.Equal({"1", "1", ""}, parts.Rows.Cast(Of DataRow).Select(Function(r) r("acpPassFlag").ToString()))
+
+        ' The pass date comes as a ROC date.
+        Assert.Equal("Y", ActMixPayFun.UpdateAccPassFlag(113, 54007, 0, 113, 1, "1", "113/05/20", "王小明", "2024/05/22 09:00:00"))
+        Assert.Equal(New Date(2024, 5, 20), CDate(MixDAL.ActPay.GetSelectDT(113, 54007, 113, 1).Rows(0)("acpPassDate")))
+    End Sub
+
+    <Fact>
+    Public Sub APassTimeThatIsNoTimeIsRefusedWithAnAlert()
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 54011, 113, 1, 1)")
+        Dim context = WebContext.Open()
+        Assert.Equal("N", ActMixPayFun.UpdateAccPassFlag(113, 54011, 0, 113, 1, "1", Nothing, "王小明", "昨天下午"))
+        context.Response.Flush()
+        Assert.StartsWith("<script>alert(", WebContext.Output.ToString())
+        Assert.True(IsDBNull(MixDAL.ActPay.GetSelectDT(113, 54011).Rows(0)("acpPassFlag")))
+    End Sub
+
+    <Fact>
+    Public Sub ReadyFlagFollowsTheStageRules()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum) VALUES (113, 54008, 'K54')")
+        Db.Exec("INSERT INTO actPayStage (acmKidNum, acmAccPass) VALUES ('K54', '1')")
+        Db.Exec("INSERT INTO actPay1Stage (acmKidNum, acmDepPass) VALUES ('K54', '1')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpPassFlag, acpReadyFlag) VALUES (113, 54008, 113, 1, 1, '1', '0')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpPassFlag, acpReadyFlag) VALUES (113, 54008, 113, 2, 1, NULL, '1')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpPassFlag, acpReadyFlag) VALUES (113, 54008, 113, 3, 2, NULL, '1')")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv, acpUnitPassFlag, acpReadyFlag) VALUES (113, 54008, 113, 1, 1, 1, NULL, '1')")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv, acpUnitPassFlag, acpReadyFlag) VALUES (113, 54008, 113, 1, 2, 1, '1', NULL)")
+
+        ActMixPayFun.UpdatePayMixReadyFlag(113, 54008, 0, 113, 1)
+        ' A pay is ready when its rule's pass flags are met; prior pay 2 is left as it was.
+        Assert.Equal({"1", "0", "1"}, MixDAL.ActPay.GetSelectDT(113, 54008, parOrderTxt:="acpPayNo").Rows.Cast(Of DataRow).Select(Function(r) r("acpReadyFlag").ToString()))
+        Assert.Equal({"0", "1"}, MixDAL.ActPay1.GetSelectDT(113, 54008, parOrderTxt:="acpPayNo1").Rows.Cast(Of DataRow).Select(Function(r) r("acpReadyFlag").ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub CaseListSumsTheWordNumberAndCountsPays()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmMonth, acmWordNum, acmMoney, acmPassFlag, acmWorkUnitNo, acmMemo) VALUES (113, 54009, 'K1', 5, 'W54009', 900, '1', 'D054L', N'總案')")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmMonth, acmWordNum, acmTopWordNum, acmMoney, acmPassFlag) VALUES (113, 54010, 'K1', 5, 'W54010', 'W54009', 400, '1')")
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D054L', N'人事室')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 54009, 1, 600)")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 54009, 2, 300)")
+        Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmMoney, acmMemo) VALUES (113, 54009, 1, 300, N'分案')")
+        Db.Exec("INSERT INTO actVisa1 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acvMoney) VALUES (113, 54009, 2, 1, 1, 300)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 54009, 113, 1, 1)")
+
+        Dim dt As DataTable = ActMixPayFun.GetAllActMainDT(113, parAcmNo:=54009, parAcmPassFlag:="1", parVisaStageFlag:="2")
+        Assert.Equal({1, 0}, Ints(dt, "acmNo1"))
+        Dim subCase As DataRow = dt.Rows(0), main As DataRow = dt.Rows(1)
+        Assert.Equal({"W54009", "分案"}, {subCase("acmWordNum"), subCase("acmMemo")})
+        Assert.Equal(300D, CDec(subCase("acmMoney")))
+        ' The main case carries the money of every case under its word number.
+        Assert.Equal({"W54009", "總案", "人事室"}, {main("acmWordNum"), main("acmMemo"), main("DepName")})
+        Assert.Equal(1300D, CDec(main("acmMoney")))
+        Assert.Equal({1, 1, 0}, {CInt(main("PCounter")), CInt(main("TimesCounter")), CInt(subCase("PCounter"))})
+    End Sub
 End Class
