@@ -47,6 +47,16 @@ Public Class ActMixPayFunTests
         Assert.Equal(0, MixDAL.ActPay1.GetSelectDT(113, 54001).Rows.Count)
         Assert.Equal("Y", MixDAL.ActPay.DeleteData(113, 54001, 113, 1))
         Assert.Equal(0, MixDAL.ActPay.GetSelectDT(113, 54001).Rows.Count)
+
+        ' Rows of an empty table, saved in bulk.
+        Dim bulk As DataTable = MixDAL.ActPay1.GetEmptyDT()
+        bulk.Rows.Add(bulk.NewRow())
+        For Each v In {("acmYear", 113), ("acmNo", 54001), ("acpPayYear", 113), ("acpPayNo", 9), ("acpPayNo1", 1), ("acpPayNoPrv", 4), ("acpMoney", 55)}
+            bulk.Rows(0)(v.Item1) = v.Item2
+        Next
+        MixDAL.ActPay1.AutoUpdateDataToDBSrv(bulk, MyAutoUpdateDBData.EnumClass.SqlDMLType.Insert)
+        Assert.Equal(55D, CDec(MixDAL.ActPay1.GetSelectDT(113, 54001, 113, 9, 1).Rows(0)("acpMoney")))
+        Assert.Equal("Y", MixDAL.ActPay1.DeleteData(113, 54001, 113, 4))
     End Sub
 
     <Fact>
