@@ -19,6 +19,7 @@ sealed class TableDef
     public string IdentityColumn;
     public long IdentitySeed = 1, IdentityIncrement = 1;
     public long? IdentityCurrent;
+    public int UndoId;                              // its undo triggers' number once made (0: none yet)
     public ColumnDef Column(string name) => Columns.FirstOrDefault(c => c.Name.Equals(name, StringComparison.OrdinalIgnoreCase));
 }
 
@@ -49,6 +50,17 @@ sealed class Session
     public readonly List<string> TempTables = new();
     public Func<string, SqlType> VariableType;
     public SqlError LastError;
+    public readonly List<UndoEntry> Undo = new();   // what undoes the open transaction's work, oldest first
+}
+
+/// <summary>One change of a transaction: a row written (its rowids before and after, its values before), or a table made.</summary>
+sealed class UndoEntry
+{
+    public char Op;                 // I(nsert), U(pdate), D(elete) of a row; C(reate) of a table
+    public int Target;              // the table's undo triggers' number (rows)
+    public long OldRowid, NewRowid;
+    public object[] Values;
+    public string Catalog, Table;   // the table made (C)
 }
 
 sealed class ResultSet
@@ -89,7 +101,9 @@ sealed class Engine
     readonly Dictionary<string, ProcedureDef> _procedures = new(StringComparer.OrdinalIgnoreCase);
     public readonly object Lock = new();
     public Session Current;
-    int _tempSeq, _objectSeq = 1000;
+    int _tempSeq, _objectSeq = 1000, _undoSeq;
+    readonly Dictionary<int, (string Sql, string[] Cols)> _undoTargets = new();
+    bool _undoing;
     readonly Dictionary<string, int> _objectIds = new(StringComparer.OrdinalIgnoreCase);
 
     public Engine()
@@ -337,8 +351,9 @@ sealed class Engine
             case TruncateTableStatement tt:
             {
                 var (sql, cat, table) = new Translator(this, c.S, c.TableVars).TableName(tt.TableName);
-                NonQuery("DELETE FROM " + sql, c);
                 var def = TableDef(cat, table);
+                if (def != null) Undoable(def, c);
+                NonQuery("DELETE FROM " + sql, c);
                 if (def != null) def.IdentityCurrent = null;
                 break;
             }
@@ -346,6 +361,7 @@ sealed class Engine
             {
                 var (sql, cat, table) = new Translator(this, c.S, c.TableVars).TableName(at.SchemaObjectName);
                 var def = TableDef(cat, table) ?? throw new SqlError(4902, $"Cannot find the object \"{table}\".");
+                DropUndoTriggers(def);
                 foreach (var col in at.Definition.ColumnDefinitions)
                 {
                     NonQuery("ALTER TABLE " + sql + " ADD COLUMN " + ColumnSql(col, def, c), c);
@@ -423,8 +439,14 @@ sealed class Engine
     long NonQuery(string sql, Context c)
     {
         using var cmd = Command(sql, c);
+        int noted = c.S.Undo.Count;
         try { return cmd.ExecuteNonQuery(); }
-        catch (SqliteException ex) { throw ToSqlError(ex); }
+        catch (SqliteException ex)
+        {
+            // SQLite took the failed statement back: so do the notes of its rows.
+            c.S.Undo.RemoveRange(noted, c.S.Undo.Count - noted);
+            throw ToSqlError(ex);
+        }
     }
 
     /// <summary>Runs a query and reads all its rows, with the T-SQL types of its columns.</summary>
@@ -583,6 +605,7 @@ sealed class Engine
         NonQuery("CREATE TABLE " + sql + " (" + string.Join(", ", def.Columns.Select(x => Q(x.Name) + " " + DeclType(x.Type))) + ")", c);
         _tables[Key(cat, table)] = def;
         if (cat == "temp") c.S.TempTables.Add(table);
+        NoteCreate(cat, table, c);
         c.RowCount = NonQuery("INSERT INTO " + sql + " SELECT * FROM (" + query + ")", c);
         // IDENTITY(type, seed, increment) AS col makes col the new table's identity, numbered on from the rows written.
         var idf = spec?.SelectElements.OfType<SelectScalarExpression>().FirstOrDefault(e => e.Expression is IdentityFunctionCall && e.ColumnName != null);
@@ -637,6 +660,7 @@ sealed class Engine
         NonQuery("CREATE TABLE " + prefix + Q(table) + " (" + string.Join(", ", parts) + ")", c);
         _tables[Key(cat, table)] = def;
         if (cat == "temp" && table.StartsWith("#")) c.S.TempTables.Add(table);
+        NoteCreate(cat, table, c);
     }
 
     void DropTemp(string table)
@@ -687,6 +711,7 @@ sealed class Engine
         var spec = ins.InsertSpecification;
         var tr = NewTranslator(c);
         var (def, sql) = Target(spec.Target, tr, c);
+        Undoable(def, c);
         var cols = spec.Columns.Count > 0
             ? spec.Columns.Select(x => def.Column(x.MultiPartIdentifier.Identifiers.Last().Value) ?? throw new SqlError(207, $"Invalid column name '{x.MultiPartIdentifier.Identifiers.Last().Value}'.")).ToList()
             : def.Columns.Where(x => !x.Name.Equals(def.IdentityColumn, StringComparison.OrdinalIgnoreCase)).ToList();
@@ -783,6 +808,7 @@ sealed class Engine
         var tr = NewTranslator(c);
         var realTarget = RealTarget(spec.Target, spec.FromClause);
         var (def, sql) = Target(realTarget, tr, c);
+        Undoable(def, c);
         string instance = TargetInstance(spec.Target, spec.FromClause);
         var fromTr = NewTranslator(c);
         string from = spec.FromClause == null ? null : fromTr.FromClause(spec.FromClause);
@@ -821,6 +847,7 @@ sealed class Engine
         var tr = NewTranslator(c);
         var realTarget = RealTarget(spec.Target, spec.FromClause);
         var (def, sql) = Target(realTarget, tr, c);
+        Undoable(def, c);
         string text;
         if (spec.FromClause == null)
         {
@@ -842,14 +869,13 @@ sealed class Engine
     }
 
     // ---------- transactions ----------
+    // A session's transaction holds only its own work: its undo list notes the rows its statements write (through
+    // triggers made on a table when a transaction first writes it) and the tables it makes; a rollback undoes those,
+    // newest first, and leaves what other sessions did meanwhile.
 
     public void BeginTran(Session s)
     {
-        lock (Lock)
-        {
-            if (s.TranCount == 0) Exec("SAVEPOINT \"tx" + s.Id + "\"");
-            s.TranCount++;
-        }
+        lock (Lock) s.TranCount++;
     }
 
     public void CommitTran(Session s)
@@ -857,10 +883,7 @@ sealed class Engine
         lock (Lock)
         {
             if (s.TranCount == 0) throw new SqlError(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.");
-            if (--s.TranCount == 0)
-            {
-                try { Exec("RELEASE \"tx" + s.Id + "\""); } catch (SqliteException) { }
-            }
+            if (--s.TranCount == 0) s.Undo.Clear();
         }
     }
 
@@ -870,8 +893,99 @@ sealed class Engine
         {
             if (s.TranCount == 0) throw new SqlError(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.");
             s.TranCount = 0;
-            try { Exec("ROLLBACK TO \"tx" + s.Id + "\""); Exec("RELEASE \"tx" + s.Id + "\""); } catch (SqliteException) { }
+            _undoing = true;
+            var moved = new Dictionary<(int, long), long>();
+            try
+            {
+                for (int i = s.Undo.Count - 1; i >= 0; i--)
+                    try { Undo(s, s.Undo[i], moved); } catch (SqliteException) { }   // a table dropped since: nothing to undo
+            }
+            finally { _undoing = false; s.Undo.Clear(); }
         }
+    }
+
+    /// <summary>Undoes one change. A deleted row comes back under its rowid, or under a new one (noted in moved) when
+    /// another session's row has taken it since.</summary>
+    void Undo(Session s, UndoEntry e, Dictionary<(int, long), long> moved)
+    {
+        if (e.Op == 'C')
+        {
+            if (e.Catalog == "temp") DropTemp(e.Table);
+            else { Exec("DROP TABLE IF EXISTS " + Q(e.Catalog) + "." + Q(e.Table)); _tables.Remove(Key(e.Catalog, e.Table)); }
+            s.TempTables.Remove(e.Table);
+            return;
+        }
+        var (sql, cols) = _undoTargets[e.Target];
+        long rowid = e.Op == 'D' ? e.OldRowid : e.NewRowid;
+        if (moved.TryGetValue((e.Target, rowid), out var m)) rowid = m;
+        using var cmd = Db.CreateCommand();
+        cmd.Parameters.AddWithValue("$r", rowid);
+        for (int i = 0; e.Op != 'I' && i < cols.Length; i++) cmd.Parameters.AddWithValue("$v" + i, e.Values[i] ?? DBNull.Value);
+        string values = string.Concat(cols.Select((_, i) => ", $v" + i)), names = string.Concat(cols.Select(x => ", " + Q(x)));
+        if (e.Op == 'D')
+        {
+            cmd.CommandText = "SELECT COUNT(*) FROM " + sql + " WHERE rowid = $r";
+            bool taken = (long)cmd.ExecuteScalar() > 0;
+            cmd.CommandText = taken
+                ? "INSERT INTO " + sql + " (" + names.Substring(2) + ") VALUES (" + values.Substring(2) + "); SELECT last_insert_rowid()"
+                : "INSERT INTO " + sql + " (rowid" + names + ") VALUES ($r" + values + "); SELECT $r";
+            moved[(e.Target, e.OldRowid)] = (long)cmd.ExecuteScalar();
+            return;
+        }
+        cmd.CommandText = e.Op == 'I'
+            ? "DELETE FROM " + sql + " WHERE rowid = $r"
+            : "UPDATE " + sql + " SET " + string.Join(", ", cols.Select((x, i) => Q(x) + " = $v" + i)) + " WHERE rowid = $r";
+        cmd.ExecuteNonQuery();
+    }
+
+    /// <summary>Before a statement of an open transaction writes the table: the triggers that note its row changes (made once; not for table variables, which no rollback touches).</summary>
+    void Undoable(TableDef def, Context c)
+    {
+        if (c.S.TranCount == 0 || def.UndoId != 0 || def.Name.StartsWith("__tv")) return;
+        int id = ++_undoSeq;
+        string sql = (def.Catalog == "temp" ? "temp." : Q(def.Catalog) + ".") + Q(def.Name);
+        var cols = def.Columns.Select(x => x.Name).ToArray();
+        // A function takes at most 127 arguments: a wide row's values go in parts.
+        string Olds(string head)
+        {
+            var parts = new List<string>();
+            for (int i = 0; i == 0 || i < cols.Length; i += 100)
+            {
+                var vals = cols.Skip(i).Take(100).Select(x => "OLD." + Q(x));
+                parts.Add(i == 0 ? "SELECT " + head + string.Concat(vals.Select(v => ", " + v)) + ")" : "SELECT tsql_undo_more(" + string.Join(", ", vals) + ")");
+            }
+            return string.Join("; ", parts);
+        }
+        Exec($"CREATE TEMP TRIGGER \"__undo{id}i\" AFTER INSERT ON {sql} BEGIN SELECT tsql_undo('I', {id}, NULL, NEW.rowid); END");
+        Exec($"CREATE TEMP TRIGGER \"__undo{id}u\" AFTER UPDATE ON {sql} BEGIN {Olds($"tsql_undo('U', {id}, OLD.rowid, NEW.rowid")}; END");
+        Exec($"CREATE TEMP TRIGGER \"__undo{id}d\" AFTER DELETE ON {sql} BEGIN {Olds($"tsql_undo('D', {id}, OLD.rowid, NULL")}; END");
+        _undoTargets[id] = (sql, cols);
+        def.UndoId = id;
+    }
+
+    /// <summary>The table's undo triggers go when its columns change; the next transaction that writes it makes new ones.</summary>
+    void DropUndoTriggers(TableDef def)
+    {
+        if (def.UndoId == 0) return;
+        foreach (var k in "iud") Exec($"DROP TRIGGER IF EXISTS temp.\"__undo{def.UndoId}{k}\"");
+        def.UndoId = 0;
+    }
+
+    /// <summary>Called by the undo triggers: a row's change, noted in the running session's open transaction.</summary>
+    public object NoteUndo(object[] a, bool more)
+    {
+        var s = Current;
+        if (_undoing || s == null || s.TranCount == 0) return null;
+        object V(object v) => v is DBNull ? null : v;
+        if (more) { var last = s.Undo[^1]; last.Values = last.Values.Concat(a.Select(V)).ToArray(); return null; }
+        s.Undo.Add(new UndoEntry { Op = ((string)a[0])[0], Target = (int)(long)a[1], OldRowid = a[2] is long o ? o : 0, NewRowid = a[3] is long n ? n : 0, Values = a.Skip(4).Select(V).ToArray() });
+        return null;
+    }
+
+    /// <summary>A table made inside an open transaction goes again at its rollback.</summary>
+    static void NoteCreate(string cat, string table, Context c)
+    {
+        if (c.S.TranCount > 0 && !table.StartsWith("__tv")) c.S.Undo.Add(new UndoEntry { Op = 'C', Catalog = cat, Table = table });
     }
 
     // ---------- functions and procedures ----------

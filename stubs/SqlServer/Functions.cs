@@ -52,6 +52,9 @@ static class Functions
         cn.CreateFunction("tsql_ident_current", (string table) => engine.IdentCurrent(table), isDeterministic: false);
         cn.CreateFunction("tsql_nextid", (string table) => engine.NextIdentity(table), isDeterministic: false);
         cn.CreateFunction("tsql_object_id", (string name) => engine.ObjectId(name), isDeterministic: false);
+        // The undo triggers of a table that a transaction writes: the change, the table's number, the rowids, the old values.
+        cn.CreateFunction("tsql_undo", (object[] args) => engine.NoteUndo(args, false), isDeterministic: false);
+        cn.CreateFunction("tsql_undo_more", (object[] args) => engine.NoteUndo(args, true), isDeterministic: false);
         // Variadic (only a Func of object[] is): the function's name, then its arguments.
         cn.CreateFunction("tsql_udf", (object[] args) => engine.CallFunction((string)args[0], args.Skip(1).ToArray()), isDeterministic: false);
     }
