@@ -10,9 +10,11 @@ Namespace MyLibrary
     Public Module DataBaseExt
         Public Const DefaultConnName As String = "SqlDbConnStr"
 
-        ''' <summary>Wraps the query as the derived table A: SELECT TOP 100 PERCENT pSELECT (or *) FROM (sql) A WHERE 1=1 pWHERE ORDER BY pORDER.</summary>
+        ''' <summary>Wraps the query as the derived table A: SELECT TOP 100 PERCENT pSELECT (or *) FROM (sql) A WHERE 1=1 pWHERE ORDER BY pORDER.
+        ''' With nothing to add (all three blank) the query is given back as it is (it may end in its own ORDER BY).</summary>
         <Extension>
         Public Function SelectExtension(ByVal sql As String, ByVal pSELECT As String, ByVal pWHERE As String, ByVal pORDER As String) As String
+            If String.IsNullOrWhiteSpace(pSELECT) AndAlso String.IsNullOrWhiteSpace(pWHERE) AndAlso String.IsNullOrWhiteSpace(pORDER) Then Return sql
             Dim s As String = "SELECT TOP 100 PERCENT " & If(String.IsNullOrWhiteSpace(pSELECT), "*", pSELECT) & vbCrLf & "FROM (" & sql & vbCrLf & ") A" & vbCrLf & "WHERE 1 = 1 " & pWHERE
             If Not String.IsNullOrWhiteSpace(pORDER) Then s &= vbCrLf & "ORDER BY " & pORDER
             Return s
