@@ -776,7 +776,14 @@ sealed class Translator
         }
         switch (name)
         {
-            case "ISNULL": return "IFNULL(" + A(0) + ", " + A(1) + ")";
+            case "ISNULL":
+            {
+                // ISNULL has its first argument's type: the replacement is converted to it ('' as a date is 1900-01-01, as a number 0).
+                var t0 = TypeOf(a[0]); var t1 = TypeOf(a[1]);
+                string b = A(1);
+                if (t0 is { IsDate: true } && t1 is not { IsDate: true } || t0 is { IsNumeric: true } && t1 is { IsString: true }) b = "tsql_convert('" + t0 + "', " + b + ", NULL, 0)";
+                return "IFNULL(" + A(0) + ", " + b + ")";
+            }
             case "LEN": return "tsql_len(" + A(0) + ")";
             case "DATALENGTH": return "tsql_datalength(" + A(0) + ")";
             case "SUBSTRING": return "substr(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
