@@ -91,6 +91,12 @@ CREATE TABLE [actFee] (
     [totamount] money NULL
 )
 GO
+CREATE TABLE [actKind] (
+    [kidNum] varchar(200) NOT NULL,
+    [kidName] nvarchar(400) NULL,
+    PRIMARY KEY ([kidNum])
+)
+GO
 CREATE TABLE [actMain] (
     [acmYear] smallint NOT NULL,
     [acmNo] int NOT NULL,
@@ -517,6 +523,7 @@ CREATE TABLE [actPay] (
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -567,6 +574,7 @@ CREATE TABLE [actPay1] (
     [acpEtcPayment] varchar(200) NULL,
     [acpEtcPayWordNum] varchar(200) NULL,
     [acpProdVisaKind] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
@@ -1585,7 +1593,11 @@ CREATE TABLE [bgtBudget] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmNo2] smallint NULL,
+    [acmNoPrv] int NULL,
     [acmYear] smallint NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
     [bgsNo] int NULL,
     [bgtAccKind] varchar(200) NULL,
     [bgtBgtSourceCode] varchar(200) NULL,
@@ -1631,6 +1643,9 @@ CREATE TABLE [bgtBudgetSet] (
     [acmNo1] smallint NULL,
     [acmNo2] smallint NULL,
     [acmYear] smallint NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
     [bgmNo] int NULL,
     [bgsBgtSourceCode] varchar(200) NULL,
     [bgsBidFlag] varchar(200) NULL,
@@ -3077,7 +3092,9 @@ CREATE TABLE [ficSubsidyMemo] (
 )
 GO
 CREATE TABLE [fileDetail] (
-    [fimPK] varchar(200) NULL
+    [fimPK] varchar(200) NULL,
+    [fidName] nvarchar(400) NULL,
+    [fidExtension] varchar(200) NULL
 )
 GO
 CREATE TABLE [GBA2_ActTran] (
@@ -3473,6 +3490,22 @@ CREATE TABLE [RelActSubSidyDtl] (
     PRIMARY KEY ([ActKeys], [PrjCaseKeys])
 )
 GO
+CREATE TABLE [RelActTrlData] (
+    [Absence_No] varchar(200) NOT NULL,
+    [ActKeys] varchar(200) NOT NULL,
+    [acvOutlayCode] varchar(200) NOT NULL,
+    [acvPlanCode] varchar(200) NOT NULL,
+    [acvOutlayYear] smallint NULL,
+    PRIMARY KEY ([Absence_No], [ActKeys], [acvOutlayCode], [acvPlanCode])
+)
+GO
+CREATE TABLE [RelEntrustMemo] (
+    [ActKeys] varchar(200) NOT NULL,
+    [PrjCaseKeys] varchar(200) NOT NULL,
+    [MemoKeys] varchar(200) NOT NULL,
+    PRIMARY KEY ([ActKeys], [PrjCaseKeys], [MemoKeys])
+)
+GO
 CREATE TABLE [RelEntrustMemoFinal] (
     [PrjCaseKeys] varchar(200) NOT NULL,
     [MemoKeys] varchar(200) NOT NULL,
@@ -3490,6 +3523,91 @@ CREATE TABLE [RelSubSidyMemoFinal] (
     [PrjCaseKeys] varchar(200) NOT NULL,
     [MemoKeys] varchar(200) NOT NULL,
     PRIMARY KEY ([PrjCaseKeys], [MemoKeys])
+)
+GO
+CREATE TABLE [Report6] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acvNo] smallint NULL,
+    [acmNo1] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [acmNoPrv] int NULL,
+    [PayName] nvarchar(400) NULL,
+    [acmMemo] nvarchar(400) NULL,
+    [V2Money] money NULL,
+    [ContractDate] datetime NULL,
+    [ContractBDate] datetime NULL,
+    [ContractEDate] datetime NULL,
+    [PlanName] varchar(200) NULL,
+    [AcpPayMoney] money NULL,
+    [VisaMoney] money NULL,
+    [ReserveMoney] money NULL,
+    [TotalMoney] money NULL,
+    [gov_y] varchar(200) NULL,
+    [gov_n] varchar(200) NULL,
+    [auth_a] varchar(200) NULL,
+    [auth_s] varchar(200) NULL,
+    [auth_o] varchar(200) NULL,
+    [report_y] varchar(200) NULL,
+    [report_n] varchar(200) NULL,
+    [judge_y] varchar(200) NULL,
+    [judge_n] varchar(200) NULL,
+    [proc_s] varchar(200) NULL,
+    [proc_p] varchar(200) NULL,
+    [proc_o] varchar(200) NULL,
+    [check_y] varchar(200) NULL,
+    [check_n] varchar(200) NULL,
+    [memo1] varchar(200) NULL,
+    [CreateUser] nvarchar(400) NULL,
+    [LoginUser] nvarchar(400) NULL,
+    [ActKeys] varchar(200) NULL,
+    [PrjCaseKeys] varchar(200) NULL,
+    [AutoSaveFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [Report7] (
+    [acmYear] smallint NULL,
+    [acmNo] int NULL,
+    [acvNo] smallint NULL,
+    [acmNo1] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [acmNoPrv] int NULL,
+    [OulName] varchar(200) NULL,
+    [acmMemo] varchar(200) NULL,
+    [PlanName] varchar(200) NULL,
+    [subsidy_y] varchar(200) NULL,
+    [subsidy_n] varchar(200) NULL,
+    [PayMoney] money NULL,
+    [KeepMoney] money NULL,
+    [TotalMoney] money NULL,
+    [finish_y] varchar(200) NULL,
+    [finish_n] varchar(200) NULL,
+    [bgt_y] varchar(200) NULL,
+    [bgt_n] varchar(200) NULL,
+    [unfinishmemo] varchar(200) NULL,
+    [ReturnMoney] money NULL,
+    [markdate] datetime NULL,
+    [check_y] varchar(200) NULL,
+    [check_n] varchar(200) NULL,
+    [memo1] varchar(200) NULL,
+    [subsidykind] varchar(200) NULL,
+    [ActKeys] varchar(200) NULL,
+    [PrjCaseKeys] varchar(200) NULL,
+    [AutoSaveFlag] varchar(200) NULL
 )
 GO
 CREATE TABLE [rmtCodeRemitKindName] (
@@ -3569,6 +3687,12 @@ CREATE TABLE [rmtMediaFileMain] (
     [rmfCateCode] varchar(200) NULL,
     [rmfFileName] varchar(200) NULL,
     PRIMARY KEY ([rmfNo])
+)
+GO
+CREATE TABLE [rptGroupWordNum] (
+    [acmYear] smallint NULL,
+    [acmWordNum] varchar(200) NULL,
+    [grpWordNum] varchar(200) NULL
 )
 GO
 CREATE TABLE [seaBaseFieldData] (
@@ -3747,7 +3871,7 @@ GO
 CREATE SYNONYM [Y113_AccName] FOR [AccSys].[dbo].[Y113_AccName]
 GO
 CREATE TABLE [z_trldatamain] (
-    [acptrlabsenceno] int NULL,
+    [acptrlabsenceno] varchar(20) NULL,
     [acptrlkind] varchar(200) NULL,
     [acptrlmemo] nvarchar(400) NULL
 )
@@ -3760,9 +3884,10 @@ CREATE TABLE [z_trldomesticdtl] (
     [acdtrlday] smallint NULL,
     [acdtrldesc] nvarchar(400) NULL,
     [acdtrlmonth] smallint NULL,
-    [acdtrlswitht] varchar(200) NULL,
-    [acdtrlttrain] varchar(200) NULL,
-    [acptrlabsenceno] int NULL,
+    [acdtrlswitht] money NULL,
+    [acdtrltcar] money NULL,
+    [acdtrlttrain] money NULL,
+    [acptrlabsenceno] varchar(20) NULL,
     [acptrlseq] smallint NULL
 )
 GO
@@ -3775,10 +3900,11 @@ CREATE TABLE [z_trlforeigndtl] (
     [acdTrlTBoats] money NULL,
     [acdtrlday] smallint NULL,
     [acdtrldesc] nvarchar(400) NULL,
-    [acdtrlfadmin] varchar(200) NULL,
+    [acdtrlfadmin] money NULL,
     [acdtrllivingcost] money NULL,
     [acdtrlmonth] smallint NULL,
-    [acptrlabsenceno] int NULL,
+    [acdtrltrail] money NULL,
+    [acptrlabsenceno] varchar(20) NULL,
     [acptrlseq] smallint NULL
 )
 GO
