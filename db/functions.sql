@@ -221,6 +221,8 @@ BEGIN
     IF @pos > LEN(@s)
         RETURN ''
     RETURN SUBSTRING(@s, LEN(@s) - @pos + 1, 1)
+END
+GO
 -- The money carried over to the next year from a case of year @acmYear, as report 06 (028
 -- Report6.GetRpt06DT) shows it: the carry-over lines of actPayVisa that the year-end carry-over
 -- writes (acvDesc N'歲出應付款結轉' for payables, @Kind '1'; N'保留數準備結轉' for reserves,
@@ -261,5 +263,19 @@ BEGIN
       JOIN fileDetail F ON F.fimPK = R.attachFilesCode
      WHERE R.ActKeys = @ActKeys AND R.PrjCaseKeys = @PrjCaseKeys
     RETURN @memo
+END
+GO
+-- A date of the GBA records, the ROC date text yyyMMdd (year - 1911), as a Gregorian date for the
+-- exchange dates of the vouchers (039 ActFun.UpdateAcvExchNoV1); e.g. 1130515 gives 2024-05-15.
+-- NULL or blank gives NULL.
+CREATE FUNCTION dbo.fn_GBACDateToWDate (@parCDate varchar(20))
+RETURNS datetime
+AS
+BEGIN
+    SET @parCDate = LTRIM(RTRIM(@parCDate))
+    IF ISNULL(@parCDate, '') = ''
+        RETURN NULL
+    RETURN CONVERT(datetime, CONVERT(varchar(4), CONVERT(int, LEFT(@parCDate, LEN(@parCDate) - 4)) + 1911)
+        + '-' + SUBSTRING(@parCDate, LEN(@parCDate) - 3, 2) + '-' + RIGHT(@parCDate, 2))
 END
 GO
