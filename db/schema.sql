@@ -61,6 +61,23 @@ CREATE TABLE [actDtlTrl] (
     [acmYear] smallint NULL
 )
 GO
+CREATE TABLE [actEstimate] (
+    [aceAbateMoney] money NULL,
+    [aceEstimateDate] datetime NULL,
+    [aceEstimateMoney] money NULL,
+    [aceEstimateType] varchar(200) NULL,
+    [aceExchNo] int NULL,
+    [aceExchPassDate] datetime NULL,
+    [aceNo] int NULL,
+    [aceOutlayCode] varchar(200) NULL,
+    [aceOutlayYear] smallint NULL,
+    [aceOverMoney] money NULL,
+    [acePassFlag] varchar(200) NULL,
+    [acePlanCode] varchar(200) NULL,
+    [acmNo] int NULL,
+    [acmYear] smallint NULL
+)
+GO
 CREATE TABLE [actExtraDtl] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
@@ -520,10 +537,10 @@ CREATE TABLE [actPay] (
     [acmTrlAppCode] varchar(200) NULL,
     [acpAutoShouldPayFlag] varchar(200) NULL,
     [acpDirectPay] varchar(200) NULL,
+    [acpIsAudit] varchar(200) NULL,
     [acpPayYear1] smallint NULL,
     [acpPrePayName] nvarchar(400) NULL,
     [actBuyKind] varchar(200) NULL,
-    [acpIsAudit] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo])
 )
 GO
@@ -573,8 +590,8 @@ CREATE TABLE [actPay1] (
     [acmNo1] int NULL,
     [acpEtcPayment] varchar(200) NULL,
     [acpEtcPayWordNum] varchar(200) NULL,
-    [acpProdVisaKind] varchar(200) NULL,
     [acpIsAudit] varchar(200) NULL,
+    [acpProdVisaKind] varchar(200) NULL,
     PRIMARY KEY ([acmYear], [acmNo], [acpPayYear], [acpPayNo], [acpPayNo1])
 )
 GO
@@ -591,6 +608,7 @@ CREATE TABLE [ActPayAllDetail] (
     [acpPayYear1] smallint NULL,
     [acvAccKind] varchar(200) NULL,
     [acvAdjustMoney] money NULL,
+    [acvBgtDepCode] varchar(200) NULL,
     [acvBgtSourceCode] varchar(200) NULL,
     [acvBizCode] varchar(200) NULL,
     [acvMoney] money NULL,
@@ -818,6 +836,7 @@ CREATE TABLE [actPayeeDtl] (
     [acnRejectFlag] varchar(200) NULL,
     [acnRejectMemo] nvarchar(400) NULL,
     [acnSubKind] varchar(200) NULL,
+    [acnInputSourFlag] varchar(200) NULL,
     PRIMARY KEY ([aceYear], [aceNo], [acdNo])
 )
 GO
@@ -1472,7 +1491,9 @@ CREATE TABLE [actVisaMore] (
 )
 GO
 CREATE TABLE [agtcglmasteracc] (
+    [gb_accountno] varchar(200) NULL,
     [gb_accounttype] varchar(200) NULL,
+    [gb_autodetailid] varchar(200) NULL,
     [gb_dcid] varchar(200) NULL,
     [gb_entryno] int NULL
 )
@@ -1519,7 +1540,14 @@ CREATE TABLE [AttMain] (
     [atmStopFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [basBankDFDetail] (
+    [BankNo] varchar(200) NULL,
+    [FieldSize] int NULL,
+    [VariableName] varchar(200) NULL
+)
+GO
 CREATE TABLE [basBankDFTop] (
+    [BankNo] varchar(200) NULL,
     [UseFlag] varchar(200) NULL
 )
 GO
@@ -1544,6 +1572,7 @@ CREATE TABLE [basEmployee] (
     [empBirthday] smallint NULL,
     [empEMail] varchar(200) NULL,
     [empID] varchar(200) NULL,
+    [empName] nvarchar(400) NULL,
     [empNum] varchar(200) NULL
 )
 GO
@@ -1551,10 +1580,10 @@ CREATE TABLE [basPayBank] (
     [payCode] varchar(200) NULL,
     [paydBankName] nvarchar(400) NULL,
     [paydBankNo] varchar(200) NULL,
-    [paydBankSubNo] int NULL,
+    [paydBankSubNo] varchar(200) NULL,
     [paydDepOfID] varchar(200) NULL,
     [paydDepositor] varchar(200) NULL,
-    [paydDepositorNo] int NULL
+    [paydDepositorNo] varchar(200) NULL
 )
 GO
 CREATE TABLE [basPayName] (
@@ -1751,14 +1780,14 @@ CREATE TABLE [briraVia] (
     [briraViaKind] varchar(200) NULL,
     [briraViaName] nvarchar(400) NULL,
     [briraViaNo] int NULL,
-    [briraViaRoleNo] int NULL,
+    [briraViaRoleNo] varchar(200) NULL,
     [cysalinCityAreaNo] int NULL,
     [cysalinCityID] varchar(200) NULL
 )
 GO
 CREATE TABLE [briraViaRole] (
     [briraViaRoleName] nvarchar(400) NULL,
-    [briraViaRoleNo] int NULL
+    [briraViaRoleNo] varchar(200) NULL
 )
 GO
 CREATE TABLE [BWKM] (
@@ -1791,6 +1820,7 @@ CREATE TABLE [cashDtl] (
     [acvSubNo1] smallint NULL,
     [csmNo] smallint NULL,
     [csmOrderFlag] smallint NULL,
+    [csmPayKind] varchar(200) NULL,
     [csmYear] smallint NULL
 )
 GO
@@ -1798,15 +1828,20 @@ CREATE TABLE [cashDtl1] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmNo2] smallint NULL,
+    [acmNoPrv] int NULL,
     [acmYear] smallint NULL,
     [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
     [acvNo] smallint NULL,
     [acvNo1] smallint NULL,
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
     [csmNo] smallint NULL,
+    [csmOrderFlag] smallint NULL,
     [csmPassFlag] varchar(200) NULL,
+    [csmPayKind] varchar(200) NULL,
     [csmRejectCause] nvarchar(400) NULL,
     [csmReturnFlag] varchar(200) NULL,
     [csmUnitPassFlag] varchar(200) NULL,
@@ -1832,7 +1867,10 @@ CREATE TABLE [cashDtl2] (
 )
 GO
 CREATE TABLE [cashIn] (
+    [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL,
     [cinDate] datetime NULL,
     [cinMemo] nvarchar(400) NULL,
     [cinMoney] money NULL,
@@ -1842,11 +1880,33 @@ CREATE TABLE [cashIn] (
     [csmYear] smallint NULL
 )
 GO
+CREATE TABLE [cashKindUnit] (
+    [csuKind] varchar(200) NULL,
+    [csuUnit] varchar(200) NULL,
+    [csuUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashKindUser] (
+    [crCode] varchar(200) NULL,
+    [csCode] varchar(200) NULL,
+    [cskKind] varchar(200) NULL,
+    [cskStatus] varchar(200) NULL,
+    [cskUnitPassFlag] varchar(200) NULL,
+    [cskUser] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashKindUserPass] (
+    [cupCskUser] nvarchar(400) NULL,
+    [cupKind] varchar(200) NULL,
+    [cupPassUser] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [cashMain] (
     [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
     [ModifyDTime] datetime NULL,
     [ModifyUser] nvarchar(400) NULL,
+    [csmBatchNo] varchar(200) NULL,
     [csmCnt] smallint NULL,
     [csmEDate] datetime NULL,
     [csmInDate] datetime NULL,
@@ -1855,14 +1915,23 @@ CREATE TABLE [cashMain] (
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
+    [csmPayDate] datetime NULL,
     [csmSDate] datetime NULL,
     [csmYear] smallint NULL
 )
 GO
 CREATE TABLE [cashMain1] (
+    [CreateDTime] datetime NULL,
+    [CreateUser] nvarchar(400) NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL,
     [csmBatchNo] varchar(200) NULL,
+    [csmCnt] smallint NULL,
     [csmEDate] datetime NULL,
+    [csmInDate] datetime NULL,
     [csmInFlag] varchar(200) NULL,
+    [csmInMoney] money NULL,
+    [csmKind] varchar(200) NULL,
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
@@ -1917,6 +1986,8 @@ CREATE TABLE [cashMain2] (
 )
 GO
 CREATE TABLE [cashOrderNo] (
+    [cnOrderBatchNo] varchar(200) NULL,
+    [cnOrderNo] int NULL,
     [cnPhase] varchar(200) NULL,
     [cnYear] smallint NULL,
     [csCode] varchar(200) NULL,
@@ -1935,11 +2006,21 @@ CREATE TABLE [cashPayName] (
 GO
 CREATE TABLE [cashPayName1] (
     [CreateDTime] datetime NULL,
-    [acmKidNum] varchar(200) NULL,
-    [acmNo] int NULL,
-    [acmYear] smallint NULL,
+    [CreateUser] nvarchar(400) NULL,
+    [csmAccNo] varchar(200) NULL,
+    [csmAmount] money NULL,
     [csmBatchNo] varchar(200) NULL,
+    [csmBillAmount] money NULL,
+    [csmBillDate] datetime NULL,
+    [csmBillFlag] varchar(200) NULL,
+    [csmCount] smallint NULL,
+    [csmDate] datetime NULL,
+    [csmFee] money NULL,
     [csmMainNo] int NULL,
+    [csmNo] smallint NULL,
+    [csmPayNameDesc] nvarchar(400) NULL,
+    [csmPayNameKind] varchar(200) NULL,
+    [csmUser] nvarchar(400) NULL,
     [csmYear] smallint NULL
 )
 GO
@@ -1958,7 +2039,7 @@ CREATE TABLE [cashPayNameList] (
     [acvSubNo1] smallint NULL,
     [csmAccountID] varchar(200) NULL,
     [csmAccountName] nvarchar(400) NULL,
-    [csmAccountNo] int NULL,
+    [csmAccountNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBankName] nvarchar(400) NULL,
     [csmBankNo] varchar(200) NULL,
@@ -1991,9 +2072,13 @@ CREATE TABLE [cashPayNameList1] (
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
     [acvSubNo1] smallint NULL,
+    [csmAccMainNo] int NULL,
+    [csmAccPayeeOrderNo] int NULL,
+    [csmAccVouKind] varchar(200) NULL,
+    [csmAccYear] smallint NULL,
     [csmAccountID] varchar(200) NULL,
     [csmAccountName] nvarchar(400) NULL,
-    [csmAccountNo] int NULL,
+    [csmAccountNo] varchar(200) NULL,
     [csmAmount] money NULL,
     [csmBankName] nvarchar(400) NULL,
     [csmBankNo] varchar(200) NULL,
@@ -2002,6 +2087,7 @@ CREATE TABLE [cashPayNameList1] (
     [csmCheckNo] int NULL,
     [csmDNo] int NULL,
     [csmEMail] varchar(200) NULL,
+    [csmEMailSendDate] datetime NULL,
     [csmEmpNum] varchar(200) NULL,
     [csmFee] varchar(200) NULL,
     [csmMainNo] int NULL,
@@ -2010,14 +2096,53 @@ CREATE TABLE [cashPayNameList1] (
     [csmPayKind] varchar(200) NULL,
     [csmPayMemo] nvarchar(400) NULL,
     [csmPayName] nvarchar(400) NULL,
+    [csmPaySubMemo] nvarchar(400) NULL,
     [csmYear] smallint NULL,
     [payCode] varchar(200) NULL
+)
+GO
+CREATE TABLE [cashRePay] (
+    [crpDate] datetime NULL,
+    [crpExpectReturnDate] datetime NULL,
+    [crpMemo] nvarchar(400) NULL,
+    [crpMoney] money NULL,
+    [crpNo] smallint NULL,
+    [crpRpDate] datetime NULL,
+    [crpRpMemo] nvarchar(400) NULL,
+    [crpRpMoney] money NULL,
+    [crpUserNo] varchar(200) NULL,
+    [crpYear] smallint NULL
+)
+GO
+CREATE TABLE [cashRePayDtl] (
+    [crdMemo] nvarchar(400) NULL,
+    [crdMoney] money NULL,
+    [crpNo] smallint NULL,
+    [crpYear] smallint NULL
+)
+GO
+CREATE TABLE [cashRoster] (
+    [crCode] varchar(200) NULL,
+    [crName] nvarchar(400) NULL
+)
+GO
+CREATE TABLE [cashRosterList] (
+    [crCode] varchar(200) NULL,
+    [crlDeptCode] varchar(200) NULL,
+    [crlInFlag] varchar(200) NULL,
+    [crlUserName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [cashSort] (
     [csCode] varchar(200) NULL,
     [csName] nvarchar(400) NULL,
     [csNote] varchar(200) NULL
+)
+GO
+CREATE TABLE [cashSortUser] (
+    [csCode] varchar(200) NULL,
+    [csuKind] varchar(200) NULL,
+    [csuPassUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [chkActBgtCode] (
@@ -2600,6 +2725,7 @@ CREATE TABLE [cysalinApply] (
     [cysalinDecideSeq] smallint NULL,
     [cysalinMarkDate] datetime NULL,
     [cysalinMarkUnitNo] varchar(200) NULL,
+    [cysalinMarkUserNo] varchar(200) NULL,
     [cysalinMemo] nvarchar(400) NULL,
     [cysalinOutlayCode] varchar(200) NULL,
     [cysalinPlanCode] varchar(200) NULL,
@@ -2633,6 +2759,7 @@ CREATE TABLE [cysalinDecide] (
     [cysalinDecideDate] datetime NULL,
     [cysalinDecideNo] int NULL,
     [cysalinMemo] nvarchar(400) NULL,
+    [cysalinPassDTime] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinWorkUnitNo] varchar(200) NULL,
     [cysalinWorkUserNo] varchar(200) NULL,
@@ -2674,8 +2801,25 @@ CREATE TABLE [cysalinEstimate] (
     [cysalinEstimateDate] datetime NULL,
     [cysalinEstimateMoney] money NULL,
     [cysalinEstimateNo] int NULL,
+    [cysalinEstimateType] varchar(200) NULL,
+    [cysalinExchNo] int NULL,
+    [cysalinExchPassDate] datetime NULL,
     [cysalinModifyDTime] datetime NULL,
     [cysalinModifyUser] nvarchar(400) NULL,
+    [cysalinPassDTime] datetime NULL,
+    [cysalinPassFlag] varchar(200) NULL,
+    [cysalinYear] smallint NULL
+)
+GO
+CREATE TABLE [cysalinEstiOverAgainst] (
+    [cysalinApplyNo] int NULL,
+    [cysalinApplySeq] smallint NULL,
+    [cysalinDecideNo] int NULL,
+    [cysalinDecideSeq] smallint NULL,
+    [cysalinEstiOverAgainstDate] datetime NULL,
+    [cysalinEstiOverAgainstMoney] money NULL,
+    [cysalinEstimateNo] int NULL,
+    [cysalinExchPassDate] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinYear] smallint NULL
 )
@@ -2701,6 +2845,8 @@ CREATE TABLE [cysalinPay] (
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
     [cysalinDecideSeq] smallint NULL,
+    [cysalinMarkDate] datetime NULL,
+    [cysalinPassDTime] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinPayNo] int NULL,
     [cysalinPayYear] smallint NULL,
@@ -2710,11 +2856,13 @@ GO
 CREATE TABLE [cysalinPayDtl] (
     [cysalinApplyNo] int NULL,
     [cysalinApplySeq] smallint NULL,
-    [cysalinCash] varchar(200) NULL,
+    [cysalinCash] money NULL,
     [cysalinDecideNo] int NULL,
     [cysalinDecideSeq] smallint NULL,
+    [cysalinEstimateMoney] money NULL,
     [cysalinExchNo] int NULL,
     [cysalinExchPassDate] datetime NULL,
+    [cysalinExchPassDate1] datetime NULL,
     [cysalinMoney] money NULL,
     [cysalinPayNo] int NULL,
     [cysalinPayYear] smallint NULL,
@@ -2726,6 +2874,7 @@ CREATE TABLE [cysalinPrePay] (
     [FK_VisaNo] int NULL,
     [cysalinApplyNo] int NULL,
     [cysalinDecideNo] int NULL,
+    [cysalinMarkDate] datetime NULL,
     [cysalinPassFlag] varchar(200) NULL,
     [cysalinPrePayNo] int NULL,
     [cysalinPrePayYear] smallint NULL,
@@ -2750,6 +2899,7 @@ CREATE TABLE [cysalinReceipt] (
     [cysalinApplySeq] smallint NULL,
     [cysalinDecideNo] int NULL,
     [cysalinDecideSeq] smallint NULL,
+    [cysalinExchPassDate] datetime NULL,
     [cysalinPayNo] int NULL,
     [cysalinPayYear] smallint NULL,
     [cysalinPrePayNo] int NULL,
@@ -3208,7 +3358,7 @@ CREATE TABLE [GBA_ActTran] (
 )
 GO
 CREATE TABLE [GBA_tagtmbudgetdetail] (
-    [GBAFlag] varchar(200) NULL,
+    [GBAFlag] int NULL,
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
     [acmNo2] smallint NULL,
@@ -3218,41 +3368,41 @@ CREATE TABLE [GBA_tagtmbudgetdetail] (
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL,
-    [actGroupNo] int NULL,
+    [actGroupNo] varchar(200) NULL,
     [acvNo] smallint NULL,
     [acvNo1] smallint NULL,
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
     [acvSubNo1] smallint NULL,
     [ge_amount] money NULL,
-    [ge_entrydate] datetime NULL,
+    [ge_entrydate] varchar(200) NULL,
     [ge_entryno] int NULL,
-    [ge_receptcnt] smallint NULL,
-    [ge_summarization] varchar(200) NULL,
-    [gf_accountno] int NULL,
+    [ge_receptcnt] int NULL,
+    [ge_summarization] nvarchar(400) NULL,
+    [gf_accountno] varchar(200) NULL,
     [gf_accounttype] varchar(200) NULL,
-    [gf_agenno] int NULL,
+    [gf_agenno] varchar(200) NULL,
     [gf_agentype] varchar(200) NULL,
     [gf_amount] money NULL,
-    [gf_budgetno] int NULL,
+    [gf_budgetno] varchar(200) NULL,
     [gf_budgetsource] varchar(200) NULL,
     [gf_budgetyear] smallint NULL,
     [gf_customername] nvarchar(400) NULL,
-    [gf_customeruniversalno] int NULL,
+    [gf_customeruniversalno] varchar(200) NULL,
     [gf_dcid] varchar(200) NULL,
-    [gf_expanlno] int NULL,
+    [gf_expanlno] varchar(200) NULL,
     [gf_fiscalyear] smallint NULL,
     [gf_importrecno] int NULL,
-    [gf_objectno] int NULL,
+    [gf_objectno] varchar(200) NULL,
     [gf_ordinaryid] varchar(200) NULL,
-    [gf_processdate] datetime NULL,
-    [gf_processno] int NULL,
-    [gf_subprojectno] int NULL,
-    [gf_summarization] varchar(200) NULL,
-    [gf_upddatetime] varchar(200) NULL,
+    [gf_processdate] varchar(200) NULL,
+    [gf_processno] varchar(200) NULL,
+    [gf_subprojectno] varchar(200) NULL,
+    [gf_summarization] nvarchar(400) NULL,
+    [gf_upddatetime] datetime NULL,
     [gf_upduserno] varchar(200) NULL,
     [gh_deducamt] money NULL,
-    [gh_deducvoucherno] int NULL,
+    [gh_deducvoucherno] varchar(200) NULL,
     [gh_deducyear] smallint NULL,
     [trnExchKind] varchar(200) NULL,
     [trnTranKind] varchar(200) NULL
@@ -3701,6 +3851,22 @@ CREATE TABLE [rmtMediaFileMain] (
     PRIMARY KEY ([rmfNo])
 )
 GO
+CREATE TABLE [RptDtl08] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [inspect] varchar(200) NULL
+)
+GO
 CREATE TABLE [rptGroupWordNum] (
     [acmYear] smallint NULL,
     [acmWordNum] varchar(200) NULL,
@@ -3854,23 +4020,29 @@ CREATE TABLE [vw_basPayBank] (
     [paydBankSubNo] int NULL,
     [paydDepOfID] varchar(200) NULL,
     [paydDepositor] varchar(200) NULL,
-    [paydDepositorNo] int NULL
+    [paydDepositorNo] varchar(200) NULL
 )
 GO
-CREATE TABLE [vw_InspectData] (
-    [briraViaName] nvarchar(400) NULL,
-    [cysalinApplyNo] int NULL,
-    [cysalinApplySeq] smallint NULL,
-    [cysalinApplyWordNum] varchar(200) NULL,
-    [cysalinDecideNo] int NULL,
-    [cysalinDecideSeq] smallint NULL,
-    [cysalinOutlayCode] varchar(200) NULL,
-    [cysalinOutlayYear] smallint NULL,
-    [cysalinPlanCode] varchar(200) NULL,
-    [cysalinTrustSubsidyName] nvarchar(400) NULL,
-    [cysalinWorkUnitNo] varchar(200) NULL,
-    [cysalinYear] smallint NULL
+CREATE TABLE [vw_basPayName] (
+    [PayName] nvarchar(400) NULL,
+    [payCode] varchar(200) NULL,
+    [payEMail] varchar(200) NULL
 )
+GO
+-- The decided grant items (approved decisions) with what the inspection lists show of them: the
+-- case's word number and name, the payee, the decided plan (else the applied one), outlay and
+-- approved amount (核定金額), and the decision's working unit.
+CREATE VIEW [vw_InspectData] AS
+SELECT A.cysalinApplyWordNum, DD.cysalinYear, DD.cysalinApplyNo, DD.cysalinApplySeq, DD.cysalinDecideNo, DD.cysalinDecideSeq
+    , DD.cysalinOutlayYear, DD.cysalinOutlayCode, COALESCE(DD.cysalinPlanCode, AD.cysalinPlanCode, A.cysalinPlanCode) AS cysalinPlanCode
+    , ISNULL(BV.briraViaName, DD.briraViaName) AS briraViaName, A.cysalinTrustSubsidyName, D.cysalinWorkUnitNo
+    , DD.cysalinMoney AS 核定金額
+  FROM cysalinDecideDtl DD
+  JOIN cysalinDecide D ON D.cysalinYear = DD.cysalinYear AND D.cysalinApplyNo = DD.cysalinApplyNo AND D.cysalinDecideNo = DD.cysalinDecideNo
+  JOIN cysalinApply A ON A.cysalinYear = DD.cysalinYear AND A.cysalinApplyNo = DD.cysalinApplyNo
+  LEFT JOIN cysalinApplyDtl AD ON AD.cysalinYear = DD.cysalinYear AND AD.cysalinApplyNo = DD.cysalinApplyNo AND AD.cysalinApplySeq = DD.cysalinApplySeq
+  LEFT JOIN briraVia BV ON BV.briraViaNo = DD.briraViaNo
+ WHERE D.cysalinPassFlag = '1'
 GO
 -- The batch numbers of the payee batches and of the travel batches, one series for both (034).
 CREATE VIEW [vw_MixBatchNum] AS
@@ -3933,6 +4105,102 @@ CREATE TABLE [z_trlforeigndtl] (
     [acptrlseq] smallint NULL
 )
 GO
+-- The editing work tables of the payee lines (051 actPayeeDtlTemp), under the default base name
+-- ZTempActPayeeDtl: the lines of actPayeeDtl with the staging number AutoDataNo.
+CREATE TABLE [ZTempActPayeeDtlSelect] (
+    [AutoDataNo] int NULL,
+    [aceYear] smallint NULL,
+    [aceNo] int NULL,
+    [acdNo] int NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankCode] varchar(200) NULL,
+    [acnBranchCode] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL,
+    [acnMoney] money NULL,
+    [acnTransferMoney] money NULL,
+    [acnPayFeeFlag] varchar(200) NULL,
+    [acnPayFeeMoney] money NULL,
+    [acnPayTaxMoney] money NULL,
+    [acnDepositorType] varchar(200) NULL,
+    [acnPayCode] varchar(200) NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayID] varchar(200) NULL,
+    [acnPayKind] varchar(200) NULL,
+    [acnInvoiceNo] varchar(200) NULL,
+    [acnEMail] varchar(200) NULL,
+    [acnAddress] nvarchar(400) NULL,
+    [acnAreaCode] varchar(200) NULL,
+    [acnTel] varchar(200) NULL,
+    [acnDepCode] varchar(200) NULL,
+    [acnDepName] nvarchar(400) NULL,
+    [acnEmpCode] varchar(200) NULL,
+    [acnEmpName] nvarchar(400) NULL,
+    [acnMemo] nvarchar(400) NULL,
+    [acnDesc] nvarchar(400) NULL,
+    [acvPlanCode] varchar(200) NULL,
+    [acvOutlayCode] varchar(200) NULL,
+    [acvPlanCodePN] varchar(200) NULL,
+    [acvOutlayCodePN] varchar(200) NULL,
+    [acvOutlayYear] smallint NULL,
+    [acnCateCode] varchar(200) NULL,
+    [mmsMailCode] varchar(200) NULL,
+    [acnSourKeys] varchar(200) NULL,
+    [acnSortNo] smallint NULL,
+    [acnRejectFlag] varchar(200) NULL,
+    [acnRejectMemo] nvarchar(400) NULL,
+    [acnSubKind] varchar(200) NULL,
+    [acnInputSourFlag] varchar(200) NULL
+)
+GO
+CREATE TABLE [ZTempActPayeeDtlUnSelect] (
+    [AutoDataNo] int NULL,
+    [aceYear] smallint NULL,
+    [aceNo] int NULL,
+    [acdNo] int NULL,
+    [acnDepositor] nvarchar(400) NULL,
+    [acnDepositorNo] varchar(200) NULL,
+    [acnBankName] nvarchar(400) NULL,
+    [acnBankCode] varchar(200) NULL,
+    [acnBranchCode] varchar(200) NULL,
+    [acnPayName] nvarchar(400) NULL,
+    [acnMoney] money NULL,
+    [acnTransferMoney] money NULL,
+    [acnPayFeeFlag] varchar(200) NULL,
+    [acnPayFeeMoney] money NULL,
+    [acnPayTaxMoney] money NULL,
+    [acnDepositorType] varchar(200) NULL,
+    [acnPayCode] varchar(200) NULL,
+    [acnPayMethod] varchar(200) NULL,
+    [acnPayID] varchar(200) NULL,
+    [acnPayKind] varchar(200) NULL,
+    [acnInvoiceNo] varchar(200) NULL,
+    [acnEMail] varchar(200) NULL,
+    [acnAddress] nvarchar(400) NULL,
+    [acnAreaCode] varchar(200) NULL,
+    [acnTel] varchar(200) NULL,
+    [acnDepCode] varchar(200) NULL,
+    [acnDepName] nvarchar(400) NULL,
+    [acnEmpCode] varchar(200) NULL,
+    [acnEmpName] nvarchar(400) NULL,
+    [acnMemo] nvarchar(400) NULL,
+    [acnDesc] nvarchar(400) NULL,
+    [acvPlanCode] varchar(200) NULL,
+    [acvOutlayCode] varchar(200) NULL,
+    [acvPlanCodePN] varchar(200) NULL,
+    [acvOutlayCodePN] varchar(200) NULL,
+    [acvOutlayYear] smallint NULL,
+    [acnCateCode] varchar(200) NULL,
+    [mmsMailCode] varchar(200) NULL,
+    [acnSourKeys] varchar(200) NULL,
+    [acnSortNo] smallint NULL,
+    [acnRejectFlag] varchar(200) NULL,
+    [acnRejectMemo] nvarchar(400) NULL,
+    [acnSubKind] varchar(200) NULL,
+    [acnInputSourFlag] varchar(200) NULL
+)
+GO
 CREATE TABLE [員工基本資料] (
     [入職日期] datetime NULL,
     [員工代碼] varchar(200) NULL,
@@ -3983,6 +4251,8 @@ CREATE TABLE [計畫科目] (
 )
 GO
 CREATE TABLE [部門名稱] (
+    [停用否] varchar(200) NULL,
+    [停用日期] datetime NULL,
     [建立日期] datetime NULL,
     [部門代碼] varchar(200) NULL,
     [部門代號] varchar(200) NULL,
