@@ -653,7 +653,8 @@ sealed class Translator
             case SimpleCaseExpression sc2:
             {
                 var t = TypeOf(sc2);
-                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
+                // CASE x WHEN v is x = v: each side read as a date or number as a comparison reads it.
+                return "CASE " + Target(sc2.InputExpression, sc2.WhenClauses.Select(w => w.WhenExpression)) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Side(sc2.InputExpression, w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
                        + (sc2.ElseExpression != null ? " ELSE " + Branch(sc2.ElseExpression, t) : "") + " END";
             }
             case CoalesceExpression co: { var t = TypeOf(co); return "COALESCE(" + string.Join(", ", co.Expressions.Select(x => Branch(x, t))) + ")"; }
