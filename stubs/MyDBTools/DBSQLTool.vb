@@ -17,10 +17,16 @@ Namespace MyDBTools
             Return New SqlConnection(setting.ConnectionString)
         End Function
 
-        ''' <summary>A parameter for the SQL text: a bare column name becomes @par + name, a name with @ is kept.</summary>
+        ''' <summary>
+        ''' A parameter for the SQL text: a bare column name becomes @par + name, a name with @ is kept. A date given as text in
+        ''' SQL Server's unseparated form (yyyyMMdd, optionally with a time) is read as that date for a date-typed parameter.
+        ''' </summary>
         Public Function GetSqlParameter(ByVal parName As String, ByVal parValue As Object, ByVal parType As SqlDbType) As SqlParameter
             If Not parName.StartsWith("@") Then parName = "@par" & parName
             Dim p As New SqlParameter(parName, parType)
+            Dim d As Date
+            If TypeOf parValue Is String AndAlso (parType = SqlDbType.DateTime OrElse parType = SqlDbType.SmallDateTime OrElse parType = SqlDbType.Date OrElse parType = SqlDbType.DateTime2) AndAlso
+               Date.TryParseExact(CStr(parValue).Trim(), {"yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm:ss.fff"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then parValue = d
             p.Value = If(parValue Is Nothing, CObj(DBNull.Value), parValue)
             Return p
         End Function
