@@ -33,7 +33,7 @@ Partial Public Class BaseAct
         ' parameter of the same name added below, or execution fails.
         Dim vInsert As String =
                 " Insert Into actMainProd ( " & vbCrLf &
-                "   acmYear , acmNo , acmNo1 " & vbCrLf &
+                "   acmYear , acmNo , acmNo1 , acmNo2 " & vbCrLf &
                 " , acmProdAssFlag , acmProdAssDate , acmProdAssDTime " & vbCrLf &
                 " , acmProdAssUser , acmProdCaseKind , acmProdChkFlag " & vbCrLf &
                 " , acmProdChkDTime , acmProdChkUser , acmProdCaseFlag " & vbCrLf &
@@ -47,7 +47,7 @@ Partial Public Class BaseAct
                 " , acmProdQry, acmProdSubMemo  " & vbCrLf &
                 " , acmProdMethod, acmProdResult " & vbCrLf &
                 "        ) Values (" & vbCrLf &
-                "   @paracmYear , @paracmNo , @paracmNo1 " & vbCrLf &
+                "   @paracmYear , @paracmNo , @paracmNo1 , @paracmNo2 " & vbCrLf &
                 " , @paracmProdAssFlag , @paracmProdAssDate , @paracmProdAssDTime " & vbCrLf &
                 " , @paracmProdAssUser , @paracmProdCaseKind , @paracmProdChkFlag " & vbCrLf &
                 " , @paracmProdChkDTime , @paracmProdChkUser , @paracmProdCaseFlag " & vbCrLf &

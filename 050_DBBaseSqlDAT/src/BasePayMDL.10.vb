@@ -73,7 +73,7 @@ Partial Public Class BasePayMDL
         ' parameter added before ExecuteNonQuery.
         sql = _
 " Insert Into actPayProd ( " & vbCrLf & _
-"   acmYear , acmNo , acmNo1, acpPayYear, acpPayNo, acpPayNo1  " & vbCrLf & _
+"   acmYear , acmNo , acmNo1, acmNo2, acpPayYear, acpPayNo, acpPayNo1  " & vbCrLf & _
 " , acmProdAssFlag , acmProdAssDate , acmProdAssDTime " & vbCrLf & _
 " , acmProdAssUser , acmProdCaseKind , acmProdChkFlag " & vbCrLf & _
 " , acmProdChkDTime , acmProdChkUser , acmProdCaseFlag " & vbCrLf & _
@@ -88,7 +88,7 @@ Partial Public Class BasePayMDL
 " , acmProdMethod, acmProdResult " & vbCrLf & _
 " , acmProdDate, acmRequireDate " & vbCrLf & _
 "        ) Values (" & vbCrLf & _
-"   @paracmYear , @paracmNo , @paracmNo1, @parAcpPayYear, @parAcpPayNo, @parAcpPayNo1  " & vbCrLf & _
+"   @paracmYear , @paracmNo , @paracmNo1, @paracmNo2, @parAcpPayYear, @parAcpPayNo, @parAcpPayNo1  " & vbCrLf & _
 " , @paracmProdAssFlag , @paracmProdAssDate , @paracmProdAssDTime " & vbCrLf & _
 " , @paracmProdAssUser , @paracmProdCaseKind , @paracmProdChkFlag " & vbCrLf & _
 " , @paracmProdChkDTime , @paracmProdChkUser , @paracmProdCaseFlag " & vbCrLf & _
