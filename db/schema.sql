@@ -449,6 +449,21 @@ CREATE TABLE [actMainProd] (
     [acmYear] smallint NULL
 )
 GO
+CREATE TABLE [actMainStage] (
+    [acmAccPass] varchar(200) NULL,
+    [acmCateGrpFlag] varchar(200) NULL,
+    [acmDepPass] varchar(200) NULL,
+    [acmEtcPayment] varchar(200) NULL,
+    [acmKidNum] varchar(200) NULL,
+    [acmPrePayFlag] varchar(200) NULL,
+    [acmProdKind] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmProdVisaKind] varchar(200) NULL,
+    [acmSecPass] varchar(200) NULL,
+    [UseID] varchar(200) NULL,
+    [UseName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [actMainTrl] (
     [acmNo] int NULL,
     [acmTrlAddr] nvarchar(400) NULL,
@@ -985,6 +1000,20 @@ CREATE TABLE [actPayProd] (
     [acpPayNo] smallint NULL,
     [acpPayNo1] smallint NULL,
     [acpPayYear] smallint NULL
+)
+GO
+CREATE TABLE [actPayStage] (
+    [acmAccPass] varchar(200) NULL,
+    [acmCateGrpFlag] varchar(200) NULL,
+    [acmDepPass] varchar(200) NULL,
+    [acmEtcPayment] varchar(200) NULL,
+    [acmKidNum] varchar(200) NULL,
+    [acmPrePayFlag] varchar(200) NULL,
+    [acmProdKind] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmProdVisaKind] varchar(200) NULL,
+    [UseID] varchar(200) NULL,
+    [UseName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [actPayTrl] (
@@ -3788,6 +3817,22 @@ CREATE TABLE [rmtMediaFileMain] (
     [rmfCateCode] varchar(200) NULL,
     [rmfFileName] varchar(200) NULL,
     PRIMARY KEY ([rmfNo])
+)
+GO
+CREATE TABLE [RptDtl08] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [acvNo] smallint NULL,
+    [acvNo1] smallint NULL,
+    [acvNo2] smallint NULL,
+    [acvSubNo] smallint NULL,
+    [acvSubNo1] smallint NULL,
+    [inspect] varchar(200) NULL
 )
 GO
 CREATE TABLE [rptGroupWordNum] (

@@ -414,7 +414,7 @@ Partial Public Class BasePayMDL
             parSqlCm.Parameters.AddWithValue("@parAcmWordNum", parAcmWordNum)
             mySumVal = Val(MsDbFun.GetDbVal(parSqlCm, Nothing, Nothing, -1) & "")
         Else
-            mySumVal = Val(MsDbFun.GetDbVal(mySql, Nothing, parCn, Nothing, -1) & "")
+            mySumVal = Val(MsDbFun.GetDbVal(mySql, {New SqlParameter("@parAcmWordNum", parAcmWordNum)}, parCn, Nothing, -1) & "")
         End If
         '未留存金額
         Dim myPassFlag As String

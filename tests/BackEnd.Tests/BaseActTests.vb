@@ -114,4 +114,144 @@ Public Class BaseActTests
         Web.HttpContext.Current.Response.Flush()
         Assert.Equal("", WebContext.Output.ToString())
     End Sub
+
+    ' ---------- 3. payment ----------
+
+    ''' <summary>Request 113/acmNo of one line (plan P5001, outlay O5001, 12000) with the given auto flags, as the request page saves it.</summary>
+    Private Shared Sub AddRequest(ByVal acmNo As Integer, Optional ByVal autoPrePay As String = Nothing, Optional ByVal autoBid As String = Nothing, Optional ByVal bgtKindSet As String = Nothing)
+        Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D5001", parAcmWordNum:="113" & acmNo, parAcmMarkDate:="113/03/05",
+                                     parAcmMoney:=12000, parAcmMemo:="購買文具", parAcmCreateUser:="王小明", parAcmAutoPrePayFlag:=autoPrePay, parAcmAutoBidFlag:=autoBid))
+        Ok(BaseAct.InsertActVisaData(113, acmNo, 1, 113, 3, parAcvPlanCode:="P5001", parAcvOutlayCode:="O5001", parAcvBgtSourceCode:="1A", parAcvMoney:=12000,
+                                     parAcvBgtDepCode:="D5001", parAcvBgtKindSet:=bgtKindSet))
+    End Sub
+
+    <Fact>
+    Public Sub APaymentWithItsLinesIsInsertedEditedAndDeleted()
+        WebContext.Open()
+        AddRequest(50003)
+        Ok(BasePayMDL.InsertActPayData(113, 50003, 113, 1, 4, 2, "2024/04/02", parAcpPayKind:="2", parAcpBgtUnitNo:="D5001", paracpMarkDate:="113/04/02",
+                                       parAcpMoney:=5000, parAcpMemo:="四月份支付", parAcpCreateUser:="陳志明"))
+        BasePayMDL.InsertActPayVisaData(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, 50003, parAcvPlanCode:="P5001", parAcvOutlayCode:="O5001", parAcvMoney:=5000, parAcvBgtDepCode:="D5001")
+        Ok(BasePayMDL.InsertPayVisaGBA(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, "P5001", 113, "O5001", "1A", "1", "0", 50003))
+        Assert.Equal("2|2024/04/02|5000|四月份支付|陳志明", Row("SELECT acpPayKind, acpMarkDate, acpMoney, acpMemo, acpCreateUser FROM actPay WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
+        Assert.Equal("P5001|O5001|5000|D5001", Row("SELECT acvPlanCode, acvOutlayCode, acvMoney, acvBgtDepCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1 AND acvNo = 1"))
+        Assert.Equal("P5001|113|1A", Row("SELECT acvPlanCode, acvOutlayYear, acvBgtSourceCode FROM actPayVisaGBA WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
+        ' The case is found by its number or word number, and its kind-2 payment with it.
+        Assert.Equal("購買文具", BasePayMDL.ActMainData(113, "11350003").Rows(0)("acmMemo"))
+        Assert.Equal(12000D, CDec(BasePayMDL.ActMainData(113, 50003).Rows(0)("acmMoney")))
+        Assert.Equal(5000D, CDec(BasePayMDL.CheckHaveActPayData(113, "11350003").Rows.Cast(Of DataRow).Single()("acpMoney")))
+
+        Ok(BasePayMDL.EditActPayData(113, 50003, 113, 1, 4, 3, "2024/04/03", parAcpPayKind:="2", parAcpMoney:=4500, parAcpMemo:="四月份支付二", parAcpModifyUser:="林美華"))
+        BasePayMDL.EditActPayVisaData(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, 50003, "P5001", 0, "O5001", "1A", Nothing, Nothing, "0", 0, 4500, Nothing, "文具",
+                                      Nothing, Nothing, 0, Nothing, Nothing, Nothing, Nothing, Nothing, 0, 0, Nothing)
+        Web.HttpContext.Current.Response.Flush()
+        Assert.Equal("", WebContext.Output.ToString())
+        Assert.Equal("3|4500|四月份支付二|林美華", Row("SELECT acpPayDay, acpMoney, acpMemo, acpModifyUser FROM actPay WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
+        Assert.Equal("4500|文具|1A", Row("SELECT acvMoney, acvMemo, acvBgtSourceCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1 AND acvNo = 1"))
+
+        Ok(BasePayMDL.DeletePayVisaGBA(113, 50003, 113, 1))
+        BasePayMDL.DeleteActPayVisaData(113, 50003, 113, 1)
+        Ok(BasePayMDL.DeleteActPayData(113, 50003, 113, 1, "林美華"))
+        Assert.Equal(0, CInt(Db.Value("SELECT (SELECT COUNT(*) FROM actPay WHERE acmYear = 113 AND acmNo = 50003) + (SELECT COUNT(*) FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50003) + " &
+                                      "(SELECT COUNT(*) FROM actPayVisaGBA WHERE acmYear = 113 AND acmNo = 50003)")))
+    End Sub
+
+    <Fact>
+    Public Sub AnAutoPrepaidRequestGetsItsTemporaryPaymentAndACarriedOverLineItsBudgetKind()
+        WebContext.Open()
+        AddRequest(50004, autoPrePay:="1", bgtKindSet:="K5004")
+        AddRequest(50005)
+
+        ' Only the request flagged for automatic prepayment is copied, as payment 113/1 of prepaid lines.
+        Ok(BasePayMDL.SaveAutoTempPay(113, 50004))
+        Ok(BasePayMDL.SaveAutoTempPay(113, 50005))
+        Assert.Equal("0|D5001|12000|購買文具|1", Row("SELECT acpPayKind, acpBgtUnitNo, acpMoney, acpMemo, acmAutoPrePayFlag FROM actPay WHERE acmYear = 113 AND acmNo = 50004 AND acpPayYear = 113 AND acpPayNo = 1"))
+        Assert.Equal("P5001|O5001|12000|1|D5001", Row("SELECT acvPlanCode, acvOutlayCode, acvMoney, acvPrePayFlag, acvBgtDepCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50004 AND acpPayNo = 1 AND acvSubNo = 1"))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actPay WHERE acmYear = 113 AND acmNo = 50005")))
+
+        ' A line carried over to payment 2 takes the budget kind of its request line.
+        BasePayMDL.InsertActPayVisaDataForCarryOver(113, 50004, 113, 2, 1, 0, 0, 0, 0, 1, 50004, parAcvPlanCode:="P5001", parAcvMoney:=3000)
+        CarryOverFun.UpdateAcvBgtKindSetByActPayVisa(113, 50004, 113, 2)
+        Assert.Equal("K5004|1|3000", Row("SELECT acvBgtKindSet, acvAutoTRFlag, acvMoney FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50004 AND acpPayNo = 2"))
+
+        Ok(BasePayMDL.DeleteAutoTempPay(113, 50004))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actPay WHERE acmYear = 113 AND acmNo = 50004")))
+        Assert.Equal(1, CInt(Db.Value("SELECT COUNT(*) FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50004")))
+    End Sub
+
+    ' ---------- 4. pass and ready flags ----------
+
+    <Fact>
+    Public Sub TheApprovalsOfARequestAndItsPaymentAreStamped()
+        WebContext.Open()
+        AddRequest(50006)
+        Ok(BaseAct.InsertActMainProdData(113, 50006, parAcmProdCaseName:="影印機採購"))
+        Ok(BaseAct.UpdateAccPassFlag("actMain", 113, 50006, "1", "2024/04/01", "U5001-(代)", 11000, parAcmPassMemo:="同意", parAcmPassDTime:="2024/04/01 09:30"))
+        Ok(BaseAct.UpdateAcmUnitPassFlag("actMain", 113, 50006, "1", "2024/03/30", "U5002-(代)", 11500, parAcmUnitPassDTime:="2024/03/30 16:00"))
+        Assert.Equal("1|2024/04/01|2024/04/01 09:30|U5001-(代)|11000|同意|1|2024/03/30|U5002-(代)|11500|U5002",
+                     Row("SELECT acmPassFlag, acmPassDate, acmPassDTime, acmPassUser, acmPassMoney, acmPassMemo, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser, acmUnitPassMoney, acmModifyUser FROM actMain WHERE acmYear = 113 AND acmNo = 50006"))
+        ' The secretary's approval goes to the purchase case; the request keeps who did it, without the "-(代)" mark.
+        Ok(BaseAct.UpdateSecrearyFlag(113, 50006, 0, "1", "U5003-(代)", "2024/04/02", 10000, "可", parAcmPassDTime:="2024/04/02 10:00"))
+        Assert.Equal("1|U5003-(代)|2024/04/02|10000|可", Row("SELECT acmProdAssFlag, acmProdAssUser, acmProdAssDate, acmProdAssMoney, acmProdAssMemo FROM actMainProd WHERE acmYear = 113 AND acmNo = 50006"))
+        Assert.Equal("U5003|2024/04/02 10:00", Row("SELECT acmModifyUser, acmModifyDTime FROM actMain WHERE acmYear = 113 AND acmNo = 50006"))
+
+        Ok(BasePayMDL.InsertActPayData(113, 50006, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000, parAcpCreateUser:="陳志明"))
+        BasePayMDL.InsertActPayVisaData(113, 50006, 113, 1, 1, 0, 0, 0, 0, 1, 50006, parAcvPlanCode:="P5001", parAcvMoney:=5000)
+        Ok(BasePayMDL.UpdateAccPassFlag("actPay", 113, 50006, 113, 1, "1", "113/04/03", 5000, 7, "付款", "U5001", parAcpPassDTime:="2024/04/03 11:00"))
+        Ok(BasePayMDL.UpdateAcpUnitPassFlag("actPay", 113, 50006, "1", "113/04/02", "U5002", 5000, parAcpPayYear:=113, parAcpPayNo:=1))
+        Ok(BasePayMDL.UpdatePassMoney("actPayVisa", "1", 113, 50006, 1, 0, 0, 0, 0, 113, 1, 1, parAcvPassMoney:=4800))
+        Assert.Equal("1|2024/04/03|U5001|5000|7|付款|1|2024/04/02|U5002|5000", Row("SELECT acpPassFlag, acpPassDate, acpPassUser, acpPassMoney, acpPassBat, acpPassMemo, " &
+                                                                                   "acpUnitPassFlag, acpUnitPassDate, acpUnitPassUser, acpUnitPassMoney FROM actPay WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
+        Assert.Equal("4800", Row("SELECT acvPassMoney FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
+        ' A flag other than "1" takes the approval back.
+        Ok(BasePayMDL.UpdateAcpUnitPassFlag("actPay", 113, 50006, "0", "", "U5002", parAcpPayYear:=113, parAcpPayNo:=1))
+        Ok(BasePayMDL.UpdatePassMoney("actPayVisa", "0", 113, 50006, 1, 0, 0, 0, 0, 113, 1, 1, parAcvPassMoney:=4800))
+        Assert.Equal("0|-|-", Row("SELECT acpUnitPassFlag, acpUnitPassDate, acpUnitPassUser FROM actPay WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
+        Assert.Equal("-", Row("SELECT acvPassMoney FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
+
+        ' Payment kind by the case's word number, on the payment and, with the main flag, on the request.
+        BasePayMDL.UpdateAcpProdVisaKind(113, "11350006", 1, "2", "林美華", "1")
+        Assert.Equal("2|林美華|2", Row("SELECT P.acpProdVisaKind, P.acpModifyUser, M.acmProdVisaKind FROM actPay P JOIN actMain M ON M.acmYear = P.acmYear AND M.acmNo = P.acmNo WHERE P.acmYear = 113 AND P.acmNo = 50006"))
+    End Sub
+
+    <Fact>
+    Public Sub ARequestIsSettledWhenItsPaymentsUseUpItsLines()
+        WebContext.Open()
+        AddRequest(50007)
+        Ok(BasePayMDL.InsertActPayData(113, 50007, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000))
+        BasePayMDL.InsertActPayVisaData(113, 50007, 113, 1, 1, 0, 0, 0, 0, 1, 50007, parAcvPlanCode:="P5001", parAcvMoney:=5000, parAcvPrePayFlag:="0")
+
+        ' 12000 requested, 5000 paid: not settled.
+        BasePayMDL.UpdateMyFinalFlag(113, "11350007", "1", "113/05/01")
+        Assert.Equal("0|-", Row("SELECT acmFinalKind, acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 50007"))
+        ' Paid in full: settled on the given date, kept inside the case's year.
+        BasePayMDL.InsertActPayVisaData(113, 50007, 113, 2, 1, 0, 0, 0, 0, 1, 50007, parAcvPlanCode:="P5001", parAcvMoney:=7000, parAcvPrePayFlag:="0")
+        Ok(BasePayMDL.InsertActPayData(113, 50007, 113, 2, 5, 2, "2024/05/02", parAcpMoney:=7000))
+        BasePayMDL.UpdateMyFinalFlag(113, "11350007", "1", "114/01/05")
+        Assert.Equal("1|2024/12/31", Row("SELECT acmFinalKind, acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 50007"))
+    End Sub
+
+    <Fact>
+    Public Sub TheReadyFlagsFollowTheStageTable()
+        WebContext.Open()
+        AddRequest(50008)
+        Ok(BaseAct.UpdateAccPassFlag("actMain", 113, 50008, "1", "2024/04/01", "U5001"))
+        Ok(BasePayMDL.InsertActPayData(113, 50008, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000))
+        ' The stage lists the kinds that are ready: kind K1 once the accountant passed it.
+        Db.Exec("INSERT INTO actMainStage (UseID, UseName, acmKidNum, acmAccPass) VALUES ('50008', N'會計已審', 'K1', '1')")
+        Db.Exec("INSERT INTO actPayStage (UseID, UseName, acmKidNum, acmAccPass) VALUES ('50008', N'會計已審', 'K1', '1')")
+
+        BaseAct.UpdateActReadyFlag("actMainStage", "actMain", 113, 50008)
+        BaseAct.UpdatePayReadyFlag("actPayStage", "actPay", 113, 50008)
+        Assert.Equal("1|0", Row("SELECT M.acmReadyFlag, P.acpReadyFlag FROM actMain M JOIN actPay P ON P.acmYear = M.acmYear AND P.acmNo = M.acmNo WHERE M.acmYear = 113 AND M.acmNo = 50008"))
+
+        ' Once the payment is passed too it is ready; the request taken back is not.
+        Ok(BasePayMDL.UpdateAccPassFlag("actPay", 113, 50008, 113, 1, "1", "113/04/03", parAcpPassUser:="U5001"))
+        Ok(BaseAct.UpdateAccPassFlag("actMain", 113, 50008, "0", Nothing, "U5001"))
+        BaseAct.UpdateActReadyFlag("actMainStage", "actMain", 113, 50008)
+        BaseAct.UpdatePayReadyFlag("actPayStage", "actPay", 113, 50008)
+        Assert.Equal("0|1", Row("SELECT M.acmReadyFlag, P.acpReadyFlag FROM actMain M JOIN actPay P ON P.acmYear = M.acmYear AND P.acmNo = M.acmNo WHERE M.acmYear = 113 AND M.acmNo = 50008"))
+        Web.HttpContext.Current.Response.Flush()
+        Assert.Equal("", WebContext.Output.ToString())
+    End Sub
 End Class
