@@ -114,8 +114,6 @@ Partial Public Class BaseAct
           FROM  actVisa1 V1                         Join actMain1 M1 ON M1.acmYear = V1.acmYear AND M1.acmNo = IsNull(V1.acmNoPrv, V1.acmNo) And M1.acmNo1=V1.acmNo1 
 "
 
-        tSqlTxt &= " From actVisa V Left Join actVisa1 V1"
-
         tSqlTxt &= " Left Join codAccKindName K On   IsNull(V1.acvAccKind, '') = K.accKind    
 "
 

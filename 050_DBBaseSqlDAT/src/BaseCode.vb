@@ -259,7 +259,7 @@ Public Class BaseCode
         SqlStr &= " FROM ("
         ' One row per commitment, with the three draws summed. Each sum is Null when nothing was
         ' drawn, because SUM over no rows is Null.
-        SqlStr &= " SELECT V.acmYear, V.acmNo, acvNo,  acvPlanCode,acvOutlayYear,acvOutlayCode,acvBgtSourceCode,acvAccKind,acvBizCode,acvPrePayFlag, acvMoney , acvMemo , inspect "
+        SqlStr &= " SELECT V.acmYear, V.acmNo, acvNo,  acvPlanCode,acvOutlayYear,acvOutlayCode,acvBgtSourceCode,acvAccKind,acvBizCode,acvPrePayFlag, acvMoney , acvMemo , V.inspect "
         'Visa1
         SqlStr &= " ,(SELECT SUM(acvMoney)+ISNULL(SUM(acvAdjustMoney),0) FROM ActVisa1 V1 "
         ' Under a date range, only sub-entries whose ActMain1 header falls in the range are

@@ -121,7 +121,7 @@ Public Class BaseActTests
     Private Shared Sub AddRequest(ByVal acmNo As Integer, Optional ByVal autoPrePay As String = Nothing, Optional ByVal autoBid As String = Nothing, Optional ByVal bgtKindSet As String = Nothing)
         Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D5001", parAcmWordNum:="113" & acmNo, parAcmMarkDate:="113/03/05",
                                      parAcmMoney:=12000, parAcmMemo:="購買文具", parAcmCreateUser:="王小明", parAcmAutoPrePayFlag:=autoPrePay, parAcmAutoBidFlag:=autoBid))
-        Ok(BaseAct.InsertActVisaData(113, acmNo, 1, 113, 3, parAcvPlanCode:="P5001", parAcvOutlayCode:="O5001", parAcvBgtSourceCode:="1A", parAcvMoney:=12000,
+        Ok(BaseAct.InsertActVisaData(113, acmNo, 1, 113, 3, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvBgtSourceCode:="1A", parAcvMoney:=12000,
                                      parAcvBgtDepCode:="D5001", parAcvBgtKindSet:=bgtKindSet))
     End Sub
 
@@ -253,5 +253,94 @@ Public Class BaseActTests
         Assert.Equal("0|1", Row("SELECT M.acmReadyFlag, P.acpReadyFlag FROM actMain M JOIN actPay P ON P.acmYear = M.acmYear AND P.acmNo = M.acmNo WHERE M.acmYear = 113 AND M.acmNo = 50008"))
         Web.HttpContext.Current.Response.Flush()
         Assert.Equal("", WebContext.Output.ToString())
+    End Sub
+
+    ' ---------- 5. generic insert, update and delete ----------
+
+    <Fact>
+    Public Sub TheGenericStatementTakesItsColumnsFromTheParameterNames()
+        WebContext.Open()
+        Dim ps As New ToolsFun.DbClass.ParameterCollection From {
+            New SqlParameter("@parAcmYear", 113), New SqlParameter("@parAcmNo", 50009), New SqlParameter("@parAcmTrlAddr", "高雄"), New SqlParameter("@parAcmTrlMemo", "會議")}
+        Ok(BaseAct.SQLMDLFun(ps, "actMainTrl"))
+        Assert.Equal("高雄|會議", Row("SELECT acmTrlAddr, acmTrlMemo FROM actMainTrl WHERE acmYear = 113 AND acmNo = 50009"))
+
+        ' "@parOld..." parameters find the row; the others are set.
+        ps = New ToolsFun.DbClass.ParameterCollection From {
+            New SqlParameter("@parAcmTrlAddr", "屏東"), New SqlParameter("@parOldAcmYear", 113), New SqlParameter("@parOldAcmNo", 50009)}
+        Ok(BaseAct.SQLMDLFun(ps, "actMainTrl", BaseAct.MDLMethod.Update))
+        Assert.Equal("屏東|會議", Row("SELECT acmTrlAddr, acmTrlMemo FROM actMainTrl WHERE acmYear = 113 AND acmNo = 50009"))
+
+        ' A delete reads only the "@parOld..." ones.
+        ps = New ToolsFun.DbClass.ParameterCollection From {
+            New SqlParameter("@parAcmTrlAddr", "台東"), New SqlParameter("@parOldAcmYear", 113), New SqlParameter("@parOldAcmNo", 50009)}
+        Ok(BaseAct.SQLMDLFun(ps, "actMainTrl", BaseAct.MDLMethod.Delete))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actMainTrl WHERE acmYear = 113 AND acmNo = 50009")))
+    End Sub
+
+    ' ---------- 6. list queries ----------
+
+    Private Shared codesSeeded As Boolean
+
+    ''' <summary>The plan, outlay, source and department names the lists show.</summary>
+    Private Shared Sub SeedCodes()
+        If codesSeeded Then Return
+        codesSeeded = True
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName) VALUES ('113', 'P5001', N'文具採購計畫')")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('113', 'O5001', N'業務費')")
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D5001', N'總務科')")
+    End Sub
+
+    <Fact>
+    Public Sub TheListsShowARequestWithItsStagesAndPayments()
+        WebContext.Open()
+        SeedCodes()
+        AddRequest(50010)
+        Ok(BaseAct.InsertActMain1Data(113, 50010, 1, 4, 1, "2024/04/01", parAcmKidNum:="K1", parAcmMoney:=3000, parAcmMemo:="追加", parAcmWorkUnitNo:="D5001"))
+        Ok(BaseAct.InsertActVisa1Data(113, 50010, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvMoney:=3000))
+        Ok(BasePayMDL.InsertActPayData(113, 50010, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000, parAcpBgtUnitNo:="D5001"))
+        BasePayMDL.InsertActPayVisaData(113, 50010, 113, 1, 1, 0, 0, 0, 0, 1, 50010, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvMoney:=5000)
+        ' A supplement signed under the request's number.
+        AddRequest(50011)
+        Db.Exec("UPDATE actMain SET acmSourWordNum = '11350010' WHERE acmYear = 113 AND acmNo = 50011")
+
+        ' The request list: the case, its name of department, and how many stages and payments it has.
+        Dim main As DataRow = BaseAct.GetAllActMainDT(113, parAcmNo:=50010).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("11350010|12000|總務科|1|1|11350010", String.Join("|", main("acmWordNum"), Text(main("acmMoney")), main("BgtDepName"), main("M1Counter"), main("PCounter"), main("TopWordNum")))
+        ' The re-sign list (stage 2) shows re-sign 1 with its own money.
+        Dim resign As DataRow = BaseAct.GetAllActMainDT(113, parAcmNo:=50010, parVisaStageFlag:="2").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("1|3000|追加|總務科", String.Join("|", resign("acmNo1"), Text(resign("acmMoney")), resign("acmMemo"), resign("DepName")))
+        ' The lines with their code names and what is left of them.
+        Dim line As DataRow = BaseAct.GetActVisaDT(113, 50010).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("文具採購計畫|業務費|總務科|12000|9000", String.Join("|", line("PlanName"), line("OulName"), line("acvBgtDepName"), Text(line("acvMoney")), Text(line("VisaMoneyLeft"))))
+        Dim line1 As DataRow = BaseAct.GetActVisa1DT(113, 50010).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("1|文具採購計畫|3000|D5001", String.Join("|", line1("acvNo1"), line1("PlanName"), Text(line1("acvMoney")), line1("acmWorkUnitNo")))
+        Assert.Equal("12000|1|1", String.Join("|", BaseAct.GetAllVisaDT(113, parAcmNo:=50010).Rows.Cast(Of DataRow).Select(Function(r) Text(r("acmMoney")) & "|" & r("M1Counter") & "|" & r("PCounter"))))
+        ' The payment lines of payment 113/1 with the payment's head.
+        Dim pay As DataRow = BasePayDT.GetAllPayVisaDT(113, 50010, 50010, parAcpPayYear:=113, parAcpPayNo:=1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("5000|5000|總務科|業務費|113|3", String.Join("|", Text(pay("acvMoney")), Text(pay("acpMoney")), pay("acpBgtDepName"), pay("OulName"), pay("acvBgtYear"), pay("acvBgtMonth")))
+        ' The supplements signed under the request's number.
+        Assert.Equal("補簽號共有：11350011", BaseActDT.GetAllAcmWordNum("11350010"))
+        Assert.Equal("", BaseActDT.GetAllAcmWordNum("11350011"))
+    End Sub
+
+    <Fact>
+    Public Sub TheRemainderQueryListsTheLinesAndWhatIsLeftOfThem()
+        WebContext.Open()
+        AddRequest(50012)
+        Ok(BasePayMDL.InsertActPayData(113, 50012, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000))
+        BasePayMDL.InsertActPayVisaData(113, 50012, 113, 1, 1, 0, 0, 0, 0, 1, 50012, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvMoney:=5000)
+
+        ' The page binds the dates, the year and the word number to the query text.
+        Dim dt As New DataTable
+        Using cn = Db.Connection(), cm As New SqlCommand(BaseCode.NewBaseSQL("2024/12/31", "2024/01/01", 113, parAcmWordNum:="11350012"), cn)
+            cm.Parameters.AddWithValue("@SDate", "2024/01/01")
+            cm.Parameters.AddWithValue("@EDate", "2024/12/31")
+            cm.Parameters.AddWithValue("@acmYear", 113)
+            cm.Parameters.AddWithValue("@parAcmWordNum", "11350012")
+            Call New SqlDataAdapter(cm).Fill(dt)
+        End Using
+        ' The payment line (kind 11) and what is left of the request line (kind 1, last used by a payment).
+        Assert.Equal("1:11:5000:5000|1:1:7000:11", String.Join("|", dt.Select("", "acvMoney_Kind Desc").Select(Function(r) String.Join(":", r("acvNo"), r("acvMoney_Kind"), Text(r("acvMoney")), If(CInt(r("acvMoney_Kind")) = 11, Text(r("PVMoney")), Text(r("acvMoney_ResFlag")))))))
     End Sub
 End Class
