@@ -46,7 +46,7 @@ Public Class BasicActFun
                 Throw New Exception("無法自動編立" & parAcmYear & "年度(" & parAcmNo & ")動支編號!!(" & parAcmWordNum & ")")
             Else
                 TmpWord = parAcmWordNum
-                parAcmWordNum = Format(DB.BaseSql.DAT.BasicActFun.GetNewWordNum(parAcmYear, parCn, parTrans), "0#######")
+                parAcmWordNum = Format(Val(DB.BaseSql.DAT.BasicActFun.GetNewWordNum(parAcmYear, parCn, parTrans)), "0#######")
 
 
                 If AutoSaveFlag Then

@@ -343,4 +343,50 @@ Public Class BaseActTests
         ' The payment line (kind 11) and what is left of the request line (kind 1, last used by a payment).
         Assert.Equal("1:11:5000:5000|1:1:7000:11", String.Join("|", dt.Select("", "acvMoney_Kind Desc").Select(Function(r) String.Join(":", r("acvNo"), r("acvMoney_Kind"), Text(r("acvMoney")), If(CInt(r("acvMoney_Kind")) = 11, Text(r("PVMoney")), Text(r("acvMoney_ResFlag")))))))
     End Sub
+
+    ' ---------- 7. numbering ----------
+
+    <Fact>
+    Public Sub WordNumbersAreHandedOutPerYearAndAClashIsRenumbered()
+        WebContext.Open()
+        ' Year 150 holds only these requests, so the numbers of the year are the test's own.
+        Assert.Equal("15000001", BasicActFun.GetNewWordNum(150))
+        Ok(BaseAct.InsertActMainData(150, 50013, "K1", 3, 5, "2061/03/05", parAcmWordNum:="15000001", parAcmWorkUserNo:="U5001", parAcmMarkDate:="150/03/05"))
+        Ok(BaseAct.InsertActMainData(150, 50014, "K2", 3, 6, "2061/03/06", parAcmWordNum:="15000009", parAcmWordNumSubNo:=0, parAcmMarkDate:="150/03/06"))
+        Assert.Equal("15000010", BasicActFun.GetNewWordNum(150))
+        Assert.Equal("15000010", BaseAct.GetAcmWordNum(150))
+        ' The same person's open request of the same kind keeps its number; another kind gets a new one.
+        Assert.Equal("15000001", BasicActFun.GetNewAcmWordNum("U5001", "K1", parAcmMarkDateStr:="150/03/31", parAcmYear:=150))
+        Assert.Equal("15000010", BasicActFun.GetNewAcmWordNum("U5001", "K9", parAcmMarkDateStr:="150/03/31", parAcmYear:=150))
+        ' Sub-numbers under one word number.
+        Assert.Equal(1, BasicActFun.GetNewWordNumSubNo("15000001", 150))
+        Assert.Equal("0", BaseAct.GetAcmWordNumSubNo(150, 50013, "15000001"))
+
+        ' Request 50014 taking the number of 50013 is given the next free one, saved on it.
+        Dim word As String = "15000001"
+        Assert.Equal("1", BasicActFun.ChkAcmWordNum(word, 150, 50014))
+        Assert.Equal("15000010", word)
+        Assert.Equal("15000010", Db.Value("SELECT acmWordNum FROM actMain WHERE acmYear = 150 AND acmNo = 50014"))
+        ' Its own number is no clash.
+        Assert.Equal("0", BasicActFun.ChkAcmWordNum(word, 150, 50014))
+        Assert.Null(BasicActFun.ChkExistAcmWordNum("15000099", , 50014, 150))
+    End Sub
+
+    <Fact>
+    Public Sub TheNextStageAndPaymentNumbersFollowTheHighestOfTheCase()
+        WebContext.Open()
+        AddRequest(50015)
+        Ok(BaseAct.InsertActMain1Data(113, 50015, 2, 4, 1, "2024/04/01"))
+        Ok(BaseAct.InsertActMain2Data(113, 50015, 2, 3, 4, 10, "2024/04/10"))
+        Ok(BasePayMDL.InsertActPayData(113, 50015, 113, 4, 4, 2, "2024/04/02", parAcmNo1:=2))
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1) VALUES (113, 50015, 113, 4, 6)")
+        Assert.Equal(3, BaseActVal.GetMaxAcmNo1Val(113, 50015))
+        Assert.Equal(4, BaseActVal.GetMaxAcmNo2Val(113, 50015, 2))
+        Assert.Equal("5", BasePayVal.GetNewPayNoVal(113, 50015, 113))
+        Assert.Equal("5", BasePayVal.GetNewPayNoVal2(113, 50015, 113))
+        Assert.Equal(7, BasePayVal.GetMaxAcpPayNo1Val(113, 50015, 113, 4))
+        Dim next1 As DataRow = BasePayDT.GetMaxAcpPayNoDT(113, 50015).Rows(0)
+        Assert.Equal("5|2", next1("acpPayNo") & "|" & next1("PCounter"))
+        Assert.Equal({4}, BasePayDT.GetAllPayNoValDT(113, "50015", 2, "113").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acpPayNo"))).ToArray())
+    End Sub
 End Class
