@@ -1899,6 +1899,7 @@ CREATE TABLE [cashDtl1] (
     [acvNo2] smallint NULL,
     [acvSubNo] smallint NULL,
     [csmNo] smallint NULL,
+    [csmOrderFlag] smallint NULL,
     [csmPassFlag] varchar(200) NULL,
     [csmRejectCause] nvarchar(400) NULL,
     [csmReturnFlag] varchar(200) NULL,
@@ -1925,21 +1926,22 @@ CREATE TABLE [cashDtl2] (
 )
 GO
 CREATE TABLE [cashIn] (
-    [CreateUser] nvarchar(400) NULL,
     [cinDate] datetime NULL,
     [cinMemo] nvarchar(400) NULL,
     [cinMoney] money NULL,
     [cinNo] int NULL,
     [cinYear] smallint NULL,
+    [CreateDTime] datetime NULL,
+    [CreateUser] nvarchar(400) NULL,
     [csmNo] smallint NULL,
-    [csmYear] smallint NULL
+    [csmYear] smallint NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [cashMain] (
     [CreateDTime] datetime NULL,
     [CreateUser] nvarchar(400) NULL,
-    [ModifyDTime] datetime NULL,
-    [ModifyUser] nvarchar(400) NULL,
     [csmCnt] smallint NULL,
     [csmEDate] datetime NULL,
     [csmInDate] datetime NULL,
@@ -1948,29 +1950,40 @@ CREATE TABLE [cashMain] (
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
+    [csmPayDate] datetime NULL,
     [csmSDate] datetime NULL,
-    [csmYear] smallint NULL
+    [csmYear] smallint NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [cashMain1] (
+    [CreateDTime] datetime NULL,
+    [CreateUser] nvarchar(400) NULL,
     [csmBatchNo] varchar(200) NULL,
+    [csmCnt] smallint NULL,
     [csmEDate] datetime NULL,
+    [csmInDate] datetime NULL,
     [csmInFlag] varchar(200) NULL,
+    [csmInMoney] money NULL,
+    [csmKind] varchar(200) NULL,
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
-    [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
+    [csmPassDTime] datetime NULL,
     [csmPassFlag] varchar(200) NULL,
     [csmPassMemo] nvarchar(400) NULL,
     [csmPassUser] nvarchar(400) NULL,
     [csmSDate] datetime NULL,
-    [csmUnitPassDTime] datetime NULL,
     [csmUnitPassDate] datetime NULL,
+    [csmUnitPassDTime] datetime NULL,
     [csmUnitPassFlag] varchar(200) NULL,
     [csmUnitPassMemo] nvarchar(400) NULL,
     [csmUnitPassUser] nvarchar(400) NULL,
-    [csmYear] smallint NULL
+    [csmYear] smallint NULL,
+    [ModifyDTime] datetime NULL,
+    [ModifyUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [cashMain2] (

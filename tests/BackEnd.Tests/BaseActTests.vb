@@ -389,4 +389,38 @@ Public Class BaseActTests
         Assert.Equal("5|2", next1("acpPayNo") & "|" & next1("PCounter"))
         Assert.Equal({4}, BasePayDT.GetAllPayNoValDT(113, "50015", 2, "113").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acpPayNo"))).ToArray())
     End Sub
+
+    ' ---------- 8. cash batches ----------
+
+    <Fact>
+    Public Sub ACashBatchWithItsLinesAndReceiptIsInsertedEditedAndDeleted()
+        WebContext.Open()
+        ' Cash batches of year 150, whose small batch numbers are the test's own.
+        ' The petty-cash batch (cashMain/cashDtl).
+        Ok(BaseCash.InsertCashMainData(150, 5016, "150/05/01", "150/05/31", "五月零用金", 2, 3000, parCreateUser:="陳志明", parModifyUser:="陳志明"))
+        Ok(BaseCash.InsertCashDtlData(150, 5016, 113, 50016, 1, parAcpPayYear:=113, parAcpPayNo:=1, parAcvSubNo:=1))
+        Ok(BaseCash.EditCashMainData(150, 5016, "150/05/01", "150/05/30", "五月零用金二", 2, 3200, "1", "150/06/02", 3200, parModifyUser:="林美華"))
+        Ok(BaseCash.EditCashMainData_BELBERA(150, 5016, "150/05/01", "150/05/30", "五月零用金三", 2, 3300, parModifyUser:="林美華", parCsmPayDate:="150/06/03"))
+        Assert.Equal("2061/05/01|2061/05/30|五月零用金三|3300|林美華", Row("SELECT csmSDate, csmEDate, csmMemo, csmMoney, ModifyUser FROM cashMain WHERE csmYear = 150 AND csmNo = 5016"))
+        Assert.Equal("113|50016|1|1", Row("SELECT acmYear, acmNo, acpPayNo, acvSubNo FROM cashDtl WHERE csmYear = 150 AND csmNo = 5016"))
+
+        ' The payment batch (cashMain1/cashDtl1) and its receipt (cashIn).
+        Ok(BaseCash.InsertCashMain1Data(150, 5016, "1", "150/05/01", "150/05/31", "B5016", "五月付款", 1, 5000, parCreateUser:="陳志明", parCsmPassFlag:="1", parCsmPassDate:="2061/06/01", parCsmPassUser:="U5001"))
+        Ok(BaseCash.InsertCashDtl1Data(150, 5016, 113, 50016, 1, parAcpPayYear:=113, parAcpPayNo:=1, parAcvSubNo:=1, parAcmNoPrv:=50016, parCsmOrderFlag:=1))
+        Ok(BaseCash.EditCashMain1Data(150, 5016, "1", "150/05/01", "150/05/31", "B5016", "五月付款二", 1, 5200, parModifyUser:="林美華"))
+        Ok(BaseCash.InsertCashInData(150, 5016, 113, 50016, "150/06/05", 5200, "繳回", parCreateUser:="陳志明"))
+        Ok(BaseCash.EditCashInData(150, 5016, 113, 50016, "150/06/06", 5100, "繳回二", parModifyUser:="林美華"))
+        Assert.Equal("B5016|五月付款二|5200|林美華", Row("SELECT csmBatchNo, csmMemo, csmMoney, ModifyUser FROM cashMain1 WHERE csmYear = 150 AND csmNo = 5016"))
+        Assert.Equal("50016|1|1", Row("SELECT acmNo, csmOrderFlag, acvSubNo FROM cashDtl1 WHERE csmYear = 150 AND csmNo = 5016"))
+        Assert.Equal("2061/06/06|5100|繳回二", Row("SELECT cinDate, cinMoney, cinMemo FROM cashIn WHERE cinYear = 150 AND cinNo = 5016"))
+
+        Ok(BaseCash.DeleteCashInData(150, 5016, "林美華"))
+        Ok(BaseCash.DeleteCashDtl1Data(150, 5016))
+        Ok(BaseCash.DeleteCashMain1Data(150, 5016, parUserName:="林美華"))
+        Ok(BaseCash.DeleteCashDtlData(150, 5016))
+        Ok(BaseCash.DeleteCashMainData(150, 5016, parUserName:="林美華"))
+        Assert.Equal(0, CInt(Db.Value("SELECT (SELECT COUNT(*) FROM cashMain WHERE csmYear = 150 AND csmNo = 5016) + (SELECT COUNT(*) FROM cashDtl WHERE csmYear = 150 AND csmNo = 5016) + " &
+                                      "(SELECT COUNT(*) FROM cashMain1 WHERE csmYear = 150 AND csmNo = 5016) + (SELECT COUNT(*) FROM cashDtl1 WHERE csmYear = 150 AND csmNo = 5016) + " &
+                                      "(SELECT COUNT(*) FROM cashIn WHERE cinYear = 150 AND cinNo = 5016)")))
+    End Sub
 End Class
