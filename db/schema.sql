@@ -2023,6 +2023,7 @@ CREATE TABLE [cashMain2] (
 )
 GO
 CREATE TABLE [cashOrderNo] (
+    [cnOrderBatchNo] varchar(200) NULL,
     [cnPhase] varchar(200) NULL,
     [cnYear] smallint NULL,
     [csCode] varchar(200) NULL,

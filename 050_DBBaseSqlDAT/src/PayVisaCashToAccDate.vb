@@ -312,6 +312,7 @@ Public Class PayVisaCashToAccDate
                 parSqlCm.CommandText = tmpXACTSet + vbCrLf + tmpSql
                 MsDbFun.GetDbExec(parSqlCm)
             Next
+            If tmpHasTrans Then parSqlTrans.Commit()
         Catch ex As Exception
             If tmpHasTrans Then parSqlTrans.Rollback()
             Throw ex

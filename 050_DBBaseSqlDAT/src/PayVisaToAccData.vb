@@ -450,10 +450,11 @@ Public Class PayVisaToAccData
                     "           Values " & vbCrLf & _
                     "               ( " & vbCrLf
                 ' The debit/credit flag is always '0'. F_MakeNo and F_PassNo both carry
-                ' F_DepanNo, and the amount is F_PassMoney, so it is 0 for unpassed lines.
+                ' F_DepanNo of a cash batch, else the case's word number, and the amount is
+                ' F_PassMoney, so it is 0 for unpassed lines.
                 strSQL &= "                  " & tmpVisaMainNo & ", " & IIf(parCsmNo > 0, VisaDT.Rows(intI)("FK_DetailNo"), VisaDT.Rows(intI)("FK_DetailNo")) & ", 1 " & vbCrLf & _
-                    "                   , '0' , '" & SqlText(VisaDT.Rows(intI)("F_MakeDate")) & "', '" & SqlText(VisaDT.Rows(intI)("F_DepanNo")) & "'" & vbCrLf & _
-                    "                   , '" & SqlText(VisaDT.Rows(intI)("F_IsPass")) & "', '" & SqlText(VisaDT.Rows(intI)("F_PassDate")) & "', '" & SqlText(VisaDT.Rows(intI)("F_DepanNo")) & "'" & vbCrLf & _
+                    "                   , '0' , '" & SqlText(VisaDT.Rows(intI)("F_MakeDate")) & "', '" & SqlText(VisaDT.Rows(intI)(IIf(parCsmNo > 0, "F_DepanNo", "acmWordNum"))) & "'" & vbCrLf & _
+                    "                   , '" & SqlText(VisaDT.Rows(intI)("F_IsPass")) & "', '" & SqlText(VisaDT.Rows(intI)("F_PassDate")) & "', '" & SqlText(VisaDT.Rows(intI)(IIf(parCsmNo > 0, "F_DepanNo", "acmWordNum"))) & "'" & vbCrLf & _
                     "                   , " & IIf(parSendBgtDepFlag = "1", IIf(VisaDT.Rows(intI)("acmBgtUnitNo") & "" = "", "'" & SqlText(VisaDT.Rows(intI)("acmWorkUnitNo")) & "'", "'" & SqlText(VisaDT.Rows(intI)("acmBgtUnitNo")) & "'"), "''") & vbCrLf & _
                     "                   , '" & SqlText(VisaDT.Rows(intI)("F_APaySubject")) & "', '" & SqlText(VisaDT.Rows(intI)("F_OtherSubject")) & "'" & vbCrLf & _
                     "                   ,  " & VisaDT.Rows(intI)("F_PassMoney") & ", '" & Replace(VisaDT.Rows(intI)("F_Memo") & "", "'", "''") & "'" & vbCrLf & _

@@ -423,4 +423,83 @@ Public Class BaseActTests
                                       "(SELECT COUNT(*) FROM cashMain1 WHERE csmYear = 150 AND csmNo = 5016) + (SELECT COUNT(*) FROM cashDtl1 WHERE csmYear = 150 AND csmNo = 5016) + " &
                                       "(SELECT COUNT(*) FROM cashIn WHERE cinYear = 150 AND cinNo = 5016)")))
     End Sub
+
+    ' ---------- 9. post to the accounting catalog ----------
+
+    Private Const Acc As String = "AccSys.dbo.Y113"
+
+    ''' <summary>Case 113/acmNo with the passed payment 113/1 of one line: plan ABCD12XY, outlay 7, 3000, budget department D5018 (alias A58).</summary>
+    Private Shared Sub AddPaidCase(ByVal acmNo As Integer)
+        If CInt(Db.Value("SELECT COUNT(*) FROM codDepartName WHERE dptCode = 'D5018'")) = 0 Then
+            Db.Exec("INSERT INTO codDepartName (dptCode, dptAliasNo, dptName) VALUES ('D5018', 'A58', N'秘書室')")
+        End If
+        Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 4, 2, "2024/04/02", parAcmBgtUnitNo:="D5018", parAcmWordNum:="113" & acmNo, parAcmMemo:="案件說明",
+                                     parAcmWorkUnitNo:="D5018", parAcmWorkUserNo:="U5018", parAcmPayName:="王小明"))
+        Ok(BasePayMDL.InsertActPayData(113, acmNo, 113, 1, 4, 2, "2024/04/02", paracpMarkDate:="113/04/02", parAcpMemo:="四月份支付", parAcpCreateUser:="陳志明", paracpPassFlag:="1"))
+        BasePayMDL.InsertActPayVisaData(113, acmNo, 113, 1, 1, 0, 0, 0, 0, 1, acmNo, parAcvPlanCode:="ABCD12XY", parAcvOutlayCode:="7", parAcvBgtSourceCode:="1A",
+                                        parAcvMoney:=3000, parAcvBgtDepCode:="D5018", parAcvPrePayFlag:="0")
+        ' The budget database reaches the year's accounting tables through the links 002 makes.
+        Global.DB.ActToOldAcc.BIZ.AccSysDB.CheckTMAccTable(113)
+    End Sub
+
+    Private Shared Function AccCount(ByVal table As String, ByVal where As String, ByVal visaNo As Integer) As Integer
+        Return CInt(Db.Value("SELECT COUNT(*) FROM " & Acc & table & " WHERE " & where, visaNo))
+    End Function
+
+    <Fact>
+    Public Sub APaymentIsPostedToTheAccountingTablesAndTakenBack()
+        WebContext.Open()
+        AddPaidCase(50018)
+        Dim today As String = Format(Date.Now, "yyyy/MM/dd")
+        Dim visaNo As Integer
+
+        PayVisaToAccData.ChkAccExchNo(113, 50018, parAcpPayYear:=113, parAcpPayNo:=1, parNewVisaNo:=visaNo)
+
+        Assert.True(visaNo > 0)
+        Assert.Equal(visaNo & "|101", Row("SELECT FK_VisaNo, FK_DetailNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50018"))
+        Assert.Equal("2024/04/02|U-D5018|四月份支付|陳志明|11350018|U5018", Row("SELECT F_MakeDate, F_ApplyUnit, F_MainMemo, F_CreateUser, F_DepanNo, F_Worker FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
+        Assert.Equal("U-A58|0-5.1.12.3-7|ABCD12XY|3000|3000|" & today & "|王小明|1|0-5.1-12.3-7",
+                     Row("SELECT F_TopSubject, F_DetailSubject, F_OtherSubject, F_ApplyMoney, F_PassMoney, F_PassDate, F_Payee, F_PaySource, F_APaySubject FROM " & Acc & "_VisaDetail WHERE PFK_VisaNo = @p0 AND PK_DetailNo = 101", visaNo))
+        Assert.Equal("11350018|0-5.1-12.3-7|3000", Row("SELECT F_MakeNo, F_DetailSubject, F_Money FROM " & Acc & "_AccExch WHERE PFK_MainNo = @p0 AND PK_DetailNo = 101", visaNo))
+        Assert.Equal(1, AccCount("_AbateRelation", "PFK_MainNo = @p0 AND PFK_GroupMainNo = PFK_MainNo AND PFK_DetailNo = 101 AND F_Money = 3000", visaNo))
+
+        Assert.Equal("", PayVisaToAccData.DeleteAccVisaData(113, 50018, parAcpPayYear:=113, parAcpPayNo:=1))
+        Assert.Equal(0, AccCount("_VisaDetail", "PFK_VisaNo = @p0", visaNo))
+        Assert.Equal(0, AccCount("_AccExch", "PFK_MainNo = @p0", visaNo))
+        Assert.Equal(0, AccCount("_AbateRelation", "PFK_MainNo = @p0", visaNo))
+        Assert.Equal(0, AccCount("_VisaMain", "PK_VisaNo = @p0", visaNo))
+        Assert.Equal("-|-", Row("SELECT FK_VisaNo, FK_DetailNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50018"))
+    End Sub
+
+    <Fact>
+    Public Sub ACashPaymentIsPostedUnderItsBatchAndAVoucheredLineCannotBeTakenBack()
+        WebContext.Open()
+        AddPaidCase(50019)
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmBatchNo, csmMemo) VALUES (113, 5019, 'B5019', N'現金付款')")
+        Ok(BaseCash.InsertCashDtl1Data(113, 5019, 113, 50019, 1, parAcpPayYear:=113, parAcpPayNo:=1, parAcvSubNo:=1))
+
+        ' The cash batch of the payment: the exchange row carries the batch number.
+        PayVisaCashToAccDate.ChkAccExchNo(113, 50019, parAcpPayYear:=113, parAcpPayNo:=1, parCsmNo:=5019)
+        Dim visaNo As Integer = CInt(Db.Value("SELECT FK_VisaNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50019"))
+        Assert.Equal("11350019|U-D5018", Row("SELECT F_DepanNo, F_ApplyUnit FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
+        Assert.Equal("B5019|3000", Row("SELECT F_MakeNo, F_Money FROM " & Acc & "_AccExch WHERE PFK_MainNo = @p0 AND PK_DetailNo = 101", visaNo))
+        Assert.Equal(1, AccCount("_VisaDetail", "PFK_VisaNo = @p0 AND F_ApplyMoney = 3000", visaNo))
+
+        ' Once an accounting voucher (V113-5019) abates the line, neither variant takes it back.
+        Db.Exec("INSERT INTO " & Acc & "_AccMain (PK_MainNo, F_VouKind, F_MakeCode) VALUES (95019, 2, 'V113-5019')")
+        Db.Exec("INSERT INTO " & Acc & "_AccExch (PFK_MainNo, PK_DetailNo, F_VouKind, F_AbatedVouKind, F_AbatedMainNo, F_AbatedDetailNo) VALUES (95019, 1, 2, 1, @p0, 101)", visaNo)
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() PayVisaCashToAccDate.DeleteAccVisaData(113, parCsmNo:=5019))
+        Assert.Contains("已開立傳票(V113-5019)", ex.Message)
+        ex = Assert.ThrowsAny(Of Exception)(Function() PayVisaToAccData.DeleteAccVisaData(113, 50019, parAcpPayYear:=113, parAcpPayNo:=1))
+        Assert.Contains("已開立傳票(V113-5019)", ex.Message)
+        Assert.Equal(1, AccCount("_VisaDetail", "PFK_VisaNo = @p0", visaNo))
+
+        ' With the voucher gone, the batch's rows are taken back and its lines let go of the head.
+        Db.Exec("DELETE FROM " & Acc & "_AccExch WHERE PFK_MainNo = 95019")
+        Assert.Equal("", PayVisaCashToAccDate.DeleteAccVisaData(113, parCsmNo:=5019))
+        Assert.Equal(0, AccCount("_VisaDetail", "PFK_VisaNo = @p0", visaNo))
+        Assert.Equal(0, AccCount("_AccExch", "PFK_MainNo = @p0", visaNo))
+        PayVisaCashToAccDate.ClearVisaNo(113, 5019)
+        Assert.Equal("-|-", Row("SELECT FK_VisaNo, FK_DetailNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50019"))
+    End Sub
 End Class
