@@ -80,8 +80,7 @@ Public Class BaseFun
         Dim TmpWDate As String = ""
         parWDate = ToolsFun.WebDateFun.StrToDate(parCDate, 0)
         If Val(parAcmYear) = 0 Then
-            Dim TmpAcmYear As String = ""
-            TmpAcmYear = ToolsFun.WebDateFun.GetWorkCYear(Nothing, 0)
+            parAcmYear = ToolsFun.WebDateFun.GetWorkCYear(Nothing, 0)
         End If
         ' Years under 1911 are taken as Taiwanese calendar years and turned into Gregorian, e.g.
         ' 112 becomes 2023, before comparing with the date's year.
@@ -186,12 +185,12 @@ Public Class BaseFun
         TmpSqlStr &= " Select 2 As DataStage, Count(*) As DataCnt, '動支再簽請示階段' As DataStageName  From actMain1 Where acmYear=" & parAcmYear & " And acmNo=" & parAcmNo & vbCrLf
         TmpSqlStr &= "Union " & vbCrLf
         ' Rows whose acmAutoBidFlag is null count as '0' and are included; auto-bid rows are not.
-        TmpSqlStr &= " Select 3 As DataStage, Count(*) As DataCnt, '動支決標階段' As DataStageName  From actMain2 Where IsNull(acmAutoBidFlag,'0') ='0' And acmYear=" & parAcmYear & " And acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1
+        TmpSqlStr &= " Select 3 As DataStage, Count(*) As DataCnt, '動支決標階段' As DataStageName  From actMain2 Where IsNull(acmAutoBidFlag,'0') ='0' And acmYear=" & parAcmYear & " And acmNo=" & parAcmNo
         If parAcmNo1 > -1 Then
             TmpSqlStr &= " And IsNull(AcmNo1,0)=" & parAcmNo1 & vbCrLf
         End If
         TmpSqlStr &= "Union " & vbCrLf
-        TmpSqlStr &= " Select 11 As DataStage, Count(*) As DataCnt, '動支核銷階段' As DataStageName  From actPay Where  IsNull(acmAutoPrePayFlag,'0') ='0' And acmYear=" & parAcmYear & " And acmNo=" & parAcmNo & " And IsNull(acmNo1,0)=" & parAcmNo1
+        TmpSqlStr &= " Select 11 As DataStage, Count(*) As DataCnt, '動支核銷階段' As DataStageName  From actPay Where  IsNull(acmAutoPrePayFlag,'0') ='0' And acmYear=" & parAcmYear & " And acmNo=" & parAcmNo
         If parAcmNo1 > -1 Then
             TmpSqlStr &= " And IsNull(AcmNo1,0)=" & parAcmNo1 & vbCrLf
         End If
@@ -203,7 +202,7 @@ Public Class BaseFun
         End If
 
         TmpSqlStr &= "Union " & vbCrLf
-        TmpSqlStr &= " Select 12 As DataStage, Count(*) As DataCnt, '動支墊借階段' As DataStageName  From actPay1 Where acmYear=" & parAcmYear & " And acmNo=" & parAcmNo & " And acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo
+        TmpSqlStr &= " Select 12 As DataStage, Count(*) As DataCnt, '動支墊借階段' As DataStageName  From actPay1 Where acmYear=" & parAcmYear & " And acmNo=" & parAcmNo
         If parAcpPayNo > 0 Then
             If parAcpPayYear <= 0 Then parAcpPayYear = parAcmYear
             TmpSqlStr &= " And acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo

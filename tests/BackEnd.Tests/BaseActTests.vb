@@ -502,4 +502,65 @@ Public Class BaseActTests
         PayVisaCashToAccDate.ClearVisaNo(113, 5019)
         Assert.Equal("-|-", Row("SELECT FK_VisaNo, FK_DetailNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50019"))
     End Sub
+
+    ' ---------- 10. checks before saving ----------
+
+    <Fact>
+    Public Sub AStageIsLockedWhileALaterStageHoldsData()
+        WebContext.Open()
+        AddRequest(50020)
+        Assert.Equal("OK", BaseFun.ChkStageData(113, 50020))
+        Ok(BaseAct.InsertActMain1Data(113, 50020, 1, 4, 1, "2024/04/01"))
+        Ok(BaseAct.InsertActMain2Data(113, 50020, 1, 1, 4, 10, "2024/04/10"))
+        Ok(BasePayMDL.InsertActPayData(113, 50020, 113, 1, 4, 2, "2024/04/02", parAcmNo1:=1))
+
+        Dim msg As String = BaseFun.ChkStageData(113, 50020)
+        Assert.StartsWith("[動支再簽請示階段]已有 1 筆資料。[動支決標階段]已有 1 筆資料。[動支核銷階段]已有 1 筆資料。", msg)
+        Assert.Contains("因此無法無法異動本階段資料。", msg)
+        ' From the award stage only the payments count; another re-sign number has none.
+        Assert.StartsWith("[動支核銷階段]已有 1 筆資料。", BaseFun.ChkStageData(113, 50020, 3))
+        Assert.Equal("OK", BaseFun.ChkStageData(113, 50020, 2, parAcmNo1:=2))
+    End Sub
+
+    <Fact>
+    Public Sub TheMonthDateAndMoneyChecksOfARequest()
+        ' A detail month before the countersign month is refused; a later year treats the date as 1 January.
+        Assert.Equal("簽證明細月份不允許小於簽證日期的月份。", BaseFun.CheckVisaMonth(113, 5, "113/05/10", 113, 4))
+        Assert.Equal("簽證明細年度不允許小於簽證日期的年度。", BaseFun.CheckVisaMonth(113, 5, "113/05/10", 112, 12))
+        Assert.Equal("OK", BaseFun.CheckVisaMonth(113, 5, "113/05/10", 113, 6, 113, 6))
+        Assert.Equal("OK", BaseFun.CheckVisaMonth(114, 1, "113/05/10", 114, 1, 114, 1))
+        Assert.Equal("2024/12/31", BaseFun.GetBasicDataStopDate(113, 2))
+
+        ' The first day of the budget year that a date falls in.
+        Dim m, d As Integer, w As String = Nothing
+        BaseFun.GetAcmWorkDate(113, "113/05/10", m, d, w)
+        Assert.Equal("5/10/2024/05/10", m & "/" & d & "/" & w)
+        BaseFun.GetAcmWorkDate(114, "113/05/10", m, d)
+        Assert.Equal("1/1", m & "/" & d)
+        BaseFun.GetAcmWorkDate(112, "113/05/10", m, d)
+        Assert.Equal("12/31", m & "/" & d)
+        ' No year: the work year of today.
+        BaseFun.GetAcmWorkDate(0, (Today.Year - 1911) & "/03/05", m, d)
+        Assert.Equal("3/5", m & "/" & d)
+
+        ' The re-signs of a work unit may not exceed what the unit was given.
+        WebContext.Open()
+        Ok(BaseAct.InsertActMainData(113, 50021, "K1", 3, 5, "2024/03/05", parAcmWordNum:="11350021", parAcmWorkUnitNo:="D5001", parAcmMoney:=10000))
+        Ok(BaseAct.InsertActMain1Data(113, 50021, 1, 4, 1, "2024/04/01", parAcmWorkUnitNo:="D5001", parAcmMoney:=6000))
+        Using cn = Db.Connection(), cm = cn.CreateCommand()
+            Assert.Equal("Y", BasicActFun.ChkWorkDepMoney(113, "11350021", "D5001", parSqlCm:=cm))
+            Ok(BaseAct.InsertActMain1Data(113, 50021, 2, 4, 2, "2024/04/02", parAcmWorkUnitNo:="D5001", parAcmMoney:=5000))
+            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() BasicActFun.ChkWorkDepMoney(113, "11350021", "D5001", parSqlCm:=cm))
+            Assert.Contains("本承辦單位所分配金額：10,000" & vbCrLf & "本承辦單位已請示總額：11,000", ex.Message)
+        End Using
+    End Sub
+
+    ' ---------- a harmless mistake the code checks for ----------
+
+    <Fact>
+    Public Sub NothingIsDeletedWithoutAKey()
+        WebContext.Open()
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() BaseAct.DeleteActVisaData(113, 0))
+        Assert.Equal("沒有Key值可以刪除。", ex.Message)
+    End Sub
 End Class
