@@ -1306,6 +1306,17 @@ CREATE TABLE [actPlanApproval] (
     [ptdTrlRecomItem] varchar(200) NULL
 )
 GO
+CREATE TABLE [actRejectData] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [actRejectDTime] datetime NULL
+)
+GO
 CREATE TABLE [actStudy] (
     [Applydate] datetime NULL,
     [CaseNo] int NULL,

@@ -25,6 +25,12 @@ Public Class actPayName
         spar = New SqlClient.SqlParameter("@parAcnDepositorNo", SqlDbType.VarChar, 0) : spar.Value = IIf(parAcnDepositorNo <> Nothing, parAcnDepositorNo, DBNull.Value) : parArgs.Add(spar)
         spar = New SqlClient.SqlParameter("@parAcnMoney", SqlDbType.Money, 0) : spar.Value = IIf(parAcnMoney > 0, parAcnMoney, DBNull.Value) : parArgs.Add(spar)
         spar = New SqlClient.SqlParameter("@parAcnPayMethod", SqlDbType.VarChar, 0) : spar.Value = IIf(parAcnPayMethod <> Nothing, parAcnPayMethod, DBNull.Value) : parArgs.Add(spar)
+        spar = New SqlClient.SqlParameter("@parAcpPayNo1", SqlDbType.SmallInt, 0) : spar.Value = parAcpPayNo1 : parArgs.Add(spar)
+        spar = New SqlClient.SqlParameter("@parOldAcmYear", SqlDbType.SmallInt, 0) : spar.Value = IIf(parOldAcmYear > 0, parOldAcmYear, parAcmYear) : parArgs.Add(spar)
+        spar = New SqlClient.SqlParameter("@parOldAcmNo", SqlDbType.Int, 0) : spar.Value = IIf(parOldAcmNo > 0, parOldAcmNo, parAcmNo) : parArgs.Add(spar)
+        spar = New SqlClient.SqlParameter("@parOldAcpPayYear", SqlDbType.SmallInt, 0) : spar.Value = IIf(parOldAcpPayYear > 0, parOldAcpPayYear, parAcpPayYear) : parArgs.Add(spar)
+        spar = New SqlClient.SqlParameter("@parOldAcpPayNo", SqlDbType.SmallInt, 0) : spar.Value = IIf(parOldAcpPayNo > 0, parOldAcpPayNo, parAcpPayNo) : parArgs.Add(spar)
+        spar = New SqlClient.SqlParameter("@parOldAcpPayNo1", SqlDbType.SmallInt, 0) : spar.Value = parAcpPayNo1 : parArgs.Add(spar)
 
 
         Dim Rcount As Boolean = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, parArgs, GetEditSql)
@@ -192,11 +198,11 @@ Public Class actPayName
 , acpPayYear = @paracpPayYear, acpPayNo = @paracpPayNo 
 , acnPayName = @paracnPayName, acnBankNo = @paracnBankNo 
 , acnBankName = @parAcnBankName, acnDepositor = @paracnDepositor 
-, acnDepositorNo = @paracnDepositorNo, acnMoney = @paracnMoney, acnNameNo=@paracnName 
+, acnDepositorNo = @paracnDepositorNo, acnMoney = @paracnMoney, acnNameNo=@paracnNameNo 
 , acpPayNo1=@parAcpPayNo1 
                              Where 1=1 
  And acmYear = @parOldacmYear And acmNo = @parOldacmNo
- And acpPayYear = @parOldacpPayYear And acpPayNo = @parOldacpPayNo And acnNameNo=@parAcnNameNo, acpPayNo1=@parOldAcpPayNo1 
+ And acpPayYear = @parOldacpPayYear And acpPayNo = @parOldacpPayNo And acnNameNo=@parAcnNameNo And acpPayNo1=@parOldAcpPayNo1 
 "
         Return str
     End Function

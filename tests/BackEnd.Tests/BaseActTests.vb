@@ -563,4 +563,110 @@ Public Class BaseActTests
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() BaseAct.DeleteActVisaData(113, 0))
         Assert.Equal("沒有Key值可以刪除。", ex.Message)
     End Sub
+
+    ' ---------- 11. code, payee-name, rejection and audit tables ----------
+
+    ''' <summary>Runs SQL text a part built, as the pages do.</summary>
+    Private Shared Function Query(ByVal sql As String) As DataTable
+        Using cn = Db.Connection(), cm As New SqlCommand(sql, cn)
+            Dim dt As New DataTable
+            Call New SqlDataAdapter(cm).Fill(dt)
+            Return dt
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub TheCostKindAndPayeeNameTablesAreMaintained()
+        WebContext.Open()
+        ' The payee names of payment 113/1 of case 50024, with the name of the payment method.
+        Db.Exec("INSERT INTO codPaymentMethod (pmmCode, pmmName) VALUES ('M5', N'匯款')")
+        Ok(actPayName.InsertData(113, 50024, 113, 1, 0, 1, "王小明", "0040001", "台灣銀行", "王小明", "123456789", 3000, "M5"))
+        Ok(actPayName.UpdateData(113, 50024, 113, 1, 0, 1, "王小明", "0040001", "台灣銀行", "王小明", "987654321", 3200, "M5"))
+        Dim name As DataRow = actPayName.GetSelectData(113, 50024, 113, 1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("王小明|987654321|3200|匯款", String.Join("|", name("acnPayName"), name("acnDepositorNo"), Text(name("acnMoney")), name("acnPayMethodName")))
+        Ok(actPayName.DeleteData(113, 50024, 113, 1, 0))
+        Assert.Equal(0, actPayName.GetSelectData(113, 50024, 113, 1).Rows.Count)
+
+        ' A cost kind, renamed under a new code, then dropped.
+        Assert.Equal("Y", codCostKind.InsertData("C5001", "印刷費", "51", "印刷", "2024/01/01"))
+        Assert.Equal("Y", codCostKind.UpdateData("C5002", "印刷裝訂費", "52", parCskStopFlag:="1", parCskStopDate:="2024/12/31", parOldCskCode:="C5001"))
+        Dim kind As DataRow = codCostKind.GetSelectData("C5002").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("印刷裝訂費|52|1|2024/12/31", String.Join("|", kind("cskName"), kind("cskAliasNo"), kind("cskStopFlag"), Text(kind("cskStopDate"))))
+        Assert.Equal(0, codCostKind.GetSelectData("C5001").Rows.Count)
+        Assert.Equal("Y", codCostKind.DeleteData("C5002"))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM codCostKind WHERE cskCode LIKE 'C500%'")))
+    End Sub
+
+    <Fact>
+    Public Sub TheLatestRejectionAndTheOnSiteAuditMarksOfALine()
+        WebContext.Open()
+        AddRequest(50025)
+        Db.Exec("UPDATE actMain SET acmUserModifyDTime = '2024-03-06 10:00' WHERE acmYear = 113 AND acmNo = 50025")
+        ' Two rejections after the last change by the user, one before it.
+        Db.Exec("INSERT INTO actRejectData (acmYear, acmNo, acmNo1, acmNo2, acpPayYear, acpPayNo, acpPayNo1, actRejectDTime) VALUES " &
+                "(113, 50025, 0, 0, 0, 0, 0, '2024-03-05 09:00'), (113, 50025, 0, 0, 0, 0, 0, '2024-03-07 09:00'), (113, 50025, 0, 0, 0, 0, 0, '2024-03-08 09:00')")
+        Assert.Equal("2024/03/08 09:00", Text(actRejectData.GetRejectDataDT("0", 113, 50025).Rows.Cast(Of DataRow).Single()("actRejectDTime")))
+        Db.Exec("UPDATE actMain SET acmUserModifyDTime = '2024-03-09 10:00' WHERE acmYear = 113 AND acmNo = 50025")
+        Assert.Equal(0, actRejectData.GetRejectDataDT("5", 113, 50025).Rows.Count)
+
+        ' The on-site audit mark of line 1 is set, then taken off.
+        BaseReport.UpdateInspect(True, 113, 50025, 1, 0, 0, 0, 0, 113, 1, 1)
+        Assert.Equal("1|113|1|1", Row("SELECT inspect, acpPayYear, acpPayNo, acvSubNo FROM RptDtl08 WHERE acmYear = 113 AND acmNo = 50025 AND acvNo = 1"))
+        BaseReport.UpdateInspect(False, 113, 50025, 1)
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM RptDtl08 WHERE acmYear = 113 AND acmNo = 50025")))
+    End Sub
+
+    <Fact>
+    Public Sub ThePickListsOfferTheCodesOfEarlierYears()
+        WebContext.Open()
+        SeedCodes()
+        ' Request 50026 spends on plan P5026 and outlay O5026 of year 112's codes.
+        Ok(BaseAct.InsertActMainData(113, 50026, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D5026"))
+        Ok(BaseAct.InsertActVisaData(113, 50026, 1, 113, 3, parAcvPlanCode:="P5026", parAcvOutlayYear:=112, parAcvOutlayCode:="O5026", parAcvBizCode:="B5026", parAcvMoney:=800))
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('112', 'P5026', N'前期計畫', 1), ('112', 'P50261', N'前期子計畫', 2)")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('112', 'O5026', N'前期用途')")
+        Db.Exec("INSERT INTO codBizName (codCodeVer, BizCode, bizName) VALUES ('113', 'B5026', N'業務五')")
+        Db.Exec("INSERT INTO codDepBiz (codCodeVer, dpzDepCode, dpzBizCode) VALUES ('113', 'D5001', 'B5026')")
+        Db.Exec("INSERT INTO codPlanCategory (plnCateCode, plnCateName) VALUES ('PC50', N'一般類')")
+
+        Dim plans As DataTable = Query(codPlanCodeSQL.GetPreviousPlanCodeSQL(113, Code:="P5026%", GetFlag:=0))
+        Assert.Equal("112:P5026=P5026 (112年度)前期計畫", String.Join(",", plans.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r("Name"))))
+        Dim outlays As DataTable = Query(codOutlayCodeSQL.GetPreviousOulCodeSQL(113, Code:="O5026"))
+        Assert.Equal("112:O5026=O5026 (112年度)前期用途", String.Join(",", outlays.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r("Name"))))
+        Assert.Equal(1, Query(CStr(codOutlayCodeSQL.GetBasePreviousData(113)) & " Where acvOutlayCode = 'O5026'").Rows.Count)
+        Assert.Equal("113:B5026=業務五", String.Join(",", Query(codBizCode.GetCodBizCodeSql(113, parBizCode:="B5026")).Rows.Cast(Of DataRow).Select(Function(r) r("bizCode") & "=" & r("bizName"))))
+        Dim depBiz As DataRow = Query(codBizCode.GetDepBizSql(113, "D5001", "B5026")).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("總務科|業務五", depBiz("dptName") & "|" & depBiz("BizName"))
+        Assert.Equal("一般類", codPlanCategory.GetSelectData("PC50").Rows.Cast(Of DataRow).Single()("plnCateName"))
+        ' The distinct plan codes of a table, sorted.
+        Dim src As New DataTable
+        src.Columns.Add("plan", GetType(String))
+        For Each c In {"P2", "P1", "P2", "P1", "P3"}
+            src.Rows.Add(c)
+        Next
+        Assert.Equal({"P1", "P2", "P3"}, New DataSetHelper().SelectDistinct("plans", src, "plan").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ThePlanCodesCountTheirChildren()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName) VALUES ('150', 'Q50', N'計畫'), ('150', 'Q501', N'子計畫一'), ('150', 'Q502', N'子計畫二'), ('150', 'Q5021', N'孫計畫')")
+        ' The recount runs over the whole table: the counts it gives other rows that had none are put back after.
+        Dim unset As New List(Of String)
+        Using cn = Db.Connection(), cm As New SqlCommand("SELECT codCodeVer + '|' + plnPlanCode FROM codPlanCode WHERE plnChildCnt IS NULL AND codCodeVer <> '150'", cn)
+            cn.Open()
+            Using r = cm.ExecuteReader()
+                While r.Read()
+                    unset.Add(r.GetString(0))
+                End While
+            End Using
+        End Using
+        Try
+            codPlanCodeDML.UpdateChildCnt()
+            Assert.Equal("Q50:3|Q501:0|Q502:1|Q5021:0", String.Join("|", Query("SELECT plnPlanCode, plnChildCnt FROM codPlanCode WHERE codCodeVer = '150' ORDER BY plnPlanCode").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1))))
+        Finally
+            For Each k In unset
+                Db.Exec("UPDATE codPlanCode SET plnChildCnt = NULL WHERE codCodeVer + '|' + plnPlanCode = @p0", k)
+            Next
+        End Try
+    End Sub
 End Class
