@@ -79,6 +79,29 @@ Public Class BaseActTests
         Web.HttpContext.Current.Response.Flush()
         Assert.Equal("", WebContext.Output.ToString())
     End Sub
+    <Fact>
+    Public Sub AnAutoAwardedRequestIsCopiedToItsAwardStage()
+        WebContext.Open()
+        AddRequest(50027, autoBid:="1")
+        AddRequest(50028)
+        ' Only the request flagged for an automatic award gets award 1 with its lines.
+        Ok(BaseBidMDL.SaveAutoBidData(113, 50027))
+        Ok(BaseBidMDL.SaveAutoBidData(113, 50028))
+        Assert.Equal("0|1|12000|購買文具|1", Row("SELECT acmNo1, acmNo2, acmMoney, acmMemo, acmAutoBidFlag FROM actMain2 WHERE acmYear = 113 AND acmNo = 50027"))
+        Assert.Equal("1|1|12000", Row("SELECT acvNo, acvNo2, acvMoney FROM actVisa2 WHERE acmYear = 113 AND acmNo = 50027 AND acmNo2 = 1"))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actMain2 WHERE acmYear = 113 AND acmNo = 50028")))
+        ' A re-sign flagged the same way is copied from the re-sign stage.
+        Ok(BaseAct.InsertActMain1Data(113, 50027, 1, 4, 1, "2024/04/01", parAcmMoney:=3000, parAcmMemo:="追加", parAcmAutoBidFlag:="1"))
+        Ok(BaseAct.InsertActVisa1Data(113, 50027, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvMoney:=3000))
+        Ok(BaseBidMDL.SaveAutoBidData(113, 50027, 1))
+        Assert.Equal("3000|追加|3000", Row("SELECT M.acmMoney, M.acmMemo, V.acvMoney FROM actMain2 M JOIN actVisa2 V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo AND V.acmNo1 = M.acmNo1 AND V.acmNo2 = M.acmNo2 WHERE M.acmYear = 113 AND M.acmNo = 50027 AND M.acmNo1 = 1"))
+
+        Ok(BaseBidMDL.DeleteAutoBidData(113, 50027))
+        Assert.Equal("1", Row("SELECT COUNT(*) FROM actMain2 WHERE acmYear = 113 AND acmNo = 50027"))
+        Ok(BaseBidMDL.DeleteAutoBidData(113, 50027, 1))
+        Assert.Equal(0, CInt(Db.Value("SELECT (SELECT COUNT(*) FROM actMain2 WHERE acmYear = 113 AND acmNo = 50027) + (SELECT COUNT(*) FROM actVisa2 WHERE acmYear = 113 AND acmNo = 50027)")))
+    End Sub
+
     ' ---------- 2. product, purchase, travel and extra details ----------
 
     <Fact>
