@@ -191,9 +191,9 @@ sealed class Engine
 
     /// <summary>
     /// Runs a batch (all its GO-separated parts) with the given parameter values; results go to the list. A scoped batch
-    /// (sp_executesql, EXEC of a string) drops the local #tables it made when it ends.
+    /// (sp_executesql, EXEC of a string) drops the local #tables it made when it ends. Gives the batch's variables as they end.
     /// </summary>
-    public void Execute(Session s, string sql, Dictionary<string, (SqlType Type, object Value)> parameters, List<ExecResult> results, bool scoped = false)
+    public Dictionary<string, Variable> Execute(Session s, string sql, Dictionary<string, (SqlType Type, object Value)> parameters, List<ExecResult> results, bool scoped = false)
     {
         var before = scoped ? s.TempTables.ToList() : null;
         var script = Parse(sql);
@@ -216,6 +216,7 @@ sealed class Engine
             foreach (var t in c.TableVars.Values) DropTemp(t);
             if (before != null) DropTempsSince(s, before);
         }
+        return c.Vars;
     }
 
     /// <summary>Drops the local #tables (not ##) the session made since the list was taken.</summary>

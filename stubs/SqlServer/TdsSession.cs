@@ -149,23 +149,24 @@ sealed class TdsSession
         }
         else proc = r.Unicode(nameLen);
         r.UShort(); // option flags
-        var pars = new List<(string Name, SqlType Type, object Value)>();
+        var pars = new List<(string Name, SqlType Type, object Value, bool Output)>();
         while (!r.AtEnd)
         {
             byte peek = 0;
             if (r.Pos < body.Length) peek = body[r.Pos];
             if (peek == 0x80 || peek == 0xFF) break;   // another RPC in the same request: not used by the client here
             string name = r.BVarChar();
-            r.Byte(); // status
+            byte status = r.Byte();   // 0x01: by reference (an OUTPUT parameter)
             var ti = TypeInfo.Read(r);
-            pars.Add((name, ti.SqlType, ti.ReadValue(r)));
+            pars.Add((name, ti.SqlType, ti.ReadValue(r), (status & 0x01) != 0));
         }
         if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) || proc.EndsWith(".sp_executesql", StringComparison.OrdinalIgnoreCase))
         {
             string sql = pars.Count > 0 ? pars[0].Value as string ?? "" : "";
             var values = new Dictionary<string, (SqlType, object)>(StringComparer.OrdinalIgnoreCase);
             for (int i = 2; i < pars.Count; i++) values[pars[i].Name] = (pars[i].Type, pars[i].Value);
-            Respond(sql, values, true);
+            var outputs = Enumerable.Range(2, Math.Max(0, pars.Count - 2)).Where(i => pars[i].Output).Select(i => (i, pars[i].Name, pars[i].Type)).ToList();
+            Respond(sql, values, true, outputs);
         }
         else
         {
@@ -182,13 +183,15 @@ sealed class TdsSession
         }
     }
 
-    void Respond(string sql, Dictionary<string, (SqlType, object)> values, bool rpc)
+    /// <summary>Runs the batch and writes its results; an RPC's OUTPUT parameters come back with their final values (RETURNVALUE).</summary>
+    void Respond(string sql, Dictionary<string, (SqlType, object)> values, bool rpc, List<(int Ordinal, string Name, SqlType Type)> outputs = null)
     {
         var results = new List<ExecResult>();
         SqlError error = null;
+        Dictionary<string, Variable> vars = null;
         lock (_engine.Lock)
         {
-            try { _engine.Execute(_s, sql, values, results, scoped: rpc); }
+            try { vars = _engine.Execute(_s, sql, values, results, scoped: rpc); }
             catch (Exception ex) when (ex is SqlError or Microsoft.Data.Sqlite.SqliteException)
             {
                 error = Engine.ToSqlError(ex);
@@ -213,6 +216,14 @@ sealed class TdsSession
         if (rpc)
         {
             w.Byte(0x79); w.Int(error == null ? 0 : -6);
+            if (vars != null && outputs != null)
+                foreach (var (ordinal, name, type) in outputs)
+                {
+                    var ti = TypeInfo.For(type);
+                    w.Byte(0xAC); w.UShort((ushort)ordinal); w.BVarChar(name); w.Byte(0x01); w.UInt(0); w.UShort(0);
+                    ti.WriteInfo(w);
+                    ti.WriteValue(w, vars.TryGetValue(name, out var v) ? v.Value : null);
+                }
             w.Done(0xFE, error == null ? TdsWriter.DoneFinal : TdsWriter.DoneError, 0, 0);
         }
         else w.Done(0xFD, error == null ? TdsWriter.DoneFinal : TdsWriter.DoneError, 0, 0);

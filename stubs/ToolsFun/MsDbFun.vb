@@ -95,14 +95,14 @@ Namespace ToolsFun
 
         ''' <summary>
         ''' The next number of NoField for the year: one past the highest in the table and past the last number handed out here,
-        ''' StartNo when the year has none yet.
+        ''' and at least StartNo (a caller reserves a block by passing its last number; 1 when the year has none yet).
         ''' </summary>
         Public Function GetDbTableYearInc(ByVal Table As String, ByVal YearField As String, ByVal Year As Integer, ByVal NoField As String,
                                           Optional ByVal StartNo As Integer = 1, Optional ByVal NoLock As Boolean = False,
                                           Optional ByRef Conn As SqlConnection = Nothing, Optional ByRef Transaction As SqlTransaction = Nothing) As Integer
             Dim maxNo As Object = GetDbVal("SELECT MAX(" & NoField & ") FROM " & Table & " WHERE " & YearField & "=@Year",
                                            New List(Of SqlParameter) From {New SqlParameter("@Year", Year)}, Conn, Transaction)
-            Dim nextNo As Integer = If(IsDBNull(maxNo) OrElse maxNo Is Nothing, Math.Max(StartNo, 1), CInt(maxNo) + 1)
+            Dim nextNo As Integer = Math.Max(StartNo, If(IsDBNull(maxNo) OrElse maxNo Is Nothing, 1, CInt(maxNo) + 1))
             SyncLock IssuedNo
                 Dim key As String = Table & "." & NoField & "." & Year
                 If IssuedNo.ContainsKey(key) AndAlso IssuedNo(key) >= nextNo Then nextNo = IssuedNo(key) + 1
