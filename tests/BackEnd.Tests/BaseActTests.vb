@@ -3,8 +3,10 @@ Imports DB.BaseSql.DAT
 
 ''' <summary>
 ''' Part 050 (DB.BaseSql.DAT): the base part of the request, payment and cash records, their
-''' flags, numbering, list queries and the post to the accounting catalog. Keys: acmNo and csmNo
-''' 50001..50999 in year 113.
+''' flags, numbering, list queries and the post to the accounting catalog. Keys: acmNo
+''' 50001..50999 in year 113; the year-wide word numbers, the cash batches (csmNo is a smallint) and
+''' the plan codes of the child count are in year 150, which only this part uses; the cash batch
+''' posted in year 113 is no. 519, below every part's range.
 ''' </summary>
 <Collection("Database")>
 Public Class BaseActTests
@@ -41,30 +43,30 @@ Public Class BaseActTests
     <Fact>
     Public Sub ARequestAndItsReSignAndAwardStagesAreInsertedEditedAndDeleted()
         WebContext.Open()
-        Assert.Equal("Y", BaseAct.InsertActMainData(113, 50001, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D5001", parAcmWordNum:="1135001",
+        Assert.Equal("Y", BaseAct.InsertActMainData(113, 50001, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D50001", parAcmWordNum:="1135001",
                                                     parAcmMarkDate:="113/03/05", parAcmMoney:=12000, parAcmMemo:="購買文具", parAcmCreateUser:="王小明",
                                                     parAcmPassFlag:="1", parAcmPassDate:="113/03/06", parAcmPassUser:="U5001", parAcmAutoBidFlag:="1"))
-        Ok(BaseAct.InsertActVisaData(113, 50001, 1, 113, 3, parAcvPlanCode:="P5001", parAcvOutlayCode:="O5001", parAcvMoney:=12000, parAcvBgtDepCode:="D5001"))
+        Ok(BaseAct.InsertActVisaData(113, 50001, 1, 113, 3, parAcvPlanCode:="P50001", parAcvOutlayCode:="O50001", parAcvMoney:=12000, parAcvBgtDepCode:="D50001"))
         Assert.Equal("K1|1135001|2024/03/05|12000|購買文具|王小明|王小明|1|2024/03/06|U5001",
                      Row("SELECT acmKidNum, acmWordNum, acmMarkDate, acmMoney, acmMemo, acmCreateUser, acmModifyUser, acmPassFlag, acmPassDate, acmPassUser FROM actMain WHERE acmYear = 113 AND acmNo = 50001"))
 
         Ok(BaseAct.EditActMainData(113, 50001, "K2", 3, 6, "2024/03/06", parAcmWordNum:="1135001", parAcmMoney:=15000, parAcmMemo:="購買紙張", parAcmModifyUser:="陳志明"))
-        Ok(BaseAct.EditActVisaData(113, 50001, 1, 113, 4, parAcvPlanCode:="P5001", parAcvOutlayCode:="O5001", parAcvMoney:=15000))
+        Ok(BaseAct.EditActVisaData(113, 50001, 1, 113, 4, parAcvPlanCode:="P50001", parAcvOutlayCode:="O50001", parAcvMoney:=15000))
         Assert.Equal("K2|6|15000|購買紙張|陳志明", Row("SELECT acmKidNum, acmDay, acmMoney, acmMemo, acmModifyUser FROM actMain WHERE acmYear = 113 AND acmNo = 50001"))
         Assert.Equal("4|15000|-", Row("SELECT acvBgtMonth, acvMoney, acvBgtDepCode FROM actVisa WHERE acmYear = 113 AND acmNo = 50001 AND acvNo = 1"))
 
         ' Re-sign 1 and award 1 of the request.
         Ok(BaseAct.InsertActMain1Data(113, 50001, 1, 4, 1, "2024/04/01", parAcmMoney:=3000, parAcmMemo:="追加", parAcmCreateUser:="王小明"))
-        Ok(BaseAct.InsertActVisa1Data(113, 50001, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvMoney:=3000))
+        Ok(BaseAct.InsertActVisa1Data(113, 50001, 1, 1, 1, 113, 4, parAcvPlanCode:="P50001", parAcvMoney:=3000))
         Ok(BaseAct.EditActMain1Data(113, 50001, 1, 4, 2, "2024/04/02", parAcmMoney:=3500, parAcmMemo:="追加二"))
-        Ok(BaseAct.EditActVisa1Data(113, 50001, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvMoney:=3500))
+        Ok(BaseAct.EditActVisa1Data(113, 50001, 1, 1, 1, 113, 4, parAcvPlanCode:="P50001", parAcvMoney:=3500))
         Assert.Equal("3500|追加二", Row("SELECT acmMoney, acmMemo FROM actMain1 WHERE acmYear = 113 AND acmNo = 50001 AND acmNo1 = 1"))
         Assert.Equal("3500", Row("SELECT acvMoney FROM actVisa1 WHERE acmYear = 113 AND acmNo = 50001 AND acmNo1 = 1 AND acvNo1 = 1"))
 
         Ok(BaseAct.InsertActMain2Data(113, 50001, 1, 1, 4, 10, "2024/04/10", parAcmMoney:=3400, parAcmMemo:="決標"))
-        Ok(BaseAct.InsertActVisa2Data(113, 50001, 1, 1, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvMoney:=3400, parAcmNoPrv:=50001))
+        Ok(BaseAct.InsertActVisa2Data(113, 50001, 1, 1, 1, 1, 1, 113, 4, parAcvPlanCode:="P50001", parAcvMoney:=3400, parAcmNoPrv:=50001))
         Ok(BaseAct.EditActMain2Data(113, 50001, 1, 1, 4, 11, "2024/04/11", parAcmMoney:=3300, parAcmMemo:="決標二"))
-        Ok(BaseAct.EditActVisa2Data(113, 50001, 1, 1, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvMoney:=3300, parAcmNoPrv:=50001))
+        Ok(BaseAct.EditActVisa2Data(113, 50001, 1, 1, 1, 1, 1, 113, 4, parAcvPlanCode:="P50001", parAcvMoney:=3300, parAcmNoPrv:=50001))
         Assert.Equal("3300|決標二|3300", Row("SELECT M.acmMoney, M.acmMemo, V.acvMoney FROM actMain2 M JOIN actVisa2 V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo AND V.acmNo1 = M.acmNo1 AND V.acmNo2 = M.acmNo2 WHERE M.acmYear = 113 AND M.acmNo = 50001"))
 
         Ok(BaseAct.DeleteActVisa2Data(113, 50001, 1, 1))
@@ -92,7 +94,7 @@ Public Class BaseActTests
         Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actMain2 WHERE acmYear = 113 AND acmNo = 50028")))
         ' A re-sign flagged the same way is copied from the re-sign stage.
         Ok(BaseAct.InsertActMain1Data(113, 50027, 1, 4, 1, "2024/04/01", parAcmMoney:=3000, parAcmMemo:="追加", parAcmAutoBidFlag:="1"))
-        Ok(BaseAct.InsertActVisa1Data(113, 50027, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvMoney:=3000))
+        Ok(BaseAct.InsertActVisa1Data(113, 50027, 1, 1, 1, 113, 4, parAcvPlanCode:="P50001", parAcvMoney:=3000))
         Ok(BaseBidMDL.SaveAutoBidData(113, 50027, 1))
         Assert.Equal("3000|追加|3000", Row("SELECT M.acmMoney, M.acmMemo, V.acvMoney FROM actMain2 M JOIN actVisa2 V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo AND V.acmNo1 = M.acmNo1 AND V.acmNo2 = M.acmNo2 WHERE M.acmYear = 113 AND M.acmNo = 50027 AND M.acmNo1 = 1"))
 
@@ -140,32 +142,32 @@ Public Class BaseActTests
 
     ' ---------- 3. payment ----------
 
-    ''' <summary>Request 113/acmNo of one line (plan P5001, outlay O5001, 12000) with the given auto flags, as the request page saves it.</summary>
+    ''' <summary>Request 113/acmNo of one line (plan P50001, outlay O50001, 12000) with the given auto flags, as the request page saves it.</summary>
     Private Shared Sub AddRequest(ByVal acmNo As Integer, Optional ByVal autoPrePay As String = Nothing, Optional ByVal autoBid As String = Nothing, Optional ByVal bgtKindSet As String = Nothing)
-        Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D5001", parAcmWordNum:="113" & acmNo, parAcmMarkDate:="113/03/05",
+        Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D50001", parAcmWordNum:="113" & acmNo, parAcmMarkDate:="113/03/05",
                                      parAcmMoney:=12000, parAcmMemo:="購買文具", parAcmCreateUser:="王小明", parAcmAutoPrePayFlag:=autoPrePay, parAcmAutoBidFlag:=autoBid))
-        Ok(BaseAct.InsertActVisaData(113, acmNo, 1, 113, 3, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvBgtSourceCode:="1A", parAcvMoney:=12000,
-                                     parAcvBgtDepCode:="D5001", parAcvBgtKindSet:=bgtKindSet))
+        Ok(BaseAct.InsertActVisaData(113, acmNo, 1, 113, 3, parAcvPlanCode:="P50001", parAcvOutlayYear:=113, parAcvOutlayCode:="O50001", parAcvBgtSourceCode:="1A", parAcvMoney:=12000,
+                                     parAcvBgtDepCode:="D50001", parAcvBgtKindSet:=bgtKindSet))
     End Sub
 
     <Fact>
     Public Sub APaymentWithItsLinesIsInsertedEditedAndDeleted()
         WebContext.Open()
         AddRequest(50003)
-        Ok(BasePayMDL.InsertActPayData(113, 50003, 113, 1, 4, 2, "2024/04/02", parAcpPayKind:="2", parAcpBgtUnitNo:="D5001", paracpMarkDate:="113/04/02",
+        Ok(BasePayMDL.InsertActPayData(113, 50003, 113, 1, 4, 2, "2024/04/02", parAcpPayKind:="2", parAcpBgtUnitNo:="D50001", paracpMarkDate:="113/04/02",
                                        parAcpMoney:=5000, parAcpMemo:="四月份支付", parAcpCreateUser:="陳志明"))
-        BasePayMDL.InsertActPayVisaData(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, 50003, parAcvPlanCode:="P5001", parAcvOutlayCode:="O5001", parAcvMoney:=5000, parAcvBgtDepCode:="D5001")
-        Ok(BasePayMDL.InsertPayVisaGBA(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, "P5001", 113, "O5001", "1A", "1", "0", 50003))
+        BasePayMDL.InsertActPayVisaData(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, 50003, parAcvPlanCode:="P50001", parAcvOutlayCode:="O50001", parAcvMoney:=5000, parAcvBgtDepCode:="D50001")
+        Ok(BasePayMDL.InsertPayVisaGBA(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, "P50001", 113, "O50001", "1A", "1", "0", 50003))
         Assert.Equal("2|2024/04/02|5000|四月份支付|陳志明", Row("SELECT acpPayKind, acpMarkDate, acpMoney, acpMemo, acpCreateUser FROM actPay WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
-        Assert.Equal("P5001|O5001|5000|D5001", Row("SELECT acvPlanCode, acvOutlayCode, acvMoney, acvBgtDepCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1 AND acvNo = 1"))
-        Assert.Equal("P5001|113|1A", Row("SELECT acvPlanCode, acvOutlayYear, acvBgtSourceCode FROM actPayVisaGBA WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
+        Assert.Equal("P50001|O50001|5000|D50001", Row("SELECT acvPlanCode, acvOutlayCode, acvMoney, acvBgtDepCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1 AND acvNo = 1"))
+        Assert.Equal("P50001|113|1A", Row("SELECT acvPlanCode, acvOutlayYear, acvBgtSourceCode FROM actPayVisaGBA WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
         ' The case is found by its number or word number, and its kind-2 payment with it.
         Assert.Equal("購買文具", BasePayMDL.ActMainData(113, "11350003").Rows(0)("acmMemo"))
         Assert.Equal(12000D, CDec(BasePayMDL.ActMainData(113, 50003).Rows(0)("acmMoney")))
         Assert.Equal(5000D, CDec(BasePayMDL.CheckHaveActPayData(113, "11350003").Rows.Cast(Of DataRow).Single()("acpMoney")))
 
         Ok(BasePayMDL.EditActPayData(113, 50003, 113, 1, 4, 3, "2024/04/03", parAcpPayKind:="2", parAcpMoney:=4500, parAcpMemo:="四月份支付二", parAcpModifyUser:="林美華"))
-        BasePayMDL.EditActPayVisaData(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, 50003, "P5001", 0, "O5001", "1A", Nothing, Nothing, "0", 0, 4500, Nothing, "文具",
+        BasePayMDL.EditActPayVisaData(113, 50003, 113, 1, 1, 0, 0, 0, 0, 1, 50003, "P50001", 0, "O50001", "1A", Nothing, Nothing, "0", 0, 4500, Nothing, "文具",
                                       Nothing, Nothing, 0, Nothing, Nothing, Nothing, Nothing, Nothing, 0, 0, Nothing)
         Web.HttpContext.Current.Response.Flush()
         Assert.Equal("", WebContext.Output.ToString())
@@ -188,12 +190,12 @@ Public Class BaseActTests
         ' Only the request flagged for automatic prepayment is copied, as payment 113/1 of prepaid lines.
         Ok(BasePayMDL.SaveAutoTempPay(113, 50004))
         Ok(BasePayMDL.SaveAutoTempPay(113, 50005))
-        Assert.Equal("0|D5001|12000|購買文具|1", Row("SELECT acpPayKind, acpBgtUnitNo, acpMoney, acpMemo, acmAutoPrePayFlag FROM actPay WHERE acmYear = 113 AND acmNo = 50004 AND acpPayYear = 113 AND acpPayNo = 1"))
-        Assert.Equal("P5001|O5001|12000|1|D5001", Row("SELECT acvPlanCode, acvOutlayCode, acvMoney, acvPrePayFlag, acvBgtDepCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50004 AND acpPayNo = 1 AND acvSubNo = 1"))
+        Assert.Equal("0|D50001|12000|購買文具|1", Row("SELECT acpPayKind, acpBgtUnitNo, acpMoney, acpMemo, acmAutoPrePayFlag FROM actPay WHERE acmYear = 113 AND acmNo = 50004 AND acpPayYear = 113 AND acpPayNo = 1"))
+        Assert.Equal("P50001|O50001|12000|1|D50001", Row("SELECT acvPlanCode, acvOutlayCode, acvMoney, acvPrePayFlag, acvBgtDepCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50004 AND acpPayNo = 1 AND acvSubNo = 1"))
         Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actPay WHERE acmYear = 113 AND acmNo = 50005")))
 
         ' A line carried over to payment 2 takes the budget kind of its request line.
-        BasePayMDL.InsertActPayVisaDataForCarryOver(113, 50004, 113, 2, 1, 0, 0, 0, 0, 1, 50004, parAcvPlanCode:="P5001", parAcvMoney:=3000)
+        BasePayMDL.InsertActPayVisaDataForCarryOver(113, 50004, 113, 2, 1, 0, 0, 0, 0, 1, 50004, parAcvPlanCode:="P50001", parAcvMoney:=3000)
         CarryOverFun.UpdateAcvBgtKindSetByActPayVisa(113, 50004, 113, 2)
         Assert.Equal("K5004|1|3000", Row("SELECT acvBgtKindSet, acvAutoTRFlag, acvMoney FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50004 AND acpPayNo = 2"))
 
@@ -219,7 +221,7 @@ Public Class BaseActTests
         Assert.Equal("U5003|2024/04/02 10:00", Row("SELECT acmModifyUser, acmModifyDTime FROM actMain WHERE acmYear = 113 AND acmNo = 50006"))
 
         Ok(BasePayMDL.InsertActPayData(113, 50006, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000, parAcpCreateUser:="陳志明"))
-        BasePayMDL.InsertActPayVisaData(113, 50006, 113, 1, 1, 0, 0, 0, 0, 1, 50006, parAcvPlanCode:="P5001", parAcvMoney:=5000)
+        BasePayMDL.InsertActPayVisaData(113, 50006, 113, 1, 1, 0, 0, 0, 0, 1, 50006, parAcvPlanCode:="P50001", parAcvMoney:=5000)
         Ok(BasePayMDL.UpdateAccPassFlag("actPay", 113, 50006, 113, 1, "1", "113/04/03", 5000, 7, "付款", "U5001", parAcpPassDTime:="2024/04/03 11:00"))
         Ok(BasePayMDL.UpdateAcpUnitPassFlag("actPay", 113, 50006, "1", "113/04/02", "U5002", 5000, parAcpPayYear:=113, parAcpPayNo:=1))
         Ok(BasePayMDL.UpdatePassMoney("actPayVisa", "1", 113, 50006, 1, 0, 0, 0, 0, 113, 1, 1, parAcvPassMoney:=4800))
@@ -242,13 +244,13 @@ Public Class BaseActTests
         WebContext.Open()
         AddRequest(50007)
         Ok(BasePayMDL.InsertActPayData(113, 50007, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000))
-        BasePayMDL.InsertActPayVisaData(113, 50007, 113, 1, 1, 0, 0, 0, 0, 1, 50007, parAcvPlanCode:="P5001", parAcvMoney:=5000, parAcvPrePayFlag:="0")
+        BasePayMDL.InsertActPayVisaData(113, 50007, 113, 1, 1, 0, 0, 0, 0, 1, 50007, parAcvPlanCode:="P50001", parAcvMoney:=5000, parAcvPrePayFlag:="0")
 
         ' 12000 requested, 5000 paid: not settled.
         BasePayMDL.UpdateMyFinalFlag(113, "11350007", "1", "113/05/01")
         Assert.Equal("0|-", Row("SELECT acmFinalKind, acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 50007"))
         ' Paid in full: settled on the given date, kept inside the case's year.
-        BasePayMDL.InsertActPayVisaData(113, 50007, 113, 2, 1, 0, 0, 0, 0, 1, 50007, parAcvPlanCode:="P5001", parAcvMoney:=7000, parAcvPrePayFlag:="0")
+        BasePayMDL.InsertActPayVisaData(113, 50007, 113, 2, 1, 0, 0, 0, 0, 1, 50007, parAcvPlanCode:="P50001", parAcvMoney:=7000, parAcvPrePayFlag:="0")
         Ok(BasePayMDL.InsertActPayData(113, 50007, 113, 2, 5, 2, "2024/05/02", parAcpMoney:=7000))
         BasePayMDL.UpdateMyFinalFlag(113, "11350007", "1", "114/01/05")
         Assert.Equal("1|2024/12/31", Row("SELECT acmFinalKind, acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 50007"))
@@ -309,9 +311,9 @@ Public Class BaseActTests
     Private Shared Sub SeedCodes()
         If codesSeeded Then Return
         codesSeeded = True
-        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName) VALUES ('113', 'P5001', N'文具採購計畫')")
-        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('113', 'O5001', N'業務費')")
-        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D5001', N'總務科')")
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName) VALUES ('113', 'P50001', N'文具採購計畫')")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('113', 'O50001', N'業務費')")
+        Db.Exec("INSERT INTO codDepartName (dptCode, dptName) VALUES ('D50001', N'總務科')")
     End Sub
 
     <Fact>
@@ -319,10 +321,10 @@ Public Class BaseActTests
         WebContext.Open()
         SeedCodes()
         AddRequest(50010)
-        Ok(BaseAct.InsertActMain1Data(113, 50010, 1, 4, 1, "2024/04/01", parAcmKidNum:="K1", parAcmMoney:=3000, parAcmMemo:="追加", parAcmWorkUnitNo:="D5001"))
-        Ok(BaseAct.InsertActVisa1Data(113, 50010, 1, 1, 1, 113, 4, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvMoney:=3000))
-        Ok(BasePayMDL.InsertActPayData(113, 50010, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000, parAcpBgtUnitNo:="D5001"))
-        BasePayMDL.InsertActPayVisaData(113, 50010, 113, 1, 1, 0, 0, 0, 0, 1, 50010, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvMoney:=5000)
+        Ok(BaseAct.InsertActMain1Data(113, 50010, 1, 4, 1, "2024/04/01", parAcmKidNum:="K1", parAcmMoney:=3000, parAcmMemo:="追加", parAcmWorkUnitNo:="D50001"))
+        Ok(BaseAct.InsertActVisa1Data(113, 50010, 1, 1, 1, 113, 4, parAcvPlanCode:="P50001", parAcvOutlayYear:=113, parAcvOutlayCode:="O50001", parAcvMoney:=3000))
+        Ok(BasePayMDL.InsertActPayData(113, 50010, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000, parAcpBgtUnitNo:="D50001"))
+        BasePayMDL.InsertActPayVisaData(113, 50010, 113, 1, 1, 0, 0, 0, 0, 1, 50010, parAcvPlanCode:="P50001", parAcvOutlayYear:=113, parAcvOutlayCode:="O50001", parAcvMoney:=5000)
         ' A supplement signed under the request's number.
         AddRequest(50011)
         Db.Exec("UPDATE actMain SET acmSourWordNum = '11350010' WHERE acmYear = 113 AND acmNo = 50011")
@@ -337,7 +339,7 @@ Public Class BaseActTests
         Dim line As DataRow = BaseAct.GetActVisaDT(113, 50010).Rows.Cast(Of DataRow).Single()
         Assert.Equal("文具採購計畫|業務費|總務科|12000|9000", String.Join("|", line("PlanName"), line("OulName"), line("acvBgtDepName"), Text(line("acvMoney")), Text(line("VisaMoneyLeft"))))
         Dim line1 As DataRow = BaseAct.GetActVisa1DT(113, 50010).Rows.Cast(Of DataRow).Single()
-        Assert.Equal("1|文具採購計畫|3000|D5001", String.Join("|", line1("acvNo1"), line1("PlanName"), Text(line1("acvMoney")), line1("acmWorkUnitNo")))
+        Assert.Equal("1|文具採購計畫|3000|D50001", String.Join("|", line1("acvNo1"), line1("PlanName"), Text(line1("acvMoney")), line1("acmWorkUnitNo")))
         Assert.Equal("12000|1|1", String.Join("|", BaseAct.GetAllVisaDT(113, parAcmNo:=50010).Rows.Cast(Of DataRow).Select(Function(r) Text(r("acmMoney")) & "|" & r("M1Counter") & "|" & r("PCounter"))))
         ' The payment lines of payment 113/1 with the payment's head.
         Dim pay As DataRow = BasePayDT.GetAllPayVisaDT(113, 50010, 50010, parAcpPayYear:=113, parAcpPayNo:=1).Rows.Cast(Of DataRow).Single()
@@ -352,7 +354,7 @@ Public Class BaseActTests
         WebContext.Open()
         AddRequest(50012)
         Ok(BasePayMDL.InsertActPayData(113, 50012, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000))
-        BasePayMDL.InsertActPayVisaData(113, 50012, 113, 1, 1, 0, 0, 0, 0, 1, 50012, parAcvPlanCode:="P5001", parAcvOutlayYear:=113, parAcvOutlayCode:="O5001", parAcvMoney:=5000)
+        BasePayMDL.InsertActPayVisaData(113, 50012, 113, 1, 1, 0, 0, 0, 0, 1, 50012, parAcvPlanCode:="P50001", parAcvOutlayYear:=113, parAcvOutlayCode:="O50001", parAcvMoney:=5000)
 
         ' The page binds the dates, the year and the word number to the query text.
         Dim dt As New DataTable
@@ -451,16 +453,16 @@ Public Class BaseActTests
 
     Private Const Acc As String = "AccSys.dbo.Y113"
 
-    ''' <summary>Case 113/acmNo with the passed payment 113/1 of one line: plan ABCD12XY, outlay 7, 3000, budget department D5018 (alias A58).</summary>
+    ''' <summary>Case 113/acmNo with the passed payment 113/1 of one line: plan ABCD12XY, outlay 7, 3000, budget department D50018 (alias A58).</summary>
     Private Shared Sub AddPaidCase(ByVal acmNo As Integer)
-        If CInt(Db.Value("SELECT COUNT(*) FROM codDepartName WHERE dptCode = 'D5018'")) = 0 Then
-            Db.Exec("INSERT INTO codDepartName (dptCode, dptAliasNo, dptName) VALUES ('D5018', 'A58', N'秘書室')")
+        If CInt(Db.Value("SELECT COUNT(*) FROM codDepartName WHERE dptCode = 'D50018'")) = 0 Then
+            Db.Exec("INSERT INTO codDepartName (dptCode, dptAliasNo, dptName) VALUES ('D50018', 'A58', N'秘書室')")
         End If
-        Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 4, 2, "2024/04/02", parAcmBgtUnitNo:="D5018", parAcmWordNum:="113" & acmNo, parAcmMemo:="案件說明",
-                                     parAcmWorkUnitNo:="D5018", parAcmWorkUserNo:="U5018", parAcmPayName:="王小明"))
+        Ok(BaseAct.InsertActMainData(113, acmNo, "K1", 4, 2, "2024/04/02", parAcmBgtUnitNo:="D50018", parAcmWordNum:="113" & acmNo, parAcmMemo:="案件說明",
+                                     parAcmWorkUnitNo:="D50018", parAcmWorkUserNo:="U5018", parAcmPayName:="王小明"))
         Ok(BasePayMDL.InsertActPayData(113, acmNo, 113, 1, 4, 2, "2024/04/02", paracpMarkDate:="113/04/02", parAcpMemo:="四月份支付", parAcpCreateUser:="陳志明", paracpPassFlag:="1"))
         BasePayMDL.InsertActPayVisaData(113, acmNo, 113, 1, 1, 0, 0, 0, 0, 1, acmNo, parAcvPlanCode:="ABCD12XY", parAcvOutlayCode:="7", parAcvBgtSourceCode:="1A",
-                                        parAcvMoney:=3000, parAcvBgtDepCode:="D5018", parAcvPrePayFlag:="0")
+                                        parAcvMoney:=3000, parAcvBgtDepCode:="D50018", parAcvPrePayFlag:="0")
         ' The budget database reaches the year's accounting tables through the links 002 makes.
         Global.DB.ActToOldAcc.BIZ.AccSysDB.CheckTMAccTable(113)
     End Sub
@@ -480,7 +482,7 @@ Public Class BaseActTests
 
         Assert.True(visaNo > 0)
         Assert.Equal(visaNo & "|101", Row("SELECT FK_VisaNo, FK_DetailNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50018"))
-        Assert.Equal("2024/04/02|U-D5018|四月份支付|陳志明|11350018|U5018", Row("SELECT F_MakeDate, F_ApplyUnit, F_MainMemo, F_CreateUser, F_DepanNo, F_Worker FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
+        Assert.Equal("2024/04/02|U-D50018|四月份支付|陳志明|11350018|U5018", Row("SELECT F_MakeDate, F_ApplyUnit, F_MainMemo, F_CreateUser, F_DepanNo, F_Worker FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
         Assert.Equal("U-A58|0-5.1.12.3-7|ABCD12XY|3000|3000|" & today & "|王小明|1|0-5.1-12.3-7",
                      Row("SELECT F_TopSubject, F_DetailSubject, F_OtherSubject, F_ApplyMoney, F_PassMoney, F_PassDate, F_Payee, F_PaySource, F_APaySubject FROM " & Acc & "_VisaDetail WHERE PFK_VisaNo = @p0 AND PK_DetailNo = 101", visaNo))
         Assert.Equal("11350018|0-5.1-12.3-7|3000", Row("SELECT F_MakeNo, F_DetailSubject, F_Money FROM " & Acc & "_AccExch WHERE PFK_MainNo = @p0 AND PK_DetailNo = 101", visaNo))
@@ -498,31 +500,31 @@ Public Class BaseActTests
     Public Sub ACashPaymentIsPostedUnderItsBatchAndAVoucheredLineCannotBeTakenBack()
         WebContext.Open()
         AddPaidCase(50019)
-        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmBatchNo, csmMemo) VALUES (113, 5019, 'B5019', N'現金付款')")
-        Ok(BaseCash.InsertCashDtl1Data(113, 5019, 113, 50019, 1, parAcpPayYear:=113, parAcpPayNo:=1, parAcvSubNo:=1))
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmBatchNo, csmMemo) VALUES (113, 519, 'B0519', N'現金付款')")
+        Ok(BaseCash.InsertCashDtl1Data(113, 519, 113, 50019, 1, parAcpPayYear:=113, parAcpPayNo:=1, parAcvSubNo:=1))
 
         ' The cash batch of the payment: the exchange row carries the batch number.
-        PayVisaCashToAccDate.ChkAccExchNo(113, 50019, parAcpPayYear:=113, parAcpPayNo:=1, parCsmNo:=5019)
+        PayVisaCashToAccDate.ChkAccExchNo(113, 50019, parAcpPayYear:=113, parAcpPayNo:=1, parCsmNo:=519)
         Dim visaNo As Integer = CInt(Db.Value("SELECT FK_VisaNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50019"))
-        Assert.Equal("11350019|U-D5018", Row("SELECT F_DepanNo, F_ApplyUnit FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
-        Assert.Equal("B5019|3000", Row("SELECT F_MakeNo, F_Money FROM " & Acc & "_AccExch WHERE PFK_MainNo = @p0 AND PK_DetailNo = 101", visaNo))
+        Assert.Equal("11350019|U-D50018", Row("SELECT F_DepanNo, F_ApplyUnit FROM " & Acc & "_VisaMain WHERE PK_VisaNo = @p0", visaNo))
+        Assert.Equal("B0519|3000", Row("SELECT F_MakeNo, F_Money FROM " & Acc & "_AccExch WHERE PFK_MainNo = @p0 AND PK_DetailNo = 101", visaNo))
         Assert.Equal(1, AccCount("_VisaDetail", "PFK_VisaNo = @p0 AND F_ApplyMoney = 3000", visaNo))
 
-        ' Once an accounting voucher (V113-5019) abates the line, neither variant takes it back.
-        Db.Exec("INSERT INTO " & Acc & "_AccMain (PK_MainNo, F_VouKind, F_MakeCode) VALUES (95019, 2, 'V113-5019')")
-        Db.Exec("INSERT INTO " & Acc & "_AccExch (PFK_MainNo, PK_DetailNo, F_VouKind, F_AbatedVouKind, F_AbatedMainNo, F_AbatedDetailNo) VALUES (95019, 1, 2, 1, @p0, 101)", visaNo)
-        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() PayVisaCashToAccDate.DeleteAccVisaData(113, parCsmNo:=5019))
-        Assert.Contains("已開立傳票(V113-5019)", ex.Message)
+        ' Once an accounting voucher (V113-0519) abates the line, neither variant takes it back.
+        Db.Exec("INSERT INTO " & Acc & "_AccMain (PK_MainNo, F_VouKind, F_MakeCode) VALUES (50519, 2, 'V113-0519')")
+        Db.Exec("INSERT INTO " & Acc & "_AccExch (PFK_MainNo, PK_DetailNo, F_VouKind, F_AbatedVouKind, F_AbatedMainNo, F_AbatedDetailNo) VALUES (50519, 1, 2, 1, @p0, 101)", visaNo)
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() PayVisaCashToAccDate.DeleteAccVisaData(113, parCsmNo:=519))
+        Assert.Contains("已開立傳票(V113-0519)", ex.Message)
         ex = Assert.ThrowsAny(Of Exception)(Function() PayVisaToAccData.DeleteAccVisaData(113, 50019, parAcpPayYear:=113, parAcpPayNo:=1))
-        Assert.Contains("已開立傳票(V113-5019)", ex.Message)
+        Assert.Contains("已開立傳票(V113-0519)", ex.Message)
         Assert.Equal(1, AccCount("_VisaDetail", "PFK_VisaNo = @p0", visaNo))
 
         ' With the voucher gone, the batch's rows are taken back and its lines let go of the head.
-        Db.Exec("DELETE FROM " & Acc & "_AccExch WHERE PFK_MainNo = 95019")
-        Assert.Equal("", PayVisaCashToAccDate.DeleteAccVisaData(113, parCsmNo:=5019))
+        Db.Exec("DELETE FROM " & Acc & "_AccExch WHERE PFK_MainNo = 50519")
+        Assert.Equal("", PayVisaCashToAccDate.DeleteAccVisaData(113, parCsmNo:=519))
         Assert.Equal(0, AccCount("_VisaDetail", "PFK_VisaNo = @p0", visaNo))
         Assert.Equal(0, AccCount("_AccExch", "PFK_MainNo = @p0", visaNo))
-        PayVisaCashToAccDate.ClearVisaNo(113, 5019)
+        PayVisaCashToAccDate.ClearVisaNo(113, 519)
         Assert.Equal("-|-", Row("SELECT FK_VisaNo, FK_DetailNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50019"))
     End Sub
 
@@ -568,12 +570,12 @@ Public Class BaseActTests
 
         ' The re-signs of a work unit may not exceed what the unit was given.
         WebContext.Open()
-        Ok(BaseAct.InsertActMainData(113, 50021, "K1", 3, 5, "2024/03/05", parAcmWordNum:="11350021", parAcmWorkUnitNo:="D5001", parAcmMoney:=10000))
-        Ok(BaseAct.InsertActMain1Data(113, 50021, 1, 4, 1, "2024/04/01", parAcmWorkUnitNo:="D5001", parAcmMoney:=6000))
+        Ok(BaseAct.InsertActMainData(113, 50021, "K1", 3, 5, "2024/03/05", parAcmWordNum:="11350021", parAcmWorkUnitNo:="D50001", parAcmMoney:=10000))
+        Ok(BaseAct.InsertActMain1Data(113, 50021, 1, 4, 1, "2024/04/01", parAcmWorkUnitNo:="D50001", parAcmMoney:=6000))
         Using cn = Db.Connection(), cm = cn.CreateCommand()
-            Assert.Equal("Y", BasicActFun.ChkWorkDepMoney(113, "11350021", "D5001", parSqlCm:=cm))
-            Ok(BaseAct.InsertActMain1Data(113, 50021, 2, 4, 2, "2024/04/02", parAcmWorkUnitNo:="D5001", parAcmMoney:=5000))
-            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() BasicActFun.ChkWorkDepMoney(113, "11350021", "D5001", parSqlCm:=cm))
+            Assert.Equal("Y", BasicActFun.ChkWorkDepMoney(113, "11350021", "D50001", parSqlCm:=cm))
+            Ok(BaseAct.InsertActMain1Data(113, 50021, 2, 4, 2, "2024/04/02", parAcmWorkUnitNo:="D50001", parAcmMoney:=5000))
+            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() BasicActFun.ChkWorkDepMoney(113, "11350021", "D50001", parSqlCm:=cm))
             Assert.Contains("本承辦單位所分配金額：10,000" & vbCrLf & "本承辦單位已請示總額：11,000", ex.Message)
         End Using
     End Sub
@@ -602,22 +604,22 @@ Public Class BaseActTests
     Public Sub TheCostKindAndPayeeNameTablesAreMaintained()
         WebContext.Open()
         ' The payee names of payment 113/1 of case 50024, with the name of the payment method.
-        Db.Exec("INSERT INTO codPaymentMethod (pmmCode, pmmName) VALUES ('M5', N'匯款')")
-        Ok(actPayName.InsertData(113, 50024, 113, 1, 0, 1, "王小明", "0040001", "台灣銀行", "王小明", "123456789", 3000, "M5"))
-        Ok(actPayName.UpdateData(113, 50024, 113, 1, 0, 1, "王小明", "0040001", "台灣銀行", "王小明", "987654321", 3200, "M5"))
+        Db.Exec("INSERT INTO codPaymentMethod (pmmCode, pmmName) VALUES ('50001', N'匯款')")
+        Ok(actPayName.InsertData(113, 50024, 113, 1, 0, 1, "王小明", "0040001", "台灣銀行", "王小明", "123456789", 3000, "50001"))
+        Ok(actPayName.UpdateData(113, 50024, 113, 1, 0, 1, "王小明", "0040001", "台灣銀行", "王小明", "987654321", 3200, "50001"))
         Dim name As DataRow = actPayName.GetSelectData(113, 50024, 113, 1).Rows.Cast(Of DataRow).Single()
         Assert.Equal("王小明|987654321|3200|匯款", String.Join("|", name("acnPayName"), name("acnDepositorNo"), Text(name("acnMoney")), name("acnPayMethodName")))
         Ok(actPayName.DeleteData(113, 50024, 113, 1, 0))
         Assert.Equal(0, actPayName.GetSelectData(113, 50024, 113, 1).Rows.Count)
 
         ' A cost kind, renamed under a new code, then dropped.
-        Assert.Equal("Y", codCostKind.InsertData("C5001", "印刷費", "51", "印刷", "2024/01/01"))
-        Assert.Equal("Y", codCostKind.UpdateData("C5002", "印刷裝訂費", "52", parCskStopFlag:="1", parCskStopDate:="2024/12/31", parOldCskCode:="C5001"))
-        Dim kind As DataRow = codCostKind.GetSelectData("C5002").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("Y", codCostKind.InsertData("C50001", "印刷費", "51", "印刷", "2024/01/01"))
+        Assert.Equal("Y", codCostKind.UpdateData("C50002", "印刷裝訂費", "52", parCskStopFlag:="1", parCskStopDate:="2024/12/31", parOldCskCode:="C50001"))
+        Dim kind As DataRow = codCostKind.GetSelectData("C50002").Rows.Cast(Of DataRow).Single()
         Assert.Equal("印刷裝訂費|52|1|2024/12/31", String.Join("|", kind("cskName"), kind("cskAliasNo"), kind("cskStopFlag"), Text(kind("cskStopDate"))))
-        Assert.Equal(0, codCostKind.GetSelectData("C5001").Rows.Count)
-        Assert.Equal("Y", codCostKind.DeleteData("C5002"))
-        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM codCostKind WHERE cskCode LIKE 'C500%'")))
+        Assert.Equal(0, codCostKind.GetSelectData("C50001").Rows.Count)
+        Assert.Equal("Y", codCostKind.DeleteData("C50002"))
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM codCostKind WHERE cskCode LIKE 'C5000%'")))
     End Sub
 
     <Fact>
@@ -643,24 +645,24 @@ Public Class BaseActTests
     Public Sub ThePickListsOfferTheCodesOfEarlierYears()
         WebContext.Open()
         SeedCodes()
-        ' Request 50026 spends on plan P5026 and outlay O5026 of year 112's codes.
-        Ok(BaseAct.InsertActMainData(113, 50026, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D5026"))
-        Ok(BaseAct.InsertActVisaData(113, 50026, 1, 113, 3, parAcvPlanCode:="P5026", parAcvOutlayYear:=112, parAcvOutlayCode:="O5026", parAcvBizCode:="B5026", parAcvMoney:=800))
-        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('112', 'P5026', N'前期計畫', 1), ('112', 'P50261', N'前期子計畫', 2)")
-        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('112', 'O5026', N'前期用途')")
-        Db.Exec("INSERT INTO codBizName (codCodeVer, BizCode, bizName) VALUES ('113', 'B5026', N'業務五')")
-        Db.Exec("INSERT INTO codDepBiz (codCodeVer, dpzDepCode, dpzBizCode) VALUES ('113', 'D5001', 'B5026')")
-        Db.Exec("INSERT INTO codPlanCategory (plnCateCode, plnCateName) VALUES ('PC50', N'一般類')")
+        ' Request 50026 spends on plan P50026 and outlay O50026 of year 112's codes.
+        Ok(BaseAct.InsertActMainData(113, 50026, "K1", 3, 5, "2024/03/05", parAcmBgtUnitNo:="D50026"))
+        Ok(BaseAct.InsertActVisaData(113, 50026, 1, 113, 3, parAcvPlanCode:="P50026", parAcvOutlayYear:=112, parAcvOutlayCode:="O50026", parAcvBizCode:="B50026", parAcvMoney:=800))
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('112', 'P50026', N'前期計畫', 1), ('112', 'P500261', N'前期子計畫', 2)")
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('112', 'O50026', N'前期用途')")
+        Db.Exec("INSERT INTO codBizName (codCodeVer, BizCode, bizName) VALUES ('113', 'B50026', N'業務五')")
+        Db.Exec("INSERT INTO codDepBiz (codCodeVer, dpzDepCode, dpzBizCode) VALUES ('113', 'D50001', 'B50026')")
+        Db.Exec("INSERT INTO codPlanCategory (plnCateCode, plnCateName) VALUES ('PC500', N'一般類')")
 
-        Dim plans As DataTable = Query(codPlanCodeSQL.GetPreviousPlanCodeSQL(113, Code:="P5026%", GetFlag:=0))
-        Assert.Equal("112:P5026=P5026 (112年度)前期計畫", String.Join(",", plans.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r("Name"))))
-        Dim outlays As DataTable = Query(codOutlayCodeSQL.GetPreviousOulCodeSQL(113, Code:="O5026"))
-        Assert.Equal("112:O5026=O5026 (112年度)前期用途", String.Join(",", outlays.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r("Name"))))
-        Assert.Equal(1, Query(CStr(codOutlayCodeSQL.GetBasePreviousData(113)) & " Where acvOutlayCode = 'O5026'").Rows.Count)
-        Assert.Equal("113:B5026=業務五", String.Join(",", Query(codBizCode.GetCodBizCodeSql(113, parBizCode:="B5026")).Rows.Cast(Of DataRow).Select(Function(r) r("bizCode") & "=" & r("bizName"))))
-        Dim depBiz As DataRow = Query(codBizCode.GetDepBizSql(113, "D5001", "B5026")).Rows.Cast(Of DataRow).Single()
+        Dim plans As DataTable = Query(codPlanCodeSQL.GetPreviousPlanCodeSQL(113, Code:="P50026%", GetFlag:=0))
+        Assert.Equal("112:P50026=P50026 (112年度)前期計畫", String.Join(",", plans.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r("Name"))))
+        Dim outlays As DataTable = Query(codOutlayCodeSQL.GetPreviousOulCodeSQL(113, Code:="O50026"))
+        Assert.Equal("112:O50026=O50026 (112年度)前期用途", String.Join(",", outlays.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "=" & r("Name"))))
+        Assert.Equal(1, Query(CStr(codOutlayCodeSQL.GetBasePreviousData(113)) & " Where acvOutlayCode = 'O50026'").Rows.Count)
+        Assert.Equal("113:B50026=業務五", String.Join(",", Query(codBizCode.GetCodBizCodeSql(113, parBizCode:="B50026")).Rows.Cast(Of DataRow).Select(Function(r) r("bizCode") & "=" & r("bizName"))))
+        Dim depBiz As DataRow = Query(codBizCode.GetDepBizSql(113, "D50001", "B50026")).Rows.Cast(Of DataRow).Single()
         Assert.Equal("總務科|業務五", depBiz("dptName") & "|" & depBiz("BizName"))
-        Assert.Equal("一般類", codPlanCategory.GetSelectData("PC50").Rows.Cast(Of DataRow).Single()("plnCateName"))
+        Assert.Equal("一般類", codPlanCategory.GetSelectData("PC500").Rows.Cast(Of DataRow).Single()("plnCateName"))
         ' The distinct plan codes of a table, sorted.
         Dim src As New DataTable
         src.Columns.Add("plan", GetType(String))
