@@ -449,6 +449,21 @@ CREATE TABLE [actMainProd] (
     [acmYear] smallint NULL
 )
 GO
+CREATE TABLE [actMainStage] (
+    [acmAccPass] varchar(200) NULL,
+    [acmCateGrpFlag] varchar(200) NULL,
+    [acmDepPass] varchar(200) NULL,
+    [acmEtcPayment] varchar(200) NULL,
+    [acmKidNum] varchar(200) NULL,
+    [acmPrePayFlag] varchar(200) NULL,
+    [acmProdKind] varchar(200) NULL,
+    [acmProdLevelKind] varchar(200) NULL,
+    [acmProdVisaKind] varchar(200) NULL,
+    [acmSecPass] varchar(200) NULL,
+    [UseID] varchar(200) NULL,
+    [UseName] nvarchar(400) NULL
+)
+GO
 CREATE TABLE [actMainTrl] (
     [acmNo] int NULL,
     [acmTrlAddr] nvarchar(400) NULL,
@@ -878,8 +893,54 @@ CREATE TABLE [actPayeeMain] (
 )
 GO
 CREATE TABLE [actPayDtlExtra] (
+    [acdExtEDate] datetime NULL,
+    [acdExtHD1] float NULL,
+    [acdExtHD10] float NULL,
+    [acdExtHD11] float NULL,
+    [acdExtHD12] float NULL,
+    [acdExtHD13] float NULL,
+    [acdExtHD14] float NULL,
+    [acdExtHD15] float NULL,
+    [acdExtHD16] float NULL,
+    [acdExtHD17] float NULL,
+    [acdExtHD18] float NULL,
+    [acdExtHD19] float NULL,
+    [acdExtHD2] float NULL,
+    [acdExtHD20] float NULL,
+    [acdExtHD21] float NULL,
+    [acdExtHD22] float NULL,
+    [acdExtHD23] float NULL,
+    [acdExtHD24] float NULL,
+    [acdExtHD25] float NULL,
+    [acdExtHD26] float NULL,
+    [acdExtHD27] float NULL,
+    [acdExtHD28] float NULL,
+    [acdExtHD29] float NULL,
+    [acdExtHD3] float NULL,
+    [acdExtHD30] float NULL,
+    [acdExtHD31] float NULL,
+    [acdExtHD4] float NULL,
+    [acdExtHD5] float NULL,
+    [acdExtHD6] float NULL,
+    [acdExtHD7] float NULL,
+    [acdExtHD8] float NULL,
+    [acdExtHD9] float NULL,
+    [acdExtHour] float NULL,
+    [acdExtPKind] varchar(200) NULL,
+    [acdExtPrice] money NULL,
+    [acdExtSDate] datetime NULL,
+    [acdExtUserProNo] varchar(200) NULL,
+    [acdExtUserUnitNo] varchar(200) NULL,
+    [acdMoney] money NULL,
+    [acdNo] smallint NULL,
+    [acdPassMoney] money NULL,
     [acmNo] int NULL,
-    [acmYear] smallint NULL
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [actExtUserNo] varchar(200) NULL,
+    [acvNo] smallint NULL,
+    [acvSubNo] smallint NULL
 )
 GO
 CREATE TABLE [actPayInfor] (
@@ -912,12 +973,13 @@ GO
 CREATE TABLE [actPayProd] (
     [acmNo] int NULL,
     [acmNo1] smallint NULL,
-    [acmProdAssDTime] datetime NULL,
+    [acmNo2] smallint NULL,
     [acmProdAssDate] datetime NULL,
+    [acmProdAssDTime] datetime NULL,
     [acmProdAssFlag] varchar(200) NULL,
     [acmProdAssUser] nvarchar(400) NULL,
-    [acmProdCaseDTime] datetime NULL,
     [acmProdCaseDate] datetime NULL,
+    [acmProdCaseDTime] datetime NULL,
     [acmProdCaseEDate] datetime NULL,
     [acmProdCaseFlag] varchar(200) NULL,
     [acmProdCaseKind] varchar(200) NULL,
@@ -926,8 +988,8 @@ CREATE TABLE [actPayProd] (
     [acmProdCaseSDate] datetime NULL,
     [acmProdCaseUser] nvarchar(400) NULL,
     [acmProdCaseVDate] datetime NULL,
-    [acmProdChkDTime] datetime NULL,
     [acmProdChkDate] datetime NULL,
+    [acmProdChkDTime] datetime NULL,
     [acmProdChkFlag] varchar(200) NULL,
     [acmProdChkUser] nvarchar(400) NULL,
     [acmProdDate] datetime NULL,
@@ -959,7 +1021,10 @@ CREATE TABLE [actPayStage] (
     [acmProdVisaKind] varchar(200) NULL,
     [acmCateGrpFlag] varchar(200) NULL,
     [acmAccPass] varchar(200) NULL,
-    [acmDepPass] varchar(200) NULL
+    [acmDepPass] varchar(200) NULL,
+    [acmPrePayFlag] varchar(200) NULL,
+    [UseID] varchar(200) NULL,
+    [UseName] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [actPayTrl] (
@@ -1250,6 +1315,17 @@ CREATE TABLE [actPlanApproval] (
     [ptdTrlNoAdoptionItem] varchar(200) NULL,
     [ptdTrlRPTDate] datetime NULL,
     [ptdTrlRecomItem] varchar(200) NULL
+)
+GO
+CREATE TABLE [actRejectData] (
+    [acmNo] int NULL,
+    [acmNo1] smallint NULL,
+    [acmNo2] smallint NULL,
+    [acmYear] smallint NULL,
+    [acpPayNo] smallint NULL,
+    [acpPayNo1] smallint NULL,
+    [acpPayYear] smallint NULL,
+    [actRejectDTime] datetime NULL
 )
 GO
 CREATE TABLE [actStudy] (
@@ -1955,14 +2031,14 @@ CREATE TABLE [cashMain1] (
     [csmMemo] nvarchar(400) NULL,
     [csmMoney] money NULL,
     [csmNo] smallint NULL,
-    [csmPassDTime] datetime NULL,
     [csmPassDate] datetime NULL,
+    [csmPassDTime] datetime NULL,
     [csmPassFlag] varchar(200) NULL,
     [csmPassMemo] nvarchar(400) NULL,
     [csmPassUser] nvarchar(400) NULL,
     [csmSDate] datetime NULL,
-    [csmUnitPassDTime] datetime NULL,
     [csmUnitPassDate] datetime NULL,
+    [csmUnitPassDTime] datetime NULL,
     [csmUnitPassFlag] varchar(200) NULL,
     [csmUnitPassMemo] nvarchar(400) NULL,
     [csmUnitPassUser] nvarchar(400) NULL,
