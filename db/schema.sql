@@ -1460,6 +1460,7 @@ CREATE TABLE [actVisa2More] (
     [acvPassAdjustMoney] money NULL,
     [acvPassMoney] money NULL,
     [acvPlanCode] varchar(200) NULL,
+    [acvPrePayFlag] varchar(200) NULL,
     [acvVisaMoney] money NULL,
     [inspect] varchar(200) NULL
 )
@@ -2941,6 +2942,22 @@ CREATE TABLE [cysalinTransfer] (
     [cysalinOldDecideNo] int NULL,
     [cysalinOldDecideSeq] smallint NULL,
     [cysalinOldYear] smallint NULL
+)
+GO
+CREATE TABLE [Ecbudget] (
+    [ageAgentNo] int NULL,
+    [ebgAgentKind] varchar(200) NULL,
+    [ebgBgtKeepNo] int NULL,
+    [ebgBgtKind] int NULL,
+    [ebgBgtNo] int NULL,
+    [ebgBgtVer] int NULL,
+    [ebgBgtYear] smallint NULL,
+    [ebgChkDate] datetime NULL,
+    [ebgChkFlag] varchar(200) NULL,
+    [ebgChkUser] nvarchar(400) NULL,
+    [ebgPassDate] datetime NULL,
+    [ebgPassFlag] varchar(200) NULL,
+    [ebgPassUser] nvarchar(400) NULL
 )
 GO
 CREATE TABLE [ebsAgent] (

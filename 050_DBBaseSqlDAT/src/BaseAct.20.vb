@@ -7,19 +7,19 @@ Partial Public Class BaseAct
         Dim aryWhere As String
 
         aryWhere = "Select Distinct * 
-               From (  
+               From ( Select * From (  
 " & GetAllVisaSql(parAcmYear, parAcmNoPrv, parAcmNo, parAcmNo1, parAcmNo2, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmKidNum _
         , parAcmMonth, parAcmWordNum, parAcmPassFlag, parSMonth, parEMonth _
         , parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parOulYear, parPlanCode, parOulCode, parBgtSourceCode _
         , parAcvBizCode, parAccKindCode, parAcvMemo, parAcvMoney, parAcvPrePayFlag, parAcvBgtYear, parAcvBgtMonth _
-        , parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag) & vbCrLf
+        , parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag) & vbCrLf & ") VS " & vbCrLf
 
         If (Val(parVisaStageFlag.Split("-")(0)) >= 30 And Val(parVisaStageFlag.Split("-")(0)) <= 33) Or (Val(parVisaStageFlag.Split("-")(0)) = 3) Or (Val(parVisaStageFlag.Split("-")(0)) = 2) Then
-            aryWhere &= " Union All " & vbCrLf & BaseActVisaMore.GetAllVisaMoreSql(parAcmYear, parAcmNoPrv, parAcmNo, parAcmNo1, parAcmNo2, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmKidNum _
+            aryWhere &= " Union All Select * From ( " & vbCrLf & BaseActVisaMore.GetAllVisaMoreSql(parAcmYear, parAcmNoPrv, parAcmNo, parAcmNo1, parAcmNo2, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmKidNum _
                 , parAcmMonth, parAcmWordNum, parAcmPassFlag, parSMonth, parEMonth _
                 , parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parOulYear, parPlanCode, parOulCode, parBgtSourceCode _
                 , parAcvBizCode, parAccKindCode, parAcvMemo, parAcvMoney, parAcvPrePayFlag, parAcvBgtYear, parAcvBgtMonth _
-                , parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum, Nothing) & vbCrLf
+                , parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum, Nothing) & vbCrLf & ") VM " & vbCrLf
         End If
         aryWhere &= ") DS " & vbCrLf
 
