@@ -18,7 +18,7 @@ namespace BackEnd.CsTests
         static bool _rowsMade, _stagesMade;
 
         /// <summary>
-        /// Request 58001 (word number 58001, budget unit 5801) with two lines: line 1 of 1200 passed at
+        /// Request 58001 (word number 1130058001, budget unit 5801) with two lines: line 1 of 1200 passed at
         /// 1000, prepaid, with plan, outlay, source, kind and business codes named in the code tables;
         /// line 2 of 300 carried over from request 58000 (acmNoPrv), not prepaid.
         /// </summary>
@@ -98,6 +98,42 @@ namespace BackEnd.CsTests
         public void AStageBeyondTheLastPaymentStageGivesNoList()
         {
             Assert.Null(AdminVerifyFun.GetAdminVerifyListDT(113, parVisaStageFlag: "13"));
+        }
+        static string Flags(int bgtNo, string agentKind = "1") => (string)Db.Value("SELECT IsNull(ebgChkFlag, '-') + ' ' + IsNull(ebgChkUser, '-') + ' ' + IsNull(ebgPassFlag, '-') + ' ' + IsNull(ebgPassUser, '-') " +
+                                                           "FROM Ecbudget WHERE ageAgentNo = 58001 AND ebgBgtNo = @p0 AND ebgAgentKind = @p1", bgtNo, agentKind);
+
+        static object Date(string column, int bgtNo) => Db.Value("SELECT " + column + " FROM Ecbudget WHERE ageAgentNo = 58001 AND ebgBgtNo = @p0 AND ebgAgentKind = '1'", bgtNo);
+
+        [Fact]
+        public void CheckingABudgetRowStampsItsCheckFlagDateAndUserOnThatRowOnly()
+        {
+            Db.Exec("INSERT INTO Ecbudget (ageAgentNo, ebgAgentKind, ebgBgtYear, ebgBgtKind, ebgBgtVer, ebgBgtKeepNo, ebgBgtNo) VALUES " +
+                    "(58001, '1', 113, 2, 1, 0, 58001), (58001, '1', 113, 2, 1, 0, 58002), (58001, '2', 113, 2, 1, 0, 58001)");
+
+            VerifyList.UpdatePassFlag("Ecbudget", "58001", "1", 113, 2, 1, 0, 58001, "1", "1", "O'Neil");
+
+            Assert.Equal("1 O'Neil - -", Flags(58001));
+            Assert.Equal(DateTime.Today, Date("ebgChkDate", 58001));
+            Assert.Equal("- - - -", Flags(58002));
+            Assert.Equal("- - - -", Flags(58001, "2"));
+        }
+
+        [Fact]
+        public void PassKindTwoStampsThePassColumnsAndAnyFlagButOneClearsThem()
+        {
+            Db.Exec("INSERT INTO Ecbudget (ageAgentNo, ebgAgentKind, ebgBgtYear, ebgBgtKind, ebgBgtVer, ebgBgtKeepNo, ebgBgtNo, ebgChkFlag, ebgChkDate, ebgChkUser) VALUES " +
+                    "(58001, '1', 113, 2, 1, 0, 58011, '1', '2024-06-01', 'chk58')");
+
+            VerifyList.UpdatePassFlag("Ecbudget", "58001", "1", 113, 2, 1, 0, 58011, "2", "1", "pass58");
+            Assert.Equal("1 chk58 1 pass58", Flags(58011));
+            Assert.Equal(DateTime.Today, Date("ebgPassDate", 58011));
+
+            VerifyList.UpdatePassFlag("Ecbudget", "58001", "1", 113, 2, 1, 0, 58011, "1", "2", "chk58");
+            Assert.Equal("- - 1 pass58", Flags(58011));
+            Assert.Equal(DBNull.Value, Date("ebgChkDate", 58011));
+
+            VerifyList.UpdatePassFlag("Ecbudget", "58001", "1", 113, 2, 1, 0, 58011, "2", "2", "pass58");
+            Assert.Equal("- - - -", Flags(58011));
         }
     }
 }
