@@ -17,10 +17,16 @@ Namespace MyDBTools
             Return New SqlConnection(setting.ConnectionString)
         End Function
 
-        ''' <summary>A parameter for the SQL text: a bare column name becomes @par + name, a name with @ is kept.</summary>
+        ''' <summary>
+        ''' A parameter for the SQL text: a bare column name becomes @par + name, a name with @ is kept. A date given as text in
+        ''' SQL Server's unseparated form (yyyyMMdd, optionally with a time) is read as that date for a date-typed parameter.
+        ''' </summary>
         Public Function GetSqlParameter(ByVal parName As String, ByVal parValue As Object, ByVal parType As SqlDbType) As SqlParameter
             If Not parName.StartsWith("@") Then parName = "@par" & parName
             Dim p As New SqlParameter(parName, parType)
+            Dim d As Date
+            If TypeOf parValue Is String AndAlso (parType = SqlDbType.DateTime OrElse parType = SqlDbType.SmallDateTime OrElse parType = SqlDbType.Date OrElse parType = SqlDbType.DateTime2) AndAlso
+               Date.TryParseExact(CStr(parValue).Trim(), {"yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm:ss.fff"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then parValue = d
             p.Value = If(parValue Is Nothing, CObj(DBNull.Value), parValue)
             Return p
         End Function
@@ -45,9 +51,22 @@ Namespace MyDBTools
             Return CheckConnection(sqlCm, sqlTrans, sqlCn, sqlParams, sqlTxt)
         End Function
 
+        ''' <summary>
+        ''' For a read, with no transaction of its own: the command's transaction and connection when it has one, else cn (the
+        ''' default connection when none), opened when closed, with the command made or pointed at it. True when it opened the connection.
+        ''' </summary>
         Public Function CheckConnection(ByRef sqlCm As SqlCommand, ByRef sqlCn As SqlConnection) As Boolean
-            Dim sqlTrans As SqlTransaction = If(sqlCm Is Nothing, Nothing, sqlCm.Transaction)
-            Return CheckConnection(sqlCm, sqlTrans, sqlCn)
+            If sqlCm IsNot Nothing AndAlso sqlCm.Transaction IsNot Nothing Then
+                sqlCn = sqlCm.Transaction.Connection
+                sqlCm.Connection = sqlCn
+                Return False
+            End If
+            If sqlCn Is Nothing Then sqlCn = NewCn()
+            Dim opened As Boolean = sqlCn.State <> ConnectionState.Open
+            If opened Then sqlCn.Open()
+            If sqlCm Is Nothing Then sqlCm = New SqlCommand
+            sqlCm.Connection = sqlCn
+            Return opened
         End Function
 
         Public Function CheckConnection(ByRef sqlTrans As SqlTransaction, ByRef sqlCn As SqlConnection) As Boolean

@@ -84,6 +84,9 @@ sealed class Translator
             }
             case BinaryQueryExpression b:
             {
+                // Only the last query of a UNION / EXCEPT / INTERSECT may have an ORDER BY (it orders them all).
+                if (EndsInOrderBy(b.FirstQueryExpression))
+                    throw new SqlError(156, $"Incorrect syntax near the keyword '{(b.BinaryQueryExpressionType == BinaryQueryExpressionType.Union ? "UNION" : b.BinaryQueryExpressionType.ToString().ToUpperInvariant())}'.", 15);
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
                 // Each column has the type of highest precedence of its members (int over smallint).
@@ -100,6 +103,13 @@ sealed class Translator
                 throw new SqlError(102, "Unsupported query form " + q.GetType().Name);
         }
     }
+
+    static bool EndsInOrderBy(QueryExpression q) => q switch
+    {
+        QuerySpecification s => s.OrderByClause != null,
+        BinaryQueryExpression b => b.OrderByClause != null || EndsInOrderBy(b.SecondQueryExpression),
+        _ => false   // a parenthesized query may have its own
+    };
 
     string CompoundMember(QueryExpression q, out List<OutColumn> cols, bool outer)
     {
@@ -529,6 +539,8 @@ sealed class Translator
                     for (int i = 0; i < dt.Columns.Count; i++) cols[i].Name = dt.Columns[i].Value;
                     inner = "SELECT * FROM (" + inner + ") AS __d(" + string.Join(", ", dt.Columns.Select(c => Q(c.Value))) + ")";
                 }
+                var twice = cols.Where(c => c.Name.Length > 0).GroupBy(c => c.Name, StringComparer.OrdinalIgnoreCase).FirstOrDefault(g => g.Count() > 1);
+                if (twice != null) throw new SqlError(8156, $"The column '{twice.First().Name}' was specified multiple times for '{src.Alias}'.");
                 src.Columns = cols.Select(c => (c.Name, c.Type)).ToList();
                 scope.Add(src);
                 return "(" + inner + ")" + (dt.Alias != null ? " AS " + Q(dt.Alias.Value) : "");
@@ -638,8 +650,8 @@ sealed class Translator
                 };
             case BinaryExpression b: return Binary(b);
             case FunctionCall f: return Function(f);
-            case LeftFunctionCall lf: return "tsql_left(" + Expr(lf.Parameters[0]) + ", " + Expr(lf.Parameters[1]) + ")";
-            case RightFunctionCall rf: return "tsql_right(" + Expr(rf.Parameters[0]) + ", " + Expr(rf.Parameters[1]) + ")";
+            case LeftFunctionCall lf: return "tsql_left(" + TextOf(lf.Parameters[0]) + ", " + Expr(lf.Parameters[1]) + ")";
+            case RightFunctionCall rf: return "tsql_right(" + TextOf(rf.Parameters[0]) + ", " + Expr(rf.Parameters[1]) + ")";
             case ConvertCall cc: return Convert(cc.DataType, cc.Parameter, cc.Style);
             case TryConvertCall tc: return Convert(tc.DataType, tc.Parameter, tc.Style);
             case CastCall ca: return Convert(ca.DataType, ca.Parameter, null);
@@ -653,7 +665,8 @@ sealed class Translator
             case SimpleCaseExpression sc2:
             {
                 var t = TypeOf(sc2);
-                return "CASE " + Expr(sc2.InputExpression) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Expr(w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
+                // CASE x WHEN v is x = v: each side read as a date or number as a comparison reads it.
+                return "CASE " + Target(sc2.InputExpression, sc2.WhenClauses.Select(w => w.WhenExpression)) + string.Concat(sc2.WhenClauses.Select(w => " WHEN " + Side(sc2.InputExpression, w.WhenExpression) + " THEN " + Branch(w.ThenExpression, t)))
                        + (sc2.ElseExpression != null ? " ELSE " + Branch(sc2.ElseExpression, t) : "") + " END";
             }
             case CoalesceExpression co: { var t = TypeOf(co); return "COALESCE(" + string.Join(", ", co.Expressions.Select(x => Branch(x, t))) + ")"; }
@@ -737,6 +750,10 @@ sealed class Translator
 
     string Convert(DataTypeReference dt, ScalarExpression v, ScalarExpression style) => ConvertSql(TypeRef(dt), v, style);
 
+    /// <summary>The operand of a string function: a money or decimal value turned into text implicitly keeps its decimals (0.50), as CONVERT(varchar, x) does.</summary>
+    string TextOf(ScalarExpression v) =>
+        TypeOf(v) is { IsExact: true } t ? "tsql_convert('nvarchar(max)', " + Expr(v) + ", NULL, " + Lit(t.ToString()) + ")" : Expr(v);
+
     string ConvertSql(SqlType t, ScalarExpression v, ScalarExpression style)
     {
         var from = TypeOf(v);
@@ -757,6 +774,7 @@ sealed class Translator
         string name = f.FunctionName.Value.ToUpperInvariant();
         var a = f.Parameters;
         string A(int i) => i < a.Count ? Expr(a[i]) : "NULL";
+        string T(int i) => i < a.Count ? TextOf(a[i]) : "NULL";
         string Part(int i) => Lit(a[i] is ColumnReferenceExpression c ? c.MultiPartIdentifier.Identifiers.Last().Value : ((Literal)a[i]).Value);
         if (f.CallTarget is MultiPartIdentifierCallTarget || _engine.Function(f.FunctionName.Value) != null && !BuiltIns.Contains(name))
         {
@@ -784,24 +802,24 @@ sealed class Translator
                 if (t0 is { IsDate: true } && t1 is not { IsDate: true } || t0 is { IsNumeric: true } && t1 is { IsString: true }) b = "tsql_convert('" + t0 + "', " + b + ", NULL, 0)";
                 return "IFNULL(" + A(0) + ", " + b + ")";
             }
-            case "LEN": return "tsql_len(" + A(0) + ")";
+            case "LEN": return "tsql_len(" + T(0) + ")";
             case "DATALENGTH": return "tsql_datalength(" + A(0) + ")";
-            case "SUBSTRING": return "substr(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
+            case "SUBSTRING": return "substr(tsql_text(" + T(0) + "), " + A(1) + ", " + A(2) + ")";
             case "CHARINDEX": return "tsql_charindex(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
             case "PATINDEX": return "tsql_patindex(" + A(0) + ", " + A(1) + ")";
-            case "LTRIM": return "ltrim(tsql_text(" + A(0) + "), ' ')";
-            case "RTRIM": return "rtrim(tsql_text(" + A(0) + "), ' ')";
-            case "TRIM": return "trim(tsql_text(" + A(0) + "), ' ')";
-            case "UPPER": case "LOWER": return name.ToLowerInvariant() + "(" + A(0) + ")";
-            case "REPLACE": return "replace(tsql_text(" + A(0) + "), " + A(1) + ", " + A(2) + ")";
-            case "REPLICATE": return "tsql_replicate(" + A(0) + ", " + A(1) + ")";
+            case "LTRIM": return "ltrim(tsql_text(" + T(0) + "), ' ')";
+            case "RTRIM": return "rtrim(tsql_text(" + T(0) + "), ' ')";
+            case "TRIM": return "trim(tsql_text(" + T(0) + "), ' ')";
+            case "UPPER": case "LOWER": return name.ToLowerInvariant() + "(" + T(0) + ")";
+            case "REPLACE": return "replace(tsql_text(" + T(0) + "), " + A(1) + ", " + A(2) + ")";
+            case "REPLICATE": return "tsql_replicate(" + T(0) + ", " + A(1) + ")";
             case "CHAR": return "tsql_char(" + A(0) + ", 255)";
             case "NCHAR": return "tsql_char(" + A(0) + ", 65535)";
             case "SPACE": return "tsql_space(" + A(0) + ")";
-            case "REVERSE": return "tsql_reverse(" + A(0) + ")";
+            case "REVERSE": return "tsql_reverse(" + T(0) + ")";
             case "STR": return "tsql_str(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
-            case "STUFF": return "(substr(tsql_text(" + A(0) + "), 1, " + A(1) + " - 1) || " + A(3) + " || substr(tsql_text(" + A(0) + "), " + A(1) + " + " + A(2) + "))";
-            case "CONCAT": return "(" + string.Join(" || ", a.Select(x => "IFNULL(tsql_text(" + Expr(x) + "), '')")) + ")";
+            case "STUFF": return "(substr(tsql_text(" + T(0) + "), 1, " + A(1) + " - 1) || " + T(3) + " || substr(tsql_text(" + T(0) + "), " + A(1) + " + " + A(2) + "))";
+            case "CONCAT": return "(" + string.Join(" || ", a.Select(x => "IFNULL(tsql_text(" + TextOf(x) + "), '')")) + ")";
             case "GETDATE": case "SYSDATETIME": case "GETUTCDATE": case "CURRENT_TIMESTAMP": return "tsql_getdate()";
             case "YEAR": case "MONTH": case "DAY": return "tsql_datepart(" + Lit(name) + ", " + A(0) + ")";
             case "DATEPART": return "tsql_datepart(" + Part(0) + ", " + A(1) + ")";
