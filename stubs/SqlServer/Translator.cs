@@ -84,6 +84,9 @@ sealed class Translator
             }
             case BinaryQueryExpression b:
             {
+                // Only the last query of a UNION / EXCEPT / INTERSECT may have an ORDER BY (it orders them all).
+                if (EndsInOrderBy(b.FirstQueryExpression))
+                    throw new SqlError(156, $"Incorrect syntax near the keyword '{(b.BinaryQueryExpressionType == BinaryQueryExpressionType.Union ? "UNION" : b.BinaryQueryExpressionType.ToString().ToUpperInvariant())}'.", 15);
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
                 // Each column has the type of highest precedence of its members (int over smallint).
@@ -100,6 +103,13 @@ sealed class Translator
                 throw new SqlError(102, "Unsupported query form " + q.GetType().Name);
         }
     }
+
+    static bool EndsInOrderBy(QueryExpression q) => q switch
+    {
+        QuerySpecification s => s.OrderByClause != null,
+        BinaryQueryExpression b => b.OrderByClause != null || EndsInOrderBy(b.SecondQueryExpression),
+        _ => false   // a parenthesized query may have its own
+    };
 
     string CompoundMember(QueryExpression q, out List<OutColumn> cols, bool outer)
     {
@@ -529,6 +539,8 @@ sealed class Translator
                     for (int i = 0; i < dt.Columns.Count; i++) cols[i].Name = dt.Columns[i].Value;
                     inner = "SELECT * FROM (" + inner + ") AS __d(" + string.Join(", ", dt.Columns.Select(c => Q(c.Value))) + ")";
                 }
+                var twice = cols.Where(c => c.Name.Length > 0).GroupBy(c => c.Name, StringComparer.OrdinalIgnoreCase).FirstOrDefault(g => g.Count() > 1);
+                if (twice != null) throw new SqlError(8156, $"The column '{twice.First().Name}' was specified multiple times for '{src.Alias}'.");
                 src.Columns = cols.Select(c => (c.Name, c.Type)).ToList();
                 scope.Add(src);
                 return "(" + inner + ")" + (dt.Alias != null ? " AS " + Q(dt.Alias.Value) : "");
