@@ -40,19 +40,19 @@ Partial Public Class BaseAct
         If parVisaStageFlag = "0" Then
             tSqlTxt &= " , IsNull(IsNull(acmTopWordNum, acmSourWordNum), acmWordNum) As TopWordNum  " & vbCrLf
         End If
-        tSqlTxt &= "           From ( " & vbCrLf
+        tSqlTxt &= "           From ( Select * From ( " & vbCrLf
 
         tSqlTxt &= GetAllActMainSql(parAcmYear, parAcmKidNum, parAcmMonth, parAcmNo, parAcmWordNum,
                                              parAcmPassFlag, parSMonth, parEMonth, parMarkUnitNo, parWorkUnitNo,
                                              parBgtUnitNo, parAcpPayNo, parAcvBgtYear, parAcvBgtMonth, parAcmNo1,
-                                             parSelectTxt, parWhereTxt, Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag, "") & vbCrLf
+                                             parSelectTxt, parWhereTxt, Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag, "") & vbCrLf & ") VS " & vbCrLf
 
         If parJoinMoreTableFlag = "1" Then
-            tSqlTxt &= " Union All " & vbCrLf
+            tSqlTxt &= " Union All Select * From ( " & vbCrLf
             tSqlTxt &= GetAllActMainSql(parAcmYear, parAcmKidNum, parAcmMonth, parAcmNo, parAcmWordNum,
                                          parAcmPassFlag, parSMonth, parEMonth, parMarkUnitNo, parWorkUnitNo,
                                          parBgtUnitNo, parAcpPayNo, parAcvBgtYear, parAcvBgtMonth, parAcmNo1,
-                                         parSelectTxt, parWhereTxt, Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag, "More") & vbCrLf
+                                         parSelectTxt, parWhereTxt, Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag, "More") & vbCrLf & ") VM " & vbCrLf
         End If
 
 

@@ -420,15 +420,15 @@ Public Class ActMixPayFun
         If parVisaStageFlag = "0" Then
             strSQL += " , IsNull(IsNull(acmTopWordNum, acmSourWordNum), acmWordNum) As TopWordNum  " & vbCrLf
         End If
-        strSQL += "           From ( " & vbCrLf
+        strSQL += "           From ( Select * From ( " & vbCrLf
         strSQL += GetAllActMainSql(parAcmYear, parAcmKidNum, parAcmMonth, parAcmNo, parAcmWordNum, parAcmPassFlag, parSMonth, parEMonth _
                                    , parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcpPayNo, parAcvBgtYear, parAcvBgtMonth, parAcmNo1, parSelectTxt, parWhereTxt _
-                                   , Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag) & vbCrLf
+                                   , Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag) & vbCrLf & ") VS " & vbCrLf
         If parJoinMoreTableFlag = "1" Then
-            strSQL += " Union All " & vbCrLf
+            strSQL += " Union All Select * From ( " & vbCrLf
             strSQL += GetAllActMainSql(parAcmYear, parAcmKidNum, parAcmMonth, parAcmNo, parAcmWordNum, parAcmPassFlag, parSMonth, parEMonth _
                                        , parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcpPayNo, parAcvBgtYear, parAcvBgtMonth, parAcmNo1, parSelectTxt, parWhereTxt _
-                                       , Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag, "More") & vbCrLf
+                                       , Nothing, parVisaStageFlag, parBaseAcmKidNum, parAcmReadyFlag, "More") & vbCrLf & ") VM " & vbCrLf
         End If
         strSQL += " ) DS " & vbCrLf
         strSQL += " GROUP BY acmYear, DS.acmWordNum, DS.acmNo1 "
