@@ -51,9 +51,22 @@ Namespace MyDBTools
             Return CheckConnection(sqlCm, sqlTrans, sqlCn, sqlParams, sqlTxt)
         End Function
 
+        ''' <summary>
+        ''' For a read, with no transaction of its own: the command's transaction and connection when it has one, else cn (the
+        ''' default connection when none), opened when closed, with the command made or pointed at it. True when it opened the connection.
+        ''' </summary>
         Public Function CheckConnection(ByRef sqlCm As SqlCommand, ByRef sqlCn As SqlConnection) As Boolean
-            Dim sqlTrans As SqlTransaction = If(sqlCm Is Nothing, Nothing, sqlCm.Transaction)
-            Return CheckConnection(sqlCm, sqlTrans, sqlCn)
+            If sqlCm IsNot Nothing AndAlso sqlCm.Transaction IsNot Nothing Then
+                sqlCn = sqlCm.Transaction.Connection
+                sqlCm.Connection = sqlCn
+                Return False
+            End If
+            If sqlCn Is Nothing Then sqlCn = NewCn()
+            Dim opened As Boolean = sqlCn.State <> ConnectionState.Open
+            If opened Then sqlCn.Open()
+            If sqlCm Is Nothing Then sqlCm = New SqlCommand
+            sqlCm.Connection = sqlCn
+            Return opened
         End Function
 
         Public Function CheckConnection(ByRef sqlTrans As SqlTransaction, ByRef sqlCn As SqlConnection) As Boolean
