@@ -529,6 +529,8 @@ sealed class Translator
                     for (int i = 0; i < dt.Columns.Count; i++) cols[i].Name = dt.Columns[i].Value;
                     inner = "SELECT * FROM (" + inner + ") AS __d(" + string.Join(", ", dt.Columns.Select(c => Q(c.Value))) + ")";
                 }
+                var twice = cols.Where(c => c.Name.Length > 0).GroupBy(c => c.Name, StringComparer.OrdinalIgnoreCase).FirstOrDefault(g => g.Count() > 1);
+                if (twice != null) throw new SqlError(8156, $"The column '{twice.First().Name}' was specified multiple times for '{src.Alias}'.");
                 src.Columns = cols.Select(c => (c.Name, c.Type)).ToList();
                 scope.Add(src);
                 return "(" + inner + ")" + (dt.Alias != null ? " AS " + Q(dt.Alias.Value) : "");
