@@ -84,6 +84,9 @@ sealed class Translator
             }
             case BinaryQueryExpression b:
             {
+                // Only the last query of a UNION / EXCEPT / INTERSECT may have an ORDER BY (it orders them all).
+                if (EndsInOrderBy(b.FirstQueryExpression))
+                    throw new SqlError(156, $"Incorrect syntax near the keyword '{(b.BinaryQueryExpressionType == BinaryQueryExpressionType.Union ? "UNION" : b.BinaryQueryExpressionType.ToString().ToUpperInvariant())}'.", 15);
                 string l = CompoundMember(b.FirstQueryExpression, out cols, outer);
                 string r = CompoundMember(b.SecondQueryExpression, out var rc, false);
                 // Each column has the type of highest precedence of its members (int over smallint).
@@ -100,6 +103,13 @@ sealed class Translator
                 throw new SqlError(102, "Unsupported query form " + q.GetType().Name);
         }
     }
+
+    static bool EndsInOrderBy(QueryExpression q) => q switch
+    {
+        QuerySpecification s => s.OrderByClause != null,
+        BinaryQueryExpression b => b.OrderByClause != null || EndsInOrderBy(b.SecondQueryExpression),
+        _ => false   // a parenthesized query may have its own
+    };
 
     string CompoundMember(QueryExpression q, out List<OutColumn> cols, bool outer)
     {
