@@ -1,5 +1,3 @@
-Imports System.IO
-Imports System.Text.RegularExpressions
 Imports DB.Cash.DAT
 
 ''' <summary>
@@ -29,22 +27,6 @@ Public Class BaseCashTests
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMemo, acpPayName, acpPassFlag, acpBgtUnitNo) VALUES (113, @p0, 113, @p1, 0, N'付款', @p2, '1', 'U46A')", acmNo, payNo, payName)
     End Sub
 
-    ''' <summary>The mails to this address that the MyEMailTools stand-in dropped in the pickup folder, removed from it, with their base64 parts decoded.</summary>
-    Private Shared Function TakeMails(ByVal address As String) As List(Of String)
-        Dim folder As String = Path.GetFullPath(Configuration.ConfigurationManager.AppSettings("MailPickupDirectory"))
-        Dim mails As New List(Of String)
-        If Not Directory.Exists(folder) Then Return mails
-        For Each file As String In Directory.GetFiles(folder, "*.eml")
-            Dim text As String = IO.File.ReadAllText(file)
-            If Not text.Contains(address) Then Continue For
-            For Each m As Match In Regex.Matches(text, "content-transfer-encoding: base64\r\n(?:[\w-]+: [^\r\n]*\r\n)*\r\n([A-Za-z0-9+/=\r\n]+?)(?:\r\n\r\n|\s*$)", RegexOptions.IgnoreCase)
-                text &= vbLf & System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)).TrimStart(ChrW(&HFEFF))
-            Next
-            mails.Add(text)
-            IO.File.Delete(file)
-        Next
-        Return mails
-    End Function
 
     <Fact>
     Public Sub BatchHeadersDetailLinesAndCashInInsertEditDelete()
@@ -374,7 +356,7 @@ Public Class BaseCashTests
         ' No notice before the batch is billed.
         Assert.Equal("", cashPayName1.CheckBillFlag(113, 4650))
         Assert.Equal("尚未完成入帳，無法發入帳通知。請先打勾「已完成入帳」。", cashPayNameList1.EmailSendBill(113, 46050, "0"))
-        Assert.Empty(TakeMails("payee46050@example.org"))
+        Assert.Empty(Mails.Take("payee46050@example.org"))
         Dim bill As DataTable = cashPayName1.SelectCashPayName1DT(113, 46050, 0)
         bill.Rows(0)("csmAccNo") = "A01" : bill.Rows(0)("csmDate") = "2024/10/04" : bill.Rows(0)("csmUser") = "E46B"
         bill.Rows(0)("csmBillFlag") = "1" : bill.Rows(0)("csmBillDate") = New Date(2024, 10, 5)
@@ -383,15 +365,15 @@ Public Class BaseCashTests
 
         WebContext.Open()
         Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46050, "0"))
-        Dim mail As String = TakeMails("payee46050@example.org").Single()
+        Dim mail As String = Mails.Take("payee46050@example.org").Single()
         Assert.Contains("總計：1,000元", mail)
         Assert.Contains("撥存日期：113/10/05", mail)
         Assert.Equal("1", cashPayNameList.GetCashPayNameListDT(113, "050", "", "", "46050").Rows(0)("sendFlag"))
         ' A payee already told is told again only on a resend.
         Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46050, "0"))
-        Assert.Empty(TakeMails("payee46050@example.org"))
+        Assert.Empty(Mails.Take("payee46050@example.org"))
         Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46050, "1"))
-        Assert.Single(TakeMails("payee46050@example.org"))
+        Assert.Single(Mails.Take("payee46050@example.org"))
 
         ' The bank media rows: a post-office bank splits the account into office and account numbers.
         Db.Exec("INSERT INTO basBankDFTop (BankNo, UseFlag) VALUES ('7000046', '0')")

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net.Mail
-Imports System.Text.RegularExpressions
 Imports DB.EMail.DAT
 Imports MyEMailTools
 Imports OutBox = DB.EMail.DAT.DAL.MmsOutBox
@@ -42,24 +41,9 @@ Public Class mmsOutBoxFunTests
         Return Rows("Select * From mmsSentBox Where mailYear = @p0 And mailNo = @p1 Order By mailSentNo", Year, no)
     End Function
 
-    ''' <summary>
-    ''' The mails with this subject that the MyEMailTools stand-in wrote to the MailPickupDirectory folder,
-    ''' removed from it: each as its headers followed by its base64 parts decoded.
-    ''' </summary>
+    ''' <summary>The mails with this subject that the MyEMailTools stand-in wrote, removed from the pickup folder.</summary>
     Private Shared Function TakeMails(ByVal subject As String) As List(Of String)
-        Dim folder As String = Path.GetFullPath(Configuration.ConfigurationManager.AppSettings("MailPickupDirectory"))
-        Dim mails As New List(Of String)
-        If Not Directory.Exists(folder) Then Return mails
-        For Each file As String In Directory.GetFiles(folder, "*.eml")
-            Dim text As String = IO.File.ReadAllText(file)
-            If Not text.Contains(vbCrLf & "Subject: " & subject & vbCrLf) Then Continue For
-            For Each m As Match In Regex.Matches(text, "content-transfer-encoding: base64\r\n(?:[\w-]+: [^\r\n]*\r\n)*\r\n([A-Za-z0-9+/=\r\n]+?)\r\n\r\n", RegexOptions.IgnoreCase)
-                text &= vbLf & System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(1).Value)).TrimStart(ChrW(&HFEFF))
-            Next
-            mails.Add(text)
-            IO.File.Delete(file)
-        Next
-        Return mails
+        Return Mails.Take(vbCrLf & "Subject: " & subject & vbCrLf)
     End Function
 
     <Fact>
