@@ -19,6 +19,7 @@ CREATE TABLE [actAccCode] (
 )
 GO
 CREATE TABLE [actDtlExtra] (
+    [acdExtUserUnitNo] varchar(200) NULL,
     [acmNo] int NULL,
     [acmYear] smallint NULL,
     [acpPayNo] smallint NULL,
@@ -1688,7 +1689,7 @@ CREATE TABLE [basPayName] (
     [dptCode] varchar(200) NULL,
     [dptWCode] varchar(200) NULL,
     [payAddress] varchar(200) NULL,
-    [payAliasNo] int NULL,
+    [payAliasNo] nvarchar(200) NULL,
     [payCode] varchar(200) NULL,
     [payCreateDTime] datetime NULL,
     [payCreateUser] nvarchar(400) NULL,
@@ -2037,6 +2038,7 @@ CREATE TABLE [cashMain1] (
     [csmPassFlag] varchar(200) NULL,
     [csmPassMemo] nvarchar(400) NULL,
     [csmPassUser] nvarchar(400) NULL,
+    [csmPayDate] datetime NULL,
     [csmSDate] datetime NULL,
     [csmUnitPassDate] datetime NULL,
     [csmUnitPassDTime] datetime NULL,
@@ -2537,6 +2539,12 @@ CREATE TABLE [codPaymentMethod] (
     [pmmStopFlag] varchar(200) NULL
 )
 GO
+CREATE TABLE [codPlanBiz] (
+    [pbBizCode] varchar(200) NULL,
+    [pbOutlayYear] smallint NULL,
+    [pbPlanCode] varchar(200) NULL
+)
+GO
 CREATE TABLE [codPlanCategory] (
     [plnCateCode] varchar(200) NULL,
     [plnCateName] nvarchar(400) NULL
@@ -2656,6 +2664,12 @@ CREATE TABLE [codPlanCodePN] (
     [plnStopDate] datetime NULL,
     [plnStopFlag] varchar(200) NULL,
     [plnWorker] varchar(200) NULL
+)
+GO
+CREATE TABLE [codPlanDep] (
+    [pdpOutlayYear] smallint NULL,
+    [pdpPlanCode] varchar(200) NULL,
+    [pdpTeaCode] varchar(200) NULL
 )
 GO
 CREATE TABLE [codProdCause] (
@@ -4284,12 +4298,21 @@ CREATE TABLE [VZHireType] (
     [hireno] int NULL
 )
 GO
--- The accounting database's yearly tables, which the case-status query (016) names bare.
+-- The accounting database's yearly tables, which the case-status query (016), the accounting
+-- post (002's ChkAccExchNo, 050's payment post) name bare; the links AccSysDB.CheckTMAccTable makes.
+CREATE SYNONYM [Y113_AbateRelation] FOR [AccSys].[dbo].[Y113_AbateRelation]
+GO
 CREATE SYNONYM [Y113_AccExch] FOR [AccSys].[dbo].[Y113_AccExch]
 GO
 CREATE SYNONYM [Y113_AccMain] FOR [AccSys].[dbo].[Y113_AccMain]
 GO
 CREATE SYNONYM [Y113_AccName] FOR [AccSys].[dbo].[Y113_AccName]
+GO
+CREATE SYNONYM [Y113_VisaDetail] FOR [AccSys].[dbo].[Y113_VisaDetail]
+GO
+CREATE SYNONYM [Y113_VisaMain] FOR [AccSys].[dbo].[Y113_VisaMain]
+GO
+CREATE SYNONYM [Y113_VisaNewMainNo] FOR [AccSys].[dbo].[Y113_VisaNewMainNo]
 GO
 CREATE TABLE [z_trldatamain] (
     [acptrlabsenceno] varchar(20) NULL,

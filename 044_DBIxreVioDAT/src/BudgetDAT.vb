@@ -361,6 +361,7 @@ Public Class BudgetDAT
                                          Optional ByVal parCn As SqlConnection = Nothing) As Integer
         Dim sqlstring, planCodeTmp, OulCodeTmp As String
         Dim starMonth As Integer = 0
+        Dim Params As New List(Of SqlParameter)
 
         sqlstring = " SELECT Count(*) " & vbCrLf & _
                     " From bgtBudget B " & vbCrLf & _
@@ -373,6 +374,7 @@ Public Class BudgetDAT
         End If
         If parTeamCode <> Nothing Then
             sqlstring &= " And  ISNULL(B.bgtTeaCode,'') LIKE @acmTeaCode   " & vbCrLf
+            Params.Add(New SqlParameter("@acmTeaCode", parTeamCode))
         End If
         If parBgtSource <> Nothing Then
             sqlstring &= " And  ISNULL(B.bgtBgtSourceCode,'') IN (" & parBgtSource & ")   " & vbCrLf
@@ -408,7 +410,7 @@ Public Class BudgetDAT
         If parOulYear > 0 OrElse starMonth > 0 Then
             sqlstring &= " And B.bgtOutlayYear=ISNULL(NULLIF(" & parOulYear & ",0),B.bgtOutlayYear)  " & vbCrLf
         End If
-        Return SqlDbHelper.GetDbVal(sqlstring, Nothing, parCn, Nothing, -1)
+        Return SqlDbHelper.GetDbVal(sqlstring, Params, parCn, Nothing, -1)
     End Function
 
     Public Shared Function GetMonthBudgetPlan(ByVal parBgtYear As Integer, ByVal parPlanCode As String, Optional parAccKind As String = Nothing, Optional parBgtSource As String = Nothing) As String

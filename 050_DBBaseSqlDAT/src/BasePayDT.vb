@@ -126,7 +126,7 @@ Public Class BasePayDT
                                             Optional ByVal parTrans As SqlClient.SqlTransaction = Nothing, _
                                             Optional ByVal parCn As SqlClient.SqlConnection = Nothing) As DataTable
 
-        Dim tmpSql As String = "SELECT (ISNULL(MAX(acpPayNo),0)+1 ) As acpPayNo, (Count(acpPayNo) +1 ) As PCounter FROM actPay1 WHERE  acmYear = " & parAcmYear & " And acmNo= " & parAcmNo & " And acpPayYear= " & parAcpPayYear & " And acpPayNo =" & parAcpPayNo
+        Dim tmpSql As String = "SELECT (ISNULL(MAX(acpPayNo1),0)+1 ) As acpPayNo, (Count(acpPayNo) +1 ) As PCounter FROM actPay1 WHERE  acmYear = " & parAcmYear & " And acmNo= " & parAcmNo & " And acpPayYear= " & parAcpPayYear & " And acpPayNo =" & parAcpPayNo
 
         Return ToolsFun.MsDbFun.GetDbTable(tmpSql, Conn:=parCn, Transaction:=parTrans)
 

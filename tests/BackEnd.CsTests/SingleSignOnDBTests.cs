@@ -17,13 +17,14 @@ namespace BackEnd.CsTests
             int next = sso.GetMaxUsrNo_From_sysBaseUser();
 
             sso.Insert_sysBaseUser(ConnStr, "sso-9001", "E9001", "陳小華", "A01");
-            sso.Insert_basPayName(ConnStr, "9001", "E9001", "陳小華", "A01");
+            // The SSO number is text, not always a number: payAliasNo keeps it as it is.
+            sso.Insert_basPayName(ConnStr, "SSO-91", "E9001", "陳小華", "A01");
 
             Assert.True(sso.Check_sysBaseUser_Exists_SSOUser("E9001"));
             Assert.Equal(next + 1, sso.GetMaxUsrNo_From_sysBaseUser());
             Assert.Equal("陳小華|E9001|sso-9001|E9001|1|9|A01", Db.Value(
                 "SELECT usrName + '|' + usrAlias + '|' + usrUserID + '|' + payCode + '|' + payKind + '|' + CONVERT(varchar, usrLevel) + '|' + depCode FROM sysBaseUser WHERE PK_usrNo = @p0", next));
-            Assert.Equal("陳小華|1|9001|9001|A01", Db.Value(
+            Assert.Equal("陳小華|1|SSO-91|SSO-91|A01", Db.Value(
                 "SELECT payName + '|' + payKind + '|' + payID + '|' + CONVERT(varchar, payAliasNo) + '|' + dptCode FROM basPayName WHERE payCode = 'E9001'"));
         }
 

@@ -410,6 +410,8 @@ Public Class BaseActTests
         Assert.Equal("5", BasePayVal.GetNewPayNoVal(113, 50015, 113))
         Assert.Equal("5", BasePayVal.GetNewPayNoVal2(113, 50015, 113))
         Assert.Equal(7, BasePayVal.GetMaxAcpPayNo1Val(113, 50015, 113, 4))
+        Dim nextPart As DataRow = BasePayDT.GetMaxAcpPayNo1DT(113, 50015, 113, 4).Rows(0)
+        Assert.Equal("7|2", nextPart("acpPayNo") & "|" & nextPart("PCounter"))
         Dim next1 As DataRow = BasePayDT.GetMaxAcpPayNoDT(113, 50015).Rows(0)
         Assert.Equal("5|2", next1("acpPayNo") & "|" & next1("PCounter"))
         Assert.Equal({4}, BasePayDT.GetAllPayNoValDT(113, "50015", 2, "113").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acpPayNo"))).ToArray())
@@ -463,8 +465,6 @@ Public Class BaseActTests
         Ok(BasePayMDL.InsertActPayData(113, acmNo, 113, 1, 4, 2, "2024/04/02", paracpMarkDate:="113/04/02", parAcpMemo:="四月份支付", parAcpCreateUser:="陳志明", paracpPassFlag:="1"))
         BasePayMDL.InsertActPayVisaData(113, acmNo, 113, 1, 1, 0, 0, 0, 0, 1, acmNo, parAcvPlanCode:="ABCD12XY", parAcvOutlayCode:="7", parAcvBgtSourceCode:="1A",
                                         parAcvMoney:=3000, parAcvBgtDepCode:="D50018", parAcvPrePayFlag:="0")
-        ' The budget database reaches the year's accounting tables through the links 002 makes.
-        Global.DB.ActToOldAcc.BIZ.AccSysDB.CheckTMAccTable(113)
     End Sub
 
     Private Shared Function AccCount(ByVal table As String, ByVal where As String, ByVal visaNo As Integer) As Integer

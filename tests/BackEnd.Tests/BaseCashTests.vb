@@ -415,7 +415,7 @@ Public Class BaseCashTests
         AddPay(46070, 1, "李四")
         AddPayLine(46070, 1, 1, 600, "文具")
         Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('113', 'O46A', N'文具費')")
-        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmKind, csmBatchNo, csmSDate, csmEDate) VALUES (113, 4670, '0', '070', '2024-11-01', '2024-11-30')")
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmKind, csmBatchNo, csmSDate, csmEDate, csmPayDate) VALUES (113, 4670, '0', '070', '2024-11-01', '2024-11-30', '2024-11-15')")
         Assert.Equal("Y", BaseCash.InsertCashDtl1Data(113, 4670, 113, 46070, 1, 0, 0, 0, 0, 113, 1, 1))
         Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46E", "1", "0", 4670, 113, 1, "B070"))
         Assert.Equal("Y", BaseCash.InsertCashInData(113, 4670, parCinDate:="113/11/10", parCinMoney:=300, parCinMemo:="撥補"))
@@ -428,6 +428,11 @@ Public Class BaseCashTests
         Assert.Contains("支用清單編號:B070", xls)
         ' Opening 0, income 300, spent 600: closing -300.
         Assert.Contains("<td>B070</td><td>113/11/01</td><td>113/11/01</td><td>P46A-O46A</td><td>-文具費</td><td>李四</td><td>付款</td><td>1</td><td>600.0000</td><td>0</td><td>300</td><td>600</td><td>-300</td><td>零用金支用清單</td><td>零用金</td><td>W46070-0-1</td>", xls)
+
+        ' The spending list of the phase-1 tables (table kind 1) gives the batch's pay date as month and day.
+        WebContext.Open()
+        ShowReport.PrintExcel("cash01-02", 113, parSDate:="2024/11/01", parEDate:="2024/11/30", parTableKind:="1", parCsmKind:="0", parCsCode:="S46E")
+        Assert.Contains("<td>600</td><td>0</td><td></td><td>3</td><td>支出</td><td>零用金備查簿</td><td>W46070</td><td>11</td><td>15</td>", WebContext.Output.ToString())
 
         ' The petty-cash ledger of phase 0, narrowed to one budget unit.
         Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4671, "113/11/05", "113/11/05"))

@@ -116,10 +116,11 @@ Public Class BasicDataTests
         Db.Exec("INSERT INTO codRankName (ranCode, ranName) VALUES ('X14R', N'專員')")
 
         Assert.Equal("Y", New BLLbasPayName().InsertData("X14P1", 1, "0123-456", "王小明", parPayTel1:="02-2345", parPayEMail:="wang@example.org",
-                                                         parPayCreateDTime:="2024/05/20 10:00:00", parDepCode:="X14D", parDepWorkCode:="X14W", parRankCode:="X14R"))
+                                                         parPayCreateDTime:="2024/05/20 10:00:00", parDepCode:="X14D", parDepWorkCode:="X14W", parRankCode:="X14R", parPayAliasNo:="A-14"))
         Dim dt As DataTable = New BLLbasPayName().GetSelectData("X14P1")
         Assert.Equal("王小明/0123-456/會計室/審核組/專員", dt.Rows(0)("payName") & "/" & dt.Rows(0)("payID") & "/" & dt.Rows(0)("dptName") & "/" & dt.Rows(0)("dptwName") & "/" & dt.Rows(0)("ranName"))
         Assert.Equal(New Date(2024, 5, 20, 10, 0, 0), dt.Rows(0)("payCreateDTime"))
+        Assert.Equal("A-14", dt.Rows(0)("payAliasNo"))
         Assert.Equal("X14P1 王小明", Col(BasicData.GetStaffDataForDDL(1, "X14D"), "payName"))
 
         Assert.Equal("Y", New BLLbasPayName().UpdateData("X14P2", 2, "0123-789", "王小明", parDepCode:="X14D", parOldPayCode:="X14P1"))

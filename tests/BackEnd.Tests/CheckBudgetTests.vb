@@ -118,6 +118,7 @@ Public Class CheckBudgetTests
         Assert.Equal("Q44PC", CheckBudget.GetMonthBudgetPlan(113, "113:Q44PC01"))
         Assert.Equal("Q44OC", CheckBudget.GetLevel1OulCode(113, "Q44OC01"))
         Assert.Equal(2, BudgetDAT.CheckBgtMonth(113, Nothing, "Q44PC", 113, "113:Q44OC"))
+        Assert.Equal(2, BudgetDAT.CheckBgtMonth(113, "K443", "Q44PC", 113, "113:Q44OC"))
         Assert.Equal("Q44PC", BudgetDAT.GetMonthBudgetPlan(113, "Q44PCA"))
     End Sub
 
@@ -353,6 +354,19 @@ Public Class CheckBudgetTests
         Assert.Equal({"D44X", "總務處"}, {dep("Code"), dep("Name")})
         Dim bgt As DataRow = BudgetDAT.GetBudgetDT("1", Nothing, "113", "113:Q44X").Rows.Cast(Of DataRow).Single()
         Assert.Equal({"44131", "計畫叉", "電腦", "800"}, {CStr(bgt("bgtNo")), bgt("PlanName"), bgt("OulName"), CDec(bgt("bgtMoney")).ToString("0")})
+
+        ' The department and the agency that plan Q44X, and the purchasing department of a payment of April.
+        Db.Exec("INSERT INTO codPlanDep (pdpOutlayYear, pdpPlanCode, pdpTeaCode) VALUES (113, 'Q44X', 'D44X')")
+        Db.Exec("INSERT INTO codPlanBiz (pbOutlayYear, pbPlanCode, pbBizCode) VALUES (113, 'Q44X', 'B44X')")
+        Db.Exec("INSERT INTO codBizName (codCodeVer, BizCode, bizName) VALUES ('113', 'B44X', N'業務叉')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayMonth) VALUES (113, 44161, 113, 1, 4)")
+        Db.Exec("INSERT INTO actDtlExtra (acmYear, acmNo, acpPayYear, acpPayNo, acdExtUserUnitNo) VALUES (113, 44161, 113, 1, 'D44X')")
+        Dim planDep As DataRow = BasicData.GetPlanDepDT("Select A.pdpTeaCode, P.plnPlanName", "113", "Q44X").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"D44X", "計畫叉"}, {planDep("pdpTeaCode"), planDep("plnPlanName")})
+        Dim planBiz As DataRow = BasicData.GetPlanBizDT("Select A.pbBizCode, B.bizName", "113", "Q44X").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"B44X", "業務叉"}, {planBiz("pbBizCode"), planBiz("bizName")})
+        Dim extra As DataRow = BasicData.GetExtraDepDataDT(Nothing, "D44X", "4").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"D44X", "總務處"}, {extra("acdExtUserUnitNo"), extra("部門名稱")})
     End Sub
 
     ' ---------- 10. misc utilities ----------

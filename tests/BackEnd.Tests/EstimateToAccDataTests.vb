@@ -120,8 +120,6 @@ Public Class EstimateToAccDataTests
     <Fact>
     Public Sub SendsAPaymentLineToTheAccountingTables()
         SeedPayment(2004)
-        ' The budget side reaches the Y113_ tables through the links CheckTMAccTable makes.
-        AccSysDB.CheckTMAccTable(113)
         Dim visaNo As Integer
 
         PayVisaToAccData.ChkAccExchNo(113, 2004, parAcpPayYear:=113, parAcpPayNo:=1, parNewVisaNo:=visaNo)
@@ -140,7 +138,6 @@ Public Class EstimateToAccDataTests
     <Fact>
     Public Sub DeletingAPaymentRemovesItsVoucherRowsAndClearsTheLink()
         SeedPayment(2005)
-        AccSysDB.CheckTMAccTable(113)
         Dim visaNo As Integer
         PayVisaToAccData.ChkAccExchNo(113, 2005, parAcpPayYear:=113, parAcpPayNo:=1, parNewVisaNo:=visaNo)
 
@@ -158,7 +155,6 @@ Public Class EstimateToAccDataTests
         SeedPayment(2011)
         Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmBatchNo, csmMemo) VALUES (113, 2011, '2011', N'第十一批付款')")
         Db.Exec("INSERT INTO cashDtl1 (csmYear, csmNo, acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo) VALUES (113, 2011, 113, 2011, 1, 0, 0, 0, 0, 113, 1, 1)")
-        AccSysDB.CheckTMAccTable(113)
         Dim visaNo As Integer
 
         PayVisaToAccData.ChkAccExchNo(113, parCsmNo:=2011, parNewVisaNo:=visaNo)
@@ -205,7 +201,6 @@ Public Class EstimateToAccDataTests
         EstimateToAccData.ChkAccExchNo(113, 1, 2007, 1, 1, 1, parspplyWordNum:="1132007")
         Dim estVisa As Integer = CInt(Db.Value("SELECT FK_VisaNo FROM cysalinEstimate WHERE cysalinYear = 113 AND cysalinApplyNo = 2007"))
         SeedPayment(2008)
-        AccSysDB.CheckTMAccTable(113)
         Dim payVisa As Integer
         PayVisaToAccData.ChkAccExchNo(113, 2008, parAcpPayYear:=113, parAcpPayNo:=1, parNewVisaNo:=payVisa)
         ' Accounting voucher 92007 (kind 2) abates both details.
@@ -243,7 +238,6 @@ Public Class EstimateToAccDataTests
     <Fact>
     Public Sub TheCallersTransactionVariantsSendAndDeleteInOneTransaction()
         SeedPayment(2010)
-        AccSysDB.CheckTMAccTable(113)
         Dim visaNo As Integer
         Using cn = Db.Connection()
             cn.Open()
@@ -280,7 +274,6 @@ Public Class EstimateToAccDataTests
         Dim before As Object = Db.Value("SELECT COUNT(*) FROM " & Acc & "_VisaDetail")
         EstimateToAccData.ChkAccExchNo(113, 1, 2999, 1, 1, 1, parspplyWordNum:="1132999")
         Assert.Equal("", EstimateToAccData.DeleteAccVisaData(113, 1, 2999, 1, 1, 1, "Delete", "1132999"))
-        AccSysDB.CheckTMAccTable(113)
         Dim visaNo As Integer = -1
         PayVisaToAccData.ChkAccExchNo(113, 2999, parAcpPayYear:=113, parAcpPayNo:=1, parNewVisaNo:=visaNo)
         Assert.Equal(-1, visaNo)
