@@ -792,7 +792,8 @@ End Function
                     " Where     acmYear=@paracmYear And  acmNo=@paracmNo And acpPayYear=@paracpPayYear  " & vbCrLf &
                     "             And acpPayNo=@paracpPayNo And  acvNo=@paracvNo And  acmNo1=@paracmNo1  " & vbCrLf &
                     "             And  acvNo1=@paracvNo1 And acmNo2=@paracmNo2 And  acvNo2=@paracvNo2  " & vbCrLf &
-                    "             And  acvSubNo=@paracvSubNo And  acmNoPrv=@paracmNoPrv  " & vbCrLf
+                    "             And  acvSubNo=@paracvSubNo And  acmNoPrv=@paracmNoPrv  " & vbCrLf &
+                    "             And  acpPayNo1=@paracpPayNo1 And  acvSubNo1=@paracvSubNo1  " & vbCrLf
            .CommandText = sqlstr
 
            With .Parameters

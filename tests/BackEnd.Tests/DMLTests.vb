@@ -193,6 +193,22 @@ Public Class DMLTests
     End Sub
 
     <Fact>
+    Public Sub EditingALineLeavesTheSameLineOfAnotherOffSetAlone()
+        AddPayVisa1(5112, 1, 1, 300)
+        AddPayVisa1(5112, 1, 2, 800)
+
+        DML.EditActPayVisa1Data(114, 5112, 114, 1, 1, 0, 0, 0, 0, 1, 5112, 1, 1, parAcvOutlayYear:=114, parAcvPrePayFlag:="1", parAcvMoney:=350,
+                                parAcvMemo:="改為三五零")
+        Dim lineSql As String = "SELECT * FROM actPayVisa1 WHERE acmYear = 114 AND acmNo = 5112 AND acvNo = 1 AND acpPayNo1 = "
+        Dim line As DataRow = Row(lineSql & "1")
+        Assert.Equal(350D, CDec(line("acvMoney")))
+        Assert.Equal("改為三五零", line("acvMemo"))
+        line = Row(lineSql & "2")
+        Assert.Equal(800D, CDec(line("acvMoney")))
+        Assert.True(IsDBNull(line("acvMemo")))
+    End Sub
+
+    <Fact>
     Public Sub ADuplicateHeaderIsShownOrThrownToTheCallersTransaction()
         Dim page As Web.HttpContext = WebContext.Open()
         AddPay1(5111, 1)
