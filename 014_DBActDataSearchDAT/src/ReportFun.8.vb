@@ -240,7 +240,7 @@ Partial Public Class ReportFun
                 For C = 0 To NameBeginC - 1
                     ' A key matches when the detail cell is blank or both cells are equal, so
                     ' blank keys act as wildcards.
-                    If (DT.Rows(R).Item(C) & "") = "" OrElse DT.Rows(FC).Item(C) = DT.Rows(R).Item(C) Then
+                    If (DT.Rows(R).Item(C) & "") = "" OrElse DT.Rows(AL(FC)).Item(C) = DT.Rows(R).Item(C) Then
                         vSum += 1
                     End If
                 Next '建立合併列
@@ -248,21 +248,21 @@ Partial Public Class ReportFun
                 ' leaves AL.
                 If vSum >= NameBeginC Then
                     If strPayFiled = "預算金額" Then
-                        DT.Rows(FC).Item("預算金額") += DT.Rows(R).Item("預算金額")
-                        DT.Rows(FC).Item("預備金或追加減預算金額") += DT.Rows(R).Item("預備金或追加減預算金額")
-                        DT.Rows(FC).Item("流入流出金額") += DT.Rows(R).Item("流入流出金額")
-                        DT.Rows(FC).Item("累計分配數") += DT.Rows(R).Item("累計分配數")
+                        DT.Rows(AL(FC)).Item("預算金額") += DT.Rows(R).Item("預算金額")
+                        DT.Rows(AL(FC)).Item("預備金或追加減預算金額") += DT.Rows(R).Item("預備金或追加減預算金額")
+                        DT.Rows(AL(FC)).Item("流入流出金額") += DT.Rows(R).Item("流入流出金額")
+                        DT.Rows(AL(FC)).Item("累計分配數") += DT.Rows(R).Item("累計分配數")
                     Else
-                        DT.Rows(FC).Item("原分配預算數") += DT.Rows(R).Item("原分配預算數")
-                        DT.Rows(FC).Item("流入金額") += DT.Rows(R).Item("流入金額")
+                        DT.Rows(AL(FC)).Item("原分配預算數") += DT.Rows(R).Item("原分配預算數")
+                        DT.Rows(AL(FC)).Item("流入金額") += DT.Rows(R).Item("流入金額")
                         ' Percentages are recomputed from the running totals rather than summed.
-                        DT.Rows(FC).Item("流入百分比") = (DT.Rows(FC).Item("流入金額") * 100) / DT.Rows(FC).Item("原分配預算數")
-                        DT.Rows(FC).Item("流出金額") += DT.Rows(R).Item("流出金額")
-                        DT.Rows(FC).Item("流出百分比") = (DT.Rows(FC).Item("流出金額") * 100) / DT.Rows(FC).Item("原分配預算數")
-                        DT.Rows(FC).Item("流用後分配預算數") = DT.Rows(FC).Item("原分配預算數") + DT.Rows(FC).Item("流入金額") - DT.Rows(FC).Item("流出金額")
+                        DT.Rows(AL(FC)).Item("流入百分比") = (DT.Rows(AL(FC)).Item("流入金額") * 100) / DT.Rows(AL(FC)).Item("原分配預算數")
+                        DT.Rows(AL(FC)).Item("流出金額") += DT.Rows(R).Item("流出金額")
+                        DT.Rows(AL(FC)).Item("流出百分比") = (DT.Rows(AL(FC)).Item("流出金額") * 100) / DT.Rows(AL(FC)).Item("原分配預算數")
+                        DT.Rows(AL(FC)).Item("流用後分配預算數") = DT.Rows(AL(FC)).Item("原分配預算數") + DT.Rows(AL(FC)).Item("流入金額") - DT.Rows(AL(FC)).Item("流出金額")
                     End If
                 Else
-                    AL.Remove(FC)
+                    AL.RemoveAt(FC)
                 End If
             Next
         Next

@@ -311,6 +311,25 @@ Public Class ActDataSearchTests
         Assert.Equal({3000D, 400D, -60D}, {CDec(r("預算金額")), CDec(r("預備金或追加減預算金額")), CDec(r("流入流出金額"))})
     End Sub
 
+    <Fact>
+    Public Sub LevelSumRollsEachGroupIntoItsOwnSumRow()
+        ' Key column 帳 before 項目; a budget cell without ";" marks the group's sum row, above its lines.
+        Dim dt As New DataTable
+        For Each c As String In {"帳", "項目", "預算金額", "預備金或追加減預算金額", "流入流出金額", "累計分配數"}
+            dt.Columns.Add(c, If(c = "帳" OrElse c = "項目", GetType(String), GetType(Object)))
+        Next
+        dt.Rows.Add("K14J", "J合計", "", 0, 0, 0)
+        dt.Rows.Add("K14J", "j1", "100;1;0", 0, 0, 0)
+        dt.Rows.Add("K14J", "j2", "200;2;0", 0, 0, 0)
+        dt.Rows.Add("K14K", "K合計", "", 0, 0, 0)
+        dt.Rows.Add("K14K", "k1", "50;5;0", 0, 0, 0)
+
+        ReportFun.LevelSumPayGroupDT(dt)
+
+        Assert.Equal({300.0, 3.0}, {CDbl(dt.Rows(0)("預算金額")), CDbl(dt.Rows(0)("預備金或追加減預算金額"))})
+        Assert.Equal({50.0, 5.0}, {CDbl(dt.Rows(3)("預算金額")), CDbl(dt.Rows(3)("預備金或追加減預算金額"))})
+    End Sub
+
     ' ---------- 9. item labels ----------
 
     <Fact>
