@@ -47,8 +47,8 @@ Partial Public Class ReportClass
         '原始查詢資料
         Dim dt01 As DataTable
         Dim BlankPlanCode As String = " IsNull(V1.acvPlanCode, V.acvPlanCode) , IsNull(V1.acvOutlayCode, V.acvOutlayCode) "
-        dt01 = ReportGen.GetGen03DT(parAcmYear, parAcmNoPrv, parAcpPayYear, parAcpPayNo, parAcmNo1, parAcmKidNum, parAcmWordNum,
-                                    parAcmPassFlag, parWorkUnitNo, parBgtUnitNo, parSelectTxt, parWhereTxt, BlankPlanCode)
+        dt01 = ReportGen.GetGen03DT(parAcmYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcmWordNum, parAcmKidNum,
+                                    parAcmPassFlag, parBgtUnitNo, parWorkUnitNo, parSelectTxt, parWhereTxt, BlankPlanCode)
 
         '臨時資料表
         Dim dtTmp As New DataTable

@@ -224,6 +224,24 @@ Public Class ReportClassTests
         Assert.Equal("貳仟壹佰元", groups.Rows(5)("CTotalMoney"))
     End Sub
 
+    ' Job 4: the voucher form with the plan lines of a payment (GetGen03DTV1), filtered by word number and work unit.
+    <Fact>
+    Public Sub VoucherFormListsThePaymentLinesWithTheirPlanNamesAndTotal()
+        PutCases()
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName, oulLevel) VALUES (113, 'S1671', N'郵資', 1), (113, 'S1672', N'電話費', 1)")
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmMonth, acmWordNum, acmWorkUnitNo, acmBgtUnitNo) VALUES (113, 16007, 'K16', 7, '11316007', 'D16W', 'D16B')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayMonth, acpPayDay, acpMarkDate, acpPassFlag) VALUES (113, 16007, 0, 113, 1, 7, 8, '2024-07-08', '1')")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvMemo) VALUES " &
+                "(113, 16007, 113, 1, 1, 0, 0, 0, 0, 1, 'P160101', 113, 'S1671', 150, N'郵票'), (113, 16007, 113, 1, 2, 0, 0, 0, 0, 1, 'P160101', 113, 'S1672', 200, N'電話')")
+
+        Dim sel As String = " Select PV.acmYear, M.acmMonth, M.acmWordNum, PV.acvOutlayYear, PV.acvPlanCode, PV.acvOutlayCode, O.oulOutlayName As OulName, PV.acvMemo, PV.acvMoney, P.acpPayMonth, P.acpPayDay "
+        Dim form As DataTable = ReportClass.GetGen03DTV1(113, 16007, 0, 113, 1, parAcmKidNum:="K16", parAcmWordNum:="11316007", parAcmPassFlag:=1, parWorkUnitNo:="D16W", parSelectTxt:=sel)
+        Assert.Equal({"150", "200"}, Rows(form, "acvMoney").OrderBy(Function(s) s, StringComparer.Ordinal).ToArray())
+        Dim line As DataRow = form.Select("acvOutlayCode = 'S1672'")(0)
+        Assert.Equal({"電話費", "電話", "一般行政" & vbLf & "行政管理" & vbLf & "資訊業務", "113年7月8日", "11316007", "7", "1", "350", "參佰伍拾元正"},
+                     {line("OulName"), line("acvMemo"), line("PlanName"), line("acpPayDate"), line("acmWordNum"), line("acmMonth"), line("GroupNo"), line("SubTotal"), line("CTotalMoney")})
+    End Sub
+
     ' Job 4: collections (prepaid lines) with the payment's notes.
     <Fact>
     Public Sub CollectionsReportTotalsEachPlanGroupWithItsNotes()
