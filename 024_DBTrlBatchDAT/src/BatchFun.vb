@@ -379,7 +379,7 @@ Public Class BatchFun
                                         Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                                         DT.DefaultView(vLIdx)("actKeys"),
                                         CDbl(DT.DefaultView(vLIdx)("acvMoney")),
-                                        Nothing, parSqlCn, parSqlTrans)
+                                        Nothing, (parSqlCn), (parSqlTrans))
         Next
 
         '此時，只對已經存在的轉檔資料做 update. actKeys 有值時，會去更新轉檔資料，但是如果
@@ -398,7 +398,7 @@ Public Class BatchFun
                                        DT.DefaultView(vLIdx)("actKeys") & "",
                                        DT.DefaultView(vLIdx)("acvMoney") & "",
                                        parCsmYear, parCsmNo, DT.DefaultView(vLIdx)("csdNo") & "",
-                                       Nothing, parSqlCn, parSqlTrans)      '更新請款單檔
+                                       Nothing, (parSqlCn), (parSqlTrans))      '更新請款單檔
             Next
         End If
 
@@ -413,7 +413,7 @@ Public Class BatchFun
                 '刪除
                 Call DAL.CashDtl2.DeleteData(parCsmYear, parCsmNo,
                                              iMaxCsdNo,
-                                             Nothing, parSqlCn, parSqlTrans)
+                                             Nothing, (parSqlCn), (parSqlTrans))
             End If
         Next
     End Sub

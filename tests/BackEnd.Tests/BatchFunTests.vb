@@ -195,6 +195,20 @@ Public Class BatchFunTests
         Assert.Equal("1", lines(0)("csmPassFlag"))
     End Sub
 
+    <Fact>
+    Public Sub ReloadWithoutAConnectionWritesEveryLine()
+        AddCase(24013)
+        AddVoucher(24013, 1, 110, "0113")
+        AddVoucher(24013, 2, 220, "0113")
+
+        ' No connection given: each line is written on a connection of its own.
+        BatchFun.ReLoadCashDtl2Data(113, 24013, "0113")
+
+        Dim lines = Dtl2.GetSelectDT(113, 24013, parOrderTxt:="C2.csdNo").Rows.Cast(Of DataRow).ToArray()
+        Assert.Equal({"1:" & Keys(24013, 1), "2:" & Keys(24013, 2)}, lines.Select(Function(r) r("csdNo") & ":" & r("csmSourKeys")))
+        Assert.Equal({110D, 220D}, lines.Select(Function(r) CDec(r("csdMoney"))))
+    End Sub
+
     ''' <summary>Travel case 113/acmNo (kind Trl1).</summary>
     Private Shared Sub AddCase(ByVal acmNo As Integer)
         Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmKidNum, acmWordNum, acmMemo) VALUES (113, @p0, 'Trl1', @p1, N'出差')", acmNo, "W" & acmNo)
