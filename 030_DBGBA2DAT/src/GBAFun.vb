@@ -315,10 +315,11 @@ Public Class GBAFun
                         ChkNum = Chr(Asc(ChkNum) + 1)
                     Else
                         ' When the second character cannot advance, the first letter advances
-                        ' and the second is kept. If the first cannot advance either, both are
-                        ' cleared.
+                        ' and the second starts again at 1 ("AZ" gives "B1"). If the first
+                        ' cannot advance either, both are cleared.
                         If Asc(ChkTxt) < 90 And Asc(ChkTxt) >= 65 Then
                             ChkTxt = Chr(Asc(ChkTxt) + 1)
+                            ChkNum = "1"
                         Else
                             ChkTxt = ""
                             ChkNum = ""

@@ -185,6 +185,18 @@ Public Class TranDataTests
     End Sub
 
     <Fact>
+    Public Sub AfterAZTheNextLetterStartsAgainAtOne()
+        CaseWithPay(30112)
+        Visa(30112, 1, 100D, "1140326AZ")
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("B1", GBAFun.GetNewAcvWTranBatchNum("1140326", trans))
+            trans.Rollback()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub VoucherLinesWithoutABatchAreCounted()
         CaseWithPay(30201)
         Visa(30201, 1, 100D, Nothing)
