@@ -206,7 +206,7 @@ Public Class ActPayVisa
         myPra.Value = IIf(parOldAcmYear > 0, parOldAcmYear, IIf(parAcmYear > 0, parAcmYear, SqlTypes.SqlInt16.Null))
         myPars.Add(myPra)
 
-        ' A new key part of zero or less is sent as NULL.
+        ' A new key part of zero or less is sent as NULL; acmNo1, acvNo1, acmNo2 and acvNo2 as 0.
         myPra = New SqlClient.SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
         myPra.Value = IIf(parAcmYear > 0, parAcmYear, SqlTypes.SqlInt16.Null)
         myPars.Add(myPra)
@@ -246,35 +246,35 @@ Public Class ActPayVisa
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parOldAcmNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parOldAcmNo1 > 0, parOldAcmNo1, IIf(parAcmNo1 > 0, parAcmNo1, SqlTypes.SqlInt16.Null))
+        myPra.Value = IIf(parOldAcmNo1 > 0, parOldAcmNo1, IIf(parAcmNo1 > 0, parAcmNo1, 0))
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcmNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcmNo1 > 0, parAcmNo1, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcmNo1 > 0, parAcmNo1, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parOldAcvNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parOldAcvNo1 > 0, parOldAcvNo1, IIf(parAcvNo1 > 0, parAcvNo1, SqlTypes.SqlInt16.Null))
+        myPra.Value = IIf(parOldAcvNo1 > 0, parOldAcvNo1, IIf(parAcvNo1 > 0, parAcvNo1, 0))
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcvNo1 > 0, parAcvNo1, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcvNo1 > 0, parAcvNo1, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parOldAcmNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parOldAcmNo2 > 0, parOldAcmNo2, IIf(parAcmNo2 > 0, parAcmNo2, SqlTypes.SqlInt16.Null))
+        myPra.Value = IIf(parOldAcmNo2 > 0, parOldAcmNo2, IIf(parAcmNo2 > 0, parAcmNo2, 0))
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcmNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcmNo2 > 0, parAcmNo2, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcmNo2 > 0, parAcmNo2, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parOldAcvNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parOldAcvNo2 > 0, parOldAcvNo2, IIf(parAcvNo2 > 0, parAcvNo2, SqlTypes.SqlInt16.Null))
+        myPra.Value = IIf(parOldAcvNo2 > 0, parOldAcvNo2, IIf(parAcvNo2 > 0, parAcvNo2, 0))
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcvNo2 > 0, parAcvNo2, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcvNo2 > 0, parAcvNo2, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parOldAcvSubNo", SqlDbType.SmallInt, 0)
@@ -464,7 +464,7 @@ Public Class ActPayVisa
                     Optional ByVal parAcpPayNoPrv As Integer = 0, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As String
         ' Inserts one row and returns "Y", raising an exception on failure. Parameters bind by
         ' name, so their order here need not match the column order. Key parts of zero are sent as
-        ' NULL, the same as in UpdateData.
+        ' NULL (acmNo1, acvNo1, acmNo2 and acvNo2 as 0), the same as in UpdateData.
         Dim myPars As DBBaseTool.ParameterCollection = New DBBaseTool.ParameterCollection
 
         Dim myPra As SqlClient.SqlParameter
@@ -490,19 +490,19 @@ Public Class ActPayVisa
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcmNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcmNo1 > 0, parAcmNo1, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcmNo1 > 0, parAcmNo1, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcvNo1 > 0, parAcvNo1, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcvNo1 > 0, parAcvNo1, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcmNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcmNo2 > 0, parAcmNo2, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcmNo2 > 0, parAcmNo2, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcvNo2 > 0, parAcvNo2, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcvNo2 > 0, parAcvNo2, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvSubNo", SqlDbType.SmallInt, 0)

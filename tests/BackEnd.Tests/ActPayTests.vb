@@ -116,6 +116,23 @@ Public Class ActPayTests
         Assert.Equal(0, ActPayVisa1.GetSelectData(113, 31004).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub VisaLinesStraightUnderTheCaseKeepTheirZeroKeyParts()
+        ' A line straight under the case has acmNo1, acvNo1, acmNo2 and acvNo2 at 0 (key columns, never NULL).
+        Assert.Equal("Y", ActPayVisa.InsertData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, parAcvMoney:=90, parAcpPayNoPrv:=1))
+        Assert.Equal("Y", ActPayVisa1.InsertData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, parAcvMoney:=40, parAcpPayNoPrv:=1))
+        Assert.Equal("Y", ActPayVisa.UpdateData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, parAcvMoney:=80, parAcpPayNoPrv:=1))
+        Assert.Equal("Y", ActPayVisa1.UpdateData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, parAcvMoney:=30, parAcpPayNoPrv:=1))
+
+        Dim parts As String() = {"acmNo1", "acvNo1", "acmNo2", "acvNo2"}
+        Dim line As DataRow = ActPayVisa.GetSelectData(113, 31601, 113, 1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({0, 0, 0, 0}, parts.Select(Function(c) CInt(line(c))))
+        Assert.Equal(80D, CDec(line("acvMoney")))
+        line = ActPayVisa1.GetSelectData(113, 31601, 113, 1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({0, 0, 0, 0}, parts.Select(Function(c) CInt(line(c))))
+        Assert.Equal(30D, CDec(line("acvMoney")))
+    End Sub
+
     ''' <summary>Case 31101: three visa lines; line 1 paid in pay 1, line 2 prepaid in pay 2 and part of that settled.</summary>
     Private Shared Sub ReadyForPayCase()
         If CInt(Db.Value("SELECT COUNT(*) FROM actMain WHERE acmYear = 113 AND acmNo = 31101")) > 0 Then Return
