@@ -664,7 +664,8 @@ Public Class ActPayVisa
     ''' </summary>
     Public Shared Function DeleteData(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcvNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcvNo1 As Integer, ByVal parAcmNo2 As Integer, ByVal parAcvNo2 As Integer, ByVal parAcvSubNo As Integer, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As String
         ' Deletes the row matching all ten key parts. A key part of zero is sent as NULL and
-        ' matches nothing. In that case no row is deleted, and the method still returns "Y".
+        ' matches nothing (acmNo1, acvNo1, acmNo2 and acvNo2 are sent as 0). In that case no row
+        ' is deleted, and the method still returns "Y".
         Dim myPars As DBBaseTool.ParameterCollection = New DBBaseTool.ParameterCollection
 
         Dim myPra As SqlClient.SqlParameter
@@ -690,19 +691,19 @@ Public Class ActPayVisa
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcmNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcmNo1 > 0, parAcmNo1, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcmNo1 > 0, parAcmNo1, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvNo1", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcvNo1 > 0, parAcvNo1, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcvNo1 > 0, parAcvNo1, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcmNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcmNo2 > 0, parAcmNo2, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcmNo2 > 0, parAcmNo2, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvNo2", SqlDbType.SmallInt, 0)
-        myPra.Value = IIf(parAcvNo2 > 0, parAcvNo2, SqlTypes.SqlInt16.Null)
+        myPra.Value = IIf(parAcvNo2 > 0, parAcvNo2, 0)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvSubNo", SqlDbType.SmallInt, 0)

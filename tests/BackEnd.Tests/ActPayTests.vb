@@ -117,7 +117,7 @@ Public Class ActPayTests
     End Sub
 
     <Fact>
-    Public Sub VisaLinesStraightUnderTheCaseKeepTheirZeroKeyParts()
+    Public Sub VisaLinesStraightUnderTheCaseAreWrittenEditedAndDeletedWithTheirZeroKeyParts()
         ' A line straight under the case has acmNo1, acvNo1, acmNo2 and acvNo2 at 0 (key columns, never NULL).
         Assert.Equal("Y", ActPayVisa.InsertData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, parAcvMoney:=90, parAcpPayNoPrv:=1))
         Assert.Equal("Y", ActPayVisa1.InsertData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, parAcvMoney:=40, parAcpPayNoPrv:=1))
@@ -131,6 +131,10 @@ Public Class ActPayTests
         line = ActPayVisa1.GetSelectData(113, 31601, 113, 1).Rows.Cast(Of DataRow).Single()
         Assert.Equal({0, 0, 0, 0}, parts.Select(Function(c) CInt(line(c))))
         Assert.Equal(30D, CDec(line("acvMoney")))
+
+        Assert.Equal("Y", ActPayVisa1.DeleteData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1))
+        Assert.Equal("Y", ActPayVisa.DeleteData(113, 31601, 113, 1, 1, 0, 0, 0, 0, 1))
+        Assert.Equal(0, ActPayVisa1.GetSelectData(113, 31601, 113, 1).Rows.Count + ActPayVisa.GetSelectData(113, 31601, 113, 1).Rows.Count)
     End Sub
 
     ''' <summary>Case 31101: three visa lines; line 1 paid in pay 1, line 2 prepaid in pay 2 and part of that settled.</summary>
