@@ -82,9 +82,9 @@ FROM
                 CAST( DATEPART(YY, FEP.PlanBDate) -1911 AS VARCHAR) +  
                 RIGHT(CAST(100 + DATEPART(MM, FEP.PlanBDate) AS VARCHAR), 2) +   
                 RIGHT(CAST(100 + DATEPART(DD, FEP.PlanBDate) AS VARCHAR), 2) + char(13)+char(10) +
-                CAST( DATEPART(YY, FEP.PlanBDate)-1911 AS VARCHAR) +  
-                RIGHT(CAST(100 + DATEPART(MM, FEP.PlanBDate) AS VARCHAR), 2) +   
-                RIGHT(CAST(100 + DATEPART(DD, FEP.PlanBDate) AS VARCHAR), 2) AS PlanDate,
+                CAST( DATEPART(YY, FEP.PlanEDate)-1911 AS VARCHAR) +  
+                RIGHT(CAST(100 + DATEPART(MM, FEP.PlanEDate) AS VARCHAR), 2) +   
+                RIGHT(CAST(100 + DATEPART(DD, FEP.PlanEDate) AS VARCHAR), 2) AS PlanDate,
                 ISNULL( CONVERT(varchar, FEP.ContractBDate, 111), '') AS ContractBDate,
                 ISNULL( CONVERT(varchar, FEP.ContractEDate, 111), '') AS ContractEDate,
                 ISNULL(FEP.ContractDate, GTD.cysalinContractDTime) AS cysalinContractDTime,

@@ -95,7 +95,7 @@ namespace BackEnd.CsTests
 
                 Pay(37003, 37004, new DateTime(2024, 5, 10), 100000, 0, 0, 304, new DateTime(2024, 5, 15));
                 Estimate(37003, 37004, "1", new DateTime(2024, 12, 20), 50000, 505, new DateTime(2024, 12, 26));
-                Db.Exec("INSERT INTO tsbficEntrustPara (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, ContractDate, ContractMoney, ContractBDate, ContractEDate, PlanBDate) VALUES (113, 37003, 1, 1, 1, @p0, 180000, @p1, @p2, @p0)",
+                Db.Exec("INSERT INTO tsbficEntrustPara (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, ContractDate, ContractMoney, ContractBDate, ContractEDate, PlanBDate, PlanEDate) VALUES (113, 37003, 1, 1, 1, @p0, 180000, @p1, @p2, @p0, @p2)",
                         new DateTime(2024, 2, 1), new DateTime(2024, 2, 5), new DateTime(2024, 11, 30));
 
                 Pay(37004, 37005, new DateTime(2024, 5, 20), 30000, 0, 0, 305, new DateTime(2024, 5, 22));
@@ -222,7 +222,7 @@ namespace BackEnd.CsTests
             Assert.Equal("Q37003|青年組|研究社|青年政策研究|281委辦費|林教授|臺北市", string.Join("|", new[] { "動支編號", "組室別", "接受委託單位或個人名稱", "委託辦理事項", "用途別", "主持人", "縣市別" }.Select(x => c[x] + "")));
             Assert.Equal(180000m, Dec(c["合約金額"]));
             Assert.Equal("113/05/15\r\n113/12/26|304\r\n505", c["傳票日期"] + "|" + c["傳票號碼"]);
-            Assert.Equal("113/02/01|113/02/05|113/11/30|1130201\r\n1130201", c["訂約日期"] + "|" + c["完成時間_預訂"] + "|" + c["完成時間_實際"] + "|" + c["計畫執行期間"]);
+            Assert.Equal("113/02/01|113/02/05|113/11/30|1130201\r\n1131130", c["訂約日期"] + "|" + c["完成時間_預訂"] + "|" + c["完成時間_實際"] + "|" + c["計畫執行期間"]);
         }
 
         [Fact]
@@ -308,7 +308,7 @@ namespace BackEnd.CsTests
             Assert.Equal(new[] { "青年發展", "青年培力", "2.社區參與", "" }, rows.Select(r => r["計畫名稱"] + "").ToArray());
             Assert.All(rows, r => Assert.Equal(100000m, Dec(r["金額"])));
             DataRow c = rows[3];
-            Assert.Equal("Q37003|研究社|青年政策研究|281委辦費|林教授|180000|2024/02/01|1130201-1130201", string.Join("|", new[] { "動支編號", "接受委託單位或個人名稱", "委託辦理事項", "用途別", "主持人" }.Select(x => c[x] + "")) + "|" + Amt(c["合約金額"]) + "|" + c["訂約日期"] + "|" + c["計畫執行期間"]);
+            Assert.Equal("Q37003|研究社|青年政策研究|281委辦費|林教授|180000|2024/02/01|1130201-1131130", string.Join("|", new[] { "動支編號", "接受委託單位或個人名稱", "委託辦理事項", "用途別", "主持人" }.Select(x => c[x] + "")) + "|" + Amt(c["合約金額"]) + "|" + c["訂約日期"] + "|" + c["計畫執行期間"]);
 
             search["briraViaName"] = "不存在";
             Assert.DoesNotContain(report.SelectData(search, 113).Rows.Cast<DataRow>(), r => r["動支編號"] + "" == "Q37003");
