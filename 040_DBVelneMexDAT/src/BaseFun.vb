@@ -393,13 +393,11 @@ Public Class BaseFun
 
         SQLstr &= " ,   M.acmMemo, M.acmPayName  "
         SQLstr &= " FROM actVisa V "
-        ' In this branch the root main record, and with it the date range, is joined only when
-        ' a date is given.
-        If SDate <> Nothing OrElse EDate <> Nothing Then
-            SQLstr &= " JOIN ActMain M ON M.acmYear=V.acmYear AND M.acmNo=V.acmNo" & vbCrLf
-            If SDate <> Nothing Then SQLstr &= "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate " & vbCrLf
-            If EDate <> Nothing Then SQLstr &= "AND  (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate " & vbCrLf
-        End If
+        ' The root main record is joined on every call; the date range joins it only when a
+        ' date is given.
+        SQLstr &= " JOIN ActMain M ON M.acmYear=V.acmYear AND M.acmNo=V.acmNo" & vbCrLf
+        If SDate <> Nothing Then SQLstr &= "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate " & vbCrLf
+        If EDate <> Nothing Then SQLstr &= "AND  (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate " & vbCrLf
         ' The department filters that follow start with And and need this WHERE.
         If acmYear > 0 Then
             SQLstr &= " WHERE V.acmYear=@acmYear "

@@ -127,6 +127,24 @@ Public Class BaseFunTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PayDetailTableWithoutDatesTakesMemoAndPayeeFromEachLevel()
+        VisaChain(40031, "0452")
+        Db.Exec("UPDATE actMain SET acmMemo = N'M40031', acmPayName = N'N-M' WHERE acmYear = 113 AND acmNo = 40031")
+        Db.Exec("UPDATE actMain1 SET acmMemo = N'M1-40031', acmPayName = N'N-M1' WHERE acmYear = 113 AND acmNo = 40031")
+        Db.Exec("UPDATE actPay SET acpMemo = N'P40031', acpPayName = N'N-P' WHERE acmYear = 113 AND acmNo = 40031")
+
+        Using cn As SqlConnection = Db.Connection()
+            ' No dates: every payment and visa of the year, whatever its date.
+            Dim name As String = BaseFun.CreatePayDetailTmpDTV1(Nothing, Nothing, 113, TmpTableName:="##PD40D", Conn:=cn)
+
+            Assert.StartsWith("##PD40D_", name)
+            Dim dt As DataTable = Query("SELECT * FROM [" & name & "] WHERE acmNo = 40031 ORDER BY acvMoney_Kind DESC", New Dictionary(Of String, Object))
+            ' The payment with its header's memo and payee, the level-1 and root remainders with their main records'.
+            Assert.Equal({"11:250:P40031:N-P", "2:350:M1-40031:N-M1", "1:400:M40031:N-M"}, Rows(dt, "acvMoney_Kind", "acvMoney", "acmMemo", "acmPayName").Select(Function(s) s.Replace(".0000", "")).ToArray())
+        End Using
+    End Sub
+
     ' ---------- 5. query-string snapshot ----------
 
     <Fact>
