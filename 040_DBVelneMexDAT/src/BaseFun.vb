@@ -393,8 +393,8 @@ Public Class BaseFun
 
         SQLstr &= " ,   M.acmMemo, M.acmPayName  "
         SQLstr &= " FROM actVisa V "
-        ' The root main record is joined on every call; the date range joins it only when a
-        ' date is given.
+        ' The root main record is joined on every call; the date range is added to the join
+        ' only when a date is given.
         SQLstr &= " JOIN ActMain M ON M.acmYear=V.acmYear AND M.acmNo=V.acmNo" & vbCrLf
         If SDate <> Nothing Then SQLstr &= "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate " & vbCrLf
         If EDate <> Nothing Then SQLstr &= "AND  (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate " & vbCrLf
