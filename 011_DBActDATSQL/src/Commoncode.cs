@@ -13,7 +13,9 @@ namespace DB.Act.DAT.SQL
 		/// These static fields are overwritten on each call, so no method depends on a value left
 		/// by another.
 		/// </summary>
+		[System.ThreadStatic]
 		private static string gSql = "";
+		[System.ThreadStatic]
 		private static SqlCommand gCmd = null;
         /// <summary>
         /// Every DataTable returned is named after this class.
