@@ -5,7 +5,9 @@ namespace DB.Act.DAT.SQL
     /// </summary>
     public class PayStage
     {
+        [System.ThreadStatic]
         private static string gSql = "";
+        [System.ThreadStatic]
         private static System.Data.SqlClient.SqlCommand gCmd = null;
         private static string gDbName = typeof(PayStage).Name;
         private static string SelectBaseSQL(string pSELECT, string pWHERE, string pORDER)
