@@ -10,10 +10,13 @@ namespace DB.Act.DAT.SQL
     public class RptGen
     {
         /// <summary>
-        /// These fields are shared by every method. Each call overwrites them before it runs, so
-        /// the table a call returns comes from the command that same call built.
+        /// The query and command fields are kept per thread and reused by every method. Each call
+        /// overwrites them before it runs, so the table a call returns comes from the command that
+        /// same call built.
         /// </summary>
+        [ThreadStatic]
         static private string gSql = "";
+        [ThreadStatic]
         static private SqlCommand gCmd = null;
         static private string gDbName = typeof(RptGen).Name;
 
