@@ -74,21 +74,21 @@ namespace DB.Act.DAT.SQL
             paramList.Add(GetFuncParaSql(typeof(Int32), pacpPayYear));
             paramList.Add(GetFuncParaSql(typeof(Int32), pacpPayNo));
 
-            gSql = @"
+            string sql = @"
 SELECT * FROM dbo.fn_GetActSourPayDT(@acmWordNum, "
                 + String.Join(", ", paramList.ToArray())
                 +@")
 ";
-            return DataBaseExt.SelectExtension(gSql, pSELECT, pWHERE, pORDER);
+            return DataBaseExt.SelectExtension(sql, pSELECT, pWHERE, pORDER);
         }
 
         static public DataTable fn_GetActSourPayDTData(string pSELECT, string pWHERE, string pORDER
             , object pacmWordNum, object pacmNo1, object pacmNo2, object pacpPayYear, object pacpPayNo)
         {
-            gCmd = new SqlCommand();
-            gCmd.CommandText = fn_GetActSourPayDTSQL(pSELECT, pWHERE, pORDER, pacmWordNum, pacmNo1, pacmNo2, pacpPayYear, pacpPayNo);
-            DataBaseExt.SetParameter(gCmd, "acmWordNum", pacmWordNum);
-            DataTable dt = MyDBTools.DBSQLTool.GetDBTable(ref gCmd);
+            SqlCommand cmd = new SqlCommand();
+            cmd.CommandText = fn_GetActSourPayDTSQL(pSELECT, pWHERE, pORDER, pacmWordNum, pacmNo1, pacmNo2, pacpPayYear, pacpPayNo);
+            DataBaseExt.SetParameter(cmd, "acmWordNum", pacmWordNum);
+            DataTable dt = MyDBTools.DBSQLTool.GetDBTable(ref cmd);
             dt.TableName = "ActSourPay";
             return dt;
         }
