@@ -42,8 +42,7 @@ SELECT TOP 100 PERCENT *
         public static SqlCommand SelectCmd(string pSELECT, string pWHERE, string pORDER
             , object pacmYear, object pacpFeeNo, string pConnectionString)
         {
-            // A new command on each call, but it is stored in the static gCmd, so concurrent
-            // callers on different threads share that field.
+            // A new command on each call, stored in the static gCmd, which is kept per thread.
             gCmd = new SqlCommand();
             // With no connection string the command has no connection, and opening one is left to
             // whatever runs it.

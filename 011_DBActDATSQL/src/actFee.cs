@@ -9,9 +9,11 @@ namespace DB.Act.DAT.SQL
     public partial class actFee
     {
         /// <summary>暫存SQL字串</summary>
+        [System.ThreadStatic]
         private static string gSql = "";
 
         /// <summary>暫存SqlCommand</summary>
+        [System.ThreadStatic]
         private static SqlCommand gCmd = null;
 
         /// <summary>暫存DataTable名稱</summary>
