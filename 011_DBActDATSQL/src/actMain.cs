@@ -13,7 +13,9 @@ namespace DB.Act.DAT.SQL
     /// </summary>
     public class MainStage
     {
+        [ThreadStatic]
         private static string gSql = "";
+        [ThreadStatic]
         private static SqlCommand gCmd = null;
         private static string gDbName = typeof(MainStage).Name;
 
@@ -264,7 +266,9 @@ LEFT JOIN (dbo.actMain M_R2 JOIN dbo.actVisa V_R2 ON V_R2.acmYear = M_R2.acmYear
     /// </summary>
     public class RptCash
     {
+        [ThreadStatic]
         private static string gSql = "";
+        [ThreadStatic]
         private static SqlCommand gCmd = null;
         private static string gDbName = typeof(RptCash).Name;
 
