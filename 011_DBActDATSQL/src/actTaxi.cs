@@ -5,17 +5,19 @@ using System.Data.SqlClient;
 namespace DB.Act.DAT.SQL
 {
     /// <summary>
-    /// Static data access for the actTaxi table. Every method writes the shared static gSql and
-    /// gCmd fields, so two threads calling into this class at once can overwrite each other's SQL
-    /// text or command.
+    /// Static data access for the actTaxi table. Every method writes the static gSql and gCmd
+    /// fields, which are kept per thread, so each thread calling into this class works with its
+    /// own SQL text and command.
     /// </summary>
     public class actTaxi
     {
         /// <summary>
-        /// Holds the SQL text most recently built by any method of this class. It is overwritten on
-        /// each call and has no meaning between calls.
+        /// Holds the SQL text most recently built by any method of this class on the current
+        /// thread. It is overwritten on each call and has no meaning between calls.
         /// </summary>
+        [ThreadStatic]
         static string gSql = "";
+        [ThreadStatic]
         static SqlCommand gCmd = null;
         /// <summary>
         /// Every returned DataTable is named after this class, so callers see "actTaxi" as the
