@@ -5,12 +5,14 @@ using System.Data.SqlClient;
 namespace DB.Act.DAT.SQL
 {
     /// <summary>
-    /// Static data access for codActKidOutlayCode. It shares the same static gSql and gCmd fields,
-    /// with the same thread-safety caveat as actTaxi.
+    /// Static data access for codActKidOutlayCode. Its static gSql and gCmd fields are kept
+    /// per thread, so concurrent callers do not share them.
     /// </summary>
     public class codActKidOutlayCode
     {
+        [ThreadStatic]
         static string gSql = "";
+        [ThreadStatic]
         static SqlCommand gCmd = null;
         static string gDbName = typeof(codActKidOutlayCode).Name;
 
