@@ -5,12 +5,14 @@ using System.Data.SqlClient;
 namespace DB.Act.DAT.SQL
 {
     /// <summary>
-    /// Static data access for codOutlayCode. It uses the same shared static gSql and gCmd, and it
+    /// Static data access for codOutlayCode. It uses per-thread static gSql and gCmd, and it
     /// adds a query for the parent levels of an outlay code.
     /// </summary>
     public class codOutlayCode
     {
+        [ThreadStatic]
         static string gSql = "";
+        [ThreadStatic]
         static SqlCommand gCmd = null;
         static string gDbName = typeof(codOutlayCode).Name;
 
