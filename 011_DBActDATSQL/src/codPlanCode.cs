@@ -13,7 +13,9 @@ namespace DB.Act.DAT.SQL
     /// </summary>
     public class codPlanCode
     {
+        [ThreadStatic]
         static string gSql = "";
+        [ThreadStatic]
         static SqlCommand gCmd = null;
         static string gDbName = typeof(codPlanCode).Name;
         #region ★取select.
