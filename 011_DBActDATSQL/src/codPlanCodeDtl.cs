@@ -14,8 +14,8 @@ namespace DB.Act.DAT.SQL
     /// </summary>
     public class codPlanCodeDtl
     {
-        static string gSql = "";
-        static SqlCommand gCmd = null;
+        [ThreadStatic] static string gSql;
+        [ThreadStatic] static SqlCommand gCmd;
         static string gDbName = typeof(codPlanCodeDtl).Name;
         #region ★取select.
         /// <summary>
