@@ -10,10 +10,12 @@ namespace DB.Act.DAT.SQL
 	public class codPlanCodePN
 	{
 		/// <summary>
-		/// These fields are shared by every caller of the class, so each method reassigns them
+		/// These fields are kept per thread, and each method reassigns them
 		/// before use instead of relying on an earlier value.
 		/// </summary>
+		[System.ThreadStatic]
 		private static string gSql = "";
+		[System.ThreadStatic]
 		private static SqlCommand gCmd = null;
         /// <summary>
         /// Every returned DataTable is named after this class, which matches the table name used in
