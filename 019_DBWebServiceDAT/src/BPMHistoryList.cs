@@ -45,7 +45,7 @@ VALUES
                         value_final = "'" + value.Replace("'", "''") + "'" + Environment.NewLine;
                     else if (item.DataType == typeof(DateTime))
                     {
-                        value_final = "'" + Convert.ToDateTime(tmpRow[item]).ToString("yyyy/MM/dd HH:mm:ss") + "'" + Environment.NewLine;
+                        value_final = Convert.IsDBNull(tmpRow[item]) ? "" : "'" + Convert.ToDateTime(tmpRow[item]).ToString("yyyy/MM/dd HH:mm:ss") + "'" + Environment.NewLine;
 
                     }
                     else if (item.DataType == typeof(int) || item.DataType == typeof(Int16) || item.DataType == typeof(Int64))
@@ -184,7 +184,7 @@ VALUES
             if (item.DataType == typeof(string))
                 return value;
             if (item.DataType == typeof(DateTime))
-                return Convert.ToDateTime(rawValue);
+                return Convert.IsDBNull(rawValue) ? (object)DBNull.Value : Convert.ToDateTime(rawValue);
             if (item.DataType == typeof(int) || item.DataType == typeof(Int16) || item.DataType == typeof(Int64))
                 return StrFun.atoi(value);
             if (item.DataType == typeof(decimal))
@@ -261,6 +261,8 @@ VALUES
 
         }
 
+        private static readonly object _LogFileLock = new object();
+
         private static void WriteFile(string pContent)
         {
             // The log path comes from the SQLLogFile app setting. Inside a web request it is
@@ -268,13 +270,15 @@ VALUES
             string _FilePath = ConfigurationManager.AppSettings["SQLLogFile"];
 
             string _FilePath2 = _FilePath;
-            if (HttpContext.Current != null)
+            if (HttpContext.Current != null && !string.IsNullOrEmpty(_FilePath))
             {
                 _FilePath2 = HttpContext.Current.Server.MapPath(_FilePath);
             }
             // With no path configured, nothing is logged.
             if (!string.IsNullOrEmpty(_FilePath2))
             {
+                lock (_LogFileLock)
+                {
                 if (File.Exists(_FilePath2))
                 {
                     FileInfo tmpFileInfo = new FileInfo(_FilePath2);
@@ -288,6 +292,7 @@ VALUES
 
 
                 File.AppendAllText(_FilePath2, pContent);
+                }
 
             }
 

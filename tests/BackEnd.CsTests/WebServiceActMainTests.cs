@@ -182,6 +182,11 @@ namespace BackEnd.CsTests
             Assert.Equal(7.25m, Convert.ToDecimal(Value("SELECT acvMoney FROM actVisa1 WHERE acmYear = 113 AND acmNo = 19007 AND acmNo1 = 2")));
             Assert.Equal(new DateTime(2024, 7, 3, 9, 0, 0), Value("SELECT acvFinalDate FROM actVisa1 WHERE acmYear = 113 AND acmNo = 19007 AND acmNo1 = 2"));
             Assert.Equal(0, new BPMHistoryList().InsertData("actVisa1", VisaLines(), ""));
+
+            // A row without a date gets a NULL date, as parameters and as literal text.
+            Assert.Equal(1, new BPMHistoryList().InsertData("actVisa1", VisaLines(new object[] { (short)113, 19007, (short)3, (short)1, (short)1, 1m, "無日期", DBNull.Value }), ""));
+            Db.Exec(BPMHistoryList.GetInsetStringFromDataTable("actVisa1", VisaLines(new object[] { (short)113, 19007, (short)4, (short)1, (short)1, 1m, "無日期", DBNull.Value })));
+            Assert.Equal(2, Convert.ToInt32(Value("SELECT COUNT(*) FROM actVisa1 WHERE acmYear = 113 AND acmNo = 19007 AND acmNo1 IN (3, 4) AND acvFinalDate IS NULL")));
         }
 
         [Fact]
