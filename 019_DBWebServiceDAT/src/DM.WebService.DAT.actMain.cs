@@ -723,6 +723,8 @@ AND acmNo1=@acmNo1 ";
             }
         }
 
+        private static readonly object sqlLogLock = new object();
+
         /// <summary>
         /// 寫入SQLLog
         /// </summary>
@@ -736,7 +738,7 @@ AND acmNo1=@acmNo1 ";
             string aspxFilePath = tmpLogFilePath;
 
             //取得 Http 目錄路徑
-            if (System.Web.HttpContext.Current != null)
+            if (System.Web.HttpContext.Current != null && !string.IsNullOrEmpty(tmpLogFilePath))
             {
                 // During a web request the setting is treated as a virtual path and mapped to
                 // disk. Outside a request it is used as given.
@@ -744,6 +746,7 @@ AND acmNo1=@acmNo1 ";
             }
 
             if (!string.IsNullOrEmpty(aspxFilePath))
+            lock (sqlLogLock)
             {
 
                 if (File.Exists(aspxFilePath))
