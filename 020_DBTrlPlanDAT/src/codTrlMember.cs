@@ -16,12 +16,12 @@ namespace DB.TrlPlan.DAT
                                                 string parcodTrlUser =null,
                                               SqlCommand parSqlCm = null, SqlTransaction parTrans=null, SqlConnection parCn = null)
         {
-            // The command, transaction and connection parameters are not used; the query always
-            // runs on its own connection outside any caller transaction.
+            // The transaction and connection parameters are passed through so the query
+            // runs on the caller's connection and inside its transaction when given.
             string Sql = codTrlMember.GetTrlMemberSql(parcodCodeVer, parplnTrlAppCode, parcodTrlUser);
 
-            SqlTransaction Trans = null;
-            SqlConnection Cn = null;
+            SqlTransaction Trans = parTrans;
+            SqlConnection Cn = parCn;
 
             return MsDbFun.GetDbTable(Sql, null, ref Cn, ref Trans);
         }
