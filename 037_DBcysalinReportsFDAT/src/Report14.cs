@@ -50,7 +50,7 @@ from
 			--預付費用賸餘款繳回=預控系統的預付費用賸餘款繳回金額
 			isnull(D.預撥繳回金額合計,0) as 預付費用賸餘款繳回,
 			--預付費用沖銷情形_餘額=預付費用金額-預付費用沖銷金額-預付費用賸餘款繳回
-			convert(decimal, isnull(D.預付餘額,0)-isnull(D.沖抵預付金額合計,0)) as 預付費用沖銷情形_餘額,
+			convert(decimal, isnull(D.預付餘額,0)-isnull(D.預撥繳回金額合計,0)) as 預付費用沖銷情形_餘額,
 			--應付未付金額=應付費用估列明細表的應付未付費用
 			convert(decimal, isnull(E.估列金額,0)-isnull(D.沖抵估列金額合計,0)-isnull(D.預付餘額,0)) as 應付未付金額,
 			--支出金額=核銷金額(不含沖預付金額)
@@ -60,7 +60,7 @@ from
 			--餘額=應付未付金額-支出金額-應付費用高估
 			convert(decimal, isnull(E.估列金額,0)-isnull(D.沖抵估列金額合計,0)-isnull(D.實支合計,0)-isnull(F.估列高估沖銷金額,0)) as 應付未付沖銷情形_餘額,
 			--估列應付費用餘額=估列應付費用金額-預付費用沖銷情形/餘額-應付未付沖銷情形/餘額
-			convert(decimal, isnull(E.估列金額,0)-isnull(D.沖抵估列金額合計,0)-(isnull(D.預付餘額,0)-isnull(D.沖抵預付金額合計,0))
+			convert(decimal, isnull(E.估列金額,0)-isnull(D.沖抵估列金額合計,0)-(isnull(D.預付餘額,0)-isnull(D.預撥繳回金額合計,0))
 							-(isnull(E.估列金額,0)-isnull(D.沖抵估列金額合計,0)-isnull(D.實支合計,0)-isnull(F.估列高估沖銷金額,0))
 			) as 估列應付費用餘額,
 			C.plnPlanCode
