@@ -61,6 +61,21 @@ namespace BackEnd.CsTests
         }
 
         [Fact]
+        public void AKeyIsLookedUpInTheCallersTransactionAndLeavesItOpen()
+        {
+            using (SqlConnection open = Db.Connection())
+            {
+                open.Open();
+                SqlConnection cn = open; SqlTransaction tr = open.BeginTransaction(); SqlCommand cm = null; ParameterCollection pc = null;
+                CodLocalAuditName.InsertData("47031", "審計三室", "2024/01/02", "0", null, null, null, ref cm, ref cn, ref tr);
+                cm = null;
+                Assert.Single(CodLocalAuditName.GetPrimaryKeyDataDT("47031", null, null, null, ref pc, ref cm, ref cn, ref tr).Rows);
+                tr.Rollback();
+            }
+            Assert.Empty(Select("47031").Rows);
+        }
+
+        [Fact]
         public void TheNextCodeIsTheHighestCodePlusOne()
         {
             Db.Exec("INSERT INTO codLocalAuditName (laCode, laName) VALUES ('47009', N'甲'), ('47010', N'乙')");
@@ -71,10 +86,14 @@ namespace BackEnd.CsTests
                 // With a code given, the maximum is taken over that code alone.
                 cm = null; cn = null; tr = null;
                 Assert.Equal("47010", CodLocalAuditName.GetNewPKCode("47009", ref cm, ref cn, ref tr));
+                // Codes of digits are compared as numbers, so "9" is not above "47010".
+                Db.Exec("INSERT INTO codLocalAuditName (laCode, laName) VALUES ('9', N'丙')");
+                cm = null; cn = null; tr = null;
+                Assert.Equal("47011", CodLocalAuditName.GetNewPKCode(null, ref cm, ref cn, ref tr));
             }
             finally
             {
-                Db.Exec("DELETE FROM codLocalAuditName WHERE laCode IN ('47009', '47010')");
+                Db.Exec("DELETE FROM codLocalAuditName WHERE laCode IN ('47009', '47010', '9')");
             }
         }
 

@@ -368,6 +368,7 @@ namespace DAL
             // Only the key column is selected, so the result says whether a row with that code
             // exists.
             string sqlSelect = " Select laCode";
+            bool autoCloseCn = DBSQLTool.CheckConnection(ref parSqlCn, ref parSqlTrans, ref parSqlCm);
             try
             {              
                 parSqlCm = DBSQLTool.CreateSqlCommand(GetSelectSql(parLaCode, sqlSelect, parWhereTxt, parOrderTxt), retParams, ref parSqlCm, ref parSqlCn, ref parSqlTrans);    
@@ -381,8 +382,11 @@ namespace DAL
             }
             finally
             {                    
-                // This closes parSqlCn in every case, including a connection the caller passed in.
-                DBSQLTool.CloseCn(ref parSqlCn);
+                // This closes parSqlCn only when it was opened here, never a connection the caller passed in.
+                if (autoCloseCn != false)
+                {
+                    DBSQLTool.CloseCn(ref parSqlCn, ref parSqlTrans, ref parSqlCm);
+                }
             }
         }
 
@@ -423,9 +427,9 @@ namespace DAL
             
 
             string sqlSelect = string.Empty;
-            // The maximum is taken as a string, so the ordering is by text. For example, "9" sorts
-            // above "10".
-            sqlSelect = " Select Max(laCode) As laCode";
+            // Digit-only codes are compared as numbers, so "10" sorts above "9". When there are no
+            // such codes, the maximum is taken as a string.
+            sqlSelect = " Select Coalesce(Convert(varchar(20), Max(Case When laCode Not Like '%[^0-9]%' Then Convert(bigint, laCode) End)), Max(laCode)) As laCode";
             try
             {
                 string maxPK = string.Empty;
@@ -476,15 +480,15 @@ namespace DAL
         public static DataTable GetSelectDTForDDL(string parLaCode, string parSelectTxt, string parWhereTxt, string parOrderTxt,
                                         ref DBBaseTool.ParameterCollection parParams, ref SqlCommand parSqlCm, ref SqlConnection parSqlCn, ref SqlTransaction parSqlTrans)
         {
-            DBBaseTool.ParameterCollection retParams = null;
+            DBBaseTool.ParameterCollection retParams = parParams;
 
             //sqlSelect:最主要之index欄位在DDL則將其前置寫入，DDL在進行selectValue時將其set來源    
             string sqlSelect = string.Empty;
             sqlSelect = " Select LTrim(" + TableColName.laCode + ") As DataCode, " + TableColName.laName;
             try
             {
-                // Passing null makes GetSelectDT build a new parameter collection, so the caller's
-                // parParams is not used here.
+                // The caller's parParams is passed on, so the where clause may use its parameters.
+                // When it is null, GetSelectDT builds a new parameter collection.
                 return GetSelectDT(parLaCode, sqlSelect, parWhereTxt, parOrderTxt, ref retParams, ref parSqlCm, ref parSqlCn, ref parSqlTrans);
             }
             catch (Exception ex)
