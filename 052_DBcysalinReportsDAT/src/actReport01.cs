@@ -313,13 +313,16 @@ WHERE
             paramtsbEDate.ParameterName = "@cysalinEDate";
             paramtsbEDate.Value = tmpEDate;
 
-            // When Type is missing or not 1-3, these three parameters have no value assigned.
+            // When Type is missing or not 1-3, these three parameters are sent as NULL.
             SqlParameter parm4 = new SqlParameter();
             parm4.ParameterName = "@IsDecide";
+            parm4.Value = DBNull.Value;
             SqlParameter parm5 = new SqlParameter();
             parm5.ParameterName = "@notClose";
+            parm5.Value = DBNull.Value;
             SqlParameter parm6 = new SqlParameter();
             parm6.ParameterName = "@IsPrePay";
+            parm6.Value = DBNull.Value;
 
             // 查詢條件
             string tmpKey = "";
