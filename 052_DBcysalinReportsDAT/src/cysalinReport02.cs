@@ -678,7 +678,7 @@ from
 	) H
 	on G.OutlayCode=H.oulOutlayCode and G.codCodeVer=H.cysalinOutlayYear
 	where 
-	(G.codCodeVer=@cysalinYear and briraViaRoleName is not null)
+	(G.codCodeVer<@cysalinYear and briraViaRoleName is not null)
 ) AL
 inner join 
 (

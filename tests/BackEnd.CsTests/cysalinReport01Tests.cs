@@ -240,6 +240,28 @@ namespace BackEnd.CsTests
         }
 
         [Fact]
+        public void ASubsidyCarriedOverFromAnEarlierOutlayYearIsListedUnderThatYear()
+        {
+            MakeGrantRows();
+            // C52041 of year 116 spends the outlay year 115: 15000 paid in cash on 2027/05/05.
+            Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('115', '35201', 4, N'政策研究')");
+            Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES ('115', '04372', N'對團體之補助')");
+            Db.Exec("INSERT INTO codSubsidyCatName (codCodeVer, SubCatCode, SubCatLevel, SubCatName, SubStopFlag) VALUES ('115', 'S52', 1, N'對民間團體之補助', '0')");
+            Db.Exec("INSERT INTO codSubsidyOutlay (codCodeVer, OutlayCode, SubCatCode) VALUES ('115', '04372', 'S52'), ('116', '04372', 'S52')");
+            Db.Exec("INSERT INTO cysalinApply (cysalinYear, cysalinApplyNo, cysalinApplyWordNum, cysalinTrustSubsidyName, cysalinPlanCode, cysalinBgtYear) VALUES (116, 52041, 'C52041', N'延續補助', '35201', 115)");
+            Db.Exec("INSERT INTO cysalinApplyDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinBgtYear, cysalinOutlayYear, cysalinPlanCode) VALUES (116, 52041, 1, 115, 115, '35201')");
+            Db.Exec("INSERT INTO cysalinDecide (cysalinYear, cysalinApplyNo, cysalinDecideNo, cysalinPassFlag, cysalinDecideDate, cysalinWorkUnitNo, cysalinWorkUserNo) VALUES (116, 52041, 1, '1', '2027/02/01', 'D52', 'U52')");
+            Db.Exec("INSERT INTO cysalinDecideDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, briraViaNo, briraViaName, cysalinBgtDepCode, cysalinBgtYear, cysalinOutlayYear, cysalinOutlayCode, cysalinPlanCode, cysalinCaseKind, cysalinMoney) " +
+                    "VALUES (116, 52041, 1, 1, 1, 52031, N'社區協會', 'D52B', 115, 115, '04372', '35201', '1', 20000)");
+            Db.Exec("INSERT INTO cysalinPay (cysalinYear, cysalinApplyNo, cysalinDecideNo, cysalinPayYear, cysalinPayNo, cysalinPassFlag, cysalinMarkDate) VALUES (116, 52041, 1, 116, 52041, '1', '2027/05/01')");
+            Db.Exec("INSERT INTO cysalinPayDtl (cysalinYear, cysalinApplyNo, cysalinApplySeq, cysalinDecideNo, cysalinDecideSeq, cysalinPayYear, cysalinPayNo, cysalinMoney, cysalinEstimateMoney, cysalinPreMoney, cysalinCash, cysalinExchNo, cysalinExchPassDate) " +
+                    "VALUES (116, 52041, 1, 1, 1, 116, 52041, 15000, 0, 0, 15000, 52041, '2027/05/05')");
+
+            DataRow r = new cysalinReport02().SelectData(new Dictionary<string, string> { { "cysalinIsAudit", "0" } }, 116, "2027/01/01", "2027/12/31", "1", "3").Rows.Cast<DataRow>().Single(x => x["動支編號"] + "" == "C52041");
+            Assert.Equal("115|對民間團體之補助|社區協會|20000|15000", r["年度"] + "|" + r["SubCatName"] + "|" + r["受補捐獎助單位名稱"] + "|" + Amt(r["預算數"]) + "|" + Amt(r["cysalinCashTot"]));
+        }
+
+        [Fact]
         public void TheQuarterlyGrantReportGivesTheQuarterAndTheYearToDate()
         {
             MakeGrantRows();
