@@ -112,7 +112,7 @@ WHERE B.累計核撥金額 > 0 AND B.累計核撥金額 IS NOT NULL
             if (pSearchValue.ContainsKey("cysalinEDate"))
             {
                 string tmpStr = pSearchValue["cysalinEDate"];
-                DateTime.TryParse(tmpStr, out tmptsbEDate);
+                if (!DateTime.TryParse(tmpStr, out tmptsbEDate)) tmptsbEDate = DateTime.Now;
             }
             String tmpWHERE = GetSearchFilterSQL(pSearchValue);
             // Rows are sorted by category first, so all 補助 rows appear together before or after

@@ -308,6 +308,8 @@ namespace BackEnd.CsTests
             Assert.Equal(new[] { "52021|委辦|研究學會|青年政策委託研究|120000", "52031|補助|社區協會|社區營造補助|40000" }, audit(null));
             Assert.Equal(new[] { "52021|委辦|研究學會|青年政策委託研究|100000", "52031|補助|社區協會|社區營造補助|10000" }, audit("2025/04/30"));
             Assert.Equal(new[] { "52021|委辦|研究學會|青年政策委託研究|100000" }, audit("2025/03/31"));
+            // A blank cut-off is today, as with none.
+            Assert.Equal(audit(null), audit(""));
         }
 
         [Fact]
