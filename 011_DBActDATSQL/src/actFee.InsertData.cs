@@ -40,8 +40,7 @@ VALUES
         /// <returns></returns>
         public static int InsertData(DataRow pDr, string pConnectionString)
         {
-            // The command goes into the static gCmd, which other calls on this class also
-            // overwrite.
+            // The command goes into the static gCmd, which is kept per thread.
             gCmd = new SqlCommand();
             if (!string.IsNullOrEmpty(pConnectionString))
             {

@@ -44,8 +44,8 @@ SELECT TOP 100 PERCENT
         public static SqlCommand SelectExtCmd(string pSELECT, string pWHERE, string pORDER
             , object pacmYear, object pacpFeeNo, string pConnectionString)
         {
-            // Shares the static gCmd with the plain select, so a call to either one replaces the
-            // other's command.
+            // Shares the static gCmd, kept per thread, with the plain select, so a call to either
+            // one replaces the other's command.
             gCmd = new SqlCommand();
             if (!string.IsNullOrEmpty(pConnectionString))
             {

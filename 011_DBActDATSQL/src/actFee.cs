@@ -25,9 +25,11 @@ namespace DB.Act.DAT.SQL
     public partial class actMeetingMeal
     {
         /// <summary>暫存SQL字串</summary>
+        [System.ThreadStatic]
         private static string gSql = "";
 
         /// <summary>暫存SqlCommand</summary>
+        [System.ThreadStatic]
         private static SqlCommand gCmd = null;
 
         /// <summary>暫存DataTable名稱</summary>

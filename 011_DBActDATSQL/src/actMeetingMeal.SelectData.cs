@@ -41,7 +41,7 @@ SELECT TOP 100 PERCENT *
         public static SqlCommand SelectCmd(string pSELECT, string pWHERE, string pORDER
             , object pacmYear, object pacmNo, object pacmNo1, string pConnectionString)
         {
-            // The static gCmd is shared by all methods of actMeetingMeal.
+            // The static gCmd, kept per thread, is shared by all methods of actMeetingMeal.
             gCmd = new SqlCommand();
             if (!string.IsNullOrEmpty(pConnectionString))
             {

@@ -16,10 +16,12 @@ namespace DB.Act.DAT.SQL
     public class actPayAttPaidFrom
     {
         /// <summary>
-        /// These fields are static and shared by every call on this class. Each method overwrites
-        /// them, so the command returned by SelectCmd is replaced by the next call.
+        /// These fields are static and kept per thread. Each method overwrites them, so the
+        /// command returned by SelectCmd is replaced by the next call on the same thread.
         /// </summary>
+        [System.ThreadStatic]
         private static string gSql = "";
+        [System.ThreadStatic]
         private static SqlCommand gCmd = null;
         // MS-SQL server 不允許資料表名稱為「保留名稱」，因此需要調整。  IN 105/07/20
         // ex. [order]
@@ -425,10 +427,11 @@ SELECT TOP 100 PERCENT *
     public class actStudy
     {
         /// <summary>
-        /// These fields are static and shared by every call on this class. Each method overwrites
-        /// them.
+        /// These fields are static and kept per thread. Each method overwrites them.
         /// </summary>
+        [System.ThreadStatic]
         private static string gSql = "";
+        [System.ThreadStatic]
         private static SqlCommand gCmd = null;
         // MS-SQL server 不允許資料表名稱為「保留名稱」，因此需要調整。  IN 105/07/20
         // ex. [order]

@@ -11,7 +11,9 @@ namespace DB.Act.DAT.SQL
      {
           #region 字段定义
 
+          [System.ThreadStatic]
           private static string gSql = "";
+          [System.ThreadStatic]
           private static SqlCommand gCmd = null;
 
           private static string gDbName = typeof(codOutlayCodePN).Name;

@@ -9,7 +9,9 @@ namespace DB.Act.DAT.SQL
      {
           #region 字段定义
 
+          [System.ThreadStatic]
           private static string gSql = "";
+          [System.ThreadStatic]
           private static SqlCommand gCmd = null;
 
           private static string gDbName = typeof(codPayFactory).Name;

@@ -7,7 +7,9 @@ namespace DB.BudgetCS.DAT.SQL
 {
     public class bgtBudget
     {
+        [System.ThreadStatic]
         static string gSql = "";
+        [System.ThreadStatic]
         static SqlCommand gCmd = null;
         static string gDbName = typeof(bgtBudget).Name;
 

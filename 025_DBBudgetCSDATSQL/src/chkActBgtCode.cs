@@ -8,7 +8,9 @@ namespace DB.BudgetCS.DAT.SQL
 {
     public class chkActBgtCode
     {
+        [System.ThreadStatic]
         static string gSql = "";
+        [System.ThreadStatic]
         static SqlCommand gCmd = null;
         static string gDbName = typeof(chkActBgtCode).Name;
 
