@@ -10,9 +10,6 @@ namespace DB.Act.DAT.SQL
 {
     public class ServerFuncs
     {
-        static private string gSql = "";
-        static private SqlCommand gCmd = null;
-
         static private string GetFuncParaSql(Type pType, Object pObject)
         {
             String para = "";
