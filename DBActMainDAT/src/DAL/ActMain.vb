@@ -792,7 +792,7 @@ Public Class ActMain
 
             Dim Str As String = GetSelectSql(parAcmYear, parAcmNo, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            Dim dt As DataTable = GetDBTable(CreateSqlCommand(Str, Params))
+            Dim dt As DataTable = GetDBTable(CreateSqlCommand(Str, Params, parSqlCm, parSqlCn, parSqlTrans))
             dt.TableName = TableName
             Return dt
 
@@ -800,7 +800,7 @@ Public Class ActMain
             Throw ex
 
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
