@@ -377,9 +377,7 @@ Public Class ActVisa
         End If
 
         Try
-            ' Unlike GetMaxPKCode, the read is built from cols alone. The caller's command and
-            ' transaction are not passed to CreateSqlCommand.
-            mySqlCm = CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcvNo, parSelectTxt, parWhereTxt, parOrderTxt), cols)
+            mySqlCm = CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcvNo, parSelectTxt, parWhereTxt, parOrderTxt), cols, parSqlCm, parSqlCn, parSqlTrans)
 
             dt = GetDBTable(mySqlCm)
             dt.TableName = TableName
@@ -388,7 +386,9 @@ Public Class ActVisa
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then
+                CloseCn(parSqlCn)
+            End If
         End Try
     End Function
 
