@@ -19,7 +19,7 @@ Public Class BLLsysUserPower
 
 	Public Sub Dispose()
 		Dispose(True)
-		GC.SuppressFinalize(True)
+		GC.SuppressFinalize(Me)
 	End Sub
 
 	'NOTE: Do not change or add Overridable to these methods.
