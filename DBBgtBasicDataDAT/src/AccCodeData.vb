@@ -114,7 +114,7 @@ Public Class AccCodeData
             End If
         End If
         If Filter <> Nothing Then Wheresql += " AND " & Filter
-        strsql += " WHERE (" & Wheresql & ")"
+        strsql += " WHERE ((" & Wheresql & ")"
         If GetFlag = 2 Then
             strsql += " OR (" & Wheresql.Replace(" A.", " B.") & ")"
         ElseIf GetFlag = 1 Then
@@ -124,6 +124,7 @@ Public Class AccCodeData
                 strsql += " AND B.plnPlanCode IS NULL"
             End If
         End If
+        strsql += ")"
         If parCodeType <> Nothing Then
             If strPlanCodeType <> "" Then strsql += strPlanCodeType
         End If
@@ -435,6 +436,7 @@ Public Class AccCodeData
             End If
         End If
         If DepCode <> Nothing Then Wheresql += " AND (W.accTeaCode='' OR W.accTeaCode = '" & SqlLiteral(DepCode) & "')"
+        If TeamKind <> Nothing Then Wheresql += " AND (W.polTeamKind='' OR W.polTeamKind Like '" & SqlLiteral(TeamKind) & "')"
         If PlanCode <> Nothing Then
             If JoinCodeFlag <> Nothing AndAlso PlanCode <> Nothing AndAlso PlanCode.IndexOf(JoinCodeFlag) >= 0 Then
                 Wheresql += " AND (W.accPlanCode='' OR W.accPlanCode Like '" & SqlLiteral(PlanCode.Split(CChar(JoinCodeFlag))(1)) & "')"
@@ -443,7 +445,7 @@ Public Class AccCodeData
             End If
         End If
         If Filter <> Nothing Then Wheresql += " AND " & Filter
-        strsql += " WHERE (" & Wheresql & ")"
+        strsql += " WHERE ((" & Wheresql & ")"
         If GetFlag = 2 Then
             strsql += " OR (" & Wheresql.Replace(" A.", " B.") & ")"
         ElseIf GetFlag = 1 Then
@@ -459,6 +461,9 @@ Public Class AccCodeData
                 strsql += " AND B.accOutlayCode IS NULL"
             End If
         End If
+        strsql += ")"
+        If parWhereTxt <> Nothing Then strsql += parWhereTxt
+        If parOrderTxt <> Nothing Then strsql += " Order By " & parOrderTxt
         Return strsql
     End Function
     '--专案名称：查询费用科目代码数据表dt（费用科目代码表 codPlanCode）
@@ -468,13 +473,13 @@ Public Class AccCodeData
                                 , Optional ByVal OnlyAccPlanFlag As Boolean = False, Optional ByVal parCn As SqlConnection = Nothing, Optional ByVal parAgentNo As String = Nothing, Optional ByVal parCodeType As String = Nothing, Optional ByVal parTableName As String = "codPlanCode") As DataTable
         Dim dt As DataTable = Nothing
         If parAgentNo <> Nothing Then
-            Dim Sql As String = GetPlanFrmEstAccCodeSql(parDepCode, Nothing, Nothing, Nothing, parDate, parOulYear, Nothing, parField, parWhereTxt, CInt(parGetFlag), parFullName, parJoinFlag, parCodeType, parAgentNo, parTableName) + " ORDER BY 1"
+            Dim Sql As String = GetPlanFrmEstAccCodeSql(parDepCode, Nothing, Nothing, parLevel, parDate, parOulYear, Nothing, parField, parWhereTxt, CInt(parGetFlag), parFullName, parJoinFlag, parCodeType, parAgentNo, parTableName) + " ORDER BY " + CStr(IIf(parOrderTxt <> Nothing, parOrderTxt, "1"))
             Dim Trans As SqlTransaction = Nothing
             dt = MsDbFun.GetDbTable(Sql, Nothing, parCn, Trans, -1)
         End If
         If OnlyAccPlanFlag = False Then
             If dt Is Nothing OrElse dt.Rows.Count = 0 Then
-                Dim Sql As String = GetPlanCodeFrmCodBgtPlanSql(Nothing, parDate, parOulYear, parPlanCode, parField, parWhereTxt, CInt(parGetFlag), parFullName, parJoinFlag, parCodeType, Nothing, parTableName) + " ORDER BY 1"
+                Dim Sql As String = GetPlanCodeFrmCodBgtPlanSql(parLevel, parDate, parOulYear, parPlanCode, parField, parWhereTxt, CInt(parGetFlag), parFullName, parJoinFlag, parCodeType, Nothing, parTableName) + " ORDER BY " + CStr(IIf(parOrderTxt <> Nothing, parOrderTxt, "1"))
                 Dim Trans As SqlTransaction = Nothing
                 dt = MsDbFun.GetDbTable(Sql, Nothing, parCn, Trans, -1)
             End If
