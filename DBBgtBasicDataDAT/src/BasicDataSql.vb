@@ -44,7 +44,7 @@ Public Class BasicDataSql
         tmpSql &= " And BG.codCodeVer= " & parCodeVer & " "
 
         If parCode <> Nothing Then
-            tmpSql &= " And BG.grpCode= " & parCode & " "
+            tmpSql &= " And BG.grpCode= '" & QuoteText(parCode) & "' "
         End If
 
         If parName <> Nothing Then
@@ -121,7 +121,7 @@ Public Class BasicDataSql
         tmpSql &= " And BO.codCodeVer= " & parCodeVer & " "
 
         If parCode <> Nothing Then
-            tmpSql &= " And BO.orgCode= " & parCode & " "
+            tmpSql &= " And BO.orgCode= '" & QuoteText(parCode) & "' "
         End If
 
         If parName <> Nothing Then
@@ -717,13 +717,13 @@ Public Class BasicDataSql
         If parSelectField <> Nothing Then
             tmpSql = parSelectField
         Else
-            tmpSql = " SELECT  ageAgentNo, accTeaCode, accCodeVer, accMainCode, accPlanCode " & _
+            tmpSql = " SELECT  A.ageAgentNo, accTeaCode, accCodeVer, accMainCode, accPlanCode " & _
                      " , accWorkCode, accOutlayCode, accAccKind, accCodeKind, accCodeType  " & _
                      " , accMapMainCode, accMapPlanCode, accMapWorkCode, accCheckNo  " & _
                      " , accAliasNo, accAliasName, accCreateDate, accStopFlag, accStopDate " & _
                      " , P.plnPlanName, D.dptName " & _
                      " , (Case When IsNull(accMapPlanCode,'')<>'' " & _
-                     "Then (Select plnPlanName From " + parPlanTableName + " Where plnPlanCode=accPlanCode And codCodeVer=accCodeVer ) " & _
+                     "Then (Select plnPlanName From " + parPlanTableName + " Where plnPlanCode=accMapPlanCode And codCodeVer=accCodeVer ) " & _
                      "End ) As MapPlanName "
         End If
         tmpSql &= " FROM  estAccCode A  "
@@ -733,7 +733,7 @@ Public Class BasicDataSql
         tmpSql &= "   Where 1=1  "
 
         If parAgentNo <> "" Then
-            tmpSql = tmpSql & " And ageAgentNo ='" & QuoteText(parAgentNo) & "'"
+            tmpSql = tmpSql & " And A.ageAgentNo ='" & QuoteText(parAgentNo) & "'"
         End If
         If parTeamCode <> Nothing Then
             tmpSql = tmpSql & " And accTeaCode ='" & QuoteText(parTeamCode) & "'"
