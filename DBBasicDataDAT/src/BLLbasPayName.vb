@@ -58,7 +58,7 @@ Public Class BLLbasPayName
     ''' </summary>
     Public Sub Dispose()
         Dispose(True)
-        GC.SuppressFinalize(True)
+        GC.SuppressFinalize(Me)
     End Sub
 
     ''' <summary>
