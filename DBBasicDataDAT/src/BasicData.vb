@@ -396,6 +396,8 @@ Public Class BasicData
         If parAcmWordNum <> Nothing Then
             StrSql += " And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum)='" & SqlText(parAcmWordNum) & "'"
         End If
+        If parWhereTxt <> Nothing Then StrSql += parWhereTxt
+        If parOrderTxt <> Nothing Then StrSql += " Order By " & parOrderTxt
         Return StrSql
 
     End Function
@@ -459,7 +461,11 @@ Public Class BasicData
         Dim parYDate As String
         Dim parEMDate As String
 
-        StrSql = " SELECT 職別代碼 as RankID, 職別名稱 as RankName, 職別代號 as RankNo, 等階 as RankLevel, 建立日期 as CreateDate, 停用否 as StopFlag, 停用日期 as StopDate "
+        If parField <> Nothing Then
+            StrSql = parField
+        Else
+            StrSql = " SELECT 職別代碼 as RankID, 職別名稱 as RankName, 職別代號 as RankNo, 等階 as RankLevel, 建立日期 as CreateDate, 停用否 as StopFlag, 停用日期 as StopDate "
+        End If
         StrSql += " FROM 職別名稱 "
         StrSql += " Where 1=1 "
         If parID <> Nothing Then StrSql += " and  職別代碼 = '" & SqlText(parID) & "'"
@@ -593,6 +599,7 @@ Public Class BasicData
             Dat = BLLbasPayName.GetSelectData(Nothing, StrField, StrWhere, Nothing, Nothing, Nothing, Nothing)
             Return Dat
         Catch ex As Exception
+            Throw
         Finally
             BLLbasPayName.Dispose()
         End Try
@@ -777,6 +784,7 @@ Public Class BasicData
         If parStaffID <> Nothing Then StrSql += " And A.BWENO= '" & SqlText(parStaffID) & "' "
         If parRankID <> Nothing Then StrSql += " And A.BWAQN= '" & SqlText(parRankID) & "' "
         If parSDate <> Nothing Then StrSql += " And A.BWSDT= '" & SqlText(parSDate) & "' "
+        If parWhereTxt <> Nothing Then StrSql += parWhereTxt
 
         StrSql += " Order By "
         If parOrderTxt <> Nothing Then
