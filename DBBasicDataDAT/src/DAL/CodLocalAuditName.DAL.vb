@@ -327,12 +327,18 @@ Public Class CodLocalAuditName
                                  Optional ByRef parSqlCn As SqlConnection = Nothing, _
                                 Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
 
-        Dim _Parameters As New MyDBTools.DBBaseTool.ParameterCollection
+        Dim _Parameters As MyDBTools.DBBaseTool.ParameterCollection = parParams
+
+        If _Parameters Is Nothing Then
+            _Parameters = New MyDBTools.DBBaseTool.ParameterCollection
+        End If
+
         If parLaCode <> Nothing Then
             _Parameters.Add(DB.BasicData.DAT.DataModule.codLocalAuditName.TableDBParameter.laCode(parLaCode))
         End If
 
         Dim tmpSelectTxt As String = " Select laCode"
+        Dim tmpCloseCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
 
         Try
 
@@ -351,7 +357,9 @@ Public Class CodLocalAuditName
         Catch Ex As Exception
             Throw Ex
         Finally
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            If tmpCloseCn Then
+                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            End If
         End Try
 
 
@@ -432,7 +440,7 @@ Public Class CodLocalAuditName
 
         Dim tmpSelectTxt As String = " Select LTrim(laCode) As laCode, laName"
         Try
-            Return GetSelectDT(parLaCode, tmpSelectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parLaCode, tmpSelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
 
         Catch Ex As Exception
             Throw Ex
