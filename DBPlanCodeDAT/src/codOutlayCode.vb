@@ -236,6 +236,9 @@ Public Class codOutlayCode
         End If
         Sql = Sql & " WHERE (" & sqlExp & ")"
         If Not parWhereTxt = Nothing Then
+            If Not LCase(Left(Trim(parWhereTxt), 3)) = LCase("and") Then
+                Sql += " And "
+            End If
             Sql = Sql + parWhereTxt
         End If
 
