@@ -8,7 +8,7 @@ Public Class codPlanCodeDT
 #Region "Get DataTable"
     Public Shared Function GetPreviousPlanDT(Optional ByVal parAcmYear As Integer = Nothing, Optional ByVal parDepCode As String = Nothing, Optional ByVal TeamKind As String = Nothing, Optional ByVal OutlayCode As String = Nothing, Optional ByVal LevelStr As String = Nothing, Optional ByVal DateStr As String = Nothing, Optional ByVal oulYear As Integer = Nothing, Optional ByVal Code As String = Nothing, Optional ByVal SelectField As String = Nothing, Optional ByVal Filter As String = Nothing, Optional ByVal GetFlag As Integer = 1, Optional ByVal FullNameFlag As Boolean = False, Optional ByVal JoinCodeFlag As String = ":") As DataTable
         Dim d As DataTable
-        Dim SQLTxt As String = GetPreviousPlanCodeSQL(parAcmYear, parDepCode, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, False, ":")
+        Dim SQLTxt As String = GetPreviousPlanCodeSQL(parAcmYear, parDepCode, TeamKind, OutlayCode, LevelStr, DateStr, oulYear, Code, SelectField, Filter, GetFlag, FullNameFlag, JoinCodeFlag)
 
         d = GetDbTable(SQLTxt, Nothing)
 
@@ -150,7 +150,7 @@ Public Class codPlanCodeDT
         End If
 
         If System.Web.HttpContext.Current.Session("_actAccCodeFlag" & parTableNameExtention) Is Nothing OrElse System.Web.HttpContext.Current.Session("_actAccCodeFlag" & parTableNameExtention) > 0 Then
-            SQLTxt = GetAccPlanCodeSQL(parDepCode, Nothing, Nothing, Nothing, parDate, parOulYear, parPlanCode, parSelectTxt, parWhereTxt, parGetFlag, parFullName, parJoinFlag, System.Web.HttpContext.Current.Session("_ShowCodeStyle"), parTableName, parTableNameExtention)
+            SQLTxt = GetAccPlanCodeSQL(parDepCode, Nothing, Nothing, parLevel, parDate, parOulYear, parPlanCode, parSelectTxt, parWhereTxt, parGetFlag, parFullName, parJoinFlag, System.Web.HttpContext.Current.Session("_ShowCodeStyle"), parTableName, parTableNameExtention)
 
             If parShowAllLevel Then
                 If System.Web.HttpContext.Current.Session("_ShowCodeStyle") = "1" Then
