@@ -639,7 +639,9 @@ Namespace DAL
             Dim tmpSql As String
             Dim tmpDt As DataTable
             Dim tmpSqlCm As SqlCommand
-            tmpParams = New ParameterCollection
+            Dim IsCallerCn As Boolean = Not parSqlCn Is Nothing OrElse Not parSqlTrans Is Nothing
+            tmpParams = parParams
+            If tmpParams Is Nothing Then tmpParams = New ParameterCollection
             If parPrjYear <> Nothing Then tmpParams.Add(TableDBParameter.prjYear(parPrjYear))
             If parPrjCaseNo <> Nothing Then tmpParams.Add(TableDBParameter.prjCaseNo(parPrjCaseNo))
             tmpSql = " Select prjYear, prjCaseNo"
@@ -661,7 +663,7 @@ Namespace DAL
                 Throw ex
 
             Finally
-                CloseCn(parSqlCn)
+                If Not IsCallerCn Then CloseCn(parSqlCn)
 
             End Try
 
@@ -743,7 +745,7 @@ Namespace DAL
 
             Dim tmpSelTxt As String = " Select LTrim(prjYear) + ':' + LTrim(prjCaseNo), prjCaseNum"
             Try
-                GetSelectDTForDDL = GetSelectDT(parPrjYear, parPrjCaseNo, tmpSelTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+                GetSelectDTForDDL = GetSelectDT(parPrjYear, parPrjCaseNo, tmpSelTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
 
             Catch ex As Exception
                 Throw ex
