@@ -713,8 +713,13 @@ Namespace DAL
             Dim tmpParams As MyDBTools.DBBaseTool.ParameterCollection
             Dim tmpSelectTxt As String
             Dim tmpDT As DataTable
+            Dim tmpOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
 
-            tmpParams = New MyDBTools.DBBaseTool.ParameterCollection
+            tmpParams = parParams
+
+            If tmpParams Is Nothing Then
+                tmpParams = New MyDBTools.DBBaseTool.ParameterCollection
+            End If
 
             If parPrjYear <> Nothing Then
                 tmpParams.Add(prjYear(parPrjYear))
@@ -736,8 +741,10 @@ Namespace DAL
                 Throw ex
             Finally
                 ' Unlike GetSelectDT, this reader passes parSqlCn to CloseCn on every exit,
-                ' including a connection the caller supplied.
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                ' unless the caller supplied the connection or the transaction.
+                If tmpOwnCn Then
+                    MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                End If
             End Try
 
         End Function
