@@ -349,6 +349,7 @@ Public Class RelEntrustMemoFinal
         ' Only the two key columns are read, even though the join to the memo table still filters
         ' the rows.
         sqlColTxt = " Select PrjCaseKeys, MemoKeys"
+        Dim isOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
         Try
             Dim sqlTxt As String
             sqlTxt = GetSelectSql(parPrjCaseKeys, parMemoKeys, sqlColTxt, parWhereTxt, parOrderTxt)
@@ -361,7 +362,7 @@ Public Class RelEntrustMemoFinal
         Catch ex As Exception
             Throw ex
         Finally
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            If isOwnCn Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -432,7 +433,8 @@ Public Class RelEntrustMemoFinal
                 If IsNumeric(objVal) Then
                     objVal = CStr(CDbl(objVal) + 1)
                 Else
-                    objVal = CStr(CDbl(objVal) + 1)
+                    Dim pos As Integer = objVal.LastIndexOf(":"c)
+                    objVal = objVal.Substring(0, pos + 1) & CStr(CDbl(objVal.Substring(pos + 1)) + 1)
                 End If
             End If
             Return objVal
