@@ -271,6 +271,7 @@ Public Class RelSubSidyMemoFinal
                                                Optional ByRef parParams As MyDBTools.DBBaseTool.ParameterCollection = Nothing, Optional ByRef parSqlCm As Data.SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As Data.SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As Data.SqlClient.SqlTransaction = Nothing) As DataTable
         '參數
         Dim parmsPK As New MyDBTools.DBBaseTool.ParameterCollection
+        Dim bolNewByMe As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
 
         If parPrjCaseKeys <> Nothing Then parmsPK.Add(TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
         If parMemoKeys <> Nothing Then parmsPK.Add(TableDBParameter.MemoKeys(parMemoKeys))
@@ -282,8 +283,8 @@ Public Class RelSubSidyMemoFinal
         Catch ex As Exception
             Throw ex
         Finally
-            ' The connection is closed here even when the caller passed it in.
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            ' The connection is closed here only when the caller did not pass one in.
+            If bolNewByMe Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -310,6 +311,11 @@ Public Class RelSubSidyMemoFinal
 
 #Region "特定 Function"
 
+    Private Shared Function GetNumericMaxSql(ByVal parColName As String) As String
+        Dim strCol As String = "LTrim(RTrim(" & parColName & "))"
+        Return "Coalesce(LTrim(Max(Case When " & strCol & " <> '' And " & strCol & " Not Like '%[^0-9]%' Then Cast(" & strCol & " As Decimal(38, 0)) End)), Max(" & parColName & "))"
+    End Function
+
     '<summary>取得流水號的新代碼</summary>
     Public Shared Function GetNewPKCode(Optional ByVal parPrjCaseKeys As String = Nothing, Optional ByVal parMemoKeys As String = Nothing, Optional ByRef parSqlCm As Data.SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As Data.SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As String
         '參數
@@ -324,11 +330,11 @@ Public Class RelSubSidyMemoFinal
         ' case.
         If parPrjCaseKeys = Nothing Then
             If strSelSQL <> Nothing Then strSelSQL += ", "
-            strSelSQL += "Max(" & TableDBColName.PrjCaseKeys & ")" & " As " & TableDBColName.PrjCaseKeys
+            strSelSQL += GetNumericMaxSql(TableDBColName.PrjCaseKeys) & " As " & TableDBColName.PrjCaseKeys
         End If
         If parMemoKeys = Nothing Then
             If strSelSQL <> Nothing Then strSelSQL += ", "
-            strSelSQL += "Max(" & TableDBColName.MemoKeys & ")" & " As " & TableDBColName.MemoKeys
+            strSelSQL += GetNumericMaxSql(TableDBColName.MemoKeys) & " As " & TableDBColName.MemoKeys
         End If
 
         strSelSQL = " Select " + strSelSQL
@@ -347,7 +353,8 @@ Public Class RelSubSidyMemoFinal
                     ' "42". The sum is stored back as a string, so leading zeros are not kept.
                     strMaxCode = CDbl(strMaxCode) + 1
                 Else
-                    strMaxCode = CDbl(strMaxCode) + 1
+                    Dim intPos As Integer = strMaxCode.LastIndexOf(":"c)
+                    strMaxCode = strMaxCode.Substring(0, intPos + 1) & CStr(CDbl(strMaxCode.Substring(intPos + 1)) + 1)
                 End If
             End If
 
