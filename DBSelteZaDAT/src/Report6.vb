@@ -36,11 +36,12 @@ Public Class Report6
 
         k = 0
 
-        ' This connection serves the per-row plan lookups in the loop and is closed at 428
-        ' once the table is built.
+        ' This connection serves the per-row plan lookups in the loop and is closed in the
+        ' Finally block once the table is built or the build fails.
         Dim cn As SqlConnection = MsDbFun.NewConn(Nothing, Nothing)
 
         cn.Open()
+        Try
 
         MySDate = WebDateFun.StrToDate(SDateStr, 0)
         MyEDate = WebDateFun.StrToDate(EDateStr, 0)
@@ -59,6 +60,7 @@ Public Class Report6
         DT = GetRpt06DT(parEDate, parSDate, parAcmYear, parOulYear, parAcmBgtUnitNo, parAcmWorkUnitNo, parPlanCode, parOutlayCode, parAcmWordNum _
                         , parSelectField, Nothing, Nothing, EMonth:=-1, SMonth:=-1, Filter:=Nothing, parCn:=Nothing, parPayName:=parPayName, parPassFlag:=parPassFlag _
                         , parAcmWorkUserNo:=acmWorkUserNo, parTmpTableName:=parTmpTableName)
+        If DT Is Nothing Then DT = New DataTable
         '傳回的欄位
         DT1 = New DataTable
         ' Columns added without a type are String. Sums and counters are stored as text, so
@@ -168,10 +170,11 @@ Public Class Report6
                     End If
 
                     ' A subtotal is written whenever the level-3 plan or the budget year
-                    ' changes. This check runs before PlanBgtYearStr is refreshed at 193, so
+                    ' changes. This check runs before PlanBgtYearStr is refreshed below, so
                     ' its budget lookup still uses the outlay year of the group being closed.
                     ' The i > 0 guard stops a subtotal from appearing before the first detail
                     ' row, because TmpPlanCodeStr and BgtYearint start as "" and 0.
+                    Dim ClosePlanCodeStr As String = TmpPlanCodeStr
                     If TmpPlanCodeStr <> myPlanCode OrElse BgtYearint <> Val(DT.DefaultView(i)("acmBgtYear") & "") Then
                         If i > 0 Then
                             MyRow = DT1.NewRow
@@ -225,10 +228,6 @@ Public Class Report6
                         End If
 
                     End If
-                    ' This is set after the subtotal check above and before the year-total
-                    ' check below, so the year-total budget lookup at 214 gets this row's
-                    ' outlay year.
-                    PlanBgtYearStr = DT.DefaultView(i)("acvOutlayYear")
                     If BgtYearint <> Val(DT.DefaultView(i)("acmBgtYear") & "") Then
                         If i > 0 Then
                             MyRow = DT1.NewRow
@@ -255,7 +254,7 @@ Public Class Report6
                             ' Unlike the subtotal lookups, this call passes Nothing where they
                             ' pass "0251".
                             BudgetVal = Val(ReportFun.GetBudgetVal(EDateStr, Nothing, -1, -1, acmYear, Nothing, PlanBgtYearStr, Nothing, Nothing, Nothing _
-                            , Nothing, Nothing, TmpPlanCodeStr, Nothing, Nothing, 0, 0, 0, 0) & "")
+                            , Nothing, Nothing, ClosePlanCodeStr, Nothing, Nothing, 0, 0, 0, 0) & "")
                             MyRow("PlanName") = "預算總數 " & Format((BudgetVal / 1000), "#,0") & "千元"
                             DT1.Rows.Add(MyRow)
 
@@ -268,6 +267,9 @@ Public Class Report6
                         BgtYearint = Val(DT.DefaultView(i)("acmBgtYear") & "")
 
                     End If
+                    ' This is set after both the subtotal and year-total checks, so their
+                    ' budget lookups use the outlay year of the group being closed.
+                    PlanBgtYearStr = DT.DefaultView(i)("acvOutlayYear")
 
                     MyRow = DT1.NewRow
                     k = k + 1
@@ -438,8 +440,9 @@ Public Class Report6
                         MyRow("ReserveMoney") = SumReserveMoney3
                         MyRow("TotalMoney") = SumTotalMoney3
                         MyRow("DataDate") = "中華民國 " & acmYear & " 年度"
-                        ' This reuses BudgetVal from the plan subtotal lookup at 345 rather
-                        ' than a year-level lookup like the one at 214.
+                        ' This makes the same year-level lookup as the year total in the loop.
+                        BudgetVal = Val(ReportFun.GetBudgetVal(EDateStr, Nothing, -1, -1, acmYear, Nothing, PlanBgtYearStr, Nothing, Nothing, Nothing _
+                        , Nothing, Nothing, TmpPlanCodeStr, Nothing, Nothing, 0, 0, 0, 0) & "")
                         MyRow("PlanName") = "預算總數 " & Format((BudgetVal / 1000), "#,0") & "千元"
 
                         DT1.Rows.Add(MyRow)
@@ -503,7 +506,9 @@ Public Class Report6
         End With
         DT = DT1
         DT.Dispose()
-        MsDbFun.CloseConn(cn)
+        Finally
+            MsDbFun.CloseConn(cn)
+        End Try
         Return DT
 
     End Function
