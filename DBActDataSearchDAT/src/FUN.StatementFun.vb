@@ -517,7 +517,7 @@ Partial Public Class ReportFun
         SBSQL = "SELECT *" + vbNewLine
         SBSQL += ASQL
 
-        SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+        SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
         SBSQL += "  WHERE " + actPVKeySQL("PV1", PV, Nothing, Nothing, Nothing)
         SBSQL += ") as acvMoney_Out_PV1" + vbNewLine
 
