@@ -160,7 +160,7 @@ Partial Public Class ReportFun
                             ' The "--n--" pieces are SQL line comments inside the string. Each one
                             ' is closed only by its trailing vbCrLf, so dropping or moving that
                             ' vbCrLf would comment out the columns that follow. Unlike acvMoney,
-                            ' acvPassMoney and the acvAdjustMoney built here are NULL when the
+                            ' acvPassMoney and acvPassAdjustMoney are NULL when the
                             ' pass flag is '0' or NULL, because these CASEs have no ELSE.
                             SeleFieldSQL = SeleFieldSQL & ",(CASE WHEN PV1.acmNo IS NOT NULL THEN (CASE WHEN ISNULL(P1.acpPassFlag,'0')<>'0' THEN ISNULL(PV1.acvPassMoney,PV1.acvMoney) END)" & vbCrLf &
                                 "WHEN PV.acmNo IS NOT NULL THEN (CASE WHEN ISNULL(P.acpPassFlag,'0')<>'0' THEN ISNULL(PV.acvPassMoney,PV.acvMoney) END)" & vbCrLf &
@@ -176,7 +176,7 @@ Partial Public Class ReportFun
                                 ",(CASE WHEN PV1.acmNo IS NOT NULL THEN (CASE WHEN ISNULL(P1.acpPassFlag,'0')<>'0' THEN ISNULL(PV1.acvPassAdjustMoney,PV1.acvAdjustMoney) END)" & vbCrLf &
                                 "WHEN PV.acmNo IS NOT NULL THEN (CASE WHEN ISNULL(P.acpPassFlag,'0')<>'0' THEN ISNULL(PV.acvPassAdjustMoney,PV.acvAdjustMoney) END)" & vbCrLf &
                                 "WHEN V2.acmNo IS NOT NULL THEN (CASE WHEN ISNULL(M2.acmPassFlag,'0')<>'0' THEN ISNULL(V2.acvPassAdjustMoney,V2.acvAdjustMoney) END)" & vbCrLf &
-                                "ELSE (CASE WHEN ISNULL(M1.acmPassFlag,'0')<>'0' THEN ISNULL(V1.acvPassAdjustMoney,V1.acvAdjustMoney) END) END) as acvAdjustMoney" & vbCrLf &
+                                "ELSE (CASE WHEN ISNULL(M1.acmPassFlag,'0')<>'0' THEN ISNULL(V1.acvPassAdjustMoney,V1.acvAdjustMoney) END) END) as acvPassAdjustMoney" & vbCrLf &
                                 ",(CASE WHEN PV1.acmNo IS NOT NULL THEN PV1.acvTranID ELSE PV.acvTranID END) as acvTranID" & vbCrLf &
                                 ",(CASE WHEN PV1.acmNo IS NOT NULL THEN PV1.acvTranBNo ELSE PV.acvTranBNo END) as acvTranBNo" & vbCrLf &
                                 ",(CASE WHEN PV1.acmNo IS NOT NULL THEN PV1.acvTranDTime ELSE PV.acvTranDTime END) as acvTranDTime" & vbCrLf &
