@@ -41,8 +41,6 @@ Partial  Public Class ReportFun
                 & ".acmNoPrv, " & PV1 & ".acmNo) And " & P1 & ".acpPayYear=" & PV1 & ".acpPayYear " & vbCrLf _
                 & " And " & P1 & ".acpPayNo=" & PV1 & ".acpPayNo And " & P1 & ".acpPayNo1=" & PV1 & ".acpPayNo1" & vbCrLf
 
-            SQL &= " And " & P1 & ".acpPayNo=ISNULL(" & PV1 & ".acpPayNoPrv," & PV1 & ".acpPayNo)" & vbCrLf
-
             ' This is appended directly after the ON conditions, so it must start with its own AND
             ' or JOIN.
             SQL &= P1FilterSQL
@@ -200,7 +198,9 @@ Partial  Public Class ReportFun
         If EDate <> Nothing Then SQL &= "AND B.bgtDate<=@EDate " & vbCrLf
         ' Budget rows with neither a plan code nor an outlay code are excluded.
         SQL &= "AND (ISNULL(B.bgtPlanCode,'')<>'' OR ISNULL(B.bgtOutlayCode,'')<>'') "
-        If bgtKind Then
+        If bgtKind = Nothing Then
+            ' No budget kind means no restriction.
+        ElseIf Not IsNumeric(bgtKind) OrElse CBool(bgtKind) Then
             SQL &= "AND B.bgtKind IN ('" & bgtKind & "') " & vbCrLf
         Else
             SQL &= "AND ISNULL(B.bgtKind,'0') NOT IN ('1','2')" & vbCrLf
