@@ -184,7 +184,7 @@ Partial Public Class ReportFun
         If UserRes1Flag = True Then
             UnionFlag = True
             strSQL += "SELECT ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvPlanCode,PV.acvPlanCode),V2.acvPlanCode),V1.acvPlanCode),V.acvPlanCode) AS acvPlanCode" & vbCrLf
-            strSQL += "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayYear,PV.acvOutlayYear),V.acvOutlayYear),V.acvOutlayYear),V.acvOutlayYear) AS acvOutlayYear" & vbCrLf
+            strSQL += "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayYear,PV.acvOutlayYear),V2.acvOutlayYear),V1.acvOutlayYear),V.acvOutlayYear) AS acvOutlayYear" & vbCrLf
             strSQL += "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayCode,PV.acvOutlayCode),V2.acvOutlayCode),V1.acvOutlayCode),V.acvOutlayCode) AS acvOutlayCode" & vbCrLf
             strSQL += "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvBgtSourceCode,PV.acvBgtSourceCode),V2.acvBgtSourceCode),V1.acvBgtSourceCode),V.acvBgtSourceCode) AS acvBgtSourceCode" & vbCrLf
             strSQL += "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvAccKind,PV.acvAccKind),V2.acvAccKind),V1.acvAccKind),V.acvAccKind) AS acvAccKind" & vbCrLf
@@ -617,9 +617,9 @@ Partial Public Class ReportFun
                         If SDate <> Nothing Then strSQL += "AND (M.acmDate>=@SDate OR (M.acmDate IS NULL AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate)) " & vbCrLf
                         If EDate <> Nothing Then strSQL += "AND (M.acmDate<=@EDate OR (M.acmDate IS NULL AND " & _
                                                                " (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate)) " & vbCrLf
-                        If SDate <> Nothing Then strSQL += "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate " & vbCrLf
-                        If EDate <> Nothing Then strSQL += "AND " & _
-                                                               " (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate " & vbCrLf
+                        If SDate <> Nothing Then strSQL += "AND (M.acmDate IS NOT NULL OR (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate) " & vbCrLf
+                        If EDate <> Nothing Then strSQL += "AND (M.acmDate IS NOT NULL OR " & _
+                                                               " (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate) " & vbCrLf
                     End If
                 End If
             End If
@@ -968,7 +968,7 @@ Partial Public Class ReportFun
 
             strSQL += " ,(SELECT SUM(acvMoney)+ISNULL(SUM(acvAdjustMoney),0) FROM ActPayVisa1 PV1 " & vbCrLf
             'Updated 2002/08/16
-            If SDate <> Nothing OrElse EDate <> Nothing Then
+            If SDate <> Nothing OrElse EDate <> Nothing OrElse SavePassFlag_P1 <> Nothing Then
 
                 strSQL += "  JOIN ActPay1 P1 ON P1.acmYear=PV1.acmYear AND P1.acmNo=IsNull(PV1.acmNoPrv,PV1.acmNo) AND P1.acpPayYear=PV1.acpPayYear AND P1.acpPayNo=PV1.acpPayNo AND P1.acpPayNo1=PV1.acpPayNo1" & vbCrLf
                 If SavePassFlag_P1 <> Nothing Then
