@@ -188,6 +188,9 @@ Partial Public Class ReportFun
         Next
         Dim getRetval As Double
         If locationNum = 0 Then
+            RunCommand.Dispose()
+            RunCommand = Nothing
+            CloseConn(selfConn)
             getRetval = 0
         Else
             Dim idxLen(locationNum - 1) As Integer
@@ -201,16 +204,14 @@ Partial Public Class ReportFun
                 SearchAry += (idxLen(k) - 1)
             Next
             Dim root As Integer = 0
-            ' Without GetParentFlag, steps 0 to SearchAry-1 are searched. With it, the range
-            ' shifts to 1 to SearchAry, and the first probe is step 1, which skips the exact
-            ' codes.
-            Dim top As Integer = SearchAry - 1
+            ' Without GetParentFlag, steps 0 to SearchAry are searched. With it, the range starts
+            ' at 1, and the first probe is step 1, which skips the exact codes.
+            Dim top As Integer = SearchAry
             Dim Idx As Integer() = New Integer(UBound(idxLen)) {}
             Dim value As Double = 0
             Dim tmpvalue As Double = 0
             If GetParentFlag = True Then
                 root += 1
-                top += 1
             End If
             Do While root <= top
                 Dim IdxNum As Integer
@@ -282,9 +283,9 @@ Partial Public Class ReportFun
             ' codes stay null.
             If value <> 0 Then
                 If acvOutlayYear > 0 Then
-                    If base_plnPlanCode <> Nothing Then base_plnPlanCode = acvOutlayYear & ":" & base_plnPlanCode
-                    If base_oulOutlayCode <> Nothing Then base_oulOutlayCode = acvOutlayYear & ":" & base_oulOutlayCode
-                    If base_acvBizCode <> Nothing Then base_acvBizCode = acvOutlayYear & ":" & base_acvBizCode
+                    If base_plnPlanCode <> Nothing Then base_plnPlanCode = acvOutlayYear & ":" & plnPlanCode
+                    If base_oulOutlayCode <> Nothing Then base_oulOutlayCode = acvOutlayYear & ":" & oulOutlayCode
+                    If base_acvBizCode <> Nothing Then base_acvBizCode = acvOutlayYear & ":" & acvBizCode
                 End If
                 getRetval = value
             Else
