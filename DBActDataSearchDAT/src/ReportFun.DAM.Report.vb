@@ -43,7 +43,7 @@ Partial Public Class ReportFun
         ' split, and Kind 3 or above adds both. The outer query tests Kind the same way,
         ' because it can only sum columns that exist here.
         If Kind = 1 OrElse Kind >= 3 Then
-            _SQL = _SQL & " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額" & vbCrLf & _
+            _SQL = _SQL & " ,(CASE WHEN ISNULL(bgtBgtSourceCode,'0') NOT IN ('0','3','4','7','10','80','90') AND ISNULL(bgtKind,'0') NOT IN ('1','2','4') THEN bgtMoney ELSE 0 END) AS 預備金或追加減預算金額" & vbCrLf & _
         " ,(CASE WHEN bgtKind='4' THEN bgtMoney ELSE 0 END) AS 流入流出金額" & vbCrLf
         End If
         If Kind = 2 OrElse Kind >= 3 Then
