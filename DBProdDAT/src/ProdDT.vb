@@ -27,7 +27,7 @@ Public Class ProdDT
 
         Dim dt As DataTable
         Dim sql As String = ProdSql.GetActDtlProdSql(parAcmYear, _
-        parAcmNo, parAcmNo1, 0, parSelectTxt, _
+        parAcmNo, parAcmNo1, parAcdNo, parSelectTxt, _
         parWhereTxt, parOrderTxt)
         dt = ToolsFun.MsDbFun.GetDbTable(sql, Nothing, parCn)
         Return dt
@@ -96,7 +96,7 @@ Public Class ProdDT
     Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parCn As SqlConnection = Nothing) As DataTable
         Dim dt As DataTable
         Dim sql As String = ProdSql.GetActPayDtlProdFrmVisaSql(parAcmYear, _
-                                parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmNo1, 0, parSelectTxt, _
+                                parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmNo1, parAcdNo, parSelectTxt, _
                                 parWhereTxt, parOrderTxt, parStatus)
         dt = ToolsFun.MsDbFun.GetDbTable(sql, Nothing, parCn)
         Return dt
@@ -115,7 +115,7 @@ Public Class ProdDT
     Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parCn As SqlConnection = Nothing) As DataTable
         Dim dt As DataTable
         Dim sql As String = ProdSql.GetActPayDtlProdSql(parAcmYear, _
-                                parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmNo1, 0, parSelectTxt, _
+                                parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcmNo1, parAcdNo, parSelectTxt, _
                                 parWhereTxt, parOrderTxt, parStatus)
         dt = ToolsFun.MsDbFun.GetDbTable(sql, Nothing, parCn)
         Return dt
