@@ -102,7 +102,7 @@ Partial Public Class DALRIVIK
              "            And '" & Replace(parOulCode, "'", "''") & "' Like oulOutlayCode +'%' " & vbCrLf
     '最小階層(有取最小階層 則順便處理 加行)
     If parMinLevel > 0 Then
-      mySql &= " And " & parMinLevel & " >= oulLevel " & vbCrLf
+      mySql &= " And oulLevel >= " & parMinLevel & vbCrLf
     End If
     '最大階層(有取階層 則順便處理 加行)
     If parMaxLevel > 0 Then
@@ -471,7 +471,7 @@ Partial Public Class DALRIVIK
              "               Left Join ( " & vbCrLf &
              "                               actPay1 P1 Join actPayVisa1 PV1 On P1.acmYear=PV1.acmYear And P1.acmNo= IsNull(PV1.acmNoPrv, PV1.acmNo) " & vbCrLf &
              "                                                              And P1.acpPayYear =PV1.acpPayYear And P1.acpPayNo=PV1.acpPayNo And P1.acpPayNo1=PV1.acpPayNo1 " & vbCrLf &
-             "                                                              And P1.acmYear=" & parAcmYear & " And P1.acmNo=" & parAcmNo & " And P1.acpPayYear =" & parAcpPayYear & " And P1.acpPayNo=" & parAcpPayNo & vbCrLf &
+             "                                                              And P1.acmYear=" & parAcmYear & " And P1.acmNo=" & parAcmNo & " And P1.acpPayYear =" & parAcpPayYear & " And P1.acpPayNo=" & parAcpPayNo & If(parAcpPayNo1 > 0, " And P1.acpPayNo1=" & parAcpPayNo1, "") & vbCrLf &
              "                         ) " & vbCrLf &
              "                   On PV1.acmYear=PV.acmYear And PV1.acmNo=PV.acmNo And PV1.acvNo=PV.acvNo " & vbCrLf &
              "                   And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1  " & vbCrLf &
