@@ -98,8 +98,8 @@ Partial Public Class DALRIVIK
     End Function
     ''' <summary>
     ''' This returns the same columns, filters and grouping as GetGen02Sql. The difference is
-    ''' acmMoney: it is one voucher-wide approved total less a single line's adjustments, reduced
-    ''' with Max instead of a per-line Sum.
+    ''' acmMoney: it is one voucher-wide approved total, reduced with Max instead of a per-line Sum,
+    ''' less the summed adjustments of all lines.
     ''' </summary>
     Public Shared Function GetGen02SqlV3(parAcmYear As Integer, parAcmNoPrv As Integer, parAcpPayYear As Integer, parAcpPayNo As Integer _
                                 , Optional ByVal parAcmNo1 As Integer = -1 _
@@ -111,13 +111,12 @@ Partial Public Class DALRIVIK
         ' The word number is quoted the same way as in GetGen02Sql, and every occurrence in the
         ' query goes through safeWordNum.
         Dim safeWordNum As String = Replace(parAcmWordNum, "'", "''")
-        ' The outer query uses Max because every DS row repeats the voucher-wide total, and Sum
-        ' would count it once per line. In the 970 and 1000 example Max returns 1000, so the
-        ' result carries the adjustment of only one line, the smallest, rather than the sum of all
-        ' adjustments.
+        ' The outer query uses Max for the total because every DS row repeats the voucher-wide
+        ' total, and Sum would count it once per line. The line adjustments are summed and
+        ' subtracted once, so in the example below the result is 1000 - 30 = 970.
         Dim mySql As String = "" _
                         & "Select " & vbCrLf _
-                        & "       Max(acmMoney) As acmMoney  " & vbCrLf _
+                        & "       Max(acmMoney) - Sum(acvAdjustMoney) As acmMoney  " & vbCrLf _
                         & "       , acmYear, acmWordNum  " & vbCrLf _
                         & "       , BarCode, acpPayNo " & vbCrLf _
                         & "       , Max(acpPayMonth) As acpPayMonth, Max(acpPayDay) as acpPayDay " & vbCrLf _
@@ -126,9 +125,9 @@ Partial Public Class DALRIVIK
                         & "   From (  " & vbCrLf
         ' This subquery declares its own V, V1, V2 and M, so it is not tied to the outer row. It
         ' sums the resolved amount over every visa line of the voucher for parAcmYear and
-        ' parAcmNo1, and every DS row carries that same total. Each row then subtracts only its
-        ' own line's adjustments for installments 1 through parAcpPayNo. For example, lines of 600
-        ' and 400 with adjustments 30 and 0 give row values 970 and 1000.
+        ' parAcmNo1, and every DS row carries that same total. Each row also carries its own
+        ' line's adjustments for installments 1 through parAcpPayNo. For example, lines of 600
+        ' and 400 with adjustments 30 and 0 give rows of 1000 with 30 and 1000 with 0.
         mySql += " Select  " & vbCrLf _
             & "       (Select  " & vbCrLf _
             & "           Sum(IsNull(IsNull(V2.acvMoney, v1.acvMoney), V.acvMoney)) " & vbCrLf _
@@ -146,13 +145,13 @@ Partial Public Class DALRIVIK
             & "                   Where V.acmYear = " & parAcmYear & vbCrLf _
             & "                   And IsNull(V1.acmNo1,0)=" & parAcmNo1 & vbCrLf _
             & "       ) " & vbCrLf _
-            & "       - IsNull((Select Sum(IsNull(acvAdjustMoney,0)) From actPayVisa PVD  " & vbCrLf _
+            & "       As acmMoney, IsNull((Select Sum(IsNull(acvAdjustMoney,0)) From actPayVisa PVD  " & vbCrLf _
             & "               Where(PVD.acmYear = IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) And PVD.acmNo = IsNull(IsNull(V2.acmNo, V1.acmNo), V.acmNo) And PVD.acvNo = IsNull(IsNull(V2.acvNo, V1.acvNo), V.acvNo)) " & vbCrLf _
             & "                   And PVD.acmNo1= IsNull(IsNull(V2.acmNo1, V1.acmNo1),0) And PVD.acvNo1=IsNull(IsNull(V2.acvNo1, V1.acvNo1),0)  " & vbCrLf _
             & "                   And PVD.acmNo2= IsNull(V2.acmNo2,0) And PVD.acvNo2=IsNull(V2.acvNo2,0)  " & vbCrLf _
             & "                   And PVD.acpPayYear=" & parAcpPayYear & " And PVD.acpPayNo <=" & parAcpPayNo & vbCrLf _
             & "           ),0)  " & vbCrLf _
-            & "       As acmMoney " & vbCrLf _
+            & "       As acvAdjustMoney " & vbCrLf _
             & "       , V.acmYear " _
             & ", IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) As acmWordNum " & vbCrLf _
             & "       , IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) +'-'+ convert(varchar, IsNull(V1.acmNo1,0)) +'-'+ Convert(varchar, " & parAcpPayNo & ") As BarCode " & vbCrLf _
