@@ -25,14 +25,14 @@ Partial Public Class DALRIVIK
         ' acpPayDay, acpPassDate and the BarCode number are scalar subqueries: more than one
         ' matching payment raises an error, and none gives NULL. BarCode is acmWordNum, a dash and
         ' the pay number, so A12 and 3 give "A12-3". acmMoney falls back to DS.acmMoney when no
-        ' actVisa2 row matches. Because that match has no ISNULL on acmNo1, this always happens
-        ' when DS.acmNo1 is NULL. AgentName needs basBaseData to hold at most one row.
+        ' actVisa2 row matches, and that match also treats a NULL DS.acmNo1 as 0. AgentName
+        ' needs basBaseData to hold at most one row.
         Sql += "  Select  " & vbCrLf _
             & "                     (  Select Count(*)  From  actPay  Where  acmYear = DS.acmYear AND acmNo = DS.acmNo   " & vbCrLf _
             & "                                                                                  AND acmNo1 = IsNull(DS.acmNo1, 0) and acpPayYear =" & parAcpPayYear & " And acpPayNo <= " & parAcpPayNo & vbCrLf _
             & "                      ) AS PayCnt1    " & vbCrLf _
             & "                   , ( Select Count(*) From actPay PD Where PD.acmYear <= DS.acmYear  " & vbCrLf _
-            & "                                       And IsNull(PD.acpPayKind,'0')='0' AND PD.acmNo1 = IsNull(DS.acmNo1, 0)  " & vbCrLf _
+            & "                                       And IsNull(PD.acpPayKind,'0')='0' AND PD.acmNo = DS.acmNo AND PD.acmNo1 = IsNull(DS.acmNo1, 0)  " & vbCrLf _
             & "                                       And PD.acpPayYear=PD.acmYear  " & vbCrLf _
             & "                                       And (  " & vbCrLf _
             & "                                               (PD.acmYear= DS.acmYear  And acpPayNo <= " & parAcpPayNo & ")  Or (PD.acmYear < DS.acmYear) " & vbCrLf _
@@ -60,7 +60,7 @@ Partial Public Class DALRIVIK
             & "                                                And (PD.acmNo1 = ISNULL(DS.acmNo1, 0)) AND  (PVD.acpPayYear = " & parAcpPayYear & "  )   " & vbCrLf _
             & "                                                And (PD.acpPayNo=" & parAcpPayNo & ")" & vbCrLf _
             & "                     ) AS PayThisTime  " & vbCrLf _
-            & "                   , IsNull(( Select Sum(acvMoney) From actVisa2 PV2D Where PV2D.acmYear=DS.acmYear And IsNull(PV2D.acmNoPrv, PV2D.acmNo)=DS.acmNo And PV2D.acmNo1= DS.acmNo1), DS.acmMoney)  As acmMoney " & vbCrLf _
+            & "                   , IsNull(( Select Sum(acvMoney) From actVisa2 PV2D Where PV2D.acmYear=DS.acmYear And IsNull(PV2D.acmNoPrv, PV2D.acmNo)=DS.acmNo And PV2D.acmNo1= IsNull(DS.acmNo1, 0)), DS.acmMoney)  As acmMoney " & vbCrLf _
             & "                  , IsNull(DS.acmMoney,0) As acmMoney1, DS.acmWordNum, DS.acmYear, DS.acmMonth   " & vbCrLf _
             & "                  , (  Select acpPayMonth  " & vbCrLf _
             & "                                          From actPay PD " & vbCrLf _
