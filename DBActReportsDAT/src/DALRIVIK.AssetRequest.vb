@@ -288,9 +288,9 @@ Partial Public Class DALRIVIK
         Dim x2 As Integer = 0
         ' Blank separator rows are inserted in ascending order. Each insert shifts the later rows,
         ' so index 7*vi-1 lands after every 6 data rows: 6, 13, 20 and so on. Example: 8 items
-        ' padded to 12 rows gives 12\7 = 1 insert at index 6, making 13 rows; the total row then
+        ' padded to 12 rows gives (12-1)\6 = 1 insert at index 6, making 13 rows; the total row then
         ' makes 14.
-        x1 = dt.Rows.Count \ vPageHead
+        x1 = (dt.Rows.Count - 1) \ (vPageHead - 1)
         ' Fewer than 7 rows fit on one page, so no separator is needed before the total row.
         If x1 < 1 Then
             dr = dt.NewRow
