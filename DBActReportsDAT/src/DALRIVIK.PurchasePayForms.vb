@@ -297,6 +297,9 @@ Partial Public Class DALRIVIK
                     ' Each outlay code is expanded into its own name plus every ancestor name,
                     ' joined by "-" in code order.
                     Dim dtC As DataTable = GetOulDataDT(.Rows(intI)("acvOutlayYear"), .Rows(intI)("acvOutlayCode"))
+                    If strOulName <> "" Then
+                        strOulName += vbLf
+                    End If
                     strOulName += GetAllLevelOulName(dtC, Nothing, "-")
 
                     strOulCode = .Rows(intI)("acvOutlayCode") & ""
@@ -304,10 +307,11 @@ Partial Public Class DALRIVIK
             Next
         End With
 
+        If AcmData.Rows.Count > 0 Then
         Dim r As DataRow
         r = retDT.NewRow
 
-        ' AcmData must hold at least one row, because Rows(0) is read without a check.
+        ' The row is added only when AcmData holds at least one row, so Rows(0) is present.
         With AcmData
             r("請辦單位") = .Rows(0)("WorkDepName") & ""
             r("請辦日期") = .Rows(0)("acmMarkDate") & ""
@@ -332,6 +336,7 @@ Partial Public Class DALRIVIK
 
         End With
         retDT.Rows.Add(r)
+        End If
 
         Return retDT
 
