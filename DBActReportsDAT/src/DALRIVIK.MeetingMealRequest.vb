@@ -165,9 +165,10 @@ Partial Public Class DALRIVIK
     End With
     Dim dtw As DataRow = dt.NewRow
 
+    ' All header fields come from the first row only; with no budget rows an empty row stands in
+    ' so the header fields come out blank.
+    If dtAcvData.Rows.Count = 0 Then dtAcvData.Rows.Add(dtAcvData.NewRow)
     With dtAcvData
-    ' All header fields come from the first row only, so dtAcvData needs at least one row or
-    ' Rows(0) throws.
     dtw("請辦單位") = .Rows(0)("WorkDepName") & ""
     dtw("請辦日期") = .Rows(0)("acmMarkDate") & ""
     dtw("需要日期") = .Rows(0)("acmRequireDate") & ""
