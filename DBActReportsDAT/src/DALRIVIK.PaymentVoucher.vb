@@ -76,6 +76,8 @@ Partial Public Class DALRIVIK
                         OutlayYear = ActPlanDT.Rows(0).Item("acvOutlayYear") & ""
                         DetailDT = SetBookPlanCodeName(ActPlanDT, OutlayYear)
                         DetailDT = SetBookOutlayCodeName(DetailDT, OutlayYear)
+                    Else
+                        Continue For
                     End If
 
                     With DetailDT
