@@ -249,8 +249,11 @@ Partial Public Class DALRIVIK
 
         Next
 
-        ' Row 0 must exist: the note lookups below read their keys from the first row of the
-        ' base query, so an empty result fails here.
+        ' The note lookups below read their keys from the first row of the base query, so an
+        ' empty result returns the empty report table here.
+        If vOldDT.Rows.Count = 0 Then
+            Return vDT
+        End If
         Dim vF_No As Integer = vOldDT.Rows(0)("acmYear") '此支付資料的出缺勤主檔年度
         ' A zero or empty acmNoPrv falls back to acmNo. For example, acmNoPrv 0 and acmNo 12
         ' give 12, while acmNoPrv 7 gives 7.
@@ -295,6 +298,11 @@ Partial Public Class DALRIVIK
         vAttDT_atd = AttItems.DAT.ActPayAtt.GetSelectData(vF_No3, vF_AcmNo3, vF_Year3, vF_No_pay3, vF_Kind3, Nothing, _
                       vF_ItemKindNo3, vSQL)
 
+        For vK0 As Integer = 3 To vAttDT_atk.Rows.Count - 1
+            vDT.Columns.Add("附記名稱" & Format((vK0 + 1), "00"))
+            vDT.Columns.Add("附記內容" & Format((vK0 + 1), "00"))
+        Next
+
         For vI As Integer = 0 To vHT.Count - 1
             ' Filters the base rows down to the current group; the key is one character, so
             ' "4" matches every plan code starting with 4.
@@ -325,8 +333,8 @@ Partial Public Class DALRIVIK
                 ' Returns an empty string whenever the group has more than one row.
                 vDR("OulName2") = GetAllLevelOulName(vOldDT.DefaultView)
 
-                ' Only the 附記 columns 01 to 03 were added to vDT, so at most three note kinds
-                ' can be written; a fourth would name a column that does not exist.
+                ' The 附記 columns 01 to 03 are always in vDT; further note kinds get their
+                ' columns added before the group rows are built.
                 For vK0 As Integer = 0 To vAttDT_atk.Rows.Count - 1
                     ' Format(…, "00") turns 1, 2, 3 into "01", "02", "03" to match the column
                     ' names.
