@@ -61,7 +61,7 @@ Public Class ReportGen
                                      , Optional ByVal parWhereTxt As String = Nothing _
                                      , Optional ByVal parOrderTxt As String = Nothing _
                                      , Optional parVisaStageFlag As String = "2") As DataTable
-        Dim mySqlStr As String = GetGen01SqlV1(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt)
+        Dim mySqlStr As String = GetGen01SqlV1(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag)
 
         Dim conn As SqlConnection = Nothing
         Dim trans As SqlTransaction = Nothing
@@ -112,6 +112,18 @@ Public Class ReportGen
 
         If parAcmWordNum <> Nothing Then
             mySqlStr &= "  And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum)='" & Replace(parAcmWordNum, "'", "''") & "'" & vbCrLf
+        End If
+
+        If parMarkUnitNo <> Nothing Then
+            mySqlStr &= " And M.acmMarkUnitNo = '" & Replace(parMarkUnitNo, "'", "''") & "'" & vbCrLf
+        End If
+
+        If parWorkUnitNo <> Nothing Then
+            mySqlStr &= " And M.acmWorkUnitNo = '" & Replace(parWorkUnitNo, "'", "''") & "'" & vbCrLf
+        End If
+
+        If parBgtUnitNo <> Nothing Then
+            mySqlStr &= " And IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo) = '" & Replace(parBgtUnitNo, "'", "''") & "'" & vbCrLf
         End If
 
         If parAcmNo1 > -1 Then
@@ -318,11 +330,14 @@ Public Class ReportGen
 
 
         mySqlMain &= _
-        "  Left Join  ( actPay P Join actPayVisa PV )ON DS.acmYear = PV.acmYear AND DS.acmNo = ISNULL(PV.acmNoPrv, PV.acmNo) " & vbCrLf & _
+        "  Left Join  ( actPay P Join actPayVisa PV On P.acmYear = PV.acmYear And P.acmNo = ISNULL(PV.acmNoPrv, PV.acmNo) " & vbCrLf & _
+        "                                                             And P.acpPayYear = PV.acpPayYear And P.acpPayNo = PV.acpPayNo )ON DS.acmYear = PV.acmYear AND DS.acmNo = ISNULL(PV.acmNoPrv, PV.acmNo) " & vbCrLf & _
         "                                                             AND  DS.acmNo1=PV.acmNo1 " & vbCrLf
+        mySqlMain &= " Left Join codOutlayCode O On IsNull(IsNull(PV.acvOutlayCode, DS.acvOutlayCode),'') = O.oulOutlayCode And IsNull(IsNull(PV.acvOUtlayYear, DS.acvOutlayYear),0) = O.codCodeVer " & vbCrLf
+        mySqlMain &= " Left Join codPlanCode PN On IsNull(IsNull(PV.acvPlanCode, DS.acvPlanCode),'') = PN.plnPlanCode And IsNull(IsNull(PV.acvOUtlayYear, DS.acvOutlayYear),0) = PN.codCodeVer " & vbCrLf
 
-        mySelectSql &= " Where PV.acpPayYear = " & IIf(Val(parAcpPayYear) = 0, parAcmYear, parAcpPayYear) & vbCrLf
-        mySelectSql &= " And acpPayNo=" & parAcpPayNo & vbCrLf
+        mySelectSql = " Where PV.acpPayYear = " & IIf(Val(parAcpPayYear) = 0, parAcmYear, parAcpPayYear) & vbCrLf
+        mySelectSql &= " And PV.acpPayNo=" & parAcpPayNo & vbCrLf
 
         mySelectSql &= " Group By " & vbCrLf & _
         "           PV.acmYear, IsNull(IsNull(PV.acvOUtlayYear, DS.acvOutlayYear),0) " & vbCrLf & _
@@ -395,7 +410,7 @@ Public Class ReportGen
                     "                                                And (PD.acmNo1 = ISNULL(DS.acmNo1, 0)) AND  (PD.acpPayYear = " & parAcpPayYear & "  )   " & vbCrLf & _
                     "                                                And (PD.acpPayNo=" & parAcpPayNo & ")" & vbCrLf & _
                     "                     ) AS acpPassDate  " & vbCrLf & _
-                    "                   , DS.acmWordNum-" & parAcpPayNo & " As 條碼編號 " & vbCrLf
+                    "                   , DS.acmWordNum + '-" & parAcpPayNo & "' As 條碼編號 " & vbCrLf
 
         Dim mySqlMain As String = "  From (  " & vbCrLf
         mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, _
@@ -508,6 +523,10 @@ Public Class ReportGen
 
         If parBgtDepCode <> Nothing Then
             mySqlStr &= " And  IsNull(IsNull(M1.acmBgtUnitNo, M1.acmWorkUnitNo), IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)) ='" & Replace(parBgtDepCode, "'", "''") & "'" & vbCrLf
+        End If
+
+        If parAcmNo > 0 Then
+            mySqlStr &= " And IsNull(PV.acmNoPrv, PV.acmNo) =" & parAcmNo & vbCrLf
         End If
 
         If parAcmNo1 > -1 Then
@@ -684,7 +703,7 @@ Public Class ReportGen
             "             , DP.acdProdPriceFac3, DP.acdProdMoneyFac3, DP.acdMemo  " & vbCrLf & _
             "             , O.oulOutlayName, PN.plnPlanName, acvPlanCode, acvOutlayCode " & vbCrLf & _
             "     From ( " & vbCrLf
-        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, mySelectSql_guess, Nothing, Nothing, parVisaStageFlag, parBaseAcmKidNum)
+        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, mySelectSql_guess, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum)
         mySqlMain &= " ) DS " & vbCrLf
 
         mySqlMain &= " Left Join actMainProd MP On MP.acmYear =DS.acmYear And MP.acmNo=DS.acmNo And MP.acmNo1=DS.acmNo1  " & vbCrLf
@@ -723,7 +742,7 @@ Public Class ReportGen
                                        , parSelectTxt _
                                        , parWhereTxt _
                                        , parOrderTxt _
-                                       , "2" _
+                                       , parVisaStageFlag _
                                        , parBaseAcmKidNum)
 
 
