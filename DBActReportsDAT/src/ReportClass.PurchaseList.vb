@@ -31,9 +31,9 @@ Partial Public Class ReportClass
         '設定每列(為一公文)內有多少個項目
         Const maxCount As Integer = 6
         '呼叫明細資料
-        Dim DT As DataTable = ReportProd.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+        Dim DT As DataTable = ReportProd.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
         '呼叫抓科目名稱
-        Dim DT1 As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+        Dim DT1 As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
 
         Dim oulCount As Integer = 0 '項目數量
         Dim PlanCodeTmp As String = "" '資本(業務)計劃編號備存用
@@ -58,19 +58,19 @@ Partial Public Class ReportClass
                 PlanNameTmp = DT1.Rows(i)("plnPlanName") & ""
             End If
 
-            ' PlanCodeTmp and PlanNameTmp come from the first row only. Names of rows with the
+            ' PlanCodeTmp and PlanNameTmp hold the current plan. Names of rows with the
             ' same plan code are joined with vbCr. A row with another code appends PlanNameTmp and
-            ' the collected names to StrAll and clears them, unless it is the last row.
+            ' the collected names to StrAll, then starts the new plan with its own name.
             If PlanCodeTmp = DT1.Rows(i)("acvPlanCode") & "" Then
                 If StrOulName <> "" Then
                     StrOulName += vbCr
                 End If
                 StrOulName += DT1.Rows(i)("oulOutlayName") & ""
             Else
-                If i <> DT1.Rows.Count - 1 Then
-                    StrAll += PlanNameTmp & vbCr & StrOulName
-                    StrOulName = ""
-                End If
+                StrAll += PlanNameTmp & vbCr & StrOulName & vbCr
+                PlanCodeTmp = DT1.Rows(i)("acvPlanCode") & ""
+                PlanNameTmp = DT1.Rows(i)("plnPlanName") & ""
+                StrOulName = DT1.Rows(i)("oulOutlayName") & ""
             End If
             ' The last row always appends PlanNameTmp and the pending names to StrAll.
             If i = DT1.Rows.Count - 1 Then
@@ -351,8 +351,8 @@ Partial Public Class ReportClass
 
                 resDT.Rows.Add(resDR) '將資料加入表格
                 ' After six items the first page closes with 小計 at DataNo 7. When DT has exactly
-                ' six rows, no 總計 row is written.
-                If oulCount = 6 Then
+                ' six rows, 總計 is written at DataNo 7 instead.
+                If oulCount = 6 AndAlso i <> DT.Rows.Count - 1 Then
                     resDR = resDT.NewRow()
                     resDR("GroupNo") = AccCount  '頁數編號
                     resDR("DataNo") = ItemSet + 1  '項目編號
