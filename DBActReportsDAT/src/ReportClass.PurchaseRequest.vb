@@ -16,7 +16,7 @@ Partial Public Class ReportClass
                                          Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, _
                                          Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parVisaStageFlag As String = "2", _
                                          Optional ByVal parCn As SqlConnection = Nothing) As System.Collections.SortedList
-        Dim vDataDT As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+        Dim vDataDT As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
         Dim vi As Integer
         Dim vNewRow As DataRow
         Dim vOutlayName As String = ""
@@ -67,7 +67,7 @@ Partial Public Class ReportClass
                     vOutlayName &= vDataDT.Rows(vi)("oulOutlayName") & ""
                 End If
             Else
-                If vi <> vDataDT.Rows.Count - 1 Then
+                If vi > 0 Then
                     If vFullSubjectName <> "" Then
                         vFullSubjectName &= vbCr
                     End If
@@ -172,7 +172,7 @@ Partial Public Class ReportClass
 
         vData1DT_1 = ReportProd.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, _
                                            parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, _
-                                           parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+                                           parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
         vAcdMoneyTotal = 0 '計算總價
 
         vi_2 = 0 '計算進入資料庫的筆數
@@ -416,7 +416,8 @@ Partial Public Class ReportClass
                     If vPageDataNo <= 19 Then
                         ' Pads the last page to 18 rows so its subtotal lands on DataNo 19. If the
                         ' continuation rows are an exact multiple of 19, vPageDataNo is already 0
-                        ' here. A page of 18 blank rows and a zero 小計 then follows.
+                        ' here. The padding and 小計 are then skipped.
+                        If vPageDataNo > 0 Then
                         For x As Integer = vPageDataNo + 1 To 18
                             vPageDataNo += 1
                             vNewRow = vData1DT.NewRow
@@ -436,6 +437,7 @@ Partial Public Class ReportClass
                         vAcdMoneyTotal = 0
                         vPageGroupNo += 1
                         vPageDataNo = 0
+                        End If
 
                         vNewRow = vData1DT.NewRow
                         vNewRow("GroupNo") = vPageGroupNo
