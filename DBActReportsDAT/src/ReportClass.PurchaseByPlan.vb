@@ -18,7 +18,7 @@ Partial Public Class ReportClass
                                          Optional ByVal parCn As SqlConnection = Nothing) As Collections.SortedList ''
         Dim DTC As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, _
                                                     parWorkUnitNo, parBgtUnitNo, parAcmNo1, _
-                                                    parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+                                                    parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
         Dim m As Integer
         Dim Preplncode As String = ""
         Dim Preplnname As String = ""
@@ -69,8 +69,8 @@ Partial Public Class ReportClass
                         preoulcode = preoulcode & .Rows(m).Item("oulOutlayName") & ""
                     End If
                 Else
-                    ' A change of plan appends the group just finished, except on the last row.
-                    If m <> DTC.Rows.Count - 1 Then
+                    ' A change of plan appends the group just finished.
+                    If m > 0 Then
                         If FullSubjectName <> "" Then
                             FullSubjectName = FullSubjectName & Chr(13)
                         End If
@@ -178,7 +178,7 @@ Partial Public Class ReportClass
         End With
         Dim DT As DataTable = ReportProd.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, _
                                             parWorkUnitNo, parBgtUnitNo, parAcmNo1, _
-                                            parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+                                            parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
         Dim Page As Integer = 1
         Dim Page1Count As Integer
         Dim Page2Count As Integer
