@@ -92,9 +92,8 @@ Partial Public Class ReportClass
 
         If payDT.Rows.Count > 0 Then
 
-            ' With exactly one payment-info row, control goes to the Else branch, so all five
-            ' boxes print unchecked and blank.
-            If payDT.Rows.Count - 1 <> 0 Then
+            ' Every payment-info row, including a single one, is read by the loop below.
+            If payDT.Rows.Count - 1 >= 0 Then
                 Dim q = payDT.Rows.Count - 1
                 For i As Integer = 0 To q
 
