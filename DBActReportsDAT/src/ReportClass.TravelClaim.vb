@@ -128,7 +128,7 @@ Partial Public Class ReportClass
                         End If
                         ' The year is printed as passed, after the ROC era prefix, with no
                         ' conversion. The day count can be fractional, e.g. "2.5".
-                        Dim vCTravelDate As String = "中華民國 " & parAcmYear & " 年 " & vPreMonth & " 月 " & vPreDay & " 日起至 " & vAftMonth & " 月 " & vAftDay & " 日止，共計 " & vSumDayInt & " 日，附單據 " & Val(vDT.Rows(I)("acpPayCnt") & "") & " 張 "
+                        Dim vCTravelDate As String = "中華民國 " & parAcmYear & " 年 " & vPreMonth & " 月 " & vPreDay & " 日起至 " & vAftMonth & " 月 " & vAftDay & " 日止，共計 " & vSumDayInt & " 日，附單據 " & Val(vDT.Rows(I - 1)("acpPayCnt") & "") & " 張 "
                         ' Writes the group's text and totals into every output row of the group,
                         ' from vRowFlag to the last row.
                         For K = vNewDT.Rows.Count - 1 To vRowFlag Step -1
