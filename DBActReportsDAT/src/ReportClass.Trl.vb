@@ -120,7 +120,7 @@ Partial Public Class ReportClass
                             ' trlAllDay prints with its fraction, for example 2.5.
                             tmpCTD = "中華民國 " & parAcmYear & " 年 " & TrlMonth & " 月 " &
                                      TrlDay & " 日起至 " & EdM & " 月 " & EdD & " 日止，" &
-                                     "共計 " & trlAllDay & " 日，附單據 " & Val(dt.Rows(i).Item("acpPayCnt") & "") & " 張 "
+                                     "共計 " & trlAllDay & " 日，附單據 " & Val(dt.Rows(i - 1).Item("acpPayCnt") & "") & " 張 "
 
                             ' 把所有 CTravelDate, CMoney 設定
                             For rowIdx = rtnDT.Rows.Count - 1 To FlagIdx Step -1
