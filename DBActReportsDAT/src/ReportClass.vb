@@ -27,7 +27,7 @@ Partial Public Class ReportClass
                                       , Optional ByVal parVisaStageFlag As String = "2") As DataTable
 
         ' Collapses all detail rows of the query into one form row for the general affairs office.
-        Dim dtData As DataTable = ReportProd.GetProd01DT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, Nothing)
+        Dim dtData As DataTable = ReportProd.GetProd01DT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, Nothing)
         Dim dt As New DataTable
         With dt
             .Columns.Add("acmWordNum")
@@ -143,7 +143,7 @@ Partial Public Class ReportClass
                                       , Optional ByVal parVisaStageFlag As String = "2" _
                                       , Optional ByVal parBaseAcmKidNum As String = Nothing) As DataTable
         ' Returns the query rows as they are, plus the mark date converted by WDateToCDate.
-        Dim dt As DataTable = ReportProd.GetProd01DT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", "", Nothing)
+        Dim dt As DataTable = ReportProd.GetProd01DT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum, Nothing)
         dt.Columns.Add("acmMarkCDate")
         For i As Integer = 0 To dt.Rows.Count - 1
             ' Rows with a blank date keep DBNull in acmMarkCDate.
@@ -195,8 +195,8 @@ Partial Public Class ReportClass
                 intOutLayYear = .Rows(x)("acvOutlayYear")
                 strOutLayPrePayFlag = IIf(.Rows(x)("acvPrePayFlag") & "" = "1", "預付費用", "")
 
-                ' The first subject row sets the plan code and plan name for the whole loop. Only
-                ' later rows with that same plan code add their outlay names to the list.
+                ' The first subject row sets the starting plan code and plan name. Rows with the
+                ' current plan code add their outlay names to the list; a new plan code starts a new group.
                 If x = 0 Then
                     strOutLayOrignCode = .Rows(x)("acvPlanCode") & ""
                     strOutLayOrignName = .Rows(x)("plnPlanName")
@@ -210,11 +210,11 @@ Partial Public Class ReportClass
                     End If
                     strOutLayName = strOutLayName & .Rows(x)("oulOutlayName")
                 Else
-                    '不是子集處理，但不是最後一筆
-                    If x <> .Rows.Count - 1 Then
-                        strOutLayFullName = strOutLayFullName & strOutLayOrignName & vbCr & strOutLayName
-                        strOutLayName = ""
-                    End If
+                    '不是子集處理
+                    strOutLayFullName = strOutLayFullName & strOutLayOrignName & vbCr & strOutLayName & vbCr
+                    strOutLayOrignCode = .Rows(x)("acvPlanCode") & ""
+                    strOutLayOrignName = .Rows(x)("plnPlanName")
+                    strOutLayName = .Rows(x)("oulOutlayName") & ""
                 End If
                 '組成科目名
                 If x = .Rows.Count - 1 Then '判斷是否為最後一筆，為最後一筆就要加上一次
