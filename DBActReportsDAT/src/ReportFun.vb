@@ -34,13 +34,14 @@ Public Class ReportFun
                 End If
             Next
             ' A leading part ending in zero, e.g. "10" of 100000, yields 壹拾零, and that trailing 零
-            ' is swapped for 萬.
-            If (Right(Char_out, 1) = "零") Then
+            ' is swapped for 萬. A 零 straight after 億 stays, as the ten-thousands part is all zeros.
+            If (Right(Char_out, 1) = "零") AndAlso (Right(Char_out, 2) <> "億零") Then
                 Char_out = Left(Char_out, Len(Char_out) - 1) & "萬"
             End If
 
-            ' Reset so the first zero of the last four digits writes its own 零, as in 壹萬零伍佰.
-            zero = False
+            ' Reset so the first zero of the last four digits writes its own 零, as in 壹萬零伍佰,
+            ' unless a 零 already follows 億.
+            zero = (Right(Char_out, 2) = "億零")
             For ii = strLen - 4 + 1 To strLen
                 If CDbl(Mid(thisStringNum, ii, 1)) = 0 Then
                     If zero = True Then
