@@ -208,12 +208,12 @@ Public Class ReportProd_DALRIVIK
         GetPordRptPlanName = Nothing
 
         ' The reversed LIKE keeps every code that is a prefix of the given one. For example,
-        ' "725111" matches "72", "725" and itself. The last SQL line is a "--" comment with no
-        ' line break after it, so any text appended to vSql would be commented out unless it
-        ' starts with vbCrLf.
+        ' "725111" matches "72", "725" and itself. Shorter codes come first, so the rows arrive
+        ' top level first.
         Dim vSql As String = "Select plnPlanCode, plnPlanName From codPlanCode PN Where PN.codCodeVer=" & parCodCodeVer & vbCrLf & _
                             "                   And @parPlanCode Like  plnPlanCode + '%' " & vbCrLf & _
-                            " --          And plnLevel > (Case When Left( @parPlanCode,1)='3' then 2 Else 0 End) And  plnLevel <=4  "
+                            " --          And plnLevel > (Case When Left( @parPlanCode,1)='3' then 2 Else 0 End) And  plnLevel <=4  " & vbCrLf & _
+                            " Order By LEN(PN.plnPlanCode) "
         Dim vWPs As New ToolsFun.DbClass.ParameterCollection
         ' A Nothing plan code is sent as "", which only matches rows whose plnPlanCode is empty.
         vWPs.Add(New SqlClient.SqlParameter("@parPlanCode", If(parPlanCode, "")))
@@ -833,7 +833,7 @@ Public Class ReportProd_DALRIVIK
         End With
         Dim vSql As String = GetCase02DataSql(parAcmYear, parAcmNoPrv, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayNoPrv, parVisaStage)
 
-        Return MsDbFun.GetDbTable(vSql, vWPs)
+        Return MsDbFun.GetDbTable(vSql, vWPs, parCn)
 
     End Function
 
