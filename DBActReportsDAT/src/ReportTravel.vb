@@ -192,7 +192,7 @@ Optional ByVal parBgtUnitNo As String = Nothing, _
 
         Dim dt As DataTable
 
-        dt = ToolsFun.MsDbFun.GetDbTable(GetTrl01Sql(parAcmYear, parAcmNoPrv, parAcpPayYear, parAcpPayNo, parAcmNo1, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, _
+        dt = ToolsFun.MsDbFun.GetDbTable(GetTrl02Sql(parAcmYear, parAcmNoPrv, parAcpPayYear, parAcpPayNo, parAcmNo1, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, _
                 parWorkUnitNo, parBgtUnitNo, parSelectTxt, parWhereTxt, parOrderTxt, "2"))
 
         Return dt
