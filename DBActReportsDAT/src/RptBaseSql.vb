@@ -77,6 +77,18 @@ Public Class RptBaseSql
             sqlTxt &= " And P.acpPayNo=" & parAcpPayNo
         End If
 
+        If parWhereTxt <> Nothing Then
+            sqlTxt &= " And " & parWhereTxt & " " & vbCrLf
+        End If
+
+        If parSelectTxt <> Nothing Then
+            sqlTxt = " Select " & parSelectTxt & " From ( " & vbCrLf & sqlTxt & vbCrLf & " ) A " & vbCrLf
+        End If
+
+        If parOrderTxt <> Nothing Then
+            sqlTxt &= " Order By " & parOrderTxt & " " & vbCrLf
+        End If
+
         Return sqlTxt
 
     End Function
