@@ -192,7 +192,7 @@ Public Class ReportProd
                        Optional parCn As SqlConnection = Nothing
                        ) As DataTable
 
-        Dim strSQL = GetProd01Sql(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, , parBaseAcmKidNum)
+        Dim strSQL = GetProd01Sql(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum)
         Dim tran As SqlTransaction = Nothing
 
         Return GetDbTable(strSQL, , parCn, tran)
@@ -230,7 +230,7 @@ Public Class ReportProd
                   "     From ( " & vbCrLf
 
 
-        strSQL &= GetProdBaseSql(parAcmYear, parAcmKidNum, parAcmWordNum, , parMarkUnitNo, parWorkUnitNo, parBgtUnitNo)
+        strSQL &= GetProdBaseSql(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo)
 
         strSQL &= " ) DS " & vbCrLf
 
@@ -280,7 +280,7 @@ Public Class ReportProd
                   "     From ( " & vbCrLf
 
 
-        strSQL &= GetProdBaseSql(parAcmYear, parAcmKidNum, parAcmWordNum, , parMarkUnitNo, parWorkUnitNo, parBgtUnitNo)
+        strSQL &= GetProdBaseSql(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo)
 
         strSQL &= " ) DS " & vbCrLf
 
