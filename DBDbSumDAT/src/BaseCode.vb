@@ -63,7 +63,7 @@ Public Class BaseCode
         SQLStr &= " FROM 工作站代碼 A"
         If FullNameFlag Then
 
-            SQLStr &= " LEFT OUTER JOIN 部門名稱 C ON A.部門代碼=C.部門代碼 AND ISNULL(A.建立日期,'')>=ISNULL(C.建立日期,'') "
+            SQLStr &= " LEFT OUTER JOIN 部門名稱 C ON A.部門代碼=C.部門代碼 AND ISNULL(A.建立日期,'')>=ISNULL(C.建立日期,'') AND NOT EXISTS (SELECT 1 FROM 部門名稱 Z WHERE Z.部門代碼=C.部門代碼 AND ISNULL(Z.建立日期,'')>ISNULL(C.建立日期,'') AND ISNULL(Z.建立日期,'')<=ISNULL(A.建立日期,'')) "
         End If
         'WHERE Condition
         If DepCode <> Nothing Then
