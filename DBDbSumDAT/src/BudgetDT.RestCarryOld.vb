@@ -97,13 +97,13 @@ Partial Public Class BudgetDT
 
         Dim sqlstr_TmpActNo As String
         ' Lists the source-year documents with acmPassFlag '1' whose acmWordNum equals WordNum
-        ' exactly. Every copy statement uses this list in its IN filter. The GROUP BY includes
-        ' acmNo, so each document number appears once.
+        ' exactly, or the one an "@" WordNum names by acmNo. Every copy statement uses this list in
+        ' its IN filter. The GROUP BY includes acmNo, so each document number appears once.
         sqlstr_TmpActNo =
             " (SELECT  Z.acmNo " _
             & " FROM actMain Z " _
             & " Where Z.acmYear= " & NowYear - 1 & " And IsNull(Z.acmPassFlag,'0') = '1' " _
-            & " And Z.acmWordNum= '" & Replace(WordNum, "'", "''") & "'" _
+            & If(WordNum.StartsWith("@"), " And Z.acmNo= " & Integer.Parse(WordNum.Substring(1)), " And Z.acmWordNum= '" & Replace(WordNum, "'", "''") & "'") _
             & " GROUP BY   ISNULL(ISNULL(NULLIF (acmTopWordNum, ''), NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear, Z.acmNo ) "
 
 
@@ -150,7 +150,7 @@ Partial Public Class BudgetDT
 
         '【複本-詳細資料】
         strSQL_VisaT =
-            " SELECT DISTINCT SELECT IDENTITY(int, 1,1) As NewAcvNo , " _
+            " SELECT DISTINCT IDENTITY(int, 1,1) As NewAcvNo , " _
             & NowYear & " as acmYear," _
             & ActNo & " as acmNo, V.acvNo As OldAcvNo, V.acmNo As OldAcmNo,V.acvBgtYear,V.acvBgtMonth,V.acvPlanCode," _
             & strOutlayYear _
@@ -172,7 +172,7 @@ Partial Public Class BudgetDT
             & vbCrLf & " WHERE  PVD1.acmYear = V.acmYear AND PVD1.acmNo = V.acmNo And PVD1.acvNo=V.acvNo   " _
             & vbCrLf & " )  -" & parResMoney1 & " AS acvMoney " _
             & vbCrLf & " , V.acvMemo " _
-            & vbCrLf & " , V.acvBgtSourceCode, V.acvAccKind, V.acvBizCode, V.acvPrePayFlag, '0' " _
+            & vbCrLf & " , V.acvBgtSourceCode, V.acvAccKind, V.acvBizCode, V.acvPrePayFlag, '0' As acvBgtKindSet, ISNULL(V1.acmNo1, 0) As acmNo1 " _
             & vbCrLf & "   Into #TempActVisa " _
             & vbCrLf & " FROM actVisa V " _
             & vbCrLf & " LEFT OUTER JOIN actVisa1 V1 ON V1.acmYear = V.acmYear AND V1.acmNo = V.acmNo And V1.acvNo=V.acvNo  " _
@@ -219,7 +219,7 @@ DD.acdProdPriceFac1, DD.acdProdMoneyFac1, DD.acdProdPriceFac2, DD.acdProdMoneyFa
 DD.acdProdPriceFac3, DD.acdProdMoneyFac3 
  FROM actDtlProd DD 
  JOIN 
- #TmpActVisa TV On TV.acmYear -1 =DD.acmYear And TV.OldAcmNo=DD.acmNo And TV.OldAcvNo=DD.acvNo And TV.acmNo1=DD.acmNo1   "
+ (SELECT DISTINCT acmYear, OldAcmNo, acmNo1 FROM #TempActVisa) TV On TV.acmYear -1 =DD.acmYear And TV.OldAcmNo=DD.acmNo And TV.acmNo1=DD.acmNo1   "
 
         ' actDtlProd rows are copied under the new year and ActNo with acmNo1 and acdNo unchanged.
         ' The temp rows carry the new year, so TV.acmYear - 1 is used to meet the source year: 113
@@ -242,7 +242,7 @@ DD.acmProdCaseVDate, DD.acmProdFactory, DD.acmProdFactory1, DD.acmProdFactory2,
 DD.acmProdFactory3 
  FROM actMainProd DD 
  JOIN 
- #TmpActVisa TV On TV.acmYear -1 =DD.acmYear And TV.OldAcmNo=DD.acmNo And TV.acmNo1=DD.acmNo1  "
+ (SELECT DISTINCT acmYear, OldAcmNo, acmNo1 FROM #TempActVisa) TV On TV.acmYear -1 =DD.acmYear And TV.OldAcmNo=DD.acmNo And TV.acmNo1=DD.acmNo1  "
 
         ' Statements are separated by ';' and only accumulate in strSQL. None of them runs until
         ' the single batch inside the transaction.
@@ -269,8 +269,8 @@ DD.acmProdFactory3
             & vbCrLf & " WHERE ISNULL(ISNULL(VD2.acmYear, VD1.acmYear), VD.acmYear) = V.acmYear " _
             & vbCrLf & " AND ISNULL(ISNULL(VD2.acmNo, VD1.acmNo), VD.acmNo) = V.acmNo " _
             & vbCrLf & " And ISNULL(ISNULL(VD2.acvNo, VD1.acvNo), VD.acvNo) = V.acvNo   " _
-            & vbCrLf & " AND ISNULL( VD1.acmNo1, 0) = V1.acmNo1  " _
-            & vbCrLf & " And ISNULL( VD1.acvNo1,0) = V1.acvNo1 ) " _
+            & vbCrLf & " AND ISNULL( VD1.acmNo1, 0) = ISNULL(V1.acmNo1, 0)  " _
+            & vbCrLf & " And ISNULL( VD1.acvNo1,0) = ISNULL(V1.acvNo1, 0) ) " _
             & vbCrLf & " -  (SELECT IsNull(SUM(IsNull(PVD.acvMoney, 0) + IsNull(PVD.acvAdjustMoney, 0)), 0) " _
             & vbCrLf & " FROM  actPayVisa PVD " _
             & vbCrLf & " WHERE  PVD.acmYear = V.acmYear AND PVD.acmNo = V.acmNo And PVD.acvNo=V.acvNo " _
@@ -309,7 +309,7 @@ DD.acmProdFactory3
             & vbCrLf & "            (SELECT IsNull(SUM(IsNull(PVD.acvMoney, 0) + IsNull(PVD.acvAdjustMoney, 0)), 0) " _
             & vbCrLf & " FROM  actPayVisa PVD " _
             & vbCrLf & " WHERE PVD.acmYear = IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) " _
-            & vbCrLf & " AND PVD.acmNo = IsNull( IsNull(V2.acmNo, V1.acmNo) , V1.acmNo)" _
+            & vbCrLf & " AND PVD.acmNo = IsNull( IsNull(V2.acmNo, V1.acmNo) , V.acmNo)" _
             & vbCrLf & " AND PVD.acmNo1 = IsNull(IsNull(V2.acmNo1, V1.acmNo1),0) " _
             & vbCrLf & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " _
             & vbCrLf & " AND PVD.acvNo = IsNull(IsNull(V2.acvNo, V1.acvNo),V.acvNo) " _
@@ -319,7 +319,7 @@ DD.acmProdFactory3
             & vbCrLf & "        -   (SELECT IsNull(SUM(IsNull(PVD1.acvMoney, 0) + IsNull(PVD1.acvAdjustMoney, 0)), 0) " _
             & vbCrLf & " FROM  actPayVisa1 PVD1 " _
             & vbCrLf & " WHERE PVD1.acmYear = IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) " _
-            & vbCrLf & " AND PVD1.acmNo = IsNull( IsNull(V2.acmNo, V1.acmNo) , V1.acmNo)" _
+            & vbCrLf & " AND PVD1.acmNo = IsNull( IsNull(V2.acmNo, V1.acmNo) , V.acmNo)" _
             & vbCrLf & " AND PVD1.acmNo1 = IsNull(IsNull(V2.acmNo1, V1.acmNo1),0) " _
             & vbCrLf & " AND PVD1.acmNo2 = IsNull(acmNo2, 0)  " _
             & vbCrLf & " AND PVD1.acvNo = IsNull(IsNull(V2.acvNo, V1.acvNo),V.acvNo) " _
@@ -437,7 +437,7 @@ DD.acmProdFactory3
         '【複本-詳細資料】
         strSQL_VisaT = ""
         strSQL_VisaT =
-            " SELECT DISTINCT SELECT IDENTITY(int, 1,1) As NewAcvNo , " _
+            " SELECT DISTINCT " _
             & NowYear & " as acmYear," _
             & ActNo & " as acmNo, V.acvNo,V.acvBgtYear,V.acvBgtMonth,V.acvPlanCode," _
             & strOutlayYear _
@@ -459,8 +459,7 @@ DD.acmProdFactory3
             & vbCrLf & " WHERE  PVD1.acmYear = V.acmYear AND PVD1.acmNo = V.acmNo And PVD1.acvNo=V.acvNo   " _
             & vbCrLf & " )  -" & parResMoney1 & " AS acvMoney " _
             & vbCrLf & " , V.acvMemo " _
-            & vbCrLf & " , V.acvBgtSourceCode, V.acvAccKind, V.acvBizCode, V.acvPrePayFlag, '0' " _
-            & vbCrLf & "   Into #TempActVisa " _
+            & vbCrLf & " , V.acvBgtSourceCode, V.acvAccKind, V.acvBizCode, V.acvPrePayFlag, '0' As acvBgtKindSet " _
             & vbCrLf & " FROM actVisa V " _
             & vbCrLf & " LEFT OUTER JOIN actVisa1 V1 ON V1.acmYear = V.acmYear AND V1.acmNo = V.acmNo And V1.acvNo=V.acvNo  " _
             & vbCrLf & " LEFT OUTER JOIN actVisa2 V2 ON V2.acmYear = ISNULL(V1.acmYear, V.acmYear) " _
@@ -502,11 +501,12 @@ DD.acmProdFactory3
                 "       , " & acvNo & vbCrLf &
                 "       , " & IIf(DT.Rows(iRow).Item("acvBgtYear") & "" = "", "Null", DT.Rows(iRow).Item("acvBgtYear")) & vbCrLf &
                 "       , " & IIf(DT.Rows(iRow).Item("acvBgtMonth") & "" = "", "Null", DT.Rows(iRow).Item("acvBgtMonth")) & vbCrLf &
-                "       ,' " & Replace(DT.Rows(iRow).Item("acvPlanCode") & "", "'", "''") & "'" & vbCrLf &
+                "       , '" & Replace(DT.Rows(iRow).Item("acvPlanCode") & "", "'", "''") & "'" & vbCrLf &
                 "       , " & DT.Rows(iRow).Item("acvOutlayYear") & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvOutlayCode") & "", "'", "''") & "'" & vbCrLf &
                 "       , " & DT.Rows(iRow).Item("acvMoney") & vbCrLf &
                 "       , N'" & Replace(DT.Rows(iRow).Item("acvMemo") & "", "'", "''") & "'" & vbCrLf &
+                "       , " & IIf(DT.Rows(iRow).Item("acvBgtSourceCode") & "" = "", "Null", "'" & Replace(DT.Rows(iRow).Item("acvBgtSourceCode") & "", "'", "''") & "'") & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvAccKind") & "", "'", "''") & "'" & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvBizCode") & "", "'", "''") & "'" & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvPrePayFlag") & "", "'", "''") & "'" & vbCrLf &
@@ -528,7 +528,7 @@ DD.acmProdFactory3
             & "V.acvOutlayCode " _
             & vbCrLf & "  , " & parResMoney1 & " AS acvMoney " _
             & vbCrLf & " , V.acvMemo " _
-            & vbCrLf & " , V.acvBgtSourceCode, V.acvAccKind, V.acvBizCode, V.acvPrePayFlag, '1' " _
+            & vbCrLf & " , V.acvBgtSourceCode, V.acvAccKind, V.acvBizCode, V.acvPrePayFlag, '1' As acvBgtKindSet " _
             & vbCrLf & " FROM actVisa V " _
             & vbCrLf & " LEFT OUTER JOIN actVisa1 V1 ON V1.acmYear = V.acmYear AND V1.acmNo = V.acmNo And V1.acvNo=V.acvNo  " _
             & vbCrLf & " LEFT OUTER JOIN actVisa2 V2 ON V2.acmYear = ISNULL(V1.acmYear, V.acmYear) " _
@@ -565,11 +565,12 @@ DD.acmProdFactory3
                 "       , " & acvNo & vbCrLf &
                 "       , " & IIf(DT.Rows(iRow).Item("acvBgtYear") & "" = "", "Null", DT.Rows(iRow).Item("acvBgtYear")) & vbCrLf &
                 "       , " & IIf(DT.Rows(iRow).Item("acvBgtMonth") & "" = "", "Null", DT.Rows(iRow).Item("acvBgtMonth")) & vbCrLf &
-                "       ,' " & Replace(DT.Rows(iRow).Item("acvPlanCode") & "", "'", "''") & "'" & vbCrLf &
+                "       , '" & Replace(DT.Rows(iRow).Item("acvPlanCode") & "", "'", "''") & "'" & vbCrLf &
                 "       , " & DT.Rows(iRow).Item("acvOutlayYear") & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvOutlayCode") & "", "'", "''") & "'" & vbCrLf &
                 "       , " & DT.Rows(iRow).Item("acvMoney") & vbCrLf &
                 "       , N'" & Replace(DT.Rows(iRow).Item("acvMemo") & "", "'", "''") & "'" & vbCrLf &
+                "       , " & IIf(DT.Rows(iRow).Item("acvBgtSourceCode") & "" = "", "Null", "'" & Replace(DT.Rows(iRow).Item("acvBgtSourceCode") & "", "'", "''") & "'") & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvAccKind") & "", "'", "''") & "'" & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvBizCode") & "", "'", "''") & "'" & vbCrLf &
                 "       , '" & Replace(DT.Rows(iRow).Item("acvPrePayFlag") & "", "'", "''") & "'" & vbCrLf &
@@ -622,14 +623,14 @@ DD.acmProdFactory3
                 & vbCrLf & "M.acmModifyUser, M.acmPassFlag, M.acmPassDate, M.acmPassDTime, M.acmPassUser, " _
                 & vbCrLf & "M.acmFinalKind, M.acmFinalDate, M.acmNo As acmBgtAcmNo " _
                 & vbCrLf & " FROM actMain M " _
-                & vbCrLf & " Left Join actMain1 M1 On M1.acmYear = M1.acmYear And M.acmNo=M1.acmNo  " _
+                & vbCrLf & " Left Join actMain1 M1 On M1.acmYear = M.acmYear And M.acmNo=M1.acmNo  " _
                 & vbCrLf & " Left Join actMain2 M2 On M2.acmYear = M1.acmYear And M2.acmNo=M1.acmNo And M2.acmNo1=M1.acmNo1 " _
                 & vbCrLf & " WHERE  M.acmYear =" & NowYear - 1 & " AND (M.acmNo IN " _
                 & vbCrLf & " ((" & "SELECT  Z.acmNo  " _
                 & vbCrLf & " FROM actMain Z " _
                 & vbCrLf & " WHERE Z.acmYear = IsNull(IsNull(M2.acmYear, M1.acmYear), M.acmYear) " _
                 & vbCrLf & " AND IsNull(Z.acmPassFlag, '0') = '1' " _
-                & vbCrLf & " AND Z.acmWordNum ='" & Replace(WordNum, "'", "''") & "'" _
+                & vbCrLf & If(WordNum.StartsWith("@"), " AND Z.acmNo = " & Integer.Parse(WordNum.Substring(1)), " AND Z.acmWordNum ='" & Replace(WordNum, "'", "''") & "'") _
                 & " GROUP BY  ISNULL(ISNULL(NULLIF (acmTopWordNum, ''),NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear,Z.acmNo)))   " _
                 & vbCrLf & " And ( SELECT  SUM(ISNULL(ISNULL(MD2.acmMoney, MD1.acmMoney), MD.acmMoney)) " _
                 & vbCrLf & " FROM  actMain MD " _
@@ -692,7 +693,7 @@ DD.acmProdFactory3
             & ", acvBgtSourceCode, acvAccKind, acvBizCode " & vbCrLf _
             & ", acvPrePayFlag, acvVisaMoney " & vbCrLf _
             & ", acvMoney, acvMemo, acvFinalKind, acvFinalDate, acvAdjustMoney, acmNoPrv " & vbCrLf _
-            & ") "
+            & ") " & strSQL_VisaT
         strSQL_VisaT1 &= " ;" & vbCrLf & vbCrLf
 
         ' actMain1 rows are copied with acmNo1 kept and month and day set to 1. The amount is the
@@ -742,7 +743,7 @@ DD.acmProdFactory3
                 & " FROM actMain Z " & vbCrLf _
                 & " WHERE Z.acmYear = IsNull(M2.acmYear, M1.acmYear) " & vbCrLf _
                 & " AND IsNull(Z.acmPassFlag, '0') = '1' " & vbCrLf _
-                & " AND Z.acmWordNum ='" & Replace(WordNum, "'", "''") & "'" _
+                & If(WordNum.StartsWith("@"), " AND Z.acmNo = " & Integer.Parse(WordNum.Substring(1)), " AND Z.acmWordNum ='" & Replace(WordNum, "'", "''") & "'") _
                 & " GROUP BY  ISNULL(ISNULL(NULLIF (acmTopWordNum, ''),NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear,Z.acmNo)))   " & vbCrLf _
                 & " And  ISNULL(M2.acmMoney, M1.acmMoney) - " & vbCrLf _
                 & " (SELECT  IsNull(SUM(IsNull(PVD.acvMoney,0)+ IsNull(PVD.acvAdjustMoney,0)), 0)  " & vbCrLf _
@@ -771,7 +772,7 @@ DD.acmProdFactory3
                 & ", acvBgtSourceCode, acvAccKind, acvBizCode " & vbCrLf _
                 & ", acvPrePayFlag, acvVisaMoney " & vbCrLf _
                 & ", acvMoney - " & vbCrLf _
-                & "          ( Select Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)) as acvMoney  " & vbCrLf _
+                & "          ( Select IsNull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney  " & vbCrLf _
                 & " From actPayVisa PVD Where PVD.acmYear= V2.acmYear " & vbCrLf _
                 & " And PVD.acmNo= V2.acmNo  And PVD.acmNo1= V2.acmNo1 " & vbCrLf _
                 & " And PVD.acmNo2= V2.acmNo2  And PVD.acvNo= V2.acvNo  " & vbCrLf _
@@ -781,7 +782,7 @@ DD.acmProdFactory3
                 & " Where  V2.acmYear = " & NowYear - 1 & vbCrLf _
                 & "   And  V2.acmNo in ( " & sqlstr_TmpActNo & " ) " & vbCrLf _
                 & "   And  V2.acvMoney - ( " & vbCrLf _
-                & " Select Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)) as acvMoney From actPayVisa PVD Where PVD.acmYear= V2.acmYear " _
+                & " Select IsNull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney From actPayVisa PVD Where PVD.acmYear= V2.acmYear " _
                 & " And PVD.acmNo= V2.acmNo  And PVD.acmNo1= V2.acmNo1  and PVD.acmNo2= V2.acmNo2   " & vbCrLf _
                 & " And PVD.acvNo= V2.acvNo  And PVD.acvNo1=  V2.acvNo1 And PVD.acvNo2=V2.acvNo2) >0  " & vbCrLf
 
