@@ -56,6 +56,8 @@ Partial Public Class BudgetDT
             ' applies no sub-number filter.
             If WordNum.StartsWith("@") Then '2014.08.09 新增以ActNo傳回(以重新更新某件)
                 SqlWhere += " AND A.acmNo = " & Val(WordNum.Substring(1))
+                ' The copy statements below select by word number, so take it from that case.
+                WordNum = StrFun.GetDef(MsDbFun.GetDbVal("SELECT A.acmWordNum FROM actMain A " & SqlWhere, Nothing, Nothing, Nothing, -1), "")
             Else
                 ' This is LIKE, so % and _ in WordNum act as wildcards in this lookup.
                 SqlWhere += " AND ISNULL(A.acmWordNum,'') Like '" & Replace(WordNum, "'", "''") & "'"
@@ -393,10 +395,10 @@ Partial Public Class BudgetDT
         SqlStr += " WHERE(IsNull(IsNull(MD2.acmYear, MD1.acmYear), MD.acmYear)) = M.acmYear AND IsNull(IsNull(MD2.acmNo, MD1.acmNo), MD.acmno) = M.acmNo) - " & vbCrLf
         SqlStr += " ( SELECT  IsNull(SUM(IsNull(PVD.acvMoney, 0) + IsNull(PVD.acvAdjustMoney, 0)), 0) " & vbCrLf
         SqlStr += " FROM  actPayVisa PVD WHERE PVD.acmYear = IsNull(IsNull(M2.acmYear, M1.acmYear), M.acmYear) " & vbCrLf
-        SqlStr += " AND PVD.acmNo = IsNull(IsnUll(M2.acmNo, M1.acmNo), M.acmNo)  And IsNull(PVD.acvPrePayFlag,'0')='0' )  " & vbCrLf
+        SqlStr += " AND IsNull(PVD.acmNoPrv, PVD.acmNo) = IsNull(IsnUll(M2.acmNo, M1.acmNo), M.acmNo)  And IsNull(PVD.acvPrePayFlag,'0')='0' )  " & vbCrLf
         SqlStr += " - ( SELECT  IsNull(SUM(IsNull(PVD1.acvMoney, 0) + IsNull(PVD1.acvAdjustMoney, 0)), 0) " & vbCrLf
         SqlStr += " FROM  actPayVisa1 PVD1 WHERE PVD1.acmYear = IsNull(IsNull(M2.acmYear, M1.acmYear), M.acmYear) " & vbCrLf
-        SqlStr += " AND PVD1.acmNo = IsNull(IsnUll(M2.acmNo, M1.acmNo), M.acmNo)  " & vbCrLf
+        SqlStr += " AND IsNull(PVD1.acmNoPrv, PVD1.acmNo) = IsNull(IsnUll(M2.acmNo, M1.acmNo), M.acmNo)  " & vbCrLf
         SqlStr += "  ) >0 " & vbCrLf
         SqlStr += " ; " & vbCrLf & vbCrLf
 
@@ -757,11 +759,18 @@ Partial Public Class BudgetDT
         '---------------------------------------------------------------------------
 
         If Conn.State <> ConnectionState.Open Then Conn.Open()
+        Dim OwnTrans As System.Data.SqlClient.SqlTransaction = Nothing
+        If TransFlag AndAlso parSqlTrans Is Nothing Then
+            OwnTrans = Conn.BeginTransaction()
+            parSqlTrans = OwnTrans
+        End If
         Try
-            ' One call runs every INSERT in the order built above. parSqlTrans is passed along
-            ' with it.
+            ' One call runs every INSERT in the order built above. The transaction in use is
+            ' passed along with it.
             MsDbFun.GetDbVal(SqlStr, Nothing, Conn, parSqlTrans, -1)
+            If OwnTrans IsNot Nothing Then OwnTrans.Commit()
         Catch ex As Exception
+            If OwnTrans IsNot Nothing AndAlso OwnTrans.Connection IsNot Nothing Then OwnTrans.Rollback()
             ' An owned connection is closed before the exception propagates, while a caller's
             ' connection stays open.
             If TransFlag Then MsDbFun.CloseConn(Conn)
