@@ -78,10 +78,11 @@ Partial Public Class BudgetDT
             End If
         End If
 
+        Dim ZWordSqlStr As String = If(WordNum.StartsWith("@"), " Z.acmNo = " & Long.Parse(WordNum.Substring(1)), " Z.acmWordNum = '" & WordNum.Replace("'", "''") & "'")
         TableSqlStr &= " (SELECT  Z.acmNo "
         TableSqlStr &= " FROM actMain Z "
         TableSqlStr &= " Where Z.acmYear= " & (NBgtYear - 1) & " And IsNull(Z.acmPassFlag,'0') = '1' "
-        TableSqlStr &= " And Z.acmWordNum= '" & WordNum.Replace("'", "''") & "'"
+        TableSqlStr &= " And" & ZWordSqlStr
         TableSqlStr &= " GROUP BY   ISNULL(ISNULL(NULLIF (acmTopWordNum, ''), NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear, Z.acmNo ) "
 
         Dim rVisaSub As String = ""
@@ -128,7 +129,7 @@ Partial Public Class BudgetDT
                 & " FROM actMain Z " & vbCrLf _
                 & " WHERE Z.acmYear = IsNull( M1.acmYear, M.acmYear) " & vbCrLf _
                 & " AND IsNull(Z.acmPassFlag, '0') = '1' " & vbCrLf _
-                & " AND Z.acmWordNum = '" & WordNum.Replace("'", "''") & "'" _
+                & " AND" & ZWordSqlStr _
                 & " GROUP BY  ISNULL(ISNULL(NULLIF (acmTopWordNum, ''),NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear,Z.acmNo)))   " & vbCrLf _
                 & " And  IsNull(  M1.acmMoney , M.acmMoney) - " & vbCrLf _
                 & " (SELECT  IsNull(SUM(IsNull(PVD.acvMoney,0)+ IsNull(PVD.acvAdjustMoney,0)), 0)  " & vbCrLf _
@@ -162,7 +163,7 @@ Partial Public Class BudgetDT
                 & " FROM actMain Z " & vbCrLf _
                 & " WHERE Z.acmYear = IsNull( M1.acmYear, M.acmYear) " & vbCrLf _
                 & " AND IsNull(Z.acmPassFlag, '0') = '1' " & vbCrLf _
-                & " AND Z.acmWordNum = '" & WordNum.Replace("'", "''") & "'" _
+                & " AND" & ZWordSqlStr _
                 & " GROUP BY  ISNULL(ISNULL(NULLIF (acmTopWordNum, ''),NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear,Z.acmNo)))   " & vbCrLf _
                 & " And  IsNull(  M1.acmMoney , M.acmMoney) - " & vbCrLf _
                 & " (SELECT  IsNull(SUM(IsNull(PVD.acvMoney,0)+ IsNull(PVD.acvAdjustMoney,0)), 0)  " & vbCrLf _
@@ -306,7 +307,7 @@ Partial Public Class BudgetDT
                 & " FROM actMain Z " & vbCrLf _
                 & " WHERE Z.acmYear = IsNull(IsNull(M2.acmYear, M1.acmYear), M.acmYear)   " & vbCrLf _
                 & " AND IsNull(Z.acmPassFlag, '0') = '1' " & vbCrLf _
-                & " AND Z.acmWordNum = '" & WordNum.Replace("'", "''") & "'" _
+                & " AND" & ZWordSqlStr _
                 & " GROUP BY  ISNULL(ISNULL(NULLIF (acmTopWordNum, ''),NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear,Z.acmNo)))    " & vbCrLf _
                 & " And ( SELECT  SUM(ISNULL(ISNULL(MD2.acmMoney, MD1.acmMoney), MD.acmMoney))   " & vbCrLf _
                 & " FROM  actMain MD " & vbCrLf _
@@ -356,7 +357,7 @@ Partial Public Class BudgetDT
                          & " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " & vbCrLf _
                          & " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " & vbCrLf _
                          & " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " & vbCrLf _
-                         & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " & vbCrLf _
+                         & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " & vbCrLf _
                          & " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " & vbCrLf _
                          & " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " & vbCrLf _
                          & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0))" & vbCrLf
@@ -366,7 +367,7 @@ Partial Public Class BudgetDT
                      & " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " & vbCrLf _
                      & " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " & vbCrLf _
                      & " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " & vbCrLf _
-                     & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " & vbCrLf _
+                     & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " & vbCrLf _
                      & " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " & vbCrLf _
                      & " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " & vbCrLf _
                      & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0) And IsNull(PVD.acvPrePayFlag,'0')='0' )" & vbCrLf _
@@ -389,7 +390,7 @@ Partial Public Class BudgetDT
                          & " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear)  " & vbCrLf _
                          & " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo)  " & vbCrLf _
                          & " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1)  " & vbCrLf _
-                         & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " & vbCrLf _
+                         & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " & vbCrLf _
                          & " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo)  " & vbCrLf _
                          & " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1)  " & vbCrLf _
                          & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0))" & vbCrLf
@@ -399,7 +400,7 @@ Partial Public Class BudgetDT
                      & " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " & vbCrLf _
                      & " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " & vbCrLf _
                      & " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " & vbCrLf _
-                     & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " & vbCrLf _
+                     & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " & vbCrLf _
                      & " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " & vbCrLf _
                      & " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " & vbCrLf _
                      & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0) And IsNull(PVD.acvPrePayFlag,'0')='0' )" & vbCrLf _
@@ -470,7 +471,7 @@ Partial Public Class BudgetDT
            & " FROM actMain Z " & vbCrLf _
            & " WHERE Z.acmYear = IsNull(M2.acmYear, M1.acmYear) " & vbCrLf _
            & " AND IsNull(Z.acmPassFlag, '0') = '1' " & vbCrLf _
-           & " AND Z.acmWordNum = '" & WordNum.Replace("'", "''") & "'" _
+           & " AND" & ZWordSqlStr _
            & " GROUP BY  ISNULL(ISNULL(NULLIF (acmTopWordNum, ''),NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear,Z.acmNo)))   " & vbCrLf _
            & " And  ISNULL(M2.acmMoney, M1.acmMoney) - " & vbCrLf
         If parChkOffSetFlag = "0" Then
@@ -513,13 +514,13 @@ Partial Public Class BudgetDT
               & ", acvPrePayFlag, acvVisaMoney " & vbCrLf _
               & ", acvMoney - " & vbCrLf
         If parChkOffSetFlag = "0" Then
-            Lv2SqlStr &= "          ( Select Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)) as acvMoney  " & vbCrLf _
+            Lv2SqlStr &= "          ( Select IsNull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney  " & vbCrLf _
                          & " From actPayVisa PVD Where PVD.acmYear= V2.acmYear " & vbCrLf _
                          & " And PVD.acmNo= V2.acmNo  And PVD.acmNo1= V2.acmNo1 " & vbCrLf _
                          & " And PVD.acmNo2= V2.acmNo2  And PVD.acvNo= V2.acvNo  " & vbCrLf _
                          & " And PVD.acvNo1=  V2.acvNo1 And PVD.acvNo2=V2.acvNo2 )   " & vbCrLf
         Else
-            Lv2SqlStr &= "          ( Select Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)) as acvMoney  " & vbCrLf _
+            Lv2SqlStr &= "          ( Select IsNull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney  " & vbCrLf _
                      & " From actPayVisa PVD Where PVD.acmYear= V2.acmYear " & vbCrLf _
                      & " And PVD.acmNo= V2.acmNo  And PVD.acmNo1= V2.acmNo1 " & vbCrLf _
                      & " And PVD.acmNo2= V2.acmNo2  And PVD.acvNo= V2.acvNo  " & vbCrLf _
@@ -536,13 +537,13 @@ Partial Public Class BudgetDT
               & "   And  V2.acmNo in ( " & TableSqlStr & " ) " & vbCrLf _
               & "   And  V2.acvMoney - "
         If parChkOffSetFlag = "0" Then
-            Lv2SqlStr &= "          ( Select Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)) as acvMoney  " & vbCrLf _
+            Lv2SqlStr &= "          ( Select IsNull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney  " & vbCrLf _
                          & " From actPayVisa PVD Where PVD.acmYear= V2.acmYear " & vbCrLf _
                          & " And PVD.acmNo= V2.acmNo  And PVD.acmNo1= V2.acmNo1 " & vbCrLf _
                          & " And PVD.acmNo2= V2.acmNo2  And PVD.acvNo= V2.acvNo  " & vbCrLf _
                          & " And PVD.acvNo1=  V2.acvNo1 And PVD.acvNo2=V2.acvNo2 )   " & vbCrLf
         Else
-            Lv2SqlStr &= "          ( Select Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)) as acvMoney  " & vbCrLf _
+            Lv2SqlStr &= "          ( Select IsNull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney  " & vbCrLf _
                      & " From actPayVisa PVD Where PVD.acmYear= V2.acmYear " & vbCrLf _
                      & " And PVD.acmNo= V2.acmNo  And PVD.acmNo1= V2.acmNo1 " & vbCrLf _
                      & " And PVD.acmNo2= V2.acmNo2  And PVD.acvNo= V2.acvNo  " & vbCrLf _
@@ -566,9 +567,21 @@ Partial Public Class BudgetDT
            & " Select " & vbCrLf _
            & "  " & NBgtYear & " as acmYear, " & NewAcmNo & "  acmNo, acmNo1, acmNo2, 1 as acmMonth, 1 as  acmDay, acmMarkDate, acmTeaCode " & vbCrLf _
            & ", acmMarkUnitNo, acmMarkUnitSubNo, acmMarkUserNo" & vbCrLf _
-           & ", acmMoney - " & vbCrLf _
-           & "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbCrLf _
-           & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1) as acmMoney" & vbCrLf _
+           & ", acmMoney - " & vbCrLf
+        If parChkOffSetFlag = "0" Then
+            Lv2SqlStr &= "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbCrLf _
+                         & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2 ) " & vbCrLf
+        Else
+            Lv2SqlStr &= "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbCrLf _
+                     & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2 ) " & vbCrLf _
+                     & "          - (SELECT IsNull(SUM(IsNull(PVD1.acvMoney, 0) + IsNull(PVD1.acvAdjustMoney, 0)), 0) " & vbCrLf _
+                     & "                      FROM  actPayVisa1 PVD1 " & vbCrLf _
+                     & "                                     WHERE PVD1.acmYear = M2.acmYear " & vbCrLf _
+                     & "                             AND PVD1.acmNo = M2.acmNo " & vbCrLf _
+                     & "                             AND PVD1.acmNo1 =M2.acmNo1 " & vbCrLf _
+                     & "                             AND PVD1.acmNo2 = M2.acmNo2 )  " & vbCrLf
+        End If
+        Lv2SqlStr &= " as acmMoney" & vbCrLf _
            & ", acmMemo, acmCreateDTime " & vbCrLf _
            & ", acmCreateUser, acmModifyDTime, acmModifyUser, acmPassFlag, acmPassDate, acmPassDTime " & vbCrLf _
            & ", acmPassUser, acmProdCaseNum, acmProdCaseName, acmProdCaseDate, acmProdCaseVDate " & vbCrLf _
@@ -737,8 +750,8 @@ Partial Public Class BudgetDT
                        & "                       , acvPassAdjustMoney, acmNoPrv, acvPassMoney, acvBgtKindSet  " & vbCrLf _
                        & "                       ) " & vbCrLf
             rVisaSub2 = " Select  " & vbCrLf _
-                           & "       V2.acmYear, V2.acmNo, V2.acvNo, V2.acmNo1, IsNull((Select Top 1 acvNo2 From actVisa2 V2D Where V2D.acmYear=V2.acmYear And V2D.acmNo=V2.acmNo And V2D.acvNo= V2.acvNo And V2D.acmNo1=V2.acmNo1 And V2D.acvNo1=V2.acvNo1 And V2D.acmNo2=V2.acmNo2 Order By V2D.acvNo2 Desc ),0) +1" & vbCrLf _
-                           & "       , V2.acmNo2, V2.acvNo2, V2.acvBgtYear, V2.acvBgtMonth " & vbCrLf _
+                           & "       V2.acmYear, V2.acmNo, V2.acvNo, V2.acmNo1, V2.acvNo1, V2.acmNo2, IsNull((Select Top 1 acvNo2 From actVisa2 V2D Where V2D.acmYear=V2.acmYear And V2D.acmNo=V2.acmNo And V2D.acvNo= V2.acvNo And V2D.acmNo1=V2.acmNo1 And V2D.acvNo1=V2.acvNo1 And V2D.acmNo2=V2.acmNo2 Order By V2D.acvNo2 Desc ),0) +1" & vbCrLf _
+                           & "       , V2.acvBgtYear, V2.acvBgtMonth " & vbCrLf _
                            & "       , V2.acvPlanCode, V2.acvOutlayYear, V2.acvOutlayCode " & vbCrLf _
                            & "       , V2.acvBgtSourceCode, V2.acvAccKind, V2.acvBizCode, V2.acvPrePayFlag " & vbCrLf _
                            & "       , V2.acvVisaMoney,  PV.acvMoney *-1 As acvMoney, V2.acvMemo " & vbCrLf _
@@ -748,7 +761,7 @@ Partial Public Class BudgetDT
             & "           Join actMain M On M.acmYear=" & NBgtYear & " And M.acmNo=" & NewAcmNo & " And M.acmYear=V2.acmYear And M.acmNo=V2.acmNo " & vbCrLf _
             & "           Join ( actPay P Join actPayVisa PV On P.acpPayKind ='2' And IsNull(PV.acvMoney,0) <>0  And P.acmYear=PV.acmYear And P.acmNo=PV.acmNo And P.acpPayYear=PV.acpPayYear And P.acpPayNo=PV.acpPayNo)" & vbCrLf _
             & "            On PV.acmYear =M.acmBgtYear And PV.acmNo =acmBgtAcmNo And V2.acvNo=PV.acvNo " & vbCrLf _
-            & "                     And V2.acmNo1=PV.acmNo1 And V2.acvNo1=PV.acvNo1 And V2.acvNo2=PV.acmNo2 And  V2.acvNo2= PV.acvNo2 " & vbCrLf
+            & "                     And V2.acmNo1=PV.acmNo1 And V2.acvNo1=PV.acvNo1 And V2.acmNo2=PV.acmNo2 And  V2.acvNo2= PV.acvNo2 " & vbCrLf
             UpdSqlStr = UpdSqlStr & rVisaSub & rVisaFrom & ";" _
                         & rVisaSub_Temp & rVisaSub2 & rVisaFrom & ";"
             UpdSqlStr &= " Delete From actVisa2 Where acmYear=" & NBgtYear & " And acmNo=" & NewAcmNo & " And IsNull(acvMoney, 0) <0 ;" & vbCrLf
@@ -852,6 +865,7 @@ Partial Public Class BudgetDT
             Next
             MsDbFun.GetDbExec(rtnStr, Nothing, Conn, parSqlTrans, -1)
         Catch ex As Exception
+            If TransFlag = True Then MsDbFun.CloseConn(Conn)
             Throw ex
         End Try
         If TransFlag = True Then MsDbFun.CloseConn(Conn)
