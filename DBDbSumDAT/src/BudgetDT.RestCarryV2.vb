@@ -573,9 +573,9 @@ Partial Public Class BudgetDT
         sSqlPrm &= " > 0 "
         sSqlPrm &= " ;" & vbNewLine & vbNewLine
 
-        ' The stored acmMoney subtracts all actPayVisa rows under the same acmNo1, independent of
-        ' acmNo2 and parChkOffSetFlag. Only the > 0 filter below depends on those. Under flag "0"
-        ' that filter still leaves out prepayment rows; the other path also subtracts actPayVisa1.
+        ' The stored acmMoney subtracts the actPayVisa rows of the same acmNo2, chosen by
+        ' parChkOffSetFlag in the same way as the > 0 filter below. Under flag "0" prepayment rows
+        ' are still left out; the other path also subtracts actPayVisa1.
         sSqlPrm &= " Insert Into actMain2 (  " & vbNewLine _
                 & "  acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay, acmMarkDate, acmTeaCode " & vbNewLine _
                 & ", acmMarkUnitNo, acmMarkUnitSubNo, acmMarkUserNo" & vbNewLine _
@@ -586,9 +586,21 @@ Partial Public Class BudgetDT
                 & " ) " & vbNewLine & " Select " & vbNewLine _
                 & "  " & CStr(nextYear) & " as acmYear, " & CStr(intActMainAcmNo) & "  acmNo, acmNo1, acmNo2, 1 as acmMonth, 1 as  acmDay, acmMarkDate, acmTeaCode " & vbNewLine _
                 & ", acmMarkUnitNo, acmMarkUnitSubNo, acmMarkUserNo" & vbNewLine _
-                & ", acmMoney - " & vbNewLine _
-                & "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbNewLine _
-                & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1) as acmMoney" & vbNewLine _
+                & ", acmMoney - " & vbNewLine
+        If parChkOffSetFlag = "0" Then
+            sSqlPrm &= "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbNewLine _
+                    & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2 And IsNull(PVD.acvPrePayFlag, '0')='0' ) " & vbNewLine
+        Else
+            sSqlPrm &= "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbNewLine _
+                    & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2 And IsNull(PVD.acvPrePayFlag, '0')='0' ) " & vbNewLine _
+                    & "          - (SELECT IsNull(SUM(IsNull(PVD1.acvMoney, 0) + IsNull(PVD1.acvAdjustMoney, 0)), 0) " & vbNewLine _
+                    & "                      FROM  actPayVisa1 PVD1 " & vbNewLine _
+                    & "                                     WHERE PVD1.acmYear = M2.acmYear " & vbNewLine _
+                    & "                             AND PVD1.acmNo = M2.acmNo " & vbNewLine _
+                    & "                             AND PVD1.acmNo1 =M2.acmNo1 " & vbNewLine _
+                    & "                             AND PVD1.acmNo2 = M2.acmNo2 )  " & vbNewLine
+        End If
+        sSqlPrm &= " as acmMoney" & vbNewLine _
                 & ", acmMemo, acmCreateDTime " & vbNewLine _
                 & ", acmCreateUser, acmModifyDTime, acmModifyUser, acmPassFlag, acmPassDate, acmPassDTime " & vbNewLine _
                 & ", acmPassUser, acmProdCaseNum, acmProdCaseName, acmProdCaseDate, acmProdCaseVDate " & vbNewLine _
@@ -795,7 +807,7 @@ Partial Public Class BudgetDT
                 If (Val(dt.Rows(i).Item("acvOutlayYear") & "") <> 0) AndAlso (Val(dt.Rows(i).Item("acvOutlayYear") & "") < nextYear) Then '以轉本年度數小於本年者產生
                     ' The budget number is fetched again for each qualifying row, after the
                     ' previous row's insert.
-                    Dim intBgtBudgetNo As Integer = ToolsFun.MsDbFun.GetDbTableYearInc("bgtBudget", "bgtYear", nextYear, "bgtNo", 1)
+                    Dim intBgtBudgetNo As Integer = ToolsFun.MsDbFun.GetDbTableYearInc("bgtBudget", "bgtYear", nextYear, "bgtNo", 1, , Conn, parSqlTrans)
                     Dim row As DataRow = dt.Rows(i)
                     ' The command uses the same Conn and parSqlTrans as the batch, so the entries
                     ' join the caller's transaction when one is given.
@@ -859,6 +871,7 @@ Partial Public Class BudgetDT
             Next
 
         Catch ex As Exception
+            If CloseFlag Then ToolsFun.MsDbFun.CloseConn(Conn)
             Throw ex
         End Try
 
