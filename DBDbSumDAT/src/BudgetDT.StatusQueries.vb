@@ -155,7 +155,7 @@ Partial Public Class BudgetDT
       sql = sql & " WHERE  ISNULL(A.acmWordNum,'') Like '" & WordNum.Replace("'", "''") & "'"
     End If
     sql = sql & " ORDER BY acpPayNo "
-    rkDt = GetDbTable(sql, Nothing, Nothing, Nothing, -1)
+    rkDt = GetDbTable(sql, Nothing, Conn, Nothing, -1)
     For i = 0 To rkDt.Rows.Count - 1
       rkDr = rkDt.Rows(i)
 
