@@ -417,6 +417,7 @@ Public Class codPlanOutlay
             End If
             If TmpFlag <> 0 Then oulYear = TmpFlag
         End If
+        Str2 = " 1=1"
         If Code <> Nothing Or OutlayCode <> Nothing Then
             If oulYear = 0 Then
                 Dim SqlStr As String = "(SELECT Max(科目年度別) FROM 計畫科目" _
@@ -470,7 +471,7 @@ Public Class codPlanOutlay
         End If
         If Filter <> Nothing Then Str2 = Str2 & " AND " & Filter
         If acmYear <= 0 Then acmYear = GetWorkCYear(DateStr)
-        Str = Str & " WHERE W.acmYear=" & acmYear & " AND (" & Str2 & ")"
+        Str = Str & " WHERE W.acmYear=" & acmYear & " AND ((" & Str2 & ")"
         If GetFlag = 2 Then
             Str = Str & " OR (" & Str2.Replace(" A.", " B.") & ")"
         ElseIf GetFlag = 1 Then
@@ -480,6 +481,7 @@ Public Class codPlanOutlay
                 Str = Str & " AND B.計畫代碼 IS NULL"
             End If
         End If
+        Str = Str & ")"
         Return Str
     End Function
 
