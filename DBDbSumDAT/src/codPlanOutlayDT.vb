@@ -125,7 +125,7 @@ Public Class codPlanOutlayDT
         If GetAccOutlayCodeDT Is Nothing OrElse GetAccOutlayCodeDT.Rows.Count = 0 Then
             ' Only when no year is given does it read one from Code, else PlanCode. It is used
             ' only if that string holds JoinCodeFlag and atoi gives a non-zero value.
-            If oulYear = 0 AndAlso JoinCodeFlag <> "" AndAlso PlanCode <> Nothing Then
+            If oulYear = 0 AndAlso JoinCodeFlag <> "" Then
                 Dim intPlan As Integer = 0
                 If Not (Code = Nothing OrElse Code.IndexOf(JoinCodeFlag) < 0) Then
                     intPlan = atoi(Code)
