@@ -284,7 +284,7 @@ Public Class ActPayTrlExchangeRate
 
         Try
             Dim mlocRtnTable As DataTable
-            mlocRtnTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcmTrlNo, parAcpTrlNo, parAceNo, parSelectTxt, parWhereTxt, parOrderTxt), mlocParams))
+            mlocRtnTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcmTrlNo, parAcpTrlNo, parAceNo, parSelectTxt, parWhereTxt, parOrderTxt), mlocParams, parSqlCm, parSqlCn, parSqlTrans))
             mlocRtnTable.TableName = TableName
             Return mlocRtnTable
         Catch ex As Exception
@@ -374,8 +374,6 @@ Public Class ActPayTrlExchangeRate
             Return mlocRtnTable
         Catch ex As Exception
             Throw ex
-        Finally
-            DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
     ''' <summary>
