@@ -487,16 +487,14 @@ Public Class BLLBgtBudgetSet
                 tmpParameterCollection.Add(tmpParameter)
             End If
 
-            ' The command is built from the SQL text and parameters only. Neither parCn nor
-            ' parTrans is handed to CreateSqlCommand here.
-            Return DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(DALBgtBudgetSet.GetSelectSql(parBgsYear, parBgsNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParameterCollection))
+            ' A caller's command, connection and transaction are used when given.
+            Return DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(DALBgtBudgetSet.GetSelectSql(parBgsYear, parBgsNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParameterCollection, parSqlCm, parCn, parTrans))
 
         Catch ex As Exception
             Throw ex
         Finally
-            ' CloseCn runs on parCn whether the read succeeds or fails, even when the caller
-            ' supplied that connection.
-            DBSQLTool.CloseCn(parCn)
+            ' A connection that carries the caller's transaction stays open for the caller.
+            If parTrans Is Nothing Then DBSQLTool.CloseCn(parCn)
         End Try
     End Function
 End Class
