@@ -242,7 +242,7 @@ Public Class RmtCodeRemitKindName
         If parRmkCode <> Nothing Then m_Params.Add(TableDBParameter.rmkCode(parRmkCode))
         Try
             Dim m_sqlTxt As String = GetSelectSql(parRmkCode, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim m_dt As DataTable = GetDBTable(CreateSqlCommand(m_sqlTxt, m_Params))
+            Dim m_dt As DataTable = GetDBTable(CreateSqlCommand(m_sqlTxt, m_Params, parSqlCm, parSqlCn, parSqlTrans))
             m_dt.TableName = TableName
             Return m_dt
         Catch ex As Exception
