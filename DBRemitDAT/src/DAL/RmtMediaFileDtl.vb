@@ -237,7 +237,7 @@ Public Class RmtMediaFileDtl
         Try
             Dim sqlSelect As String
             sqlSelect = GetSelectSql(parRmfNo, parRmdNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim MySqlCm As SqlCommand = DBSQLTool.CreateSqlCommand(sqlSelect, MyParams)
+            Dim MySqlCm As SqlCommand = DBSQLTool.CreateSqlCommand(sqlSelect, MyParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim MyDT As DataTable = DBSQLTool.GetDBTable(MySqlCm)
             MyDT.TableName = TableName
             Return MyDT
@@ -291,14 +291,14 @@ Public Class RmtMediaFileDtl
         Try
             Dim sqlSelect As String
             sqlSelect = GetSelectSql(parRmfNo, parRmdNo, MySelecTxt, parWhereTxt, parOrderTxt)
-            Dim MySqlCm As SqlCommand = DBSQLTool.CreateSqlCommand(sqlSelect, MyParams)
+            Dim MySqlCm As SqlCommand = DBSQLTool.CreateSqlCommand(sqlSelect, MyParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim MyDT As DataTable = DBSQLTool.GetDBTable(MySqlCm)
             MyDT.TableName = TableName
             Return MyDT
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
