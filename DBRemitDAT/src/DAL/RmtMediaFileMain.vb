@@ -412,7 +412,7 @@ Public Class RmtMediaFileMain
             '------------------------------------------------
             Dim strSql As String = GetSelectSql(parRmfNo, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            Dim sqlCm As SqlClient.SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(strSql, params)
+            Dim sqlCm As SqlClient.SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(strSql, params, parSqlCm, parSqlCn, parSqlTrans)
             dt = MyDBTools.DBSQLTool.GetDBTable(sqlCm)
             ' The table name is set so that AutoUpdateDataToDBSrv, which reads parDT.TableName,
             ' can write this table back.
@@ -509,16 +509,18 @@ Public Class RmtMediaFileMain
             '------------------------------------------------
             Dim strSql As String = GetSelectSql(parRmfNo, pselect, parWhereTxt, parOrderTxt)
 
-            Dim sqlCm As SqlClient.SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(strSql, params)
+            Dim sqlCm As SqlClient.SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(strSql, params, parSqlCm, parSqlCn, parSqlTrans)
             Dim dt As DataTable = MyDBTools.DBSQLTool.GetDBTable(sqlCm)
             dt.TableName = TableName
             Return dt
         Catch ex As Exception
             Throw ex
         Finally
-            ' The connection passed in is closed here even when the caller supplied it, so later
-            ' work on that connection must reopen it.
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            ' The connection passed in is closed here unless the caller supplied a transaction, so
+            ' later work on a connection without one must reopen it.
+            If parSqlTrans Is Nothing Then
+                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            End If
         End Try
     End Function
 
