@@ -250,7 +250,10 @@ Namespace DAL
             End If
             Try
                 MyDT = GetDBTable(CreateSqlCommand(GetSelectSql(parMdfColNo, parSelectTxt, parWhereTxt, parOrderTxt) _
-                                                        , MyParams))
+                                                        , MyParams _
+                                                        , parSqlCm _
+                                                        , parSqlCn _
+                                                        , parSqlTrans))
                 MyDT.TableName = TableName
                 GetSelectDT = MyDT
             Catch ex As Exception
