@@ -184,6 +184,7 @@ csmYear , csmNo , csdNo
                 '非新增
                 '2016/12/23新加
                 If Not parcsmNo = 0 Then
+                    If Not parcsmYear = 0 Then .Append("   And C2.csmYear=@parCsmYear " + vbCrLf)
                     .Append("   And C2.csmNo=@parCsmNo " + vbCrLf)
                 End If
 
@@ -410,7 +411,7 @@ csmYear , csmNo , csdNo
         Try
             Dim dtTab As DataTable
             dtTab = DBSQLTool.GetDBTable(sqlCm:=DBSQLTool.CreateSqlCommand(GetSelectSql(parCsmYear, parCsmNo, parCsdNo, parSelectTxt, parWhereTxt, parOrderTxt, parDataType),
-                                                selParams, sqlCm:=Nothing, sqlCn:=Nothing, sqlTrans:=Nothing))
+                                                selParams, sqlCm:=parSqlCm, sqlCn:=parSqlCn, sqlTrans:=parSqlTrans))
             dtTab.TableName = TableName
             Return dtTab
         Catch ex As Exception
@@ -476,9 +477,7 @@ csmYear , csmNo , csdNo
         Dim selParams As New DBBaseTool.ParameterCollection
         Dim sbSelectTxt As String
 
-        If parCsmYear <> 0 Then
-            selParams.Add(TableDBParameter.csmYear(parCsmYear))
-        End If
+        selParams.Add(TableDBParameter.csmYear(parCsmYear))
         If parCsmNo <> 0 Then
             selParams.Add(TableDBParameter.csmNo(parCsmNo))
         End If
@@ -542,9 +541,7 @@ csmYear , csmNo , csdNo
         Dim findMaxCode As String
         Dim findSQL As SqlClient.SqlCommand '目前所查詢到的SQL(組合好的)
 
-        If parCsmYear <> 0 Then
-            selParams.Add(TableDBParameter.csmYear(parCsmYear))
-        End If
+        selParams.Add(TableDBParameter.csmYear(parCsmYear))
         If parCsmNo <> 0 Then
             selParams.Add(TableDBParameter.csmNo(parCsmNo))
         End If
