@@ -109,7 +109,9 @@ Public Class CashMain2
         mySql &= " " & _
                   " From  CashMain2" & vbCrLf & _
                   " Where 1=1 " & vbCrLf
-        mySql &= " And csmYear = " & " @parcsmYear"
+        If parcsmYear <> Nothing Then
+            mySql &= " And csmYear = " & " @parcsmYear"
+        End If
 
 
         If parcsmNo > 0 Then
@@ -400,7 +402,7 @@ Public Class CashMain2
         End If
         Try
             Dim mySql As String = GetSelectSql(parCsmYear, parCsmNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim mySqlCm As SqlCommand = CreateSqlCommand(mySql, tmpParams)
+            Dim mySqlCm As SqlCommand = CreateSqlCommand(mySql, tmpParams, parSqlCm, parSqlCn, parSqlTrans)
             myDt = GetDBTable(mySqlCm)
             myDt.TableName = TableName
 
@@ -409,7 +411,7 @@ Public Class CashMain2
             Throw ex
         Finally
             '關閉資料連線
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
