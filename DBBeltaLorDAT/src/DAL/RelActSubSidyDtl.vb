@@ -196,32 +196,34 @@ Namespace DAL
             Dim ParObj As New DBBaseTool.ParameterCollection
             If parActKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.ActKeys(parActKeys))
             If parPrjCaseKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
+            Dim BeCloseCn As Boolean = (parSqlCn Is Nothing AndAlso parTrans Is Nothing)
             Try
                 Dim rtn As DataTable
-                rtn = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, parSelectTxt, parWhereTxt, parOrderTxt), ParObj))
+                rtn = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, parSelectTxt, parWhereTxt, parOrderTxt), ParObj, parSqlCm, parSqlCn, parTrans))
                 rtn.TableName = TableName
                 Return rtn
             Catch ex As Exception
                 Throw ex
             Finally
 
-                DBSQLTool.CloseCn(parSqlCn)
+                If BeCloseCn Then DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
         Public Shared Function GetSelectDT(Optional ByVal parActKeys As String = Nothing, Optional ByVal parPrjCaseKeys As String = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parTrans As SqlClient.SqlTransaction = Nothing) As DataTable
             Dim ParObj As New DBBaseTool.ParameterCollection
             If parActKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.ActKeys(parActKeys))
             If parPrjCaseKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
+            Dim BeCloseCn As Boolean = (parSqlCn Is Nothing AndAlso parTrans Is Nothing)
             Try
                 Dim rtn As DataTable
-                rtn = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, parSelectTxt, parWhereTxt, parOrderTxt), ParObj))
+                rtn = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, parSelectTxt, parWhereTxt, parOrderTxt), ParObj, parSqlCm, parSqlCn, parTrans))
                 rtn.TableName = TableName
                 Return rtn
             Catch ex As Exception
                 Throw ex
             Finally
 
-                DBSQLTool.CloseCn(parSqlCn)
+                If BeCloseCn Then DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -255,17 +257,18 @@ Namespace DAL
             If parPrjCaseKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
             'sql陳述
             Dim ParSql As String = " Select ActKeys, PrjCaseKeys"
+            Dim BeCloseCn As Boolean = (parSqlCn Is Nothing AndAlso parTrans Is Nothing)
             Try
                 Dim rtn As DataTable
 
-                rtn = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, ParSql, parWhereTxt, parOrderTxt), ParObj))
+                rtn = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, ParSql, parWhereTxt, parOrderTxt), ParObj, parSqlCm, parSqlCn, parTrans))
                 rtn.TableName = TableName
 
                 Return rtn
             Catch ex As Exception
                 Throw ex
             Finally
-                DBSQLTool.CloseCn(parSqlCn)
+                If BeCloseCn Then DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
         Public Shared Function GetPrimaryKeyEmptyDT() As DataTable
