@@ -340,8 +340,8 @@ Public Class RelEntrustMemo
         Catch ex As Exception
             Throw
         Finally
-            ' parSqlCn goes to CloseCn on every exit, including a connection the caller supplied.
-            CloseCn(parSqlCn) 'Close Database Connection 
+            ' parSqlCn goes to CloseCn only when the caller supplied none; a caller's connection is left open.
+            If parSqlCn Is Nothing Then CloseCn(parSqlCn) 'Close Database Connection 
         End Try
     End Function
 #End Region
@@ -422,7 +422,7 @@ Public Class RelEntrustMemo
         Catch ex As Exception
             Throw
         Finally
-            CloseCn(parSqlCn) 'Close Database Connection 
+            If parSqlCn Is Nothing Then CloseCn(parSqlCn) 'Close Database Connection 
         End Try
     End Function
 
