@@ -255,6 +255,8 @@ Public Class RelSubSidyMemo
         If parPrjCaseKeys <> Nothing Then parParams.Add(DataModule.RelSubSidyMemo.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
         If parMemoKeys <> Nothing Then parParams.Add(DataModule.RelSubSidyMemo.TableDBParameter.MemoKeys(parMemoKeys))
 
+        Dim isCallerCn As Boolean = parSqlCn IsNot Nothing
+
         Try
             Dim strSQL As String = GetSelectSql(parActKeys:=parActKeys, parPrjCaseKeys:=parPrjCaseKeys, parMemoKeys:=parMemoKeys, _
                                                 parSelectTxt:=parSelectTxt, parWhereTxt:=parWhereTxt, parOrderTxt:=parOrderTxt)
@@ -265,7 +267,7 @@ Public Class RelSubSidyMemo
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If Not isCallerCn Then DBSQLTool.CloseCn(parSqlCn)
         End Try
 
 
@@ -479,7 +481,12 @@ Public Class RelSubSidyMemo
                 If IsNumeric(strResult) Then
                     strResult = CStr(CDbl(strResult) + 1)
                 Else
-                    strResult = CStr(CDbl(strResult) + 1)
+                    Dim intPos As Integer = strResult.LastIndexOf(":"c)
+                    If intPos >= 0 Then
+                        strResult = strResult.Substring(0, intPos + 1) & CStr(CDbl(strResult.Substring(intPos + 1)) + 1)
+                    Else
+                        strResult = CStr(CDbl(strResult) + 1)
+                    End If
                 End If
             End If
 
