@@ -391,9 +391,10 @@ Namespace DAL
             TablePKColName.prjCaseNo _
             & ""
 
+        Dim bolOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim dt As DataTable
-            dt = GetDBTable(CreateSqlCommand(GetSelectSql(parPrjYear, parPrjCaseNo, strSelectTxt, parWhereTxt, parOrderTxt), myparam))
+            dt = GetDBTable(CreateSqlCommand(GetSelectSql(parPrjYear, parPrjCaseNo, strSelectTxt, parWhereTxt, parOrderTxt), myparam, parSqlCm, parSqlCn, parTrans))
 
             dt.TableName = TableName
 
@@ -403,7 +404,7 @@ Namespace DAL
             Throw ex
 
         Finally
-            CloseCn(parSqlCn)
+            If bolOwnCn Then CloseCn(parSqlCn)
         End Try
     End Function
 
