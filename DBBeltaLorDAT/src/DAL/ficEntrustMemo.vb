@@ -306,11 +306,12 @@ Public Class ficEntrustMemo
         End If
 
 
+        Dim bolOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
         Try
 
             Dim StrSql = GetSelectSql(parMemoYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt)
             Dim dt As DataTable
-            Dim mySqlCm = CreateSqlCommand(StrSql, ParamList)
+            Dim mySqlCm = CreateSqlCommand(StrSql, ParamList, parSqlCm, parSqlCn, parSqlTrans)
             dt = GetDBTable(mySqlCm)
             dt.TableName = TableName
 
@@ -319,7 +320,7 @@ Public Class ficEntrustMemo
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If bolOwnCn Then DBSQLTool.CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -377,10 +378,11 @@ Public Class ficEntrustMemo
         ' Always overrides any passed select text, so only the key columns come back. parParams is
         ' not used here either.
         parSelectTxt = " Select memoYear, memoNo"
+        Dim bolOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
         Try
             Dim StrSql = GetSelectSql(parMemoYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt)
             Dim dt As DataTable
-            Dim mySqlCm = CreateSqlCommand(StrSql, paramList)
+            Dim mySqlCm = CreateSqlCommand(StrSql, paramList, parSqlCm, parSqlCn, parSqlTrans)
             dt = GetDBTable(mySqlCm)
 
             dt.TableName = TableName
@@ -389,7 +391,7 @@ Public Class ficEntrustMemo
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If bolOwnCn Then DBSQLTool.CloseCn(parSqlCn)
         End Try
 
     End Function
