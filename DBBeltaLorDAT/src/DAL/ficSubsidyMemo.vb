@@ -236,7 +236,10 @@ memoYear , memoNo , Memo
                                                  Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, _
                                                  Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, _
                                                  Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
-            Dim pCollParam As New ParameterCollection
+            Dim pCollParam = parParams
+            If pCollParam Is Nothing Then
+                pCollParam = New ParameterCollection
+            End If
             ' A key of 0 adds no parameter, matching GetSelectSql, which then adds no filter for
             ' that key.
             If parMemoYear <> Nothing Then
