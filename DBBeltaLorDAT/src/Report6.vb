@@ -44,6 +44,7 @@ Public Class Report6
         Dim i2 As Integer = 0
         Dim cn As SqlConnection = MsDbFun.NewConn
         cn.Open()
+        Try
 
         Dim SDate As String
         Dim EDate As String
@@ -56,6 +57,7 @@ Public Class Report6
         , parTmpTableName:=parTmpTableName _
         , parAcvExchNoFlag:=parAcvExchNoFlag
         )
+        If DT Is Nothing Then DT = New DataTable
 
         Dim DR As DataRow
         Dim PlanCodeBak As String, PlanNameBak As String, PlanCode As String, PlanName As String
@@ -155,6 +157,8 @@ Public Class Report6
                 Else
                     NewPlanFlag = True
                 End If
+                Dim ClosingPlanCode As String = PlanCodeBak
+                Dim ClosingBgtYear As String = BgtYear_Par
                 ' I > 0 keeps a subtotal from being written before the first detail row, when
                 ' nothing has been summed yet.
                 If NewPlanFlag And I > 0 Then    '判別是否顯示此筆的上一筆資料的底部
@@ -226,7 +230,7 @@ Public Class Report6
                         DR("ContractDate") = ""
                         DR("ContractBDate") = ""
                         DR("ContractEDate") = ""
-                        DR("acvPlanCode") = PlanCodeBak
+                        DR("acvPlanCode") = ClosingPlanCode
                         DR("ColorVal") = 15
                         DR("AcpPayMoney") = AcpPayMoneyTotal       '實支金額
                         DR("VisaMoney") = VisaMoneyTotal           '暫付金額
@@ -236,7 +240,7 @@ Public Class Report6
                         ' This is the same budget lookup as for a subtotal but without the
                         ' "0251" argument. It uses the plan code and year of the last plan of
                         ' the closing year.
-                        TotalBgt = Val(Global.DB.IxreVio.DAT.ReportFun.GetBudgetVal(EDateStr, Nothing, -1, -1, acmYear, Nothing, CInt(BgtYear_Par), Nothing, Nothing, Nothing, Nothing, Nothing, PlanCodeBak, Nothing, Nothing, 0, 0, 0, 0) & "")
+                        TotalBgt = Val(Global.DB.IxreVio.DAT.ReportFun.GetBudgetVal(EDateStr, Nothing, -1, -1, acmYear, Nothing, CInt(ClosingBgtYear), Nothing, Nothing, Nothing, Nothing, Nothing, ClosingPlanCode, Nothing, Nothing, 0, 0, 0, 0) & "")
                         DR("PlanName") = "預算總數 " & Format(TotalBgt / 1000, "#,0") & "千元"
                         TempDT6.Rows.Add(DR)
                         V2MoneyTotal = 0          '決標金額
@@ -396,8 +400,9 @@ Public Class Report6
                     DR("ReserveMoney") = ReserveMoneyTotal    '保留金額
                     DR("TotalMoney") = TotalMoneyTotal         '支付數
                     DR("DataDate") = "中華民國 " & CStr(acmYear) & " 年度"
-                    ' This reuses TotalBgt from the subtotal lookup just above, which passed
-                    ' "0251". The year total written mid-loop makes its own lookup instead.
+                    ' This makes its own lookup without "0251", as the year total written
+                    ' mid-loop does.
+                    TotalBgt = Val(Global.DB.IxreVio.DAT.ReportFun.GetBudgetVal(EDateStr, Nothing, -1, -1, acmYear, Nothing, CInt(BgtYear_Par), Nothing, Nothing, Nothing, Nothing, Nothing, PlanCodeBak, Nothing, Nothing, 0, 0, 0, 0) & "")
                     DR("PlanName") = "預算總數 " & Format(TotalBgt / 1000, "#,0") & "千元"
 
                     TempDT6.Rows.Add(DR)
@@ -455,7 +460,9 @@ Public Class Report6
         DT.Dispose()
 
         ' cn served only the plan lookups in the loop; it is not handed to GetRpt06DT.
-        MsDbFun.CloseConn(cn)
+        Finally
+            MsDbFun.CloseConn(cn)
+        End Try
 
         Return DT
     End Function
