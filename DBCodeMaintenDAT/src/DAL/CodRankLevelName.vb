@@ -348,13 +348,18 @@ Namespace DAL
             If parRalCode <> Nothing Then
                 objParams.Add(DataModule.codRankLevelName.TableDBParameter.ralCode(parRalCode))
             End If
+            Dim blnCallerCn As Boolean = parSqlCn IsNot Nothing OrElse parSqlTrans IsNot Nothing
 
             Try
                 Dim dt As DataTable
                 Dim strSql As String
 
                 strSql = CodRankLevelName.GetSelectSql(parRalCode, parSelectTxt, parWhereTxt, parOrderTxt)
-                dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams))
+                If blnCallerCn Then
+                    dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams, parSqlCm, parSqlCn, parSqlTrans))
+                Else
+                    dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams))
+                End If
 
                 dt.TableName = TableName
 
@@ -362,7 +367,9 @@ Namespace DAL
             Catch ex As Exception
                 Throw ex
             Finally
-                DBSQLTool.CloseCn(parSqlCn)
+                If Not blnCallerCn Then
+                    DBSQLTool.CloseCn(parSqlCn)
+                End If
             End Try
 
         End Function
@@ -465,7 +472,7 @@ Namespace DAL
             End If
             ' Max always yields one row, even on an empty table. With a code given, only rows with
             ' that code are considered.
-            strSelectTxt = " Select Max(ralCode) As ralCode"
+            strSelectTxt = " Select Max(Right(Replicate('0', 40) + RTrim(ralCode), 40)) As ralCode"
             Try
                 Dim objSqlCm As SqlCommand
                 Dim strResult As String
