@@ -240,9 +240,8 @@ Public Class TranData
             .Append("       , Max(gf_customeruniversalno) As gg_customeruniversalno" & vbCrLf)
             .Append("       , Max(gf_customername) As gg_customername" & vbCrLf)
             .Append("       , Max(gf_summarization) As gg_summarization" & vbCrLf)
-            ' gg_amount is the largest single amount in the group, while HAVING tests the group's
-            ' total.
-            .Append("       , Max(gf_amount) As gg_amount" & vbCrLf)
+            ' gg_amount is the group's total, the same total that HAVING tests.
+            .Append("       , Sum(gf_amount) As gg_amount" & vbCrLf)
             .Append("   From GBA2_tagtmbudgetdetail " & vbCrLf)
             .Append("   Where 1 = 1 " & vbCrLf)
             .Append("           And trnTranKind='1'" & vbCrLf)
