@@ -487,6 +487,7 @@ acmYear , acmNo , acpPayYear
     ''' 取回資料
     ''' </summary>
     Public Shared Function GetSelectData(Optional ByVal parAcmYear As Integer = Nothing, Optional ByVal parAcmNo As Integer = Nothing, Optional ByVal parAcpPayYear As Integer = Nothing, Optional ByVal parAcpPayNo As Integer = Nothing, Optional ByVal parAcpPayNo1 As Integer = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parTrans As SqlTransaction = Nothing) As DataTable
+        Dim isOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim prms As New MyDBTools.DBBaseTool.ParameterCollection
 
@@ -528,14 +529,14 @@ acmYear , acmNo , acpPayYear
                 prms.Add(prm)
             End If
 
-            Dim sqlCm As SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parSelectTxt, parWhereTxt, parOrderTxt), prms)
+            Dim sqlCm As SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parSelectTxt, parWhereTxt, parOrderTxt), prms, parSqlCm, parSqlCn, parTrans)
 
             Return MyDBTools.DBSQLTool.GetDBTable(sqlCm)
 
         Catch ex As Exception
             Throw ex
         Finally
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            If isOwnCn Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
         End Try
 
     End Function
