@@ -350,7 +350,7 @@ Public Class ActPayVisa
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvAdjustMoney", SqlDbType.Money, 0)
-        myPra.Value = IIf(parAcvAdjustMoney > 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
+        myPra.Value = IIf(parAcvAdjustMoney <> 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvTranID", SqlDbType.VarChar, 0)
@@ -566,7 +566,7 @@ Public Class ActPayVisa
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvAdjustMoney", SqlDbType.Money, 0)
-        myPra.Value = IIf(parAcvAdjustMoney > 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
+        myPra.Value = IIf(parAcvAdjustMoney <> 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
         myPars.Add(myPra)
 
         myPra = New SqlClient.SqlParameter("@parAcvTranID", SqlDbType.VarChar, 0)
@@ -742,20 +742,19 @@ Public Class ActPayVisa
                                          Optional parAcvNo1 As Integer = 0, Optional parAcmNo2 As Integer = 0, Optional parAcvNo2 As Integer = 0, Optional parAcvSubNo As Integer = 0, Optional parSelectTxt As String = Nothing, Optional parWhereTxt As String = Nothing, Optional parOrderTxt As String = Nothing, _
                                          Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parTrans As SqlClient.SqlTransaction = Nothing) As DataTable
         ' Returns the matching rows as a DataTable. parAcmYear defaults to 0 here, but
-        ' GetSelectSql always references @paracmYear. A year greater than zero must therefore be
-        ' passed for the parameter to exist.
+        ' GetSelectSql always references @paracmYear. The year parameter is therefore always
+        ' supplied; a year of zero is sent as NULL and matches no row.
+        Dim isOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim myPars As DBBaseTool.ParameterCollection = New DBBaseTool.ParameterCollection
             Dim myPra As SqlClient.SqlParameter
 
-            ' Each parameter is added under the same "greater than zero" test that GetSelectSql
-            ' uses for the matching condition. Changing one test without the other leaves a
-            ' placeholder without a value, or a value without a placeholder.
-            If parAcmYear > 0 Then
-                myPra = New SqlClient.SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
-                myPra.Value = parAcmYear
-                myPars.Add(myPra)
-            End If
+            ' Apart from the year, each parameter is added under the same "greater than zero" test
+            ' that GetSelectSql uses for the matching condition. Changing one test without the other
+            ' leaves a placeholder without a value, or a value without a placeholder.
+            myPra = New SqlClient.SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
+            myPra.Value = IIf(parAcmYear > 0, parAcmYear, SqlTypes.SqlInt16.Null)
+            myPars.Add(myPra)
             If parAcmNo > 0 Then
                 myPra = New SqlClient.SqlParameter("@parAcmNo", SqlDbType.Int, 0)
                 myPra.Value = parAcmNo
@@ -811,15 +810,14 @@ Public Class ActPayVisa
             ' The custom select, where and order texts are passed through unchanged. Any
             ' placeholder they add needs its own parameter in myPars.
             Dim mySql As String = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNoPrv, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            ' The command is built from mySql and myPars only. It is not bound to the parSqlCm or
-            ' parTrans arguments.
-            Dim myCmd As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(mySql, myPars)
+            ' The command runs on the caller's command, connection and transaction when they are passed.
+            Dim myCmd As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(mySql, myPars, parSqlCm, parSqlCn, parTrans)
             Return DBSQLTool.GetDBTable(myCmd)
         Catch ex As Exception
             Throw ex
         Finally
-            ' The passed connection goes to CloseCn whether the query succeeds or fails.
-            DBSQLTool.CloseCn(parSqlCn)
+            ' Only a connection the method made itself is closed; the caller's stays open.
+            If isOwnCn Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
