@@ -95,6 +95,14 @@ Public Class TranDataTests
     End Sub
 
     <Fact>
+    Public Sub KindOneLinesOfOneAccountGiveTheirTotal()
+        ' Two kind-1 debit lines of one account and budget number make one GG line of 80 + 120.
+        Stage("12", 1, 1, "120000", "1", "3030301", "01", "O30301", N("一"), 80D, 200D, "1", 30013)
+        Stage("12", 1, 2, "120000", "1", "3030301", "01", "O30301", N("二"), 120D, 200D, "1", 30013)
+        Assert.Equal({"120000:200"}, TranData.GetTranGGDT("114030112").Select("", "gg_accountno").Select(Function(r) $"{r("gg_accountno")}:{CDec(r("gg_amount")):0}"))
+    End Sub
+
+    <Fact>
     Public Sub AnExtractBecomesXml()
         Stage("21", 1, 1, "510000", "1", "3030301", "01", "O30301", N("一"), 400D, 400D, "0", 30021)
         Dim ge As DataTable = TranData.GetTranGEDT("U30", "114030121")
