@@ -315,13 +315,18 @@ Namespace DAL
             If parRalCode <> Nothing Then
                 objParams.Add(DataModule.codRankLevelName.TableDBParameter.ralCode(parRalCode))
             End If
+            Dim blnCallerCn As Boolean = parSqlCn IsNot Nothing OrElse parSqlTrans IsNot Nothing
 
             Try
                 Dim dt As DataTable
                 Dim strSql As String
 
                 strSql = CodRankLevelName.GetSelectSql(parRalCode, parSelectTxt, parWhereTxt, parOrderTxt)
-                dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams))
+                If blnCallerCn Then
+                    dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams, parSqlCm, parSqlCn, parSqlTrans))
+                Else
+                    dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams))
+                End If
 
                 ' The name set here is what AutoUpdateDataToDBSrv later uses as the target table.
                 dt.TableName = TableName
@@ -329,7 +334,9 @@ Namespace DAL
             Catch ex As Exception
                 Throw ex
             Finally
-                DBSQLTool.CloseCn(parSqlCn)
+                If Not blnCallerCn Then
+                    DBSQLTool.CloseCn(parSqlCn)
+                End If
             End Try
 
         End Function
@@ -427,19 +434,26 @@ Namespace DAL
                 objParams.Add(DataModule.codRankLevelName.TableDBParameter.ralCode(parRalCode))
             End If
             Dim strSelectTxt As String = " Select ralCode"
+            Dim blnCallerCn As Boolean = parSqlCn IsNot Nothing OrElse parSqlTrans IsNot Nothing
             Try
                 Dim dt As DataTable
                 Dim strSql As String
 
                 strSql = CodRankLevelName.GetSelectSql(parRalCode, strSelectTxt, parWhereTxt, parOrderTxt)
-                dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams))
+                If blnCallerCn Then
+                    dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams, parSqlCm, parSqlCn, parSqlTrans))
+                Else
+                    dt = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(strSql, objParams))
+                End If
 
                 dt.TableName = TableName
                 Return dt
             Catch ex As Exception
                 Throw ex
             Finally
-                DBSQLTool.CloseCn(parSqlCn)
+                If Not blnCallerCn Then
+                    DBSQLTool.CloseCn(parSqlCn)
+                End If
             End Try
 
         End Function
