@@ -41,6 +41,10 @@ Public Class CodRankLevelNameTests
             cn.Open()
             Dim trans As SqlTransaction = cn.BeginTransaction()
             Assert.Equal("Y", Rank.InsertData("29003", "書記", parSqlCn:=cn, parSqlTrans:=trans))
+            ' The reads see the uncommitted row through the caller's connection and leave it open.
+            Assert.Equal({"29003"}, Codes(Rank.GetSelectDT("29003", parSqlCn:=cn, parSqlTrans:=trans)))
+            Assert.Equal({"29003"}, Codes(Rank.GetSelectData("29003", parSqlCn:=cn, parSqlTrans:=trans)))
+            Assert.Equal({"29003"}, Codes(Rank.GetPrimaryKeyDataDT("29003", parSqlCn:=cn, parSqlTrans:=trans)))
             trans.Rollback()
         End Using
         Assert.Equal(0, Rank.GetSelectDT("29003").Rows.Count)
@@ -80,13 +84,16 @@ Public Class CodRankLevelNameTests
     Public Sub NextCodeIsTheMaximumPlusOne()
         Rank.InsertData("29021", "甲")
         Rank.InsertData("29022", "乙")
-        ' Only this part writes the table, so the highest code is one of these.
+        Rank.InsertData("2909", "丙")
+        ' Only this part writes the table, so the highest code is one of these: codes are compared
+        ' as numbers, so the shorter 2909 is not the highest.
         Assert.Equal("29023", Rank.GetMaxPKCode())
         ' With a code given, only that code's row counts; an unknown code gives "1".
         Assert.Equal("29022", Rank.GetMaxPKCode("29021"))
         Assert.Equal("1", Rank.GetMaxPKCode("29999"))
         Rank.DeleteData("29021")
         Rank.DeleteData("29022")
+        Rank.DeleteData("2909")
     End Sub
 
     <Fact>
