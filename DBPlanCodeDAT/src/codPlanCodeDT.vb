@@ -181,7 +181,7 @@ Public Class codPlanCodeDT
                     vbCrLf
                 End If
             End If
-            SQLTxt &= " Order By 1 "
+            SQLTxt &= " Order By " & IIf(parOrderTxt <> Nothing, parOrderTxt, "1") & " "
 
             DT = GetDbTable(SQLTxt)
 
@@ -236,7 +236,7 @@ Public Class codPlanCodeDT
                         vbCrLf
                     End If
                 End If
-                SQLTxt &= " Order By 1 "
+                SQLTxt &= " Order By " & IIf(parOrderTxt <> Nothing, parOrderTxt, "1") & " "
 
 
                 DT = GetDbTable(SQLTxt)
