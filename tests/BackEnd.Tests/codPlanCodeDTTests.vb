@@ -16,6 +16,8 @@ Public Class codPlanCodeDTTests
         Dim dt As DataTable = codOutlayCode.GetDepPlanOutlayDT(12001, "D12001", "P1", parJoinFlag:=":", parGetFlag:="1")
 
         Assert.Equal({"12001:120101|業務費－旅費"}, Lines(dt))
+        ' A where text without a leading And is joined with one.
+        Assert.Empty(Lines(codOutlayCode.GetDepPlanOutlayDT(12001, "D12001", "P1", parJoinFlag:=":", parGetFlag:="1", parWhereTxt:="A.oulLevel = 1")))
     End Sub
 
     <Fact>
@@ -45,6 +47,8 @@ Public Class codPlanCodeDTTests
 
         Assert.Equal({"12011:120101|120101 一般行政－國際交流"}, Lines(codPlanCodeDT.GetDepPlanDT(12011, "D12011", parJoinFlag:=":", parGetFlag:="1")))
         Assert.Equal({"12011:120101|120101 國際交流"}, Lines(codPlanCodeDT.GetAccPlanCodeDT("D12011", "1", oulYear:=12011)))
+        ' A level the authorised plan is not on leaves nothing.
+        Assert.Empty(Lines(codPlanCodeDT.GetDepPlanDT(12011, "D12011", parLevel:="=1", parJoinFlag:=":", parGetFlag:="1")))
     End Sub
 
     <Fact>
@@ -55,6 +59,8 @@ Public Class codPlanCodeDTTests
         Db.Exec("INSERT INTO actAccCode (accCodeVer, accDepCode, accPlanCode, accOutlayCode, accChildCnt) VALUES (12012, 'D12011', '120101', '', 0)")
         Assert.Equal({"12012:1201*|1201 一般行政", "12012:120101|120101 國際交流"},
                      Lines(codPlanCodeDT.GetDepPlanDT(12012, "D12011", parJoinFlag:=":", parGetFlag:="1", parShowAllLevel:=True)))
+        Assert.Equal({"12012:120101|120101 國際交流", "12012:1201*|1201 一般行政"},
+                     Lines(codPlanCodeDT.GetDepPlanDT(12012, "D12011", parJoinFlag:=":", parGetFlag:="1", parOrderTxt:="1 Desc", parShowAllLevel:=True)))
 
         ' No authorisation rows for the year: the leaf plans still open in the month (120102 stopped in January).
         WebContext.Open()
@@ -77,5 +83,7 @@ Public Class codPlanCodeDTTests
         Dim dt As DataTable = codPlanCodeDT.GetPreviousPlanDT(114, "D12021")
 
         Assert.Equal({"113:120101|120101 (113年度)國際交流", "113:120102|120102 (113年度)資訊管理"}, Lines(dt).OrderBy(Function(s) s).ToArray())
+        ' A code asked for keeps only that plan.
+        Assert.Equal({"113:120102|120102 (113年度)資訊管理"}, Lines(codPlanCodeDT.GetPreviousPlanDT(114, "D12021", Code:="120102")))
     End Sub
 End Class
