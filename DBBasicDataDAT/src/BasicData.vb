@@ -803,7 +803,9 @@ Public Class BasicData
         Dim parYDate As String
         Dim parEMDate As String
 
-        If parJoinFlag <> Nothing Then
+        If parField <> Nothing Then
+            StrSql = parField
+        ElseIf parJoinFlag <> Nothing Then
             StrSql = " Select (Convert(varchar, A.codCodeVer) + '" & SqlText(parJoinFlag) & "' + A.BizCode) as bizCode , A.bizName "
         Else
             StrSql = " Select A.codCodeVer, A.bizCode, A.bizName, A.bizAliasNo, A.bizAliasName, A.bizCreateDate, A.bizStopFlag, bizStopDate "
