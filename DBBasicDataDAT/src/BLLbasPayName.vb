@@ -665,8 +665,8 @@ Public Class BLLbasPayName
             Throw ex
         Finally
             ' The instance connection is closed after every query, success or failure,
-            ' including one supplied to the constructor.
-            CloseCn(objCn)
+            ' but not one holding the caller's transaction: the caller still needs it.
+            If objTrans Is Nothing Then CloseCn(objCn)
         End Try
 
     End Function
