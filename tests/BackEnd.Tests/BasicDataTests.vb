@@ -60,6 +60,8 @@ Public Class BasicDataTests
         Assert.Equal("X11|X1101", Col(BasicDataDT.GetDepDT(parWhereTxt:=" And A.dptCode Like 'X11%'", parDate:="113/05"), "dptCode"))
         Assert.Equal("X11|X1102", String.Join("|", BasicDataDT.GetM1AssDepDT(113, parAcmWordNum:="W10001").Select("", "dptCode").Select(Function(r) r("dptCode"))))
         Assert.Equal("文書科", Col(BasicDataDT.GetM1AssDepDT(113, 10002), "dptName"))
+        Assert.Equal("X1102", Col(BasicDataDT.GetM1AssDepDT(113, 10001, parWhereTxt:=" And A.dptLevel = 2"), "dptCode"))
+        Assert.Equal("X1102|X11", Col(BasicDataDT.GetM1AssDepDT(113, 10001, parOrderTxt:=" A.dptCode Desc"), "dptCode"))
         Assert.Equal("採購組/文書科", Col(BasicDataDT.GetTeamDT(parID:="X11T"), "teaName") & "/" & Col(BasicDataDT.GetTeamDT(parID:="X11T"), "dptName"))
         Assert.Equal("科員", Col(BasicDataDT.GetRankDT(parID:="X11R"), "ranName"))
         Assert.Equal("王小明:004", Col(BasicDataDT.GetStaffDT(parID:="X11001"), "StaffName") & ":" & Col(BasicDataDT.GetStaffDT(parID:="X11001"), "DefBank"))
@@ -67,6 +69,7 @@ Public Class BasicDataTests
         Dim staff As DataTable = BasicDataDT.GetDepStaffDT(parDepID:="X1101", parSDate:="2024/01/01", parOrderTxt:=" A.BWENO Desc")
         Assert.Equal("李小華|王小明", Col(staff, "StaffName"))
         Assert.Equal("文書科/科員/收發", staff.Rows(0)("DepName") & "/" & staff.Rows(0)("RankName") & "/" & staff.Rows(0)("StationName"))
+        Assert.Equal("李小華", Col(BasicDataDT.GetDepStaffDT(parDepID:="X1101", parWhereTxt:=" And A.BWENO = 'X11002'"), "StaffName"))
         ' The user's own department and those under it, while a group of the user holds the power.
         Assert.Equal("X11|X1101|X1102", String.Join("|", BasicDataDT.GetActPowerDepDT(10001, 10001).Select("", "dptCode").Select(Function(r) r("dptCode"))))
         Assert.Equal("X11|X1101", String.Join("|", BasicDataDT.GetActPowerDepDT(10001, 10001, "2024/05/20").Select("", "dptCode").Select(Function(r) r("dptCode"))))
@@ -132,6 +135,20 @@ Public Class BasicDataTests
     End Sub
 
     <Fact>
+    Public Sub PayeeReadLeavesTheCallersConnectionOpen()
+        Assert.Equal("Y", New BLLbasPayName().InsertData("X17P1", 1, "0123-000", "陳小美"))
+        ' An instance made on the caller's connection and transaction reads, and the caller goes on with both.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("陳小美", Col(New BLLbasPayName(cn, trans).GetSelectData("X17P1"), "payName"))
+            Assert.Equal("Y", New BLLbasPayName(cn, trans).DeleteData("X17P1", parSqlCn:=cn, parSqlTrans:=trans))
+            trans.Commit()
+        End Using
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM basPayName WHERE payCode = 'X17P1'")))
+    End Sub
+
+    <Fact>
     Public Sub LocalAuditNameInsertReadUpdateDelete()
         Assert.Equal("Y", DAL.CodLocalAuditName.InsertData("10001", "地方審計室", "2024/01/01", "0", Nothing, "備註", "說明"))
         Dim dt As DataTable = DAL.CodLocalAuditName.GetSelectDT("10001")
@@ -148,6 +165,27 @@ Public Class BasicDataTests
 
         Assert.Equal("Y", DAL.CodLocalAuditName.DeleteData("10002"))
         Assert.Equal(0, DAL.CodLocalAuditName.GetSelectDT("10002").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub LocalAuditNameReadsWithTheCallersParametersAndTransaction()
+        Assert.Equal("Y", DAL.CodLocalAuditName.InsertData("10031", "第三審計室", "2024/01/01", "0"))
+        Dim params As New MyDBTools.DBBaseTool.ParameterCollection
+        params.Add(DataModule.codLocalAuditName.TableDBParameter.laName("第三審計室"))
+        Dim where As String = " And laName = @parlaName"
+        Assert.Equal("10031", Col(DAL.CodLocalAuditName.GetPrimaryKeyDataDT(parWhereTxt:=where, parParams:=params), "laCode"))
+        Assert.Equal("10031", Col(DAL.CodLocalAuditName.GetSelectDTForDDL(parWhereTxt:=where, parParams:=params), "laCode"))
+
+        ' Read inside the caller's transaction, given with or without its connection: the caller commits it afterwards.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("10031", Col(DAL.CodLocalAuditName.GetPrimaryKeyDataDT("10031", parSqlCn:=cn, parSqlTrans:=trans), "laCode"))
+            Assert.Equal("10031", Col(DAL.CodLocalAuditName.GetPrimaryKeyDataDT("10031", parSqlTrans:=trans), "laCode"))
+            Assert.Equal("Y", DAL.CodLocalAuditName.DeleteData("10031", parSqlCn:=cn, parSqlTrans:=trans))
+            trans.Commit()
+        End Using
+        Assert.Equal(0, DAL.CodLocalAuditName.GetSelectDT("10031").Rows.Count)
     End Sub
 
     <Fact>
