@@ -747,6 +747,12 @@ Public Class BasicDataSql
         If parOulCode <> Nothing Then
             tmpSql = tmpSql & " And accOutlayCode ='" & QuoteText(parOulCode) & "'"
         End If
+        If parWhereTxt <> Nothing Then
+            tmpSql &= parWhereTxt
+        End If
+        If parOrderTxt <> Nothing Then
+            tmpSql &= " Order By " & parOrderTxt
+        End If
         Return tmpSql
     End Function
     ''' <summary>  
