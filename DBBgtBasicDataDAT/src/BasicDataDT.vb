@@ -53,7 +53,7 @@ Public Class BasicDataDT
                                           Optional ByVal parSelectField As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, _
                                           Optional ByVal parOrderTxt As String = Nothing) As DataTable
 
-        Dim sql As String = GetEstAccCodeSql(parAgentNo, parTeamCode, parOulYear, parPlanCode, parOulCode, Nothing, parSelectField, "2", "1", Nothing, Nothing, "codPlanCode")
+        Dim sql As String = GetEstAccCodeSql(parAgentNo, parTeamCode, parOulYear, parPlanCode, parOulCode, Nothing, parSelectField, "2", "1", parWhereTxt, parOrderTxt, "codPlanCode")
         Return GetDbTable(sql)
     End Function
 
