@@ -112,4 +112,39 @@ Public Class BasicDataSqlTests
         Assert.Equal(year & ":7051=新版", Pairs(AccCodeData.GetAccOutlayCodeDT("7151")))
         Assert.Equal(year & ":7051=7051 新計畫", Pairs(AccCodeData.GetDepPlanDT(parDepCode:="7151", parJoinFlag:=":", parAgentNo:="7005")))
     End Sub
+
+    <Fact>
+    Public Sub TheDepartmentPlanListKeepsItsCodeTypeLevelAndOrder()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel, plnCodeType) VALUES (7061, '71', N'一般行政', 1, '1'), (7061, '7101', N'行政管理', 2, '1'), (7061, '7102', N'資訊管理', 2, '3')")
+        Db.Exec("INSERT INTO estAccCode (ageAgentNo, accTeaCode, accCodeVer, accPlanCode, accOutlayCode) VALUES (7006, '7161', 7061, '7101', ''), (7006, '7161', 7061, '7102', '')")
+        Assert.Equal("7061:71|7061:7101", Col(AccCodeData.GetDepPlanDT(parOulYear:=7061, parDepCode:="7161", parJoinFlag:=":", parGetFlag:="2", parCodeType:="1", parAgentNo:="7006"), "Code"))
+        Assert.Equal("7061:7102|7061:7101", Col(AccCodeData.GetDepPlanDT(parOulYear:=7061, parDepCode:="7161", parJoinFlag:=":", parLevel:="2", parOrderTxt:="1 DESC", parAgentNo:="7006"), "Code"))
+        Assert.Equal("7061:7102|7061:7101", Col(AccCodeData.GetDepPlanDT(parOulYear:=7061, parDepCode:="7199", parJoinFlag:=":", parLevel:="2", parOrderTxt:="1 DESC", parAgentNo:="7006"), "Code"))
+    End Sub
+
+    <Fact>
+    Public Sub TheDepartmentOutlayListKeepsItsTeamKindWhereTextAndOrder()
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName, oulLevel) VALUES (7062, '71', N'業務費', 1), (7062, '7101', N'旅費', 2), (7062, '7102', N'郵電費', 2)")
+        Db.Exec("INSERT INTO estAccCode (ageAgentNo, accTeaCode, accCodeVer, accPlanCode, accOutlayCode, polTeamKind) VALUES (7006, '7162', 7062, '', '7101', '1'), (7006, '7162', 7062, '', '7102', '2')")
+        Assert.Equal("7062:71=業務費|7062:7101=業務費－旅費", Pairs(AccCodeData.GetAccOutlayCodeDT("7162", TeamKind:="1", oulYear:=7062)))
+        Assert.Equal("7062:7102|7062:7101", Col(AccCodeData.GetAccOutlayCodeDT("7162", oulYear:=7062, parWhereTxt:=" And A.oulLevel = 2", parOrderTxt:="1 DESC"), "Code"))
+    End Sub
+
+    <Fact>
+    Public Sub TheAccountCodesOfAnAgentShowTheMappedPlanName()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES (7063, '7101', N'行政管理', 2), (7063, '7102', N'資訊管理', 2)")
+        Db.Exec("INSERT INTO estAccCode (ageAgentNo, accTeaCode, accCodeVer, accPlanCode, accMapPlanCode, accOutlayCode) VALUES (7007, '7163', 7063, '7101', '7102', '71'), (7007, '7164', 7063, '7102', '', '71')")
+        Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable(BasicDataSql.GetEstAccCodeSql1("7007", parOulYear:=7063, parOrderTxt:="accTeaCode DESC"))
+        Assert.Equal("7164|7163", Col(dt, "accTeaCode"))
+        Assert.Equal("|資訊管理", Col(dt, "MapPlanName"))
+        Assert.Equal("7164", Col(BasicDataDT.GetEstAccCodeDT1("7007", parOulYear:=7063, parWhereTxt:=" And A.accTeaCode = '7164'"), "accTeaCode"))
+    End Sub
+
+    <Fact>
+    Public Sub AnOriginOrGroupCodeWithALeadingZeroIsFound()
+        Db.Exec("INSERT INTO codBgtOrigin (codCodeVer, orgCode, orgName) VALUES (7064, '01', N'中央'), (7064, '1', N'地方')")
+        Db.Exec("INSERT INTO codBgtGroup (codCodeVer, grpCode, grpName) VALUES (7064, '01', N'一般'), (7064, '1', N'特別')")
+        Assert.Equal("中央", Col(BasicDataDT.GetCodBgtOriginDT(7064, parCode:="01"), "BgtOrgName"))
+        Assert.Equal("一般", Col(BasicDataDT.GetCodBgtGroupDT(7064, parCode:="01"), "BgtGroupName"))
+    End Sub
 End Class
