@@ -752,7 +752,7 @@ Public Class ActMain
 
             Dim Str As String = GetSelectSql(parAcmYear, parAcmNo, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            Dim dt As DataTable = GetDBTable(CreateSqlCommand(Str, Params))
+            Dim dt As DataTable = GetDBTable(CreateSqlCommand(Str, Params, parSqlCm, parSqlCn, parSqlTrans))
             ' Naming the table lets it go straight back through AutoUpdateDataToDBSrv, which takes
             ' its target from TableName.
             dt.TableName = TableName
@@ -762,7 +762,7 @@ Public Class ActMain
             Throw ex
 
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -937,7 +937,7 @@ Public Class ActMain
 
         Try
 
-            Dim dt As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, Str, parWhereTxt, parOrderTxt), Params))
+            Dim dt As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, Str, parWhereTxt, parOrderTxt), Params, parSqlCm, parSqlCn, parSqlTrans))
             dt.TableName = TableName
             Return dt
 
@@ -945,7 +945,7 @@ Public Class ActMain
             Throw ex
 
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function

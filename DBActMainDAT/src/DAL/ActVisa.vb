@@ -344,7 +344,7 @@ Public Class ActVisa
         End If
 
         Try
-            Dim mySqlCm As SqlClient.SqlCommand = CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcvNo, parSelectTxt, parWhereTxt, parOrderTxt), cols)
+            Dim mySqlCm As SqlClient.SqlCommand = CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcvNo, parSelectTxt, parWhereTxt, parOrderTxt), cols, parSqlCm, parSqlCn, parSqlTrans)
 
             dt = GetDBTable(mySqlCm)
             ' The table is named after ActVisa so the result can be sent back through
@@ -355,9 +355,10 @@ Public Class ActVisa
         Catch ex As Exception
             Throw ex
         Finally
-            ' The caller's connection goes to CloseCn after every read, whether the read succeeded
-            ' or failed.
-            CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then
+                CloseCn(parSqlCn)
+            End If
         End Try
     End Function
 
@@ -466,7 +467,7 @@ Public Class ActVisa
         selectTxt = " Select acmYear, acmNo, acvNo"
 
         Try
-            Dim mySqlCm As SqlClient.SqlCommand = CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcvNo, selectTxt, parWhereTxt, parOrderTxt), cols)
+            Dim mySqlCm As SqlClient.SqlCommand = CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcvNo, selectTxt, parWhereTxt, parOrderTxt), cols, parSqlCm, parSqlCn, parSqlTrans)
 
             dt = GetDBTable(mySqlCm)
             dt.TableName = TableName
@@ -475,7 +476,9 @@ Public Class ActVisa
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then
+                CloseCn(parSqlCn)
+            End If
         End Try
     End Function
 
@@ -541,9 +544,9 @@ Public Class ActVisa
         selectTxt = " Select " & selectTxt
 
         Try
-            ' Unlike the other reads, this one passes the caller's command, connection and
-            ' transaction to CreateSqlCommand. It also has no Finally that closes the connection,
-            ' so the connection stays with the caller.
+            ' Like the other reads, this one passes the caller's command, connection and
+            ' transaction to CreateSqlCommand. It has no Finally that closes the connection, so the
+            ' connection stays with the caller.
             Dim mySqlCm As SqlClient.SqlCommand = CreateSqlCommand( _
             GetSelectSql( _
                                                  parAcmYear, parAcmNo, parAcvNo, selectTxt), cols, parSqlCm, parSqlCn, parSqlTrans)
