@@ -90,6 +90,28 @@ Public Class ActMainTests
     End Sub
 
     <Fact>
+    Public Sub ReadsInsideTheCallersTransactionLeaveItOpen()
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("Y", DAL.ActMain.InsertData(113, 3070, parAcmMemo:="交通費", parSqlCn:=cn, parSqlTrans:=trans))
+            Assert.Equal("Y", DAL.ActVisa.InsertData(113, 3070, 1, parAcvMoney:=300, parSqlCn:=cn, parSqlTrans:=trans))
+
+            ' Each read runs on the caller's connection and leaves it open for the commit.
+            Assert.Equal("交通費", DAL.ActMain.GetSelectData(113, 3070, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("acmMemo"))
+            Assert.Equal(1, DAL.ActMain.GetSelectDataForDDL(113, 3070, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActMain.GetPrimaryKeyDataDT(113, 3070, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            ' Given the transaction alone, the read takes its connection and leaves it open too.
+            Assert.Equal(1, DAL.ActMain.GetSelectDT(113, 3070, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(300D, CDec(DAL.ActVisa.GetSelectData(113, 3070, 1, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("acvMoney")))
+            Assert.Equal(1, DAL.ActVisa.GetSelectDataForDDL(113, 3070, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActVisa.GetPrimaryKeyDataDT(113, 3070, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, DAL.ActVisa.GetPrimaryKeyDataDT(113, 3070).Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub ApplySummarySumsEachSubCaseWithTheSubCasesGroupedUnderIt()
         ' Case 3050 is split into sub-cases 1 and 2 through actVisa1; sub-case 3 is grouped under 1.
         DAL.ActMain.InsertData(113, 3050, parAcmKidNum:="A1", parAcmWordNum:="11303050", parAcmMarkDate:="2024/03/01", parAcmMoney:=1000)
