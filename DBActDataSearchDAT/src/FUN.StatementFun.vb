@@ -382,7 +382,7 @@ Partial Public Class ReportFun
 
             SBSQL += ASQL
 
-            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             SBSQL += "  WHERE " + actVKeySQL("PV1", V)
             SBSQL += ") as acvMoney_Adj_PV1" + vbNewLine
 
@@ -446,7 +446,7 @@ Partial Public Class ReportFun
 
             SBSQL += ASQL
 
-            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             SBSQL += "  WHERE " + actV1KeySQL("PV1", V1, Nothing)
             SBSQL += ") as acvMoney_Adj_PV1" + vbNewLine
 
@@ -489,7 +489,7 @@ Partial Public Class ReportFun
 
             SBSQL += ASQL
 
-            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             SBSQL += "  WHERE " + actV2KeySQL("PV1", V2, Nothing, Nothing)
             SBSQL += ") as acvMoney_Adj_PV1" + vbNewLine
 
@@ -525,7 +525,7 @@ Partial Public Class ReportFun
             ASQL = ",(SELECT SUM(acvAdjustMoney) as acvMoney_Adj FROM "
             SBSQL += ASQL
 
-            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            SBSQL += actPV1JoinP1SQL(Nothing, Nothing, "PV1", If(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             SBSQL += "  WHERE " + actPVKeySQL("PV1", PV, Nothing, Nothing, Nothing)
             SBSQL += ") as acvMoney_Adj_PV1" + vbNewLine
 
