@@ -159,7 +159,7 @@ Partial Public Class ReportFun
         Next
 
         StIdx = 0
-        EnIdx = Quot - 1
+        EnIdx = Quot
         ReDim CntIdx(UBound(Funds))
 
         SumedVal = 0
@@ -167,7 +167,6 @@ Partial Public Class ReportFun
 
         If GetParentFlag = True Then
             StIdx += 1
-            EnIdx += 1
         End If
         While StIdx <= EnIdx
             If GetParentFlag = True Then
