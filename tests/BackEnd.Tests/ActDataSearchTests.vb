@@ -190,6 +190,18 @@ Public Class ActDataSearchTests
         Assert.Equal({7000.0, 1000.0, 6000.0}, {parentVal, childVal, leftOver})
         Assert.Equal(1, childCnt)
         Assert.Equal(250.0, ReportFun.GetUpYearVal(113, "K144"))
+        ' The code as the lookup hands it back, year and all, keeps one year.
+        Assert.Equal(7000.0, ReportFun.GetHaveBgtVal("113/12/31", Nothing, -1, -1, 113, "K144", 0, Nothing, Nothing, Nothing, Nothing, Nothing, plan))
+        Assert.Equal("113:Q14P6A", plan)
+    End Sub
+
+    <Fact>
+    Public Sub LookupsWithoutCodesFindTheBudgetOfTheYear()
+        ' Year 140 holds this line alone.
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtIndepFlag, bgtMoney) VALUES (140, 14131, '0', 900)")
+
+        Assert.Equal(900.0, ReportFun.GetHaveBgtVal(Nothing, Nothing, -1, -1, 140))
+        Assert.Equal(900.0, ReportFun.GetHaveBgtValV1(Nothing, Nothing, -1, -1, 140))
     End Sub
 
     ' ---------- 5. adjustment sums ----------
@@ -258,6 +270,32 @@ Public Class ActDataSearchTests
 
         Assert.Equal({300D, 200D, 500D}, all.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(2))).ToArray())
         Assert.Equal({300D, 700D}, passed.Rows.Cast(Of DataRow).Select(Function(r) CDec(r(2))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TransferLineOfAMixedPayJoinsItsPartPay()
+        Visa(14121, "K14N", "Q14P121", "Q14O121", 1000)
+        Pay(14121, 1, "Q14P121", "Q14O121", 300)
+        ' Part pay 1 of pay 1, booked under the mixed (prior) pay number 3.
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayMonth, acpPayDay, acpPayNoPrv) VALUES (113, 14121, 113, 1, 1, 5, 20, 3)")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvPlanCode, acvMoney, acpPayNoPrv) " &
+                "VALUES (113, 14121, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 'Q14P121', 100, 3)")
+
+        Dim dt As DataTable = PayDetail(14121, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 0))
+
+        ' The transfer (12), the pay less the transfer (11, used by 12) and the visa less the pay.
+        Assert.Equal({"12:1:100", "11:12:200", "1:11:700"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & CDec(r(2)).ToString("0")).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub FifthFieldGroupAddsThePassedAdjustmentBesideThePlainOne()
+        Visa(14151, "K14P", "Q14P151", "Q14O151", 1000)
+        Pay(14151, 1, "Q14P151", "Q14O151", 300, passFlag:="1")
+        Db.Exec("UPDATE actPayVisa SET acvAdjustMoney = -30, acvPassAdjustMoney = -10 WHERE acmYear = 113 AND acmNo = 14151")
+
+        Dim dt As DataTable = Query("SELECT acvAdjustMoney, acvPassAdjustMoney FROM (" & ReportFun.GetPayDetailSQL(Nothing, Nothing, 5, 0) & ") EV WHERE EV.acmNo=@p0 AND acvMoney_Kind=11", 14151)
+
+        Assert.Equal({-30D, -10D}, {CDec(dt.Rows(0)(0)), CDec(dt.Rows(0)(1))})
     End Sub
 
     ' ---------- 7. temp / cache tables ----------
