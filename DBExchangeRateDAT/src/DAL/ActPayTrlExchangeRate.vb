@@ -369,7 +369,7 @@ Public Class ActPayTrlExchangeRate
 
         Try
             Dim mlocRtnTable As DataTable
-            mlocRtnTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcmTrlNo, parAcpTrlNo, parAceNo, mlocSelect, parWhereTxt, parOrderTxt), mlocParams))
+            mlocRtnTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcmTrlNo, parAcpTrlNo, parAceNo, mlocSelect, parWhereTxt, parOrderTxt), mlocParams, parSqlCm, parSqlCn, parSqlTrans))
             mlocRtnTable.TableName = TableName
             Return mlocRtnTable
         Catch ex As Exception
