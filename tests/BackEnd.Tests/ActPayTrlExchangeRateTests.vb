@@ -38,6 +38,19 @@ Public Class ActPayTrlExchangeRateTests
     End Sub
 
     <Fact>
+    Public Sub AKeyReadInsideTheCallersTransactionLeavesItOpen()
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("Y", ExRate.InsertData(114, 18003, 1, 1, "USD", "美金", "US Dollar", "$", 31.5, "1", parSqlCn:=cn, parSqlTrans:=trans))
+            Assert.Equal(1, ExRate.GetPrimaryKeyDataDT(114, 18003, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, ExRate.GetSelectDT(114, 18003).Rows.Count)
+        Assert.Equal("Y", ExRate.DeleteData(114, 18003, 1, 1))
+    End Sub
+
+    <Fact>
     Public Sub BatchSavesATableAndADataSet()
         Dim dt As DataTable = ExRate.GetEmptyDTByStringType()
         dt.Rows.Add("114", Nothing, "18002", Nothing, "1", Nothing, "1", Nothing, "USD", "美金", "US Dollar", "$", "31.5", "2")
