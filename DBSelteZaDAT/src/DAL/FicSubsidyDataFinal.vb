@@ -872,7 +872,7 @@ Namespace DAL
 
             Try
 
-                Return GetSelectDT(parPrjYear, parPrjCaseNo, tmpSelect, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+                Return GetSelectDT(parPrjYear, parPrjCaseNo, tmpSelect, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
 
             Catch ex As Exception
                 Throw ex
