@@ -270,7 +270,8 @@ Public Class RelSubSidyMemoFinal
                                                Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, _
                                                Optional ByRef parParams As MyDBTools.DBBaseTool.ParameterCollection = Nothing, Optional ByRef parSqlCm As Data.SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As Data.SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As Data.SqlClient.SqlTransaction = Nothing) As DataTable
         '參數
-        Dim parmsPK As New MyDBTools.DBBaseTool.ParameterCollection
+        Dim parmsPK As MyDBTools.DBBaseTool.ParameterCollection = parParams
+        If parmsPK Is Nothing Then parmsPK = New MyDBTools.DBBaseTool.ParameterCollection
         Dim bolNewByMe As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
 
         If parPrjCaseKeys <> Nothing Then parmsPK.Add(TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
@@ -374,7 +375,7 @@ Public Class RelSubSidyMemoFinal
         Dim strSelDDL As String = " Select LTrim(" & TablePKColName.PrjCaseKeys & ")" & " + ':' + " & "LTrim(" & TablePKColName.MemoKeys & ")"
 
         Try
-            Return RelSubSidyMemoFinal.GetSelectDT(parPrjCaseKeys, parMemoKeys, strSelDDL, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return RelSubSidyMemoFinal.GetSelectDT(parPrjCaseKeys, parMemoKeys, strSelDDL, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
