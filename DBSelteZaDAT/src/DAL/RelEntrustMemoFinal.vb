@@ -337,8 +337,8 @@ Public Class RelEntrustMemoFinal
                                        Optional ByRef parSqlCm As SqlCommand = Nothing, _
                                        Optional ByRef parSqlCn As SqlConnection = Nothing, _
                                        Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-        ' This uses a new parameter collection, so anything passed in parParams is not used here.
-        Dim par As New MyDBTools.DBBaseTool.ParameterCollection()
+        Dim par As MyDBTools.DBBaseTool.ParameterCollection = parParams
+        If par Is Nothing Then par = New MyDBTools.DBBaseTool.ParameterCollection()
         If parPrjCaseKeys <> Nothing Then
             par.Add(TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
         End If
@@ -387,6 +387,14 @@ Public Class RelEntrustMemoFinal
     End Function
 
     ''' <summary>
+    ''' The largest all-digit value of the column compared as a number, else its text maximum.
+    ''' </summary>
+    Private Shared Function GetNumericMaxSql(ByVal parColName As String) As String
+        Dim col As String = "LTrim(RTrim(" & parColName & "))"
+        Return "Coalesce(LTrim(Max(Case When " & col & " <> '' And " & col & " Not Like '%[^0-9]%' Then Cast(" & col & " As Decimal(38, 0)) End)), Max(" & parColName & "))"
+    End Function
+
+    ''' <summary>
     ''' Get Max Primary Key Code
     ''' </summary>
     ''' <param name="parPrjCaseKeys"></param>
@@ -413,11 +421,11 @@ Public Class RelEntrustMemoFinal
         ' within that case.
         If parPrjCaseKeys = Nothing Then
             If sql <> Nothing Then sql += ", "
-            sql += "Max(PrjCaseKeys) As PrjCaseKeys"
+            sql += GetNumericMaxSql("PrjCaseKeys") & " As PrjCaseKeys"
         End If
         If parMemoKeys = Nothing Then
             If sql <> Nothing Then sql += ", "
-            sql += "Max(MemoKeys) As MemoKeys"
+            sql += GetNumericMaxSql("MemoKeys") & " As MemoKeys"
         End If
         sql = " Select " & sql
         Try
@@ -468,10 +476,10 @@ Public Class RelEntrustMemoFinal
                                        Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
         Dim selectTxt As String
         ' This returns one unnamed text column of the form "case:memo" for list binding.
-        ' parSelectTxt and parParams are replaced here.
+        ' parSelectTxt is replaced here.
         selectTxt = " Select LTrim(PrjCaseKeys) + ':' + LTrim(MemoKeys)"
         Try
-            Return GetSelectDT(parPrjCaseKeys, parMemoKeys, selectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parPrjCaseKeys, parMemoKeys, selectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
