@@ -87,6 +87,45 @@ Public Class FicEntrustDataFinalTests
         Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM RelSubSidyMemoFinal WHERE PrjCaseKeys LIKE '113:1303%'")))
     End Sub
 
+    Private Shared Function Params(ByVal name As String, ByVal value As String) As MyDBTools.DBBaseTool.ParameterCollection
+        Return New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter(name, value, SqlDbType.NVarChar)}
+    End Function
+
+    <Fact>
+    Public Sub KeysAndListsAreReadInsideTheCallersTransactionWithItsParameters()
+        Db.Exec("INSERT INTO ficEntrustMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13094, N'待驗收', 1)")
+        ' As a page does within one unit of work: write, read the keys on its connection and transaction
+        ' with its own where parameter, then commit.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            DAL.FicEntrustDataFinal.InsertData(113, 13091, parPrjCaseNum:="委13091", parPayName:="丁顧問社", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.FicSubsidyDataFinal.InsertData(113, 13092, parPrjCaseNum:="補13092", parPayName:="戊協會", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.RelEntrustMemoFinal.InsertData("113:13091", "113:13094", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.RelSubSidyMemoFinal.InsertData("113:13092", "113:13093", parSqlCn:=cn, parSqlTrans:=trans)
+
+            Assert.Equal(13091, CInt(DAL.FicEntrustDataFinal.GetPrimaryKeyDataDT(113, parWhereTxt:=" And PayName = @parName", parParams:=Params("@parName", "丁顧問社"),
+                                                                                parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("prjCaseNo")))
+            Assert.Equal(13092, CInt(DAL.FicSubsidyDataFinal.GetPrimaryKeyDataDT(113, parWhereTxt:=" And PayName = @parName", parParams:=Params("@parName", "戊協會"),
+                                                                                parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("prjCaseNo")))
+            Assert.Equal("113:13094", DAL.RelEntrustMemoFinal.GetPrimaryKeyDataDT(parWhereTxt:=" And PrjCaseKeys = @parCase", parParams:=Params("@parCase", "113:13091"),
+                                                                                  parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("MemoKeys"))
+            Assert.Equal("113:13093", DAL.RelSubSidyMemoFinal.GetPrimaryKeyDataDT(parWhereTxt:=" And PrjCaseKeys = @parCase", parParams:=Params("@parCase", "113:13092"),
+                                                                                  parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("MemoKeys"))
+
+            Assert.Equal("委13091", DAL.FicEntrustDataFinal.GetSelectDTForDDL(113, parWhereTxt:=" And PayName = @parName", parParams:=Params("@parName", "丁顧問社"),
+                                                                             parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(1))
+            Assert.Equal("補13092", DAL.FicSubsidyDataFinal.GetSelectDTForDDL(113, parWhereTxt:=" And PayName = @parName", parParams:=Params("@parName", "戊協會"),
+                                                                             parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(1))
+            Assert.Equal("113:13091:113:13094", DAL.RelEntrustMemoFinal.GetSelectDTForDDL(parWhereTxt:=" And PrjCaseKeys = @parCase", parParams:=Params("@parCase", "113:13091"),
+                                                                                         parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
+            Assert.Equal("113:13092:113:13093", DAL.RelSubSidyMemoFinal.GetSelectDTForDDL(parWhereTxt:=" And PrjCaseKeys = @parCase", parParams:=Params("@parCase", "113:13092"),
+                                                                                         parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
+            trans.Commit()
+        End Using
+        Assert.Equal(1, DAL.FicEntrustDataFinal.GetSelectDT(113, 13091).Rows.Count)
+    End Sub
+
     <Fact>
     Public Sub Report06And07FootnotesFoldTheYearsMemosInAliasOrder()
         Db.Exec("INSERT INTO ficEntrustMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13062, N'尚未結案', 132), (113, 13061, N'分年付款', 131)")
