@@ -127,6 +127,21 @@ Public Class FicEntrustDataFinalTests
     End Sub
 
     <Fact>
+    Public Sub NewMemoLinkCodeFollowsTheLargestKeyOfTheCase()
+        ' Plain serial numbers are compared as numbers: after 1 to 10 comes 11, not a second 10.
+        For n As Integer = 1 To 10
+            DAL.RelSubSidyMemoFinal.InsertData("113:13095", CStr(n))
+        Next
+        Assert.Equal("11", DAL.RelSubSidyMemoFinal.GetNewPKCode("113:13095"))
+        ' Year:number keys, the tables' own form, raise the number after the colon.
+        DAL.RelSubSidyMemoFinal.InsertData("113:13096", "113:13096")
+        Assert.Equal("113:13097", DAL.RelSubSidyMemoFinal.GetNewPKCode("113:13096"))
+        Db.Exec("INSERT INTO ficEntrustMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13097, N'逾期', 1)")
+        DAL.RelEntrustMemoFinal.InsertData("113:13097", "113:13097")
+        Assert.Equal("113:13098", DAL.RelEntrustMemoFinal.GetNewPKCode("113:13097"))
+    End Sub
+
+    <Fact>
     Public Sub Report06And07FootnotesFoldTheYearsMemosInAliasOrder()
         Db.Exec("INSERT INTO ficEntrustMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13062, N'尚未結案', 132), (113, 13061, N'分年付款', 131)")
         Db.Exec("INSERT INTO ficSubsidyMemo (memoYear, memoNo, Memo, memoAliasNo) VALUES (113, 13063, N'已繳回結餘', 133)")
