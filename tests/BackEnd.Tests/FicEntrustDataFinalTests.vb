@@ -166,6 +166,7 @@ Public Class FicEntrustDataFinalTests
     Public Sub Report06ListsEntrustedCasesWithPlanSubtotalsYearTotalsAndBudget()
         Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('113', '13A01', N'委辦計畫甲', 3), ('112', '13A01', N'委辦計畫甲', 3)")
         Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtMoney, bgtDate) VALUES (113, 13071, 113, '13A01', '0251', 5000000, @p0)", #1/2/2024#)
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtMoney, bgtDate) VALUES (113, 13072, 112, '13A01', '0252', 800000, @p0)", #1/2/2024#)
         DAL.FicEntrustDataFinal.InsertData(113, 13071, parPayName:="A顧問社", parAcmMemo:="研究案A", parV2Money:=1000000, parContractDate:="2024/03/01",
                                            parAcpPayMoney:=400000, parAcpTempPayMoney:=100000, parReserveMoney:=500000,
                                            parAcmWordNum:="13-R6", parAcvOutlayYear:=113, parAcvPlanCode:="13A0101", parAcmBgtYear:=113)
@@ -193,6 +194,9 @@ Public Class FicEntrustDataFinalTests
         Assert.Equal(1000000.0, Val(dt.Rows(2)("AcpPayMoney")))
         Assert.Equal("委辦計畫甲(預算總數 5,000千元)", dt.Rows(2)("PlanName"))
         Assert.Equal(1600000.0, Val(dt.Rows(3)("TotalMoney")))
+        ' Each year total shows the budget of its own outlay year, the last one included.
+        Assert.Equal("預算總數 5,000千元", dt.Rows(3)("PlanName"))
+        Assert.Equal("預算總數 800千元", dt.Rows(6)("PlanName"))
         Dim total As DataRow = dt.Rows(7)
         Assert.Equal(1600000.0, Val(total("Visa2Money")))
         Assert.Equal(1050000.0, Val(total("AcpPayMoney")))
