@@ -121,6 +121,11 @@ Public Class FicEntrustDataFinalTests
                                                                                          parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
             Assert.Equal("113:13092:113:13093", DAL.RelSubSidyMemoFinal.GetSelectDTForDDL(parWhereTxt:=" And PrjCaseKeys = @parCase", parParams:=Params("@parCase", "113:13092"),
                                                                                          parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
+            ' Given only the transaction, the key reads run in it and leave its connection open too.
+            For Each keys As DataTable In {DAL.FicEntrustDataFinal.GetPrimaryKeyDataDT(113, 13091, parSqlTrans:=trans), DAL.FicSubsidyDataFinal.GetPrimaryKeyDataDT(113, 13092, parSqlTrans:=trans),
+                                           DAL.RelEntrustMemoFinal.GetPrimaryKeyDataDT("113:13091", parSqlTrans:=trans), DAL.RelSubSidyMemoFinal.GetPrimaryKeyDataDT("113:13092", parSqlTrans:=trans)}
+                Assert.Equal(1, keys.Rows.Count)
+            Next
             trans.Commit()
         End Using
         Assert.Equal(1, DAL.FicEntrustDataFinal.GetSelectDT(113, 13091).Rows.Count)
