@@ -311,7 +311,7 @@ DD.acmProdFactory3
             & vbCrLf & " WHERE PVD.acmYear = IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) " _
             & vbCrLf & " AND PVD.acmNo = IsNull( IsNull(V2.acmNo, V1.acmNo) , V.acmNo)" _
             & vbCrLf & " AND PVD.acmNo1 = IsNull(IsNull(V2.acmNo1, V1.acmNo1),0) " _
-            & vbCrLf & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " _
+            & vbCrLf & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " _
             & vbCrLf & " AND PVD.acvNo = IsNull(IsNull(V2.acvNo, V1.acvNo),V.acvNo) " _
             & vbCrLf & " AND PVD.acvNo1 = IsNull(Isnull(V2.acvno1, V1.acvNo1),0) " _
             & vbCrLf & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0)   " _
@@ -321,7 +321,7 @@ DD.acmProdFactory3
             & vbCrLf & " WHERE PVD1.acmYear = IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) " _
             & vbCrLf & " AND PVD1.acmNo = IsNull( IsNull(V2.acmNo, V1.acmNo) , V.acmNo)" _
             & vbCrLf & " AND PVD1.acmNo1 = IsNull(IsNull(V2.acmNo1, V1.acmNo1),0) " _
-            & vbCrLf & " AND PVD1.acmNo2 = IsNull(acmNo2, 0)  " _
+            & vbCrLf & " AND PVD1.acmNo2 = IsNull(V2.acmNo2, 0)  " _
             & vbCrLf & " AND PVD1.acvNo = IsNull(IsNull(V2.acvNo, V1.acvNo),V.acvNo) " _
             & vbCrLf & " AND PVD1.acvNo1 = IsNull(Isnull(V2.acvno1, V1.acvNo1),0) " _
             & vbCrLf & " AND PVD1.acvNo2 = IsNull(V2.acvNo2, 0)   " _
@@ -665,7 +665,7 @@ DD.acmProdFactory3
             & vbCrLf & " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " _
             & vbCrLf & " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " _
             & vbCrLf & " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " _
-            & vbCrLf & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " _
+            & vbCrLf & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " _
             & vbCrLf & " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " _
             & vbCrLf & " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " _
             & vbCrLf & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0)) AS acvMoney " _
@@ -681,7 +681,7 @@ DD.acmProdFactory3
             & vbCrLf & " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " _
             & vbCrLf & " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " _
             & vbCrLf & " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " _
-            & vbCrLf & " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " _
+            & vbCrLf & " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " _
             & vbCrLf & " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " _
             & vbCrLf & " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " _
             & vbCrLf & " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0)) >0 "
@@ -789,8 +789,8 @@ DD.acmProdFactory3
         strSQL_Visa2 &= " ;" & vbCrLf & vbCrLf
 
         ' actMain2 rows get month and day set to 1. Their amount is reduced by all actPayVisa
-        ' payments matched on year, document and acmNo1. IsNull lets a row with no payments keep
-        ' its full amount; only positive results are copied.
+        ' payments matched on year, document, acmNo1 and acmNo2. IsNull lets a row with no
+        ' payments keep its full amount; only positive results are copied.
         strSQL_Visa2 &= " Insert Into actMain2 (  " & vbCrLf _
                 & "  acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay, acmMarkDate, acmTeaCode " & vbCrLf _
                 & ", acmMarkUnitNo, acmMarkUnitSubNo, acmMarkUserNo" & vbCrLf _
@@ -804,7 +804,7 @@ DD.acmProdFactory3
                 & ", acmMarkUnitNo, acmMarkUnitSubNo, acmMarkUserNo" & vbCrLf _
                 & ", acmMoney - " & vbCrLf _
                 & "              ( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbCrLf _
-                & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1) as acmMoney" & vbCrLf _
+                & " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2) as acmMoney" & vbCrLf _
                 & ", acmMemo, acmCreateDTime " & vbCrLf _
                 & ", acmCreateUser, acmModifyDTime, acmModifyUser, acmPassFlag, acmPassDate, acmPassDTime " & vbCrLf _
                 & ", acmPassUser, acmProdCaseNum, acmProdCaseName, acmProdCaseDate, acmProdCaseVDate " & vbCrLf _
@@ -813,7 +813,7 @@ DD.acmProdFactory3
                 & " Where  M2.acmYear = " & NowYear - 1 _
                 & "   And  M2.acmNo in ( " & sqlstr_TmpActNo & " ) " & vbCrLf _
                 & "   And  M2.acmMoney - ( " & vbCrLf _
-                & " Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1)>0  "
+                & " Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2)>0  "
 
         strSQL &= strSQL_Visa2 & ";" & vbCrLf
 
