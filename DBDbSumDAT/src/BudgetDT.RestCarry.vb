@@ -431,7 +431,7 @@ Partial Public Class BudgetDT
         VisaSql1 += " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " & vbCrLf
         VisaSql1 += " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " & vbCrLf
         VisaSql1 += " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " & vbCrLf
-        VisaSql1 += " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " & vbCrLf
+        VisaSql1 += " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " & vbCrLf
         VisaSql1 += " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " & vbCrLf
         VisaSql1 += " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " & vbCrLf
         VisaSql1 += " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0) And IsNull(PVD.acvPrePayFlag,'0')='0' ) " & vbCrLf
@@ -458,7 +458,7 @@ Partial Public Class BudgetDT
         VisaSql1 += " WHERE PVD.acmYear = IsNull(V2.acmYear, V1.acmYear) " & vbCrLf
         VisaSql1 += " AND PVD.acmNo = IsNull(V2.acmNo, V1.acmNo) " & vbCrLf
         VisaSql1 += " AND PVD.acmNo1 = IsNull(V2.acmNo1, V1.acmNo1) " & vbCrLf
-        VisaSql1 += " AND PVD.acmNo2 = IsNull(acmNo2, 0)  " & vbCrLf
+        VisaSql1 += " AND PVD.acmNo2 = IsNull(V2.acmNo2, 0)  " & vbCrLf
         VisaSql1 += " AND PVD.acvNo = IsNull(V2.acvNo, V1.acvNo) " & vbCrLf
         VisaSql1 += " AND PVD.acvNo1 = Isnull(V2.acvno1, V1.acvNo1) " & vbCrLf
         VisaSql1 += " AND PVD.acvNo2 = IsNull(V2.acvNo2, 0)  And IsNull(PVD.acvPrePayFlag,'0')='0' ),0) " & vbCrLf
@@ -630,7 +630,7 @@ Partial Public Class BudgetDT
         VisaSql2 += ", acmMarkUnitNo, acmMarkUnitSubNo, acmMarkUserNo" & vbCrLf
         VisaSql2 += ", acmMoney - " & vbCrLf
         VisaSql2 += "             IsNull(( Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney " & vbCrLf
-        VisaSql2 += " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 " & vbCrLf
+        VisaSql2 += " From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2 " & vbCrLf
         VisaSql2 += " And IsNull(PVD.acvPrePayFlag,'0')='0'),0) " & vbCrLf
         VisaSql2 += "   - IsNull(( SELECT  IsNull(SUM(IsNull(PVD1.acvMoney, 0) + IsNull(PVD1.acvAdjustMoney, 0)), 0) " & vbCrLf
         VisaSql2 += "           FROM  actPayVisa1 PVD1 WHERE PVD1.acmYear = M2.acmYear " & vbCrLf
@@ -646,7 +646,7 @@ Partial Public Class BudgetDT
         VisaSql2 += " From actMain2 M2 " & vbCrLf
         VisaSql2 += " Where  M2.acmYear = " & (TargYear - 1) & "   And  M2.acmNo in ( " & LastSql & " ) " & vbCrLf
         VisaSql2 += "   And  M2.acmMoney - IsNull(( " & vbCrLf
-        VisaSql2 += " Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1  " & vbCrLf
+        VisaSql2 += " Select Isnull(Sum(IsNull(PVD.acvMoney,0) + IsNull(PVD.acvAdjustMoney,0)),0) as acvMoney From actPayVisa PVD Where PVD.acmYear= M2.acmYear And PVD.acmNo=M2.acmNo And PVD.acmNo1=M2.acmNo1 And PVD.acmNo2=M2.acmNo2  " & vbCrLf
         VisaSql2 += " And IsNull(PVD.acvPrePayFlag,'0')='0'),0) " & vbCrLf
         VisaSql2 += "   - IsNull(( SELECT  IsNull(SUM(IsNull(PVD1.acvMoney, 0) + IsNull(PVD1.acvAdjustMoney, 0)), 0) " & vbCrLf
         VisaSql2 += "           FROM  actPayVisa1 PVD1 WHERE PVD1.acmYear = M2.acmYear " & vbCrLf
