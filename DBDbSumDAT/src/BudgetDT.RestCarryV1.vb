@@ -688,6 +688,11 @@ Partial Public Class BudgetDT
         End If
 
         If Conn.State <> ConnectionState.Open Then Conn.Open()
+        Dim OwnTrans As SqlTransaction = Nothing
+        If TransFlag AndAlso parSqlTrans Is Nothing Then
+            OwnTrans = Conn.BeginTransaction()
+            parSqlTrans = OwnTrans
+        End If
         Try
             MsDbFun.GetDbVal(SqlStr, Nothing, Conn, parSqlTrans, -1)
 
@@ -863,8 +868,10 @@ Partial Public Class BudgetDT
                     rtnStr &= " ; " & vbCrLf & vbCrLf
                 End If
             Next
-            MsDbFun.GetDbExec(rtnStr, Nothing, Conn, parSqlTrans, -1)
+            If rtnStr <> Nothing Then MsDbFun.GetDbExec(rtnStr, Nothing, Conn, parSqlTrans, -1)
+            If OwnTrans IsNot Nothing Then OwnTrans.Commit()
         Catch ex As Exception
+            If OwnTrans IsNot Nothing AndAlso OwnTrans.Connection IsNot Nothing Then OwnTrans.Rollback()
             If TransFlag = True Then MsDbFun.CloseConn(Conn)
             Throw ex
         End Try
