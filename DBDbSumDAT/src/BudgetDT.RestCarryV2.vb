@@ -25,9 +25,9 @@ Partial Public Class BudgetDT
         ' The source year is nextYear - 1. Every read below is limited to it, and every row
         ' written gets nextYear.
         Dim nextYear As Integer = ToolsFun.WebDateFun.GetWorkCYear(WorkYear) + 1
-        ' StrWhere is used only by the existence check. WordNumSubNo and the LIKE match therefore
-        ' narrow only that check. With CheckExistFlag False they have no effect, and the copy
-        ' covers every matching passed document.
+        ' StrWhere is used only by the existence check and the "@" lookup of the word number.
+        ' WordNumSubNo and the LIKE match therefore narrow only that check. With CheckExistFlag
+        ' False they have no effect, and the copy covers every matching passed document.
         Dim StrWhere As String = " WHERE A.acmYear=" & CStr(nextYear - 1)
         If WordNum <> Nothing Then
             ' "@" followed by a number selects by acmNo, e.g. "@57" gives acmNo = 57. Val reads
@@ -55,6 +55,8 @@ Partial Public Class BudgetDT
         Else
             CloseFlag = False
         End If
+        ' The copy statements below select by word number, so an "@" call takes it from that case.
+        If WordNum.StartsWith("@") Then WordNum = ToolsFun.StrFun.GetDef(ToolsFun.MsDbFun.GetDbVal("SELECT A.acmWordNum FROM actMain A " & StrWhere, , Conn, parSqlTrans), "")
 
         If CheckExistFlag Then
             ' The join finds next year's carry records: acmBgtKind '1' with the same acmWordNum,
@@ -725,6 +727,11 @@ Partial Public Class BudgetDT
         ' The connection is opened only when needed, covering one created by NewConn or one passed
         ' in closed. When parSqlTrans is given, Conn must be the connection it belongs to.
         If Conn.State <> ConnectionState.Open Then Conn.Open()
+        Dim OwnTrans As SqlTransaction = Nothing
+        If CloseFlag AndAlso parSqlTrans Is Nothing Then
+            OwnTrans = Conn.BeginTransaction()
+            parSqlTrans = OwnTrans
+        End If
 
         Try
 
@@ -869,8 +876,10 @@ Partial Public Class BudgetDT
                     End Using
                 End If
             Next
+            If OwnTrans IsNot Nothing Then OwnTrans.Commit()
 
         Catch ex As Exception
+            If OwnTrans IsNot Nothing AndAlso OwnTrans.Connection IsNot Nothing Then OwnTrans.Rollback()
             If CloseFlag Then ToolsFun.MsDbFun.CloseConn(Conn)
             Throw ex
         End Try
