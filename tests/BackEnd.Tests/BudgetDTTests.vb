@@ -33,6 +33,16 @@ Public Class BudgetDTTests
     End Sub
 
     <Fact>
+    Public Sub NamesAWorkstationAfterTheDepartmentNameOfItsTime()
+        ' The department was renamed in 2010 and again in 2030; the workstation dates from 2015.
+        Db.Exec("INSERT INTO 部門名稱 (部門代碼, 部門名稱, 建立日期) VALUES ('D17D', N'舊總務室', '2000-01-01'), ('D17D', N'總務室', '2010-01-01'), ('D17D', N'新總務室', '2030-01-01')")
+        Db.Exec("INSERT INTO 工作站代碼 (部門代碼, 工作站代碼, 工作站名稱, 建立日期) VALUES ('D17D', 'W17D', N'文書科', '2015-01-01')")
+
+        Dim dt As DataTable = BaseCodeDT.GetSubDepCodeDT("D17D", FullNameFlag:=True)
+        Assert.Equal({"W17D 總務室－文書科"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("Code") & " " & r("Name")).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub SumsTheBudgetTheVisasAndThePaymentsOfAPlan()
         Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, PassFlag, bgtKind, bgtPlanCode, bgtOutlayCode, bgtOutlayYear, bgtMoney) VALUES " &
                 "(113, 17001, '1', '0', 'P17X', 'O17X', 113, 10000), (113, 17002, '1', '1', 'P17X', 'O17X', 113, 500), (113, 17003, NULL, '0', 'P17X', 'O17X', 113, 700)")
@@ -171,6 +181,17 @@ Public Class BudgetDTTests
         Assert.Equal(117, CInt(Web.HttpContext.Current.Session("_actAccCodeFlag")))
         WebContext.Open(New Dictionary(Of String, Object) From {{"_actAccCodeFlag", 0}})
         Assert.Equal({"117:O1701"}, codPlanOutlayDT.GetAccOutlayCodeDT("D17Z", oulYear:=117, GetFlag:=1).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Code"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ListsThePlanCodesTheVisasOfAYearUse()
+        Db.Exec("INSERT INTO 計畫科目 (科目年度別, 計畫代碼, 計畫名稱) VALUES (150, 'P17E', N'行政'), (150, 'P17E1', N'管理'), (150, 'P17F', N'業務'), (150, 'P17F1', N'推廣')")
+        ' A visa of 150 on P17E1, and one of 149 on P17F1 charged to the codes of 150.
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (150, 17081, 1, 'P17E1', 150, 100), (149, 17082, 1, 'P17F1', 150, 100)")
+
+        ' By default the last level only, with GetFlag 2 every level, of the codes the visas of 150 use.
+        Assert.Equal({"150:P17E1"}, Rows(codPlanOutlay.GetActPlanCodeSQL(150) & " ORDER BY 1"))
+        Assert.Equal({"150:P17E", "150:P17E1"}, Rows(codPlanOutlay.GetActPlanCodeSQL(150, Code:="P17%", GetFlag:=2, oulYear:=150) & " ORDER BY 1"))
     End Sub
 
     <Fact>
@@ -315,6 +336,50 @@ Public Class BudgetDTTests
         Assert.Equal(102, CInt(Db.Value("SELECT bgtNo FROM bgtBudget_bgtYear_bgtNo_Inc WHERE bgtYear = 129")))
         ' What the copy left empty is taken from last year's line.
         Assert.Equal("CK17", Db.Value("SELECT acvCostKind FROM actVisa WHERE acmYear = 129 AND acmNo = @p0 AND acvNo = 1", n))
+    End Sub
+
+    <Fact>
+    Public Sub EveryCarryOverVersionAlsoTakesTheCaseByItsNumber()
+        PutCaseToCarryOver(130, 17071, False)
+        PutCaseToCarryOver(132, 17072, False)
+        PutCaseToCarryOver(134, 17073, False)
+        PutCaseToCarryOver(136, 17074, False)
+
+        ' "@" and the acmNo name the case instead of its word number.
+        Dim carried As Integer() = {BudgetDT.ActNoToNextYearRest_Old("@17071", 130), BudgetDT.ActNoToNextYearRest("@17072", 132),
+                                    BudgetDT.ActNoToNextYearRestV1("@17073", 134), BudgetDT.ActNoToNextYearRestV2("@17074", 136)}
+        For i As Integer = 0 To 3
+            Assert.Equal("700:700:P17K", Db.Value("SELECT CAST(CAST(M.acmMoney AS int) AS varchar(9)) + ':' + CAST(CAST(V.acvMoney AS int) AS varchar(9)) + ':' + V.acvPlanCode FROM actMain M JOIN actVisa V ON V.acmYear = M.acmYear AND V.acmNo = M.acmNo WHERE M.acmYear = @p0 AND M.acmNo = @p1 AND V.acvNo = 1", 131 + 2 * i, carried(i)))
+        Next
+        Assert.Equal("電腦", Db.Value("SELECT acdProdName FROM actDtlProd WHERE acmYear = 131 AND acmNo = @p0", carried(0)))
+    End Sub
+
+    ''' <summary>
+    ''' A passed case of the year with word number year &amp; no whose one visa line of 1000 is split in two level-2 lines
+    ''' of 600 and 400; the 400 one is paid.
+    ''' </summary>
+    Private Shared Sub PutSplitCaseToCarryOver(ByVal year As Integer, ByVal no As Integer)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmPassFlag, acmFinalKind, acmMoney) VALUES (@p0, @p1, @p2, 0, 'CASE', 5, '1', '0', 1000)", year, no, CStr(year) & no)
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (@p0, @p1, 1, 'P17K', @p0, 1000)", year, no)
+        Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmPassFlag, acmMoney) VALUES (@p0, @p1, 1, '1', 1000)", year, no)
+        Db.Exec("INSERT INTO actVisa1 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acvPlanCode, acvOutlayYear, acvMoney) VALUES (@p0, @p1, 1, 1, 1, 'P17K', @p0, 1000)", year, no)
+        Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmPassFlag, acmMoney) VALUES (@p0, @p1, 1, 1, '1', 600), (@p0, @p1, 1, 2, '1', 400)", year, no)
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (@p0, @p1, 1, 1, 1, 1, 1, 'P17K', @p0, 600), (@p0, @p1, 1, 1, 1, 2, 1, 'P17K', @p0, 400)", year, no)
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayKind, acpPassFlag, acpMoney) VALUES (@p0, @p1, 1, @p0, 1, '0', '1', 400)", year, no)
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (@p0, @p1, @p0, 1, 1, 1, 1, 2, 1, 1, 'P17K', @p0, 400)", year, no)
+    End Sub
+
+    <Fact>
+    Public Sub CarriesTheUnpaidLevelTwoLineOfASplitCaseWithItsOwnRest()
+        PutSplitCaseToCarryOver(138, 17075)
+        PutSplitCaseToCarryOver(140, 17076)
+
+        ' Only the unpaid 600 goes on, at every level: the 400 paid on its sibling is not taken off it.
+        Dim sql As String = "SELECT 'V1:' + CAST(CAST(acvMoney AS int) AS varchar(9)) FROM actVisa1 WHERE acmYear = {0} AND acmNo = {1} " &
+            "UNION ALL SELECT 'V2:' + CAST(acmNo2 AS varchar(5)) + ':' + CAST(CAST(acvMoney AS int) AS varchar(9)) FROM actVisa2 WHERE acmYear = {0} AND acmNo = {1} " &
+            "UNION ALL SELECT 'M2:' + CAST(acmNo2 AS varchar(5)) + ':' + CAST(CAST(acmMoney AS int) AS varchar(9)) FROM actMain2 WHERE acmYear = {0} AND acmNo = {1}"
+        Assert.Equal({"V1:600", "V2:1:600", "M2:1:600"}, Rows(String.Format(sql, 139, BudgetDT.ActNoToNextYearRestV1("13817075", 138))))
+        Assert.Equal({"V1:600", "V2:1:600", "M2:1:600"}, Rows(String.Format(sql, 141, BudgetDT.ActNoToNextYearRest("14017076", 140))))
     End Sub
 
     Private Shared Function Rows(ByVal sql As String) As String()
