@@ -695,6 +695,7 @@ Public Class ActPay
             Optional ByRef parTrans As SqlClient.SqlTransaction = Nothing
     ) As DataTable
 
+        Dim isOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
 
             Dim strSql As String
@@ -727,14 +728,14 @@ Public Class ActPay
                 End If
                 strSql = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, 0, parSelectTxt, parWhereTxt, parOrderTxt)
 
-                Return GetDBTable(CreateSqlCommand(strSql, Para))
+                Return GetDBTable(CreateSqlCommand(strSql, Para, parSqlCm, parSqlCn, parTrans))
 
             Catch ex As Exception
                 Throw ex
             End Try
 
         Finally
-            CloseCn(parSqlCn)
+            If isOwnCn Then CloseCn(parSqlCn)
         End Try
 
     End Function
