@@ -350,7 +350,7 @@ acmYear , acmNo , acpPayYear
         objParam.Value = IIf(Not parAcvFinalDate = Nothing, parAcvFinalDate, DBNull.Value)
         Params.Add(objParam)
         objParam = New SqlParameter("@parAcvAdjustMoney", SqlDbType.Money, 0)
-        objParam.Value = IIf(parAcvAdjustMoney > 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
+        objParam.Value = IIf(parAcvAdjustMoney <> 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
         Params.Add(objParam)
         objParam = New SqlParameter("@parAcvRePayNo", SqlDbType.VarChar, 0)
         objParam.Value = IIf(Not parAcvRePayNo = Nothing, parAcvRePayNo, DBNull.Value)
@@ -548,7 +548,7 @@ acmYear , acmNo , acpPayYear
         objParam.Value = IIf(Not parAcvFinalDate = Nothing, parAcvFinalDate, DBNull.Value)
         Params.Add(objParam)
         objParam = New SqlParameter("@parAcvAdjustMoney", SqlDbType.Money, 0)
-        objParam.Value = IIf(parAcvAdjustMoney > 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
+        objParam.Value = IIf(parAcvAdjustMoney <> 0, parAcvAdjustMoney, SqlTypes.SqlMoney.Null)
         Params.Add(objParam)
         objParam = New SqlParameter("@parAcvRePayNo", SqlDbType.VarChar, 0)
         objParam.Value = IIf(Not parAcvRePayNo = Nothing, parAcvRePayNo, DBNull.Value)
@@ -721,15 +721,14 @@ acmYear , acmNo , acpPayYear
         Dim objParam As SqlParameter
         Dim Params As ParameterCollection
         Dim strCMD As String
+        Dim isOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
 
         Try
             Params = New ParameterCollection
 
-            If parAcmYear > 0 Then
-                objParam = New SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
-                objParam.Value = parAcmYear
-                Params.Add(objParam)
-            End If
+            objParam = New SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
+            objParam.Value = IIf(parAcmYear > 0, parAcmYear, SqlTypes.SqlInt16.Null)
+            Params.Add(objParam)
 
             If parAcmNo > 0 Then
                 objParam = New SqlParameter("@parAcmNo", SqlDbType.Int, 0)
@@ -804,12 +803,12 @@ acmYear , acmNo , acpPayYear
             End If
 
             strCMD = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNoPrv, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parAcpPayNo1, parAcvSubNo1, parSelectTxt, parWhereTxt, parOrderTxt)
-            GetSelectData = GetDBTable(CreateSqlCommand(strCMD, Params))
+            GetSelectData = GetDBTable(CreateSqlCommand(strCMD, Params, parSqlCm, parSqlCn, parTrans))
 
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If isOwnCn Then CloseCn(parSqlCn)
         End Try
     End Function
 End Class
