@@ -137,6 +137,39 @@ Public Class ActPayTests
         Assert.Equal(0, ActPayVisa1.GetSelectData(113, 31601, 113, 1).Rows.Count + ActPayVisa.GetSelectData(113, 31601, 113, 1).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub VisaLinesKeepANegativeAdjustmentAndAReadWithoutAYearFindsNone()
+        ' A downward correction is a negative adjustment and is written as given.
+        Assert.Equal("Y", ActPayVisa.InsertData(113, 31701, 113, 1, 1, 0, 0, 0, 0, 1, parAcvMoney:=100, parAcvAdjustMoney:=-15, parAcpPayNoPrv:=1))
+        Assert.Equal(-15D, CDec(ActPayVisa.GetSelectData(113, 31701).Rows(0)("acvAdjustMoney")))
+        Assert.Equal("Y", ActPayVisa.UpdateData(113, 31701, 113, 1, 1, 0, 0, 0, 0, 1, parAcvMoney:=100, parAcvAdjustMoney:=-10, parAcpPayNoPrv:=1))
+        Assert.Equal(-10D, CDec(ActPayVisa.GetSelectData(113, 31701).Rows(0)("acvAdjustMoney")))
+        Assert.Equal("Y", ActPayVisa1.InsertData(113, 31701, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, parAcvMoney:=40, parAcvAdjustMoney:=-5, parAcpPayNoPrv:=1))
+        Assert.Equal(-5D, CDec(ActPayVisa1.GetSelectData(113, 31701).Rows(0)("acvAdjustMoney")))
+
+        ' The visa line SQL always filters on the year: a read without one finds nothing.
+        Assert.Equal(0, ActPayVisa.GetSelectData(parAcmNo:=31701).Rows.Count)
+        Assert.Equal(0, ActPayVisa1.GetSelectData(parAcmNo:=31701).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ReadsInTheCallersTransactionLeaveItsConnectionOpen()
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            ActPay.InsertData(113, 31702, 113, 1, parAcpPayNoPrv:=1, parSqlCn:=cn, parSqlTrans:=trans)
+            ActPay1.InsertData(113, 31702, 113, 1, 1, parSqlCn:=cn, parSqlTrans:=trans)
+            ActPayVisa.InsertData(113, 31702, 113, 1, 1, 0, 0, 0, 0, 1, parAcpPayNoPrv:=1, parSqlCn:=cn, parSqlTrans:=trans)
+            ActPayVisa1.InsertData(113, 31702, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, parAcpPayNoPrv:=1, parSqlCn:=cn, parSqlTrans:=trans)
+            Assert.Equal(1, ActPay.GetSelectData(113, 31702, 113, 1, parSqlCn:=cn, parTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPay1.GetSelectData(113, 31702, parSqlCn:=cn, parTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPayVisa.GetSelectData(113, 31702, parSqlCn:=cn, parTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPayVisa1.GetSelectData(113, 31702, parSqlCn:=cn, parTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, ActPayVisa1.GetSelectData(113, 31702).Rows.Count)
+    End Sub
+
     ''' <summary>Case 31101: three visa lines; line 1 paid in pay 1, line 2 prepaid in pay 2 and part of that settled.</summary>
     Private Shared Sub ReadyForPayCase()
         If CInt(Db.Value("SELECT COUNT(*) FROM actMain WHERE acmYear = 113 AND acmNo = 31101")) > 0 Then Return
