@@ -307,7 +307,7 @@ Partial Public Class ReportClass
                                       Optional ByVal parVisaStageFlag As String = "2") As DataTable
 
         ''一. 復刻繳款單內容(當年度)   
-        Dim dt As DataTable = ReportGen.GetGen02DT(parAcmYear, parAcmNoPrv, parAcpPayYear, parAcpPayNo, parAcmNo1, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parSelectTxt, parWhereTxt, Nothing, "2")
+        Dim dt As DataTable = ReportGen.GetGen02DT(parAcmYear, parAcmNoPrv, parAcpPayYear, parAcpPayNo, parAcmNo1, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parSelectTxt, parWhereTxt, Nothing, parVisaStageFlag)
 
         ''二. 逐筆填入報表欄位
         Dim repDT As New DataTable
