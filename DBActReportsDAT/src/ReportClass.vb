@@ -170,10 +170,10 @@ Partial Public Class ReportClass
                                     , Optional ByVal parCn As SqlConnection = Nothing) As DataTable
 
         '帶出DB資料
-        Dim dtData As DataTable = ReportProd.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+        Dim dtData As DataTable = ReportProd.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
         ' Subject rows are read separately to build the plan and outlay name block that every
         ' output row shares.
-        Dim dtSubject As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+        Dim dtSubject As DataTable = ReportProd.GetProdSubjectDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag, Nothing, parCn)
 
         '抓會議編號的科目母子資料
         Dim strOutLayName As String = ""
