@@ -556,7 +556,7 @@ Partial Public Class DALRIVIK
             "       ,ISNULL(" & parVisaStage & ".acpPassMoney," & parVisaStage & ".acpMoney) AS acpMoney " & vbCrLf &
             "       ,(SELECT Top 1 sysOrgName FROM basBaseData) AS AgentName " & vbCrLf &
             "FROM   actPay P LEFT JOIN actPay1 P1 On P.acmYear =P1.acmYear And P.acmNo=P1.acmNo " & vbCrLf &
-            "                                     And P.acpPayYear=P1.acpPayYear And P.acpPayNo=P1.acpPayNo " & vbCrLf &
+            "                                     And P.acpPayYear=P1.acpPayYear And P.acpPayNo=P1.acpPayNo " & If(parAcpPayNo1 > 0, " And P1.acpPayNo1=" & parAcpPayNo1, "") & vbCrLf &
             "WHERE 1=1 " & vbCrLf
     ' With P1 these conditions sit on the left-joined table, so a payment without an actPay1 row
     ' returns no rows. acpPayNo is always matched on P.
