@@ -51,6 +51,18 @@ Public Class lanvovo
             strSQL &= "  And M.acmWordNum='" & Replace(parAcmWordNum, "'", "''") & "'" & vbCrLf
         End If
 
+        If parMarkUnitNo <> Nothing Then
+            strSQL &= " And M.acmMarkUnitNo = '" & Replace(parMarkUnitNo, "'", "''") & "'" & vbCrLf
+        End If
+
+        If parWorkUnitNo <> Nothing Then
+            strSQL &= " And M.acmWorkUnitNo = '" & Replace(parWorkUnitNo, "'", "''") & "'" & vbCrLf
+        End If
+
+        If parBgtUnitNo <> Nothing Then
+            strSQL &= " And IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo) = '" & Replace(parBgtUnitNo, "'", "''") & "'" & vbCrLf
+        End If
+
         If parAcmNo1 > -1 Then
             strSQL &= " And  IsNull(PV.acmNo1, 0)= " & parAcmNo1 & vbCrLf
         End If
