@@ -154,16 +154,14 @@ Partial Public Class DALRIVIK
 
         Dim vSQL As String
 
-        ' The select, where and order texts are not passed to the base SQL, so the query
-        ' depends only on the year, voucher and word arguments.
         vSQL = RptBaseSql.GetGen06BaseSql(parAcmYear _
                                           , parAcmNo _
                                           , parAcmWordNum _
                                           , parAcpPayYear _
                                           , parAcpPayNo _
-                                          , Nothing _
-                                          , Nothing _
-                                          , Nothing _
+                                          , parSelectTxt _
+                                          , parWhereTxt _
+                                          , parOrderTxt _
                                    )
 
         Return vSQL
