@@ -95,6 +95,32 @@ Public Class ReportClassTests
         Dim page5 As DataTable = CType(ReportClass.GetProd01DTV5(113, parAcmWordNum:="11316001")("DT"), DataTable)
         Assert.Equal({"印表機", "碳粉", "", "", "", "", "總計"}, Rows(page5, "acdProdName"))
         Assert.Equal("1200", page5.Rows(6)("acdMoney"))
+
+        ' A pass flag the case does not have selects no items.
+        Assert.Equal(0, CType(ReportClass.GetProd01DT(113, parAcmWordNum:="11316001", parAcmPassFlag:=0)("DT"), DataTable).Rows.Count)
+    End Sub
+
+    ' Job 3: a case on two plans lists both in the subject text; six items close the first page with the total.
+    <Fact>
+    Public Sub AFormOnTwoPlansNamesBothAndSixItemsCloseWithTheTotal()
+        PutCases()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMarkDate, acmWorkUnitNo, acmMemo) VALUES (113, 16008, '11316008', '2024-03-12', 'D16W', N'雜支')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvAccKind, acvMoney) VALUES " &
+                "(113, 16008, 1, 'P160101', 113, 'O160101', 'K16', 400), (113, 16008, 2, 'Q160101', 113, 'O16', 'K16', 200)")
+        For i As Integer = 1 To 6
+            Db.Exec("INSERT INTO actDtlProd (acmYear, acmNo, acmNo1, acmNo2, acdNo, acdProdName, acdProdQry, acdProdPrice, acdMoney) VALUES (113, 16008, 0, 0, @p0, @p1, '1', 100, 100)", i, "品" & i)
+        Next
+
+        Dim page As DataTable = CType(ReportClass.GetProd01DT(113, parAcmWordNum:="11316008")("DT"), DataTable)
+        Assert.Equal({"品1", "品2", "品3", "品4", "品5", "品6", "總計"}, Rows(page, "acdProdName"))
+        Assert.Equal({"7", "600"}, {page.Rows(6)("DataNo"), page.Rows(6)("acdMoney")})
+        Dim subjects As String = "資訊業務" & vbCr & "業務費" & vbCr & "物品" & vbCr & "代收押標金" & vbCr & "業務費"
+        Assert.Equal(subjects, page.Rows(0)("FullSubjectName"))
+        Assert.Equal(subjects, ReportClass.GetPord01DTV2(113, parAcmWordNum:="11316008").Rows(0)("FullSubjectName"))
+        Assert.Equal("資訊業務" & vbCr & "　業務費" & vbCr & "　　物品" & vbCr & "代收押標金" & vbCr & "　業務費",
+                     CType(ReportClass.GetProd01DTV5(113, parAcmWordNum:="11316008")("DT"), DataTable).Rows(0)("FullSubjectName"))
+        Assert.Equal("一般行政" & vbCr & "資訊業務" & vbCr & "　業務費" & vbCr & "　　物品" & vbCr & "代收押標金" & vbCr & "　業務費",
+                     CType(ReportClass.GetProd01DTV6(113, parAcmWordNum:="11316008")("DT"), DataTable).Rows(0)("FullSubjectName"))
     End Sub
 
     ' Job 3: purchase request forms with budget subjects and item columns.
@@ -120,6 +146,11 @@ Public Class ReportClassTests
         Dim paid As DataRow = DALRIVIK.GetAcpPayPord01DT(113, 16001, 113, 1).Rows(0)
         Assert.Equal({"印表機　規格：A4　數量：2 台　單價：575　小計：1,150", "1150", "印表機兩台", "丁廠商　$1,150", "一般行政-行政管理-資訊業務", "業務費-物品-非消耗品", "11316001-0-1"},
                      {paid("規格"), paid("預估金額"), paid("名稱"), paid("估價情形1"), paid("業務計畫"), paid("用途別"), paid("動支編號")})
+
+        ' A payment with no visa rows gives an empty table.
+        Assert.Equal(0, DALRIVIK.GetAcpPayPord01DT(113, 16001, 113, 9).Rows.Count)
+        ' A meeting form whose case has no budget rows still gives its one row.
+        Assert.Equal(1, DALRIVIK.GetPord03DT(113, 16099, parAcmWordNum:="11316099").Rows.Count)
 
         Dim caseForm As DataRow = DALRIVIK.GetCase01DT(113, 16001, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal({"P160資訊業務", "O160101非消耗品", "1200", "印表機"}, {caseForm("業務計畫"), caseForm("用途別"), caseForm("金額"), caseForm("事由")})
@@ -182,10 +213,18 @@ Public Class ReportClassTests
         Assert.Equal({"0", "0", "2", "1", "$"}, {row("D1"), row("D2"), row("D3"), row("D4"), row("D5")})
         Assert.Equal({"■", "台北市", "□", "　　　"}, {row("CB1"), row("TB1"), row("CB2"), row("TB2")})
         Assert.Equal("一般行政" & vbCr & "　行政管理" & vbCr & "　　資訊業務" & vbCr & "業務費" & vbCr & "物品", row("FullSubjectName"))
+        ' Another work unit selects no lines.
+        Assert.Equal(0, ReportClass.GetGen01DT(113, 16001, 0, -1, 113, 1, parAcmWordNum:="11316001", parWorkUnitNo:="D16B").Rows.Count)
+
+        ' A payment with a single info row prints that row.
+        Db.Exec("INSERT INTO actPayInfor (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpInforNo, acpInforFlag, acpInforData) VALUES (113, 16002, 0, 113, 2, 1, '1', N'高雄市')")
+        Dim oneInfo As DataRow = ReportClass.GetGen01DT(113, 16002, 0, -1, 113, 2, parAcmWordNum:="11316002").Rows(0)
+        Assert.Equal({"■", "高雄市"}, {oneInfo("CB1"), oneInfo("TB1")})
 
         Dim summary As DataRow = ReportClass.GetGen02DT(113, 16001, 113, 1, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal({"11316001", "1", "1200", "1200.0000", "0", "0", "113年度3月份"},
                      {summary("acmWordNum"), summary("PayCnt"), summary("TotalShouldPay"), summary("TotalThisTime"), summary("TotalLastTime"), summary("TotalUnPay"), summary("acmDate")})
+        Assert.Equal("11316001-1", ReportGen.GetGen02DT(113, 16001, 113, 1, parAcmWordNum:="11316001").Rows(0)("條碼編號"))
 
         Dim slip As DataRow = DALRIVIK.GetGen02DT(113, 16001, 113, 1, 0, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal({"11316001-0-1", "1", "4", "5"}, {slip("BarCode"), slip("acpPayNo") & "", slip("acpPayMonth") & "", slip("acpPayDay") & ""})
@@ -222,6 +261,21 @@ Public Class ReportClassTests
         Assert.Equal({"1", "2", "3", "4", "5", "1"}, Rows(groups, "DataNo"))
         Assert.Equal({"1,500", "1,500", "1,500", "1,500", "1,500", "600"}, Rows(groups, "SubTotal"))
         Assert.Equal("貳仟壹佰元", groups.Rows(5)("CTotalMoney"))
+        ' Without a word number the case number alone keeps other cases' lines out.
+        Assert.Equal({"R161", "R162", "R163", "R164", "R165", "R166"}, Rows(ReportClass.GetGen03DT(113, 16006, 0, 113, 1, parAcmPassFlag:="1"), "acvOutlayCode"))
+
+        ' A payment made in two sub-payments: asked for the second, only it is printed.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMonth) VALUES (113, 16009, '11316009', 6)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayMonth, acpPayDay, acpMoney) VALUES (113, 16009, 0, 113, 1, 6, 10, 900)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 16009, 113, 1, 1, 0, 0, 0, 0, 1, 'P160101', 113, 'O160101', 900)")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acpPayMonth, acpPayDay, acpMoney) VALUES " &
+                "(113, 16009, 0, 113, 1, 1, 6, 11, 400), (113, 16009, 0, 113, 1, 2, 6, 12, 500)")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES " &
+                "(113, 16009, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 'P160101', 113, 'O160101', 400), (113, 16009, 113, 1, 1, 0, 0, 0, 0, 1, 2, 1, 'P160101', 113, 'O160101', 500)")
+        Dim second As DataTable = DALRIVIK.GetGen03DT(113, 16009, 113, 1, parAcpPayNo1:=2)
+        Assert.Equal({"伍佰元"}, Rows(second, "CTotalMoney"))
+        Dim secondPaid As DataTable = DALRIVIK.GetGen031DT(113, 16009, 113, 1, 2, 0, Nothing, "P1")
+        Assert.Equal({"500"}, secondPaid.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("acpMoney")).ToString("0")).ToArray())
     End Sub
 
     ' Job 4: the voucher form with the plan lines of a payment (GetGen03DTV1), filtered by word number and work unit.
@@ -256,6 +310,13 @@ Public Class ReportClassTests
                      {row("GroupNo"), row("ReportTitle"), row("acpMoney"), row("CMoney"), row("acpMarkDate"), row("acpReturnDate"), row("acmWordNum"), row("acpSubMemo")})
         Assert.Equal("B16─0101" & vbLf & "代收押標金", row("PlanName2"))
         Assert.Equal({"附記事項", "■已驗收"}, {row("附記名稱01"), row("附記內容01")})
+        ' A fourth note kind gets its own columns; a payment with no lines gives no rows.
+        Db.Exec("INSERT INTO actPayAtt (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, atkCode, atkName, atmCode, atmName, atdNo, atdNameHtml) VALUES " &
+                "(113, 16002, 0, 113, 2, 0, 'AK17', N'附記二', 'AM17', N'乙', 1, N'乙'), (113, 16002, 0, 113, 2, 0, 'AK18', N'附記三', 'AM18', N'丙', 1, N'丙'), " &
+                "(113, 16002, 0, 113, 2, 0, 'AK19', N'附記四', 'AM19', N'丁', 1, N'丁')")
+        Dim four As DataRow = DALRIVIK.GetGen06DT(113, 16002, Nothing, 113, 2).Rows(0)
+        Assert.Equal({"附記三", "附記事項", "附記二", "附記四"}, {four("附記名稱01"), four("附記名稱02"), four("附記名稱03"), four("附記名稱04")}.Select(Function(o) CStr(o)).OrderBy(Function(t) t, StringComparer.Ordinal).ToArray())
+        Assert.Equal(0, DALRIVIK.GetGen06DT(113, 16002, Nothing, 113, 9).Rows.Count)
 
         Dim lines As DataTable = ReportClass.GetGen06DT(113, 16002, 113, 2)
         Assert.Equal({"新台幣參佰元整", "新台幣貳佰元整"}, Rows(lines, "CMoney").OrderByDescending(Function(s) s.Length).ThenBy(Function(s) s).ToArray())
@@ -373,7 +434,7 @@ Public Class ReportClassTests
     ' Job 9: amounts spelled in capital numerals.
     <Fact>
     Public Sub AmountsAreSpelledInCapitalNumerals()
-        Assert.Equal({"柒元", "壹仟貳佰元", "壹仟零伍元", "壹萬零伍佰元", "壹拾萬元", "參佰肆拾伍萬陸仟柒佰捌拾玖元"},
-                     {7, 1200, 1005, 10500, 100000, 3456789}.Select(Function(n) ReportFun.WNumToChtNum(n)).ToArray())
+        Assert.Equal({"柒元", "壹仟貳佰元", "壹仟零伍元", "壹萬零伍佰元", "壹拾萬元", "參佰肆拾伍萬陸仟柒佰捌拾玖元", "壹億元", "壹億零壹仟貳佰元"},
+                     {7, 1200, 1005, 10500, 100000, 3456789, 100000000, 100001200}.Select(Function(n) ReportFun.WNumToChtNum(n)).ToArray())
     End Sub
 End Class
