@@ -214,9 +214,10 @@ Public Class RelActEntrustDtl
         If Not parActKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.ActKeys(parActKeys))
         If Not parPrjCaseKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
 
+        Dim blnOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim strSql As String = GetSelectSql(parActKeys, parPrjCaseKeys, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim objSqlCommand As System.Data.SqlClient.SqlCommand = CreateSqlCommand(strSql, objParameterCollection)
+            Dim objSqlCommand As System.Data.SqlClient.SqlCommand = CreateSqlCommand(strSql, objParameterCollection, parSqlCm, parSqlCn, parTrans)
 
             Dim oDT As DataTable = MyDBTools.DBSQLTool.GetDBTable(objSqlCommand)
             oDT.TableName = RelActEntrustDtl.TableName
@@ -224,7 +225,7 @@ Public Class RelActEntrustDtl
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If blnOwnCn Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -234,9 +235,10 @@ Public Class RelActEntrustDtl
         If Not parActKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.ActKeys(parActKeys))
         If Not parPrjCaseKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
 
+        Dim blnOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim strSql As String = GetSelectSql(parActKeys, parPrjCaseKeys, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim objSqlCommand As System.Data.SqlClient.SqlCommand = CreateSqlCommand(strSql, objParameterCollection)
+            Dim objSqlCommand As System.Data.SqlClient.SqlCommand = CreateSqlCommand(strSql, objParameterCollection, parSqlCm, parSqlCn, parTrans)
 
             Dim oDT As DataTable = MyDBTools.DBSQLTool.GetDBTable(objSqlCommand)
             oDT.TableName = RelActEntrustDtl.TableName
@@ -244,7 +246,7 @@ Public Class RelActEntrustDtl
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If blnOwnCn Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -283,9 +285,10 @@ Public Class RelActEntrustDtl
         If Not parPrjCaseKeys = Nothing Then objParameterCollection.Add(DataModule.RelActEntrustDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
 
         Dim strSql As String = " Select ActKeys, PrjCaseKeys"
+        Dim blnOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim strFullSql As String = GetSelectSql(parActKeys, parPrjCaseKeys, strSql, parWhereTxt, parOrderTxt)
-            Dim objSqlCommand As System.Data.SqlClient.SqlCommand = CreateSqlCommand(strFullSql, objParameterCollection)
+            Dim objSqlCommand As System.Data.SqlClient.SqlCommand = CreateSqlCommand(strFullSql, objParameterCollection, parSqlCm, parSqlCn, parTrans)
 
             Dim oDT As DataTable = MyDBTools.DBSQLTool.GetDBTable(objSqlCommand)
             oDT.TableName = RelActEntrustDtl.TableName
@@ -293,7 +296,7 @@ Public Class RelActEntrustDtl
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If blnOwnCn Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -346,7 +349,7 @@ Public Class RelActEntrustDtl
             ElseIf IsNumeric(strSql) Then
                 strSql = strSql + 1
             Else
-                strSql = strSql + 1
+                strSql = strSql.Substring(0, strSql.LastIndexOf(":") + 1) & (strSql.Substring(strSql.LastIndexOf(":") + 1) + 1)
             End If
             Return strSql
         Catch ex As Exception
@@ -362,7 +365,7 @@ Public Class RelActEntrustDtl
         Dim strSelect As String = " Select ActKeys, PrjCaseKeys, E.CreateDTime"
 
         Try
-            Return GetSelectDT(parActKeys, parPrjCaseKeys, strSelect)
+            Return GetSelectDT(parActKeys, parPrjCaseKeys, strSelect, , , parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
