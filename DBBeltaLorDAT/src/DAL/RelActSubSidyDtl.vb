@@ -313,7 +313,7 @@ Namespace DAL
                 ElseIf IsNumeric(rtnString) Then
                     rtnString = CDbl(rtnString) + 1
                 Else
-                    rtnString = CDbl(rtnString) + 1
+                    rtnString = rtnString.Substring(0, rtnString.LastIndexOf(":") + 1) & CStr(CDbl(rtnString.Substring(rtnString.LastIndexOf(":") + 1)) + 1)
                 End If
                 Return rtnString
             Catch ex As Exception
@@ -327,7 +327,7 @@ Namespace DAL
             If parPrjCaseKeys <> Nothing Then ParObj.Add(DataModule.RelActSubSidyDtl.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
             Dim ParSql As String = " Select ActKeys, PrjCaseKeys, S.CreateDTime"
             Try
-                Return GetSelectDT(parActKeys, parPrjCaseKeys, ParSql)
+                Return GetSelectDT(parActKeys, parPrjCaseKeys, ParSql, , , parSqlCm, parSqlCn, parSqlTrans)
             Catch ex As Exception
                 Throw ex
             End Try
