@@ -324,6 +324,7 @@ Public Class RelEntrustMemo
         If parPrjCaseKeys <> Nothing Then parParams.Add(TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
         If parMemoKeys <> Nothing Then parParams.Add(TableDBParameter.MemoKeys(parMemoKeys))
 
+        Dim IsOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             '------------------------------------------------------------------------------------
             'Sql 命令設定 Start
@@ -331,9 +332,8 @@ Public Class RelEntrustMemo
             Dim SBSql As String = GetSelectSql(parActKeys, parPrjCaseKeys _
                                     , parMemoKeys, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            ' The query runs on a command from CreateSqlCommand; parSqlCm and parTrans are not
-            ' passed to it.
-            Dim DT As DataTable = CreateSqlCommand(SBSql, parParams).GetDBTable
+            ' The query runs on the caller's command, connection and transaction when given.
+            Dim DT As DataTable = CreateSqlCommand(SBSql, parParams, parSqlCm, parSqlCn, parTrans).GetDBTable
 
             DT.TableName = TableName
             Return DT
@@ -341,7 +341,7 @@ Public Class RelEntrustMemo
             Throw
         Finally
             ' parSqlCn goes to CloseCn only when the caller supplied none; a caller's connection is left open.
-            If parSqlCn Is Nothing Then CloseCn(parSqlCn) 'Close Database Connection 
+            If IsOwnCn Then CloseCn(parSqlCn) 'Close Database Connection 
         End Try
     End Function
 #End Region
@@ -414,15 +414,16 @@ Public Class RelEntrustMemo
         'Sql
         Dim SBSql As String = " Select " & TableColName.ActKeys & ", " & TableColName.PrjCaseKeys & ", " & TableColName.MemoKeys
 
+        Dim IsOwnCn As Boolean = parSqlCn Is Nothing AndAlso parTrans Is Nothing
         Try
             Dim DT As DataTable = CreateSqlCommand(GetSelectSql(parActKeys, parPrjCaseKeys, parMemoKeys _
-                            , SBSql, parWhereTxt, parOrderTxt), Params).GetDBTable
+                            , SBSql, parWhereTxt, parOrderTxt), Params, parSqlCm, parSqlCn, parTrans).GetDBTable
             DT.TableName = TableName
             Return DT
         Catch ex As Exception
             Throw
         Finally
-            If parSqlCn Is Nothing Then CloseCn(parSqlCn) 'Close Database Connection 
+            If IsOwnCn Then CloseCn(parSqlCn) 'Close Database Connection 
         End Try
     End Function
 
@@ -516,14 +517,14 @@ Public Class RelEntrustMemo
                                                    , Params, parSqlCm, parSqlCn, parSqlTrans).GetDBVal & ""
             ' The method returns the next number, not the current maximum. No value gives "1".
             ' "41" gives "42". "007" gives "8", because the Double sum drops leading zeros. A
-            ' value that is not numeric makes CDbl throw, and the exception reaches the caller.
+            ' key of year and number, "113:41", gives "113:42".
             If MaxNum = "" Then
                 MaxNum = "1"
             ElseIf IsNumeric(MaxNum) Then
                 MaxNum = CDbl(MaxNum) + 1
             Else
                 '純字串
-                MaxNum = CDbl(MaxNum) + 1
+                MaxNum = MaxNum.Substring(0, MaxNum.LastIndexOf(":") + 1) & CStr(CDbl(MaxNum.Substring(MaxNum.LastIndexOf(":") + 1)) + 1)
             End If
 
             Return MaxNum
@@ -560,9 +561,9 @@ Public Class RelEntrustMemo
         SBSql = " Select " & TableColName.ActKeys & ", " & TableColName.PrjCaseKeys & ", " & TableColName.MemoKeys
 
         Try
-            ' GetSelectDT adds the key parameters itself and opens its own command; only the keys
-            ' and the select list are passed on.
-            Return GetSelectDT(parActKeys, parPrjCaseKeys, parMemoKeys, SBSql)
+            ' GetSelectDT adds the key parameters itself; the keys, the select list and the
+            ' caller's command, connection and transaction are passed on.
+            Return GetSelectDT(parActKeys, parPrjCaseKeys, parMemoKeys, SBSql, , , , parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw
         End Try
