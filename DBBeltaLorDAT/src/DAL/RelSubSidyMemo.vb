@@ -212,17 +212,19 @@ Public Class RelSubSidyMemo
         If parPrjCaseKeys <> Nothing Then parParams.Add(DataModule.RelSubSidyMemo.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
         If parMemoKeys <> Nothing Then parParams.Add(DataModule.RelSubSidyMemo.TableDBParameter.MemoKeys(parMemoKeys))
 
+        Dim isCallerCn As Boolean = parSqlCn IsNot Nothing OrElse parTrans IsNot Nothing
+
         Try
             Dim strSQL As String = GetSelectSql(parActKeys:=parActKeys, parPrjCaseKeys:=parPrjCaseKeys, parMemoKeys:=parMemoKeys,
                                                         parSelectTxt:=parSelectTxt, parWhereTxt:=parWhereTxt, parOrderTxt:=parOrderTxt)
-            Dim sqlCM As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, parParams)
+            Dim sqlCM As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, parParams, parSqlCm, parSqlCn, parTrans)
             Dim result As DataTable = DBSQLTool.GetDBTable(sqlCM)
             result.TableName = TableName
             Return result
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If Not isCallerCn Then DBSQLTool.CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -255,12 +257,12 @@ Public Class RelSubSidyMemo
         If parPrjCaseKeys <> Nothing Then parParams.Add(DataModule.RelSubSidyMemo.TableDBParameter.PrjCaseKeys(parPrjCaseKeys))
         If parMemoKeys <> Nothing Then parParams.Add(DataModule.RelSubSidyMemo.TableDBParameter.MemoKeys(parMemoKeys))
 
-        Dim isCallerCn As Boolean = parSqlCn IsNot Nothing
+        Dim isCallerCn As Boolean = parSqlCn IsNot Nothing OrElse parTrans IsNot Nothing
 
         Try
             Dim strSQL As String = GetSelectSql(parActKeys:=parActKeys, parPrjCaseKeys:=parPrjCaseKeys, parMemoKeys:=parMemoKeys, _
                                                 parSelectTxt:=parSelectTxt, parWhereTxt:=parWhereTxt, parOrderTxt:=parOrderTxt)
-            Dim sqlCM As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, parParams)
+            Dim sqlCM As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, parParams, parSqlCm, parSqlCn, parTrans)
             Dim result As DataTable = DBSQLTool.GetDBTable(sqlCM)
             result.TableName = TableName
             Return result
@@ -380,17 +382,19 @@ Public Class RelSubSidyMemo
 
         Dim strSelectTxt As String = " Select ActKeys, PrjCaseKeys, MemoKeys"
 
+        Dim isCallerCn As Boolean = parSqlCn IsNot Nothing OrElse parTrans IsNot Nothing
+
         Try
             Dim strSQL As String = RelSubSidyMemo.GetSelectSql(parActKeys:=parActKeys, parPrjCaseKeys:=parPrjCaseKeys, parMemoKeys:=parMemoKeys, _
                                                                parSelectTxt:=strSelectTxt, parWhereTxt:=parWhereTxt, parOrderTxt:=parOrderTxt)
-            Dim sqlCm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, SQL_Param)
+            Dim sqlCm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, SQL_Param, parSqlCm, parSqlCn, parTrans)
             Dim result As DataTable = DBSQLTool.GetDBTable(sqlCm)
             result.TableName = TableName
             Return result
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If Not isCallerCn Then DBSQLTool.CloseCn(parSqlCn)
         End Try
 
 
