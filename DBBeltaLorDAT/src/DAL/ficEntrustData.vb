@@ -473,7 +473,7 @@ Namespace DAL
         strSelectTxt = " Select prjYear, prjCaseNo, prjCaseNum"
 
         Try
-            Return GetSelectDT(parPrjYear, parPrjCaseNo, strSelectTxt)
+            Return GetSelectDT(parPrjYear, parPrjCaseNo, strSelectTxt, , , parSqlCm, parSqlCn, parSqlTrans)
 
         Catch ex As Exception
             Throw ex
