@@ -365,7 +365,9 @@ Public Class ficEntrustMemo
                              Optional ByRef parSqlCn As SqlConnection = Nothing,
                              Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
 
-        Dim paramList = New ParameterCollection
+        Dim paramList = parParams
+
+        If paramList Is Nothing Then paramList = New ParameterCollection
 
         If parMemoYear <> 0 Then
             paramList.Add(TableDBParameter.memoYear(parMemoYear))
@@ -375,8 +377,7 @@ Public Class ficEntrustMemo
             paramList.Add(TableDBParameter.memoNo(parMemoNo))
         End If
 
-        ' Always overrides any passed select text, so only the key columns come back. parParams is
-        ' not used here either.
+        ' Always overrides any passed select text, so only the key columns come back.
         parSelectTxt = " Select memoYear, memoNo"
         Dim bolOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
         Try
@@ -501,8 +502,8 @@ Public Class ficEntrustMemo
 
         Try
 
-            ' Only the key columns are selected. parSelectTxt and parParams are not passed on.
-            Return GetSelectDT(parMemoYear, parMemoNo, strSQL, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            ' Only the key columns are selected. parSelectTxt is not passed on.
+            Return GetSelectDT(parMemoYear, parMemoNo, strSQL, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
 
         Catch ex As Exception
             Throw ex
