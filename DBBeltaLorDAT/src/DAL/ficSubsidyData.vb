@@ -897,6 +897,7 @@ Namespace DAL
 			'==================================================
 			Dim mySqlCmd As SqlCommand
 			Dim mySelectTxt As String
+			Dim myIsCreateConn As Boolean
 			Dim myParameterCollection As New ParameterCollection
 			Dim myDT As DataTable
 
@@ -912,20 +913,23 @@ Namespace DAL
 							prjCaseNo(parPrjCaseNo))
 			End If
 			mySelectTxt = " Select prjYear, prjCaseNo"
+			myIsCreateConn = parSqlCn Is Nothing AndAlso parTrans Is Nothing
 
 
 			Try
-				' The command is created without the caller's command, connection or transaction,
-				' so this read does not take part in a transaction the caller has open.
-				mySqlCmd = DBSQLTool.CreateSqlCommand(GetSelectSql(parPrjYear, parPrjCaseNo, mySelectTxt, parWhereTxt, parOrderTxt), myParameterCollection)
+				' The command runs on the caller's command, connection and transaction when given,
+				' so this read takes part in a transaction the caller has open.
+				mySqlCmd = DBSQLTool.CreateSqlCommand(GetSelectSql(parPrjYear, parPrjCaseNo, mySelectTxt, parWhereTxt, parOrderTxt), myParameterCollection, parSqlCm, parSqlCn, parTrans)
 				myDT = DBSQLTool.GetDBTable(mySqlCmd)
 				myDT.TableName = TableName
 				Return myDT
 			Catch ex As Exception
 				Throw ex
 			Finally
-				' parSqlCn is closed here whether or not the caller passed it in.
-				DBSQLTool.CloseCn(parSqlCn)
+				' parSqlCn is closed here only when the caller passed neither it nor a transaction.
+				If myIsCreateConn = True Then
+					DBSQLTool.CloseCn(parSqlCn)
+				End If
 			End Try
 
 		End Function
@@ -1062,17 +1066,17 @@ Namespace DAL
 			'--Select的欄位處理
 			mySelectTxt = " Select prjYear, prjCaseNo, prjCaseNum"
 			Try
-				' The caller's command, connection and transaction are not passed on, so
-				' GetSelectDT opens its own. The select list limits the result to the key and
-				' prjCaseNum for a dropdown list.
+				' The caller's command, connection and transaction are passed on, so GetSelectDT
+				' opens its own only when none is given. The select list limits the result to the
+				' key and prjCaseNum for a dropdown list.
 				Return GetSelectDT(parPrjYear _
 																		, parPrjCaseNo _
 																		, mySelectTxt _
 																		, Nothing _
 																		, Nothing _
-																		, Nothing _
-																		, Nothing _
-																		, Nothing _
+																		, parSqlCm _
+																		, parSqlCn _
+																		, parSqlTrans _
 																		)
 			Catch ex As Exception
 				Throw ex
