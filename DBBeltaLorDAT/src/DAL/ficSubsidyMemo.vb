@@ -248,11 +248,12 @@ memoYear , memoNo , Memo
             If parMemoNo <> Nothing Then
                 pCollParam.Add(TableDBParameter.memoNo(parMemoNo))
             End If
+            Dim pblnOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
             Try
                 Dim pdtResult As DataTable
                 Dim pstrSql = GetSelectSql(parMemoYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt)
-                ' The command is created without the caller's command, connection or transaction.
-                pdtResult = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(pstrSql, pCollParam, Nothing, Nothing, Nothing))
+                ' The command runs on the caller's command, connection and transaction when given.
+                pdtResult = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(pstrSql, pCollParam, parSqlCm, parSqlCn, parSqlTrans))
                 ' The table name is set so the result can be handed straight to
                 ' AutoUpdateDataToDBSrv, which takes its target table from this name.
                 pdtResult.TableName = TableName
@@ -260,7 +261,7 @@ memoYear , memoNo , Memo
             Catch ex As Exception
                 Throw ex
             Finally
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                If pblnOwnCn Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -286,16 +287,17 @@ memoYear , memoNo , Memo
             If parMemoNo <> Nothing Then
                 pCollParam.Add(TableDBParameter.memoNo(parMemoNo))
             End If
+            Dim pblnOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
             Try
                 Dim pdtResult As DataTable
                 Dim pstrSql = GetSelectSql(parMemoYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt)
-                pdtResult = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(pstrSql, pCollParam, Nothing, Nothing, Nothing))
+                pdtResult = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(pstrSql, pCollParam, parSqlCm, parSqlCn, parSqlTrans))
                 pdtResult.TableName = TableName
                 Return pdtResult
             Catch ex As Exception
                 Throw ex
             Finally
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                If pblnOwnCn Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -337,7 +339,10 @@ memoYear , memoNo , Memo
                                Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, _
                                Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, _
                                Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
-            Dim pCollParam As New ParameterCollection
+            Dim pCollParam = parParams
+            If pCollParam Is Nothing Then
+                pCollParam = New ParameterCollection
+            End If
             If parMemoYear <> Nothing Then
                 pCollParam.Add(TableDBParameter.memoYear(parMemoYear))
             End If
@@ -347,16 +352,17 @@ memoYear , memoNo , Memo
             ' Any select text from the caller is overwritten, so only the two key columns come
             ' back.
             parSelectTxt = " Select memoYear, memoNo"
+            Dim pblnOwnCn As Boolean = parSqlCn Is Nothing AndAlso parSqlTrans Is Nothing
             Try
                 Dim pdtResult As DataTable
                 Dim pstrSql = GetSelectSql(parMemoYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt)
-                pdtResult = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(pstrSql, pCollParam, Nothing, Nothing, Nothing))
+                pdtResult = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(pstrSql, pCollParam, parSqlCm, parSqlCn, parSqlTrans))
                 pdtResult.TableName = TableName
                 Return pdtResult
             Catch ex As Exception
                 Throw ex
             Finally
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                If pblnOwnCn Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -464,12 +470,11 @@ memoYear , memoNo , Memo
                                     Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, _
                                     Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
 
-            ' The caller's select text is replaced by the key columns, and parParams is not passed
-            ' on.
+            ' The caller's select text is replaced by the key columns.
             parSelectTxt = " Select memoYear, memoNo"
             Try
                 Return GetSelectDT(parMemoYear, parMemoNo, parSelectTxt, parWhereTxt, parOrderTxt, _
-                                   Nothing, parSqlCm, parSqlCn, parSqlTrans)
+                                   parParams, parSqlCm, parSqlCn, parSqlTrans)
             Catch ex As Exception
                 Throw ex
             End Try
