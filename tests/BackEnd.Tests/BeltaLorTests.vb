@@ -1,5 +1,6 @@
 Imports System.Collections.Specialized
 Imports DB.BeltaLor.DAT
+Imports MyDBTools
 
 ''' <summary>Part 028 (DBBeltaLorDAT): entrusted and subsidy cases, their memos and activity links, the report tables, report 06. Keys 28001..28999, footnote year 128.</summary>
 <Collection("Database")>
@@ -135,6 +136,71 @@ Public Class BeltaLorTests
         Assert.Equal(0, DAL.RelSubSidyMemo.GetSelectDT(act).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ReadsOnTheCallersConnectionKeepItsTransaction()
+        Dim act As String = BeltaLor.GetActKeys(Activity(28081))
+        DAL.ficEntrustData.InsertData(113, 28081, parPayName:="壬顧問社")
+        DAL.ficSubsidyData.InsertData(113, 28082, parOulName:="癸協會")
+        DAL.ficEntrustMemo.InsertData(113, 28081, "待驗收", 81)
+        DAL.ficSubsidyMemo.InsertData(113, 28082, "待核銷", 82)
+
+        ' As a page saving the links in one transaction reads them back on it before committing.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            DAL.RelActEntrustDtl.InsertData(act, "113:28081", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.RelActSubSidyDtl.InsertData(act, "113:28082", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.RelEntrustMemo.InsertData(act, "113:28081", "113:28081", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.RelSubSidyMemo.InsertData(act, "113:28082", "113:28082", parSqlCn:=cn, parSqlTrans:=trans)
+
+            Assert.Equal("壬顧問社", DAL.RelActEntrustDtl.GetSelectDT(act, parSqlCn:=cn, parTrans:=trans).Rows(0)("PayName"))
+            Assert.Equal("癸協會", DAL.RelActSubSidyDtl.GetSelectDT(act, parSqlCn:=cn, parTrans:=trans).Rows(0)("OulName"))
+            Assert.Equal("待驗收", DAL.RelEntrustMemo.GetSelectDT(act, parSqlCn:=cn, parTrans:=trans).Rows(0)("Memo"))
+            Assert.Equal("113:28082", DAL.RelSubSidyMemo.GetSelectDataForDDL(act, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("MemoKeys"))
+            Assert.Equal(1, DAL.ficEntrustData.GetPrimaryKeyDataDT(113, 28081, parSqlCn:=cn, parTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ficSubsidyData.GetPrimaryKeyDataDT(113, 28082, parSqlCn:=cn, parTrans:=trans).Rows.Count)
+            Assert.Equal("待驗收", DAL.ficEntrustMemo.GetSelectDT(113, 28081, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("Memo"))
+            Assert.Equal("待核銷", DAL.ficSubsidyMemo.GetSelectDT(113, 28082, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("Memo"))
+            ' Given only the transaction, a read leaves its connection open too.
+            Assert.Equal(1, DAL.RelActSubSidyDtl.GetPrimaryKeyDataDT(act, parTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ficEntrustMemo.GetPrimaryKeyDataDT(113, 28081, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ficEntrustData.GetPrimaryKeyDataDT(113, 28081, parTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+
+        Assert.Equal(1, DAL.RelActEntrustDtl.GetSelectDT(act).Rows.Count)
+        Assert.Equal(1, DAL.RelActSubSidyDtl.GetSelectDT(act).Rows.Count)
+        Assert.Equal(1, DAL.RelEntrustMemo.GetSelectDT(act).Rows.Count)
+        Assert.Equal(1, DAL.RelSubSidyMemo.GetSelectDT(act).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub MemoReadsTakeTheCallersWhereParameters()
+        DAL.ficSubsidyMemo.InsertData(113, 28091, "結餘繳回", 91)
+        DAL.ficSubsidyMemo.InsertData(113, 28092, "延期結案", 92)
+        DAL.ficEntrustMemo.InsertData(113, 28093, "分期驗收", 93)
+        Dim prm As New DBBaseTool.ParameterCollection
+        prm.Add(DBSQLTool.GetSqlParameter("@parAlias", 92, SqlDbType.Int))
+        Dim dt As DataTable = DAL.ficSubsidyMemo.GetSelectData(113, parWhereTxt:=" And memoAliasNo = @parAlias", parParams:=prm)
+        Assert.Equal({"延期結案"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Memo"))).ToArray())
+
+        prm = New DBBaseTool.ParameterCollection
+        prm.Add(DBSQLTool.GetSqlParameter("@parAlias", 93, SqlDbType.Int))
+        Assert.Equal(28093, CInt(DAL.ficEntrustMemo.GetSelectDataForDDL(113, parWhereTxt:=" And memoAliasNo = @parAlias", parParams:=prm).Rows(0)("memoNo")))
+    End Sub
+
+    <Fact>
+    Public Sub NextMemoKeyOfALinkAddsOneToTheLastMemoNumber()
+        Dim act As String = BeltaLor.GetActKeys(Activity(28101))
+        DAL.ficSubsidyMemo.InsertData(113, 28101, "待補正", 101)
+        DAL.ficEntrustMemo.InsertData(113, 28102, "待補正", 102)
+        DAL.RelSubSidyMemo.InsertData(act, "113:28103", "113:28101")
+        DAL.RelEntrustMemo.InsertData(act, "113:28104", "113:28102")
+
+        Assert.Equal("113:28102", DAL.RelSubSidyMemo.GetMaxPKCode(act, "113:28103"))
+        Assert.Equal("113:28103", DAL.RelEntrustMemo.GetMaxPKCode(act, "113:28104"))
+    End Sub
+
     ' ---------- 3. activity key ----------
 
     <Fact>
@@ -205,13 +271,14 @@ Public Class BeltaLorTests
 
     ' ---------- 6. report 06 ----------
 
-    ''' <summary>Case AcmNo of word number 28-R6: visa line 1 (plan Plan, outlay 0251) and payment 1 on it, paid 113/4/10.</summary>
-    Private Shared Sub PaidCase(ByVal acmNo As Integer, ByVal payName As String, ByVal memo As String, ByVal plan As String, ByVal visaMoney As Decimal, ByVal payMoney As Decimal)
-        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmBgtYear, acmPayName, acmMemo, acmMarkDate) VALUES (113, @p0, '28-R6', 113, @p1, @p2, '2024-03-05')", acmNo, payName, memo)
-        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, @p0, 1, @p1, 113, '0251', @p2)", acmNo, plan, visaMoney)
+    ''' <summary>Case AcmNo of word number 28-R6 (or wordNum): visa line 1 (plan Plan, outlay 0251 of outlayYear) and payment 1 on it, paid 113/4/10.</summary>
+    Private Shared Sub PaidCase(ByVal acmNo As Integer, ByVal payName As String, ByVal memo As String, ByVal plan As String, ByVal visaMoney As Decimal, ByVal payMoney As Decimal,
+                                Optional ByVal wordNum As String = "28-R6", Optional ByVal outlayYear As Integer = 113)
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmBgtYear, acmPayName, acmMemo, acmMarkDate) VALUES (113, @p0, @p3, 113, @p1, @p2, '2024-03-05')", acmNo, payName, memo, wordNum)
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, @p0, 1, @p1, @p3, '0251', @p2)", acmNo, plan, visaMoney, outlayYear)
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayKind, acpMarkDate) VALUES (113, @p0, 113, 1, '1', '2024-04-10')", acmNo)
         Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) " &
-                "VALUES (113, @p0, 113, 1, 1, 0, 0, 0, 0, 1, @p1, 113, '0251', @p2)", acmNo, plan, payMoney)
+                "VALUES (113, @p0, 113, 1, 1, 0, 0, 0, 0, 1, @p1, @p3, '0251', @p2)", acmNo, plan, payMoney, outlayYear)
     End Sub
 
     ''' <summary>Two paid cases of plan 28A01 under word number 28-R6; the first is linked to entrusted case 113:28061 and keeps 100000 for next year, the second carries 50000 payable.</summary>
@@ -266,6 +333,24 @@ Public Class BeltaLorTests
         Assert.Equal({"甲廠商", "0"}, {a("PayName"), CStr(Val(a("Visa2Money")))})
         dt = Report6.ShowRpt06(acmYear:=113, acmWordNum:="28-R6", parPayName:="乙")
         Assert.Equal({"乙摘要", "小計", "113年度總計", "總計"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("AcmMemo"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Report06YearTotalsShowTheBudgetOfTheYearTheyClose()
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName, plnLevel) VALUES ('113', '28C01', N'委辦計畫丙', 3), ('112', '28D01', N'委辦計畫丁', 3)")
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtMoney, bgtDate) VALUES " &
+                "(113, 28111, 113, '28C01', '0251', 1000000, '2024-01-02'), (113, 28112, 112, '28D01', '0251', 200000, '2024-01-02'), " &
+                "(113, 28113, 112, '28D01', '0252', 100000, '2024-01-02')")
+        PaidCase(28111, "丙廠商", "丙摘要", "28C0101", 500000, 400000, "28-R7")
+        PaidCase(28112, "丁廠商", "丁摘要", "28D0101", 300000, 250000, "28-R7", 112)
+
+        Dim dt As DataTable = Report6.ShowRpt06(EDateStr:="113/12/31", SDateStr:="113/01/01", acmYear:=113, acmWordNum:="28-R7")
+
+        Assert.Equal({"丙摘要", "小計", "113年度總計", "丁摘要", "小計", "112年度總計", "總計"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("AcmMemo"))).ToArray())
+        ' The year total met at the next year's first row looks up the closing year's last plan.
+        Assert.Equal({"28C01", "預算總數 1,000千元"}, {dt.Rows(2)("acvPlanCode"), dt.Rows(2)("PlanName")})
+        ' The last year total looks up the plan's whole budget, as the one above does, not the 0251 part of its subtotal.
+        Assert.Equal("預算總數 300千元", dt.Rows(5)("PlanName"))
     End Sub
 
     ' ---------- 7. report 06 footnotes ----------
