@@ -174,7 +174,7 @@ csmYear , csmNo , csdNo
                 .Append("                       ) ,'0')='1'" + vbCrLf)
                 .Append("    )" + vbCrLf)
             ElseIf parDataType = EnumFun.enuGetDataFlag.Edit Then
-                .Append("   And (C2.csmNo=@parCsmNo Or C2.csmNo IS Null " + vbCrLf)
+                .Append("   And ((C2.csmYear=@parCsmYear And C2.csmNo=@parCsmNo) Or C2.csmNo IS Null " + vbCrLf)
                 .Append("   " + vbTab + vbTab + "OR" + vbTab + "ISNULL((SELECT MIN(IsNull(csmRejectFlag,0)) " + vbCrLf)
                 .Append("                   FROM cashDtl2 D2 WHERE D2.csmYear=C2.csmYear " + vbCrLf)
                 .Append("                       AND D2.csmSourKeys=C2.csmSourKeys " + vbCrLf)
@@ -474,8 +474,12 @@ csmYear , csmNo , csdNo
                                                 Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing,
                                                 Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
 
-        Dim selParams As New DBBaseTool.ParameterCollection
+        Dim selParams As DBBaseTool.ParameterCollection = parParams
         Dim sbSelectTxt As String
+
+        If selParams Is Nothing Then
+            selParams = New DBBaseTool.ParameterCollection
+        End If
 
         selParams.Add(TableDBParameter.csmYear(parCsmYear))
         If parCsmNo <> 0 Then
@@ -490,13 +494,13 @@ csmYear , csmNo , csdNo
         Try
             Dim dtTab As DataTable
             dtTab = DBSQLTool.GetDBTable(sqlCm:=DBSQLTool.CreateSqlCommand(GetSelectSql(parCsmYear, parCsmNo, parCsdNo, sbSelectTxt, parWhereTxt, parOrderTxt),
-                                                selParams, sqlCm:=Nothing, sqlCn:=Nothing, sqlTrans:=Nothing))
+                                                selParams, sqlCm:=parSqlCm, sqlCn:=parSqlCn, sqlTrans:=parSqlTrans))
             dtTab.TableName = TableName
             Return dtTab
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -608,7 +612,7 @@ csmYear , csmNo , csdNo
         sbSelectTxt = " Select csmYear, csmNo, csdNo"
 
         Try
-            Return GetSelectDT(parCsmYear, parCsmNo, parCsdNo, sbSelectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parCsmYear, parCsmNo, parCsdNo, sbSelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
