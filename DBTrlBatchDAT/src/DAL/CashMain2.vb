@@ -494,7 +494,10 @@ Public Class CashMain2
                                                , Optional ByRef parSqlTrans As System.Data.SqlClient.SqlTransaction = Nothing _
                                        ) As DataTable
 
-        Dim myParams As New MyDBTools.DBBaseTool.ParameterCollection
+        Dim myParams As MyDBTools.DBBaseTool.ParameterCollection = parParams
+        If IsNothing(myParams) Then
+            myParams = New MyDBTools.DBBaseTool.ParameterCollection
+        End If
         If parCsmYear <> Nothing Then myParams.Add(TableDBParameter.csmYear(parCsmYear))
         If parCsmNo <> Nothing Then myParams.Add(TableDBParameter.csmNo(parCsmNo))
 
@@ -502,7 +505,7 @@ Public Class CashMain2
 
         Try
             Dim mySql As String = GetSelectSql(parCsmYear, parCsmNo, mySelectTxt, parWhereTxt, parOrderTxt)
-            Dim mySqlCm As SqlCommand = CreateSqlCommand(mySql, myParams)
+            Dim mySqlCm As SqlCommand = CreateSqlCommand(mySql, myParams, parSqlCm, parSqlCn, parSqlTrans)
 
             Dim myDt As DataTable = GetDBTable(mySqlCm)
             myDt.TableName = TableName
@@ -511,7 +514,7 @@ Public Class CashMain2
             Throw ex
         Finally
             '關閉資料連線
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -600,7 +603,7 @@ Public Class CashMain2
         Const mySelectTxt As String = " Select csmYear, csmNo"
 
         Try
-            Return GetSelectDT(parCsmYear, parCsmNo, mySelectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parCsmYear, parCsmNo, mySelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
