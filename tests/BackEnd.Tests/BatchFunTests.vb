@@ -4,7 +4,7 @@ Imports Dtl2 = DB.TrlBatch.DAT.DAL.CashDtl2
 Imports MyAutoUpdateDBData
 
 ''' <summary>
-''' Part 024 (travel-expense batches): batches and travel cases 24001 to 24099 of year 113; the batch
+''' Part 024 (travel-expense batches): batches and travel cases 24001 to 24099 of year 113 (batch 24014 also in 112); the batch
 ''' numbering, which reads the highest number of a whole year, runs in year 124.
 ''' </summary>
 <Collection("Database")>
@@ -92,6 +92,42 @@ Public Class BatchFunTests
         Assert.Equal({2, 3}, payNos(Dtl2.GetSelectDT(113, parDataType:=EnumFun.enuGetDataFlag.Add)))
         Assert.Equal({1, 2, 3}, payNos(Dtl2.GetSelectDT(113, 24007, parDataType:=EnumFun.enuGetDataFlag.Edit)))
         Assert.Equal({1}, payNos(Dtl2.GetSelectDT(113, 24007)))
+    End Sub
+
+    <Fact>
+    Public Sub AYearAndNumberFindOnlyThatYearsBatchAndYearZeroMeansAnyYear()
+        ' Batch 24014 exists in 112 and in 113, each with a line 1.
+        For Each year As Integer In {112, 113}
+            Main2.InsertData(year, 24014)
+            Dtl2.InsertData(year, 24014, "1")
+        Next
+
+        Assert.Equal(113, CInt(Dtl2.GetSelectDT(113, 24014).Rows.Cast(Of DataRow).Single()("csmYear")))
+        Assert.Equal(113, CInt(Dtl2.GetSelectDT(113, 24014, parDataType:=EnumFun.enuGetDataFlag.Edit).Rows.Cast(Of DataRow).
+                                Where(Function(r) (r("csmNo") & "") = "24014").Single()("csmYear")))
+
+        ' Year 0: the keys of the number in every year, and the next year after the highest one.
+        Assert.Equal({112, 113}, Dtl2.GetPrimaryKeyDataDT(0, 24014).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("csmYear"))).OrderBy(Function(y) y))
+        Assert.Equal("114", Dtl2.GetMaxPKCode(0, 24014))
+        Assert.Equal("114", Main2.GetMaxPKCode(0, 24014))
+    End Sub
+
+    <Fact>
+    Public Sub ReadsInsideThePagesTransactionLeaveItOpen()
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Main2.InsertData(113, 24015, parCsmMemo:="交易中", parSqlCn:=cn, parSqlTrans:=trans)
+            Dtl2.InsertData(113, 24015, "1", parSqlCn:=cn, parSqlTrans:=trans)
+
+            ' Given the connection with its transaction, or the transaction alone, each read runs on them and leaves them open.
+            Assert.Equal("交易中", Main2.GetSelectDT(113, 24015, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("csmMemo"))
+            Assert.Equal("交易中", Main2.GetSelectDT(113, 24015, parSqlTrans:=trans).Rows(0)("csmMemo"))
+            Assert.Equal(1, Main2.GetPrimaryKeyDataDT(113, 24015, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, Dtl2.GetPrimaryKeyDataDT(113, 24015, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, CInt(Db.Value("SELECT COUNT(*) FROM cashDtl2 WHERE csmYear = 113 AND csmNo = 24015")))
     End Sub
 
     <Fact>
