@@ -428,7 +428,8 @@ ByVal parAcmYear as Integer _
 , Optional ByRef parSqlCn As SqlConnection = Nothing _
 , Optional ByRef parSqlTrans As SqlTransaction = Nothing _
 ) As DataTable
-        Dim myParams As New ParameterCollection
+        Dim myParams As ParameterCollection = parParams
+        If myParams Is Nothing Then myParams = New ParameterCollection
         
         If parAcmYear <> 0 Then
         myParams.Add(TableDBParameter.acmYear(parAcmYear))
@@ -443,14 +444,14 @@ ByVal parAcmYear as Integer _
 
         Try
             Dim SqlTxt As String = GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim parSqlCommand As SqlCommand = CreateSqlCommand(SqlTxt, myParams, Nothing, Nothing, Nothing)
+            Dim parSqlCommand As SqlCommand = CreateSqlCommand(SqlTxt, myParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim parDT As DataTable = GetDBTable(parSqlCommand)
             parDT.TableName = TableName
             Return parDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -517,14 +518,14 @@ ByVal parAcmYear as Integer _
         
         Try
             Dim SqlTxt As String = GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim parSqlCommand As SqlCommand = CreateSqlCommand(SqlTxt, myParams, Nothing, Nothing, Nothing)
+            Dim parSqlCommand As SqlCommand = CreateSqlCommand(SqlTxt, myParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim parDT As DataTable = GetDBTable(parSqlCommand)
             parDT.TableName = TableName
             Return parDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 #End Region
@@ -619,7 +620,8 @@ ByVal parAcmYear as Integer _
 , Optional ByRef parSqlTrans As SqlTransaction = Nothing _
 ) As DataTable
         '方便傳入參數
-        Dim myParams As New ParameterCollection
+        Dim myParams As ParameterCollection = parParams
+        If myParams Is Nothing Then myParams = New ParameterCollection
         If parAcmYear <> 0 Then
         myParams.Add(TableDBParameter.acmYear(parAcmYear))
         End If
@@ -636,14 +638,14 @@ ByVal parAcmYear as Integer _
 
         Try
             Dim SqlTxt As String = GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, mySelectTxt, parWhereTxt, parOrderTxt)
-            Dim parSqlCommand As SqlCommand = CreateSqlCommand(SqlTxt, myParams, Nothing, Nothing, Nothing)
+            Dim parSqlCommand As SqlCommand = CreateSqlCommand(SqlTxt, myParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim parDT As DataTable = GetDBTable(parSqlCommand)
             parDT.TableName = TableName
             Return parDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -754,7 +756,7 @@ Optional ByVal parAcmYear As Integer = 0 _
         
 
         Try
-            Return GetSelectDT(parAcmYear, parAcpTrlNo, parAcmTrlNo, mySelectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAcmYear, parAcpTrlNo, parAcmTrlNo, mySelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
