@@ -683,7 +683,8 @@ Public Class ActPayDtlTrl
    , Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing _
    , Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
         Dim tmpDT As DataTable
-        Dim tmpParams As New ParameterCollection
+        Dim tmpParams As ParameterCollection = parParams
+        If tmpParams Is Nothing Then tmpParams = New ParameterCollection
 
         ' Zero keys are left out, in step with the zero check in GetSelectSql. A negative key adds
         ' a parameter, but GetSelectSql writes no condition for it, so it filters nothing.
@@ -694,10 +695,7 @@ Public Class ActPayDtlTrl
 
         Try
 
-            ' Only the four key parameters go into this command, so parWhereTxt here can refer to
-            ' no other placeholder. No connection or transaction is handed to CreateSqlCommand,
-            ' unlike in GetMaxPKCode.
-            tmpDT = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParams))
+            tmpDT = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParams, parSqlCm, parSqlCn, parSqlTrans))
             ' AutoUpdateDataToDBSrv takes its target from DataTable.TableName. Naming the result
             ' after TableName lets edits made to it be written back to this table.
             tmpDT.TableName = TableName
@@ -706,8 +704,8 @@ Public Class ActPayDtlTrl
         Catch ex As Exception
             Throw ex
         Finally
-            ' parSqlCn is handed to CloseCn on every exit, whether the read succeeded or failed.
-            DBSQLTool.CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
     ''' <summary>
@@ -717,8 +715,7 @@ Public Class ActPayDtlTrl
    , Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing _
    , Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing _
    , Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-        ' Unlike GetSelectData, this lets extra parameters for placeholders in parWhereTxt come in
-        ' through parParams.
+        ' Extra parameters for placeholders in parWhereTxt come in through parParams.
         Dim tmpDT As DataTable
         Dim tmpParams As ParameterCollection
         tmpParams = parParams
@@ -734,14 +731,14 @@ Public Class ActPayDtlTrl
 
         Try
 
-            tmpDT = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParams))
+            tmpDT = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParams, parSqlCm, parSqlCn, parSqlTrans))
             tmpDT.TableName = TableName
             Return tmpDT
 
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -875,7 +872,8 @@ Public Class ActPayDtlTrl
         ' whatever the caller passes. Zero keys are not filtered, as in GetSelectData.
         Dim tmpDT As DataTable
         Dim tmpSelectTxt As String
-        Dim tmpParams As New ParameterCollection
+        Dim tmpParams As ParameterCollection = parParams
+        If tmpParams Is Nothing Then tmpParams = New ParameterCollection
 
         If parAcmYear <> Nothing Then tmpParams.Add(TableDBParameter.acmYear(parAcmYear))
         If parAcpTrlNo <> Nothing Then tmpParams.Add(TableDBParameter.acpTrlNo(parAcpTrlNo))
@@ -886,14 +884,14 @@ Public Class ActPayDtlTrl
 
         Try
 
-            tmpDT = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, tmpSelectTxt, parWhereTxt, parOrderTxt), tmpParams))
+            tmpDT = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, tmpSelectTxt, parWhereTxt, parOrderTxt), tmpParams, parSqlCm, parSqlCn, parSqlTrans))
             tmpDT.TableName = TableName
             Return tmpDT
 
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -946,7 +944,7 @@ Public Class ActPayDtlTrl
         ' matching the keys given. Example: GetMaxPKCode(2023, 5, 2) reads Max(acdNo) for those
         ' three keys. If the highest acdNo is 7 the result is "8", and with no such rows it is
         ' "1". When more than one key is left at 0, the select holds several Max columns and
-        ' GetDBVal decides which one is read. Unlike the select functions, this passes the
+        ' GetDBVal decides which one is read. Like the select functions, this passes the
         ' caller's command, connection and transaction on, so it can run inside an open
         ' transaction.
         Dim tmpSelectTxt As String
@@ -1010,14 +1008,13 @@ Public Class ActPayDtlTrl
    , Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing _
    , Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing _
    , Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-        ' The column list is fixed to the four keys and parSelectTxt is replaced. Nothing is
-        ' passed for parParams, so GetSelectDT starts a fresh collection, and no placeholder other
-        ' than the keys has a value.
+        ' The column list is fixed to the four keys and parSelectTxt is replaced. parParams is
+        ' passed on, so placeholders in parWhereTxt get the caller's values.
         Dim tmpSelectTxt As String
         tmpSelectTxt = " Select acmYear, acpTrlNo, acmTrlNo, acdNo"
 
         Try
-            Return GetSelectDT(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, tmpSelectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAcmYear, parAcpTrlNo, parAcmTrlNo, parAcdNo, tmpSelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
