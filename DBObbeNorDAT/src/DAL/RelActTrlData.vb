@@ -238,7 +238,8 @@ Absence_No , ActKeys , acvOutlayCode
                         , Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
 
         '==================建立SQL的參數集合
-        Dim Params As New DBBaseTool.ParameterCollection
+        Dim Params As DBBaseTool.ParameterCollection = parParams
+        If Params Is Nothing Then Params = New DBBaseTool.ParameterCollection
         If parAbsence_No <> Nothing Then
             Params.Add(TableDBParameter.Absence_No(parAbsence_No))
         End If
@@ -258,13 +259,13 @@ Absence_No , ActKeys , acvOutlayCode
 
         Try
             '==========================建立command並放入參數
-            Dim RtnDT As DataTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, parSelectTxt, parWhereTxt, parOrderTxt), Params))
+            Dim RtnDT As DataTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, parSelectTxt, parWhereTxt, parOrderTxt), Params, parSqlCm, parSqlCn, parSqlTrans))
             RtnDT.TableName = TableName
             Return RtnDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -281,7 +282,8 @@ Absence_No , ActKeys , acvOutlayCode
                         , Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
 
         '==================建立SQL的參數集合
-        Dim Params As New DBBaseTool.ParameterCollection
+        Dim Params As DBBaseTool.ParameterCollection = parParams
+        If Params Is Nothing Then Params = New DBBaseTool.ParameterCollection
         If parAbsence_No <> Nothing Then
             Params.Add(TableDBParameter.Absence_No(parAbsence_No))
         End If
@@ -301,13 +303,13 @@ Absence_No , ActKeys , acvOutlayCode
 
         Try
             '==========================建立command並放入參數
-            Dim RtnDT As DataTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, parSelectTxt, parWhereTxt, parOrderTxt), Params))
+            Dim RtnDT As DataTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, parSelectTxt, parWhereTxt, parOrderTxt), Params, parSqlCm, parSqlCn, parSqlTrans))
             RtnDT.TableName = TableName
             Return RtnDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -346,7 +348,8 @@ Absence_No , ActKeys , acvOutlayCode
         '' 依照主鍵查詢整筆DataTable
 
         '==================建立SQL的參數集合
-        Dim Params As New DBBaseTool.ParameterCollection
+        Dim Params As DBBaseTool.ParameterCollection = parParams
+        If Params Is Nothing Then Params = New DBBaseTool.ParameterCollection
         If parAbsence_No <> Nothing Then
             Params.Add(TableDBParameter.Absence_No(parAbsence_No))
         End If
@@ -366,13 +369,13 @@ Absence_No , ActKeys , acvOutlayCode
         '==================主鍵欄位資料
         Dim PkColTxt As String = " Select Absence_No, ActKeys, acvOutlayCode, acvPlanCode"
         Try
-            Dim RtnDT As DataTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, PkColTxt, parWhereTxt, parOrderTxt), Params))
+            Dim RtnDT As DataTable = DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(GetSelectSql(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, PkColTxt, parWhereTxt, parOrderTxt), Params, parSqlCm, parSqlCn, parSqlTrans))
             RtnDT.TableName = TableName
             Return RtnDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -477,7 +480,7 @@ Absence_No , ActKeys , acvOutlayCode
                                 , Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
         Dim sql As String = " Select Absence_No, ActKeys, acvOutlayCode, acvPlanCode"
         Try
-            Return GetSelectDT(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, sql, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAbsence_No, parActKeys, parAcvOutlayCode, parAcvPlanCode, sql, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
