@@ -163,4 +163,37 @@ Public Class CoreFunTests
         Assert.Equal("Y", DAL.RelActTrlData.DeleteData("ABS43030", "113:43030:1:113:2:0", "O43E", "P43E"))
         Assert.Equal(0, DAL.RelActTrlData.GetSelectData("ABS43030").Rows.Count)
     End Sub
+
+    Private Shared Function Params(ByVal name As String, ByVal value As String) As MyDBTools.DBBaseTool.ParameterCollection
+        Return New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter(name, value, SqlDbType.NVarChar)}
+    End Function
+
+    <Fact>
+    Public Sub ReadsRunInsideTheCallersTransactionWithItsParameters()
+        ' As a page does within one unit of work: write, read back on its connection and transaction
+        ' with its own where parameter, then commit.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            DAL.ActPayTrl.InsertData(113, 43040, 1, parAcpTrlMemo:="赴高雄開會", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.ActPayDtlTrl.InsertData(113, 43040, 1, 1, parAcdTrlAddrE:="高雄", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.RelActTrlData.InsertData("ABS43040", "113:43040:1:113:1:0", "O43F", "P43F", 113, parSqlCn:=cn, parSqlTrans:=trans)
+
+            Dim memo As String = " And acpTrlMemo = @parMemo", addr As String = " And acdTrlAddrE = @parAddr", plan As String = " And acvPlanCode = @parPlan"
+            Assert.Equal(1, DAL.ActPayTrl.GetSelectData(113, 43040, parWhereTxt:=memo, parParams:=Params("@parMemo", "赴高雄開會"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayTrl.GetSelectDT(113, 43040, parWhereTxt:=memo, parParams:=Params("@parMemo", "赴高雄開會"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayTrl.GetPrimaryKeyDataDT(113, 43040, parWhereTxt:=memo, parParams:=Params("@parMemo", "赴高雄開會"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayTrl.GetSelectDataForDDL(113, 43040, parWhereTxt:=memo, parParams:=Params("@parMemo", "赴高雄開會"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayDtlTrl.GetSelectData(113, 43040, parWhereTxt:=addr, parParams:=Params("@parAddr", "高雄"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayDtlTrl.GetSelectDT(113, 43040, parWhereTxt:=addr, parParams:=Params("@parAddr", "高雄"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayDtlTrl.GetPrimaryKeyDataDT(113, 43040, parWhereTxt:=addr, parParams:=Params("@parAddr", "高雄"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.ActPayDtlTrl.GetSelectDataForDDL(113, 43040, parWhereTxt:=addr, parParams:=Params("@parAddr", "高雄"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.RelActTrlData.GetSelectData("ABS43040", parWhereTxt:=plan, parParams:=Params("@parPlan", "P43F"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.RelActTrlData.GetSelectDT("ABS43040", parWhereTxt:=plan, parParams:=Params("@parPlan", "P43F"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.RelActTrlData.GetPrimaryKeyDataDT("ABS43040", parWhereTxt:=plan, parParams:=Params("@parPlan", "P43F"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, DAL.RelActTrlData.GetSelectDataForDDL("ABS43040", parWhereTxt:=plan, parParams:=Params("@parPlan", "P43F"), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, DAL.ActPayDtlTrl.GetSelectData(113, 43040, 1, 1).Rows.Count)
+    End Sub
 End Class
