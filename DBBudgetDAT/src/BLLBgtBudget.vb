@@ -710,14 +710,14 @@ Public Class BLLBgtBudget
 
                 '获取资料表
                 GetSelectData = DBSQLTool.GetDBTable( _
-                        DBSQLTool.CreateSqlCommand(DALBgtBudget.GetSelectSql(parBgtYear, parBgtNo, parSelectTxt, parWhereTxt, parOrderTxt), lsPar))
+                        DBSQLTool.CreateSqlCommand(DALBgtBudget.GetSelectSql(parBgtYear, parBgtNo, parSelectTxt, parWhereTxt, parOrderTxt), lsPar, parSqlCm, parCn, parTrans))
 
             Catch ex As Exception
                 Throw ex
             End Try
         Finally
             '释放资源
-            Call DBSQLTool.CloseCn(parCn)
+            If parTrans Is Nothing Then Call DBSQLTool.CloseCn(parCn)
         End Try
 
     End Function
