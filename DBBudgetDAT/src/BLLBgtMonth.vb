@@ -202,12 +202,12 @@ Public Class BLLBgtMonth
                 sql = DALBgtMonth.GetSelectSql(parBgtYear, 0, parBgtNo, 0, _
                         parSelectTxt, _
                     parWhereTxt, parOrderTxt)
-                Return GetDBTable(CreateSqlCommand(sql, SqlParametercoll))
+                Return GetDBTable(CreateSqlCommand(sql, SqlParametercoll, parSqlCm, parCn, parTrans))
             Catch ex As System.Exception
                 Throw ex
             End Try
         Finally
-            CloseCn(parCn)
+            If parTrans Is Nothing Then CloseCn(parCn)
         End Try
     End Function
 End Class
