@@ -53,6 +53,22 @@ Public Class BLLBgtBudgetTests
     End Sub
 
     <Fact>
+    Public Sub ReadsInsideTheCallersTransactionLeaveItOpen()
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            BLLBgtBudgetSet.InsertData(113, 21051, parBgsTotal:=5000, parSqlCn:=cn, parSqlTrans:=trans)
+            BLLBgtBudget.InsertData(113, 21051, parBgtMoney:=5000, parBgsNo:=21051, parSqlCn:=cn, parSqlTrans:=trans)
+            BLLBgtMonth.InsertData(113, 21051, 5, 1200, parSqlCn:=cn, parSqlTrans:=trans)
+            Assert.Equal(5000D, CDec(BLLBgtBudgetSet.GetSelectData(113, 21051, parCn:=cn, parTrans:=trans).Rows(0)("bgsTotal")))
+            Assert.Equal(5000D, CDec(BLLBgtBudget.GetSelectData(113, 21051, parCn:=cn, parTrans:=trans).Rows(0)("bgtMoney")))
+            Assert.Equal(1200D, CDec(BLLBgtMonth.GetSelectData(113, 21051, parCn:=cn, parTrans:=trans).Rows(0)("bgtmMoney")))
+            trans.Commit()
+        End Using
+        Assert.Equal(1, CInt(Db.Value("SELECT COUNT(*) FROM bgtMonth WHERE bgtYear = 113 AND bgtNo = 21051")))
+    End Sub
+
+    <Fact>
     Public Sub DeletingWithoutAKeyRemovesNothing()
         BLLBgtBudget.InsertData(113, 21009, parBgtMoney:=900)
         ' An empty year and number are sent as null, which matches no row.
