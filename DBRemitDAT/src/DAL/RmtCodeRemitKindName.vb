@@ -278,8 +278,8 @@ Public Class RmtCodeRemitKindName
     End Function
 
     ''' <summary>
-    ''' Always selects only rmkCode, so parSelectTxt and parParams have no effect. parSqlCn is
-    ''' closed when the method ends, including a connection passed in by the caller.
+    ''' Always selects only rmkCode, so parSelectTxt has no effect. parSqlCn is closed when the
+    ''' method ends unless the caller passed a transaction.
     ''' </summary>
     Public Shared Function GetPrimaryKeyDataDT( _
                                         Optional ByVal parRmkCode As Integer = Nothing, _
@@ -291,18 +291,19 @@ Public Class RmtCodeRemitKindName
                                         Optional ByRef parSqlCn As SqlConnection = Nothing, _
                                         Optional ByRef parSqlTrans As SqlTransaction = Nothing _
                                         ) As DataTable
-        Dim m_Params As New ParameterCollection()
+        Dim m_Params As ParameterCollection = parParams
+        If m_Params Is Nothing Then m_Params = New ParameterCollection()
         If parRmkCode <> Nothing Then m_Params.Add(TableDBParameter.rmkCode(parRmkCode))
         Dim m_selectTxt As String = " Select rmkCode"
         Try
             Dim m_sqlTxt As String = GetSelectSql(parRmkCode, m_selectTxt, parWhereTxt, parOrderTxt)
-            Dim m_dt As DataTable = GetDBTable(CreateSqlCommand(m_sqlTxt, m_Params))
+            Dim m_dt As DataTable = GetDBTable(CreateSqlCommand(m_sqlTxt, m_Params, parSqlCm, parSqlCn, parSqlTrans))
             m_dt.TableName = TableName
             Return m_dt
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -356,8 +357,7 @@ Public Class RmtCodeRemitKindName
     End Function
 
     ''' <summary>
-    ''' Returns only the rmkCode column whatever parSelectTxt holds, and the caller's parameter
-    ''' collection is not passed on.
+    ''' Returns only the rmkCode column whatever parSelectTxt holds.
     ''' </summary>
     Public Shared Function GetSelectDataForDDL(Optional ByVal parRmkCode As Integer = Nothing, _
                                         Optional ByVal parSelectTxt As String = Nothing, _
@@ -370,7 +370,7 @@ Public Class RmtCodeRemitKindName
                                        ) As DataTable
         Dim m_selectTxt As String = " Select rmkCode"
         Try
-            Return GetSelectDT(parRmkCode, m_selectTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parRmkCode, m_selectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
