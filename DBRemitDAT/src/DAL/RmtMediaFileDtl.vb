@@ -283,7 +283,8 @@ Public Class RmtMediaFileDtl
             , Optional ByRef parSqlCn As SqlConnection = Nothing _
             , Optional ByRef parSqlTrans As SqlTransaction = Nothing _
             ) As DataTable
-        Dim MyParams As New ParameterCollection
+        Dim MyParams As ParameterCollection = parParams
+        If MyParams Is Nothing Then MyParams = New ParameterCollection
         If parRmfNo <> Nothing Then MyParams.Add(TableDBParameter.rmfNo(parRmfNo))
         If parRmdNo <> Nothing Then MyParams.Add(TableDBParameter.rmdNo(parRmdNo))
         Dim MySelecTxt As String
@@ -372,7 +373,7 @@ Public Class RmtMediaFileDtl
         MySelecTxt = " Select rmfNo, rmdNo"
 
         Try
-            Return GetSelectDT(parRmfNo, parRmdNo, MySelecTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parRmfNo, parRmdNo, MySelecTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
