@@ -492,7 +492,8 @@ Public Class RmtMediaFileMain
                                                 ) As DataTable
 
         '--作業用変数
-        Dim params As DBBaseTool.ParameterCollection = New MyDBTools.DBBaseTool.ParameterCollection()
+        Dim params As DBBaseTool.ParameterCollection = parParams
+        If params Is Nothing Then params = New MyDBTools.DBBaseTool.ParameterCollection()
 
         '------------------------------------------------
         'パラメータコレクションオブジェクト(SqlParameter)
@@ -599,9 +600,9 @@ Public Class RmtMediaFileMain
                                                 ) As DataTable
         Dim pselect As String = " Select rmfNo"
         Try
-            ' The select text is always " Select rmfNo", and no caller parameters are passed on,
-            ' so only the key filter and the where text shape the query.
-            Return GetSelectDT(parRmfNo, pselect, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            ' The select text is always " Select rmfNo", so only the key filter, the where text and
+            ' the caller's parameters shape the query.
+            Return GetSelectDT(parRmfNo, pselect, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
