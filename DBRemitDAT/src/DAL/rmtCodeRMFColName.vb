@@ -294,7 +294,8 @@ Namespace DAL
                                          , Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing _
                                          , Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                                     ) As DataTable
-            Dim MyParams As DBBaseTool.ParameterCollection = New DBBaseTool.ParameterCollection()
+            Dim MyParams As DBBaseTool.ParameterCollection = parParams
+            If (MyParams Is Nothing) Then MyParams = New DBBaseTool.ParameterCollection()
             If (parMdfColNo <> Nothing) Then
                 MyParams.Add(DataModule.rmtCodeRMFColName.TableDBParameter.mdfColNo(parMdfColNo))
             End If
@@ -302,15 +303,19 @@ Namespace DAL
             Dim MyDT As DataTable
             Try
                 MyDT = GetDBTable(CreateSqlCommand(GetSelectSql(parMdfColNo, sSelectSQL, parWhereTxt, parOrderTxt) _
-                                                        , MyParams))
+                                                        , MyParams _
+                                                        , parSqlCm _
+                                                        , parSqlCn _
+                                                        , parSqlTrans))
                 MyDT.TableName = TableName
                 GetPrimaryKeyDataDT = MyDT
             Catch ex As Exception
                 Throw ex
             Finally
-                ' CloseCn gets the passed connection on every exit, success or failure, so a
-                ' caller must not count on it staying open afterwards.
-                CloseCn(parSqlCn)
+                ' CloseCn gets the passed connection on every exit, success or failure, unless the
+                ' caller gave a transaction, so a caller without one must not count on it staying
+                ' open afterwards.
+                If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -377,7 +382,7 @@ Namespace DAL
             ' Only the key column is selected for the drop-down list.
             Dim strSelectSQL As String = " Select mdfColNo"
             Try
-                GetSelectDataForDDL = GetSelectDT(parMdfColNo, strSelectSQL, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+                GetSelectDataForDDL = GetSelectDT(parMdfColNo, strSelectSQL, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
             Catch ex As Exception
                 Throw ex
             End Try
