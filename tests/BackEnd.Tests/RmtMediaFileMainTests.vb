@@ -165,4 +165,31 @@ Public Class RmtMediaFileMainTests
         Dim keys As Integer() = rmtMediaFileFun.GetSelectDTForDDL().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("rmfNo"))).Where(Function(n) n = 23006 OrElse n = 23007).ToArray()
         Assert.Equal({23006, 23007}, keys)
     End Sub
+
+    <Fact>
+    Public Sub KeyReadsKeepTheCallersTransactionAndParameters()
+        Dim no As New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter("@parKey", 23010, SqlDbType.Int)}
+        Dim code As New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter("@parKey", "23010", SqlDbType.VarChar)}
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Main.InsertData(23010, "700", parSqlCn:=cn, parSqlTrans:=trans)
+            Dtl.InsertData(23010, 1, "帳號", "acpAccount", 1, 14, parSqlCn:=cn, parSqlTrans:=trans)
+            Kind.InsertData(23010, "薪資轉帳", parSqlCn:=cn, parSqlTrans:=trans)
+            ColName.InsertData("23010", "受款人帳號", parSqlCn:=cn, parSqlTrans:=trans)
+            ' The reads take the caller's parameters and run in its transaction, which stays open for its commit;
+            ' a caller may pass the transaction alone.
+            Assert.Equal(1, Main.GetPrimaryKeyDataDT(parWhereTxt:=" And rmfNo = @parKey", parParams:=no, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, Main.GetSelectDataForDDL(parWhereTxt:=" And rmfNo = @parKey", parParams:=no, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, Dtl.GetPrimaryKeyDataDT(parWhereTxt:=" And rmfNo = @parKey", parParams:=no, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, Dtl.GetPrimaryKeyDataDT(23010, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, Kind.GetPrimaryKeyDataDT(parWhereTxt:=" And rmkCode = @parKey", parParams:=no, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, ColName.GetPrimaryKeyDataDT(parWhereTxt:=" And mdfColNo = @parKey", parParams:=code, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, Db.Exec("DELETE FROM rmtMediaFileDtl WHERE rmfNo = 23010"))
+        Assert.Equal(1, Db.Exec("DELETE FROM rmtMediaFileMain WHERE rmfNo = 23010"))
+        Assert.Equal(1, Db.Exec("DELETE FROM rmtCodeRemitKindName WHERE rmkCode = 23010"))
+        Assert.Equal(1, Db.Exec("DELETE FROM rmtCodeRMFColName WHERE mdfColNo = '23010'"))
+    End Sub
 End Class
