@@ -408,7 +408,8 @@ Namespace DAL
         End Function
 
         Public Shared Function GetSelectDT(Optional ByVal parAcmYear As Integer = 0, Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As MyDBTools.DBBaseTool.ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-            Dim Params As New MyDBTools.DBBaseTool.ParameterCollection
+            Dim Params As MyDBTools.DBBaseTool.ParameterCollection = parParams
+            If Params Is Nothing Then Params = New MyDBTools.DBBaseTool.ParameterCollection
             ' Each key value that is not zero gets a parameter. The SQL text from GetSelectSql
             ' refers to it only when the value is above zero.
             If parAcmYear <> 0 Then
@@ -436,7 +437,7 @@ Namespace DAL
                 ' rules in GetSelectSql apply here too.
                 Dim SqlTxt As String = ActPay1.GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parSelectTxt, parWhereTxt, parOrderTxt)
 
-                Dim SQLcm As SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(SqlTxt, Params, Nothing, Nothing, Nothing)
+                Dim SQLcm As SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(SqlTxt, Params, parSqlCm, parSqlCn, parSqlTrans)
                 Dim DT As DataTable = MyDBTools.DBSQLTool.GetDBTable(SQLcm)
                 ' Setting TableName to the database table name lets AutoUpdateDataToDBSrv later
                 ' send this table's rows back to actPay1.
@@ -445,9 +446,8 @@ Namespace DAL
             Catch ex As Exception
                 Throw ex
             Finally
-                ' parSqlCn is handed to CloseCn on every exit, including when the caller supplied
-                ' it.
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                ' A connection that holds the caller's transaction stays open for the caller.
+                If parSqlTrans Is Nothing Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -523,7 +523,8 @@ Namespace DAL
         ''' parWhereTxt.
         ''' </summary>
         Public Shared Function GetPrimaryKeyDataDT(Optional ByVal parAcmYear As Integer = 0, Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As MyDBTools.DBBaseTool.ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-            Dim Params As New MyDBTools.DBBaseTool.ParameterCollection
+            Dim Params As MyDBTools.DBBaseTool.ParameterCollection = parParams
+            If Params Is Nothing Then Params = New MyDBTools.DBBaseTool.ParameterCollection
             If parAcmYear <> 0 Then
                 Params.Add(TableDBParameter.acmYear(parAcmYear))
             End If
@@ -560,14 +561,14 @@ Namespace DAL
             Try
                 Dim SqlTxt As String = ActPay1.GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, SelectTxt, parWhereTxt, parOrderTxt)
 
-                Dim SQLcm As SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(SqlTxt, Params, Nothing, Nothing, Nothing)
+                Dim SQLcm As SqlCommand = MyDBTools.DBSQLTool.CreateSqlCommand(SqlTxt, Params, parSqlCm, parSqlCn, parSqlTrans)
                 Dim DT As DataTable = MyDBTools.DBSQLTool.GetDBTable(SQLcm)
                 DT.TableName = DA.ActPay1.TableName
                 Return DT
             Catch ex As Exception
                 Throw ex
             Finally
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+                If parSqlTrans Is Nothing Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
             End Try
         End Function
 
@@ -706,7 +707,7 @@ Namespace DAL
             SelectTxt &= ", " & TableDBColName.acpPayNo1
 
             Try
-                Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, SelectTxt, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+                Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, SelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
             Catch ex As Exception
                 Throw ex
             End Try
