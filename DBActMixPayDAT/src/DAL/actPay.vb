@@ -493,7 +493,8 @@ Namespace DAL
         Dim DoSql As String
         Dim MyDt As DataTable
         Dim TmpComm As SqlCommand
-        Dim Params As New ParameterCollection
+        Dim Params As ParameterCollection = parParams
+        If Params Is Nothing Then Params = New ParameterCollection
 
         If parAcmYear <> Nothing Then Params.Add(C.TableDBParameter.acmYear(parAcmYear))
         If parAcmNo <> Nothing Then Params.Add(C.TableDBParameter.acmNo(parAcmNo))
@@ -502,7 +503,7 @@ Namespace DAL
 
         Try
             DoSql = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            TmpComm = CreateSqlCommand(DoSql, Params, Nothing, Nothing, Nothing)
+            TmpComm = CreateSqlCommand(DoSql, Params, parSqlCm, parSqlCn, parSqlTrans)
 
             MyDt = GetDBTable(TmpComm)
             MyDt.TableName = TableName
@@ -511,7 +512,7 @@ Namespace DAL
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -603,7 +604,8 @@ Namespace DAL
         Dim DoSql As String
         Dim MyDt As DataTable
         Dim TmpComm As SqlCommand
-        Dim Params As New ParameterCollection
+        Dim Params As ParameterCollection = parParams
+        If Params Is Nothing Then Params = New ParameterCollection
 
         If parAcmYear <> Nothing Then Params.Add(C.TableDBParameter.acmYear(parAcmYear))
         If parAcmNo <> Nothing Then Params.Add(C.TableDBParameter.acmNo(parAcmNo))
@@ -616,7 +618,7 @@ Namespace DAL
 
         Try
             DoSql = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, DoSql, parWhereTxt, parOrderTxt)
-            TmpComm = CreateSqlCommand(DoSql, Params, Nothing, Nothing, Nothing)
+            TmpComm = CreateSqlCommand(DoSql, Params, parSqlCm, parSqlCn, parSqlTrans)
 
             MyDt = GetDBTable(TmpComm)
             MyDt.TableName = TableName
@@ -625,7 +627,7 @@ Namespace DAL
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -734,7 +736,7 @@ Namespace DAL
         DoSql &= ", acpPayNo"
 
         Try
-            Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, DoSql, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, DoSql, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
