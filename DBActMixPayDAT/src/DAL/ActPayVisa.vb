@@ -631,7 +631,8 @@ Namespace DAL
 						   Optional ByRef parSqlCn As SqlConnection = Nothing,
 						   Optional ByRef parSqlTrans As SqlTransaction = Nothing
 					 ) As DataTable
-			Dim vParams As New ParameterCollection
+			Dim vParams As ParameterCollection = parParams
+			If vParams Is Nothing Then vParams = New ParameterCollection
 			If parAcmYear <> Nothing Then
 				vParams.Add(TableDBParameter.acmYear(parAcmYear))
 			End If
@@ -663,16 +664,15 @@ Namespace DAL
 				vParams.Add(TableDBParameter.acvSubNo(parAcvSubNo))
 			End If
 			Try
-				Dim vDT As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parSelectTxt, parWhereTxt, parOrderTxt), vParams))
+				Dim vDT As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parSelectTxt, parWhereTxt, parOrderTxt), vParams, parSqlCm, parSqlCn, parSqlTrans))
 				' The name lets the rows be saved back through AutoUpdateDataToDBSrv.
 				vDT.TableName = TableName
 				Return vDT
 			Catch ex As Exception
 				Throw ex
 			Finally
-				' CloseCn is given parSqlCn in every case, including a connection the caller
-				' passed in.
-				CloseCn(parSqlCn)
+				' A connection that holds the caller's transaction stays open for the caller.
+				If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
 			End Try
 		End Function
 		#End Region
@@ -698,7 +698,8 @@ Namespace DAL
 						   Optional ByRef parSqlCn As SqlConnection = Nothing,
 						   Optional ByRef parSqlTrans As SqlTransaction = Nothing
 					 ) As DataTable
-			Dim vParams As New ParameterCollection
+			Dim vParams As ParameterCollection = parParams
+			If vParams Is Nothing Then vParams = New ParameterCollection
 			If parAcmYear <> Nothing Then
 				vParams.Add(TableDBParameter.acmYear(parAcmYear))
 			End If
@@ -730,15 +731,14 @@ Namespace DAL
 				vParams.Add(TableDBParameter.acvSubNo(parAcvSubNo))
 			End If
 			Try
-				Dim vDT As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parSelectTxt, parWhereTxt, parOrderTxt), vParams))
+				Dim vDT As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parSelectTxt, parWhereTxt, parOrderTxt), vParams, parSqlCm, parSqlCn, parSqlTrans))
 				vDT.TableName = TableName
 				Return vDT
 			Catch ex As Exception
 				Throw ex
 			Finally
-				' CloseCn is given parSqlCn in every case, including a connection the caller
-				' passed in.
-				CloseCn(parSqlCn)
+				' A connection that holds the caller's transaction stays open for the caller.
+				If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
 			End Try
 		End Function
 		#End Region
@@ -843,7 +843,8 @@ Namespace DAL
 						   Optional ByRef parSqlCn As SqlConnection = Nothing,
 						   Optional ByRef parSqlTrans As SqlTransaction = Nothing
 					 ) As DataTable
-			Dim vParams As New ParameterCollection
+			Dim vParams As ParameterCollection = parParams
+			If vParams Is Nothing Then vParams = New ParameterCollection
 			Dim vSelectTxt As String
 			If parAcmYear <> Nothing Then
 				vParams.Add(TableDBParameter.acmYear(parAcmYear))
@@ -879,15 +880,14 @@ Namespace DAL
 			' same way as in GetSelectDT.
 			vSelectTxt = " Select acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo"
 			Try
-				Dim vDT As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, parWhereTxt, parOrderTxt), vParams))
+				Dim vDT As DataTable = GetDBTable(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, parWhereTxt, parOrderTxt), vParams, parSqlCm, parSqlCn, parSqlTrans))
 				vDT.TableName = TableName
 				Return vDT
 			Catch ex As Exception
 				Throw ex
 			Finally
-				' CloseCn is given parSqlCn in every case, including a connection the caller
-				' passed in.
-				CloseCn(parSqlCn)
+				' A connection that holds the caller's transaction stays open for the caller.
+				If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
 			End Try
 		End Function
 		#End Region
@@ -1042,7 +1042,7 @@ Namespace DAL
 			End If
 			vSelectTxt = " Select " & vSelectTxt
 			Try
-				' Unlike the select methods, this passes the caller's command, connection and
+				' Like the select methods, this passes the caller's command, connection and
 				' transaction, so the maximum is read inside the caller's transaction.
 				Dim vSql As String = GetDBVal(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, Nothing, Nothing), vParams, parSqlCm, parSqlCn, parSqlTrans)) & ""
 				' The & "" above turns Nothing or DBNull into "". That is what Max yields when no
@@ -1083,11 +1083,11 @@ Namespace DAL
 						   Optional ByRef parSqlTrans As SqlTransaction = Nothing
 					 ) As DataTable
 			Dim vSelectTxt As String
-			' Any parSelectTxt is replaced by the ten key columns. The where, order and connection
-			' arguments are passed on to GetSelectDT.
+			' Any parSelectTxt is replaced by the ten key columns. The where, order, parameter and
+			' connection arguments are passed on to GetSelectDT.
 			vSelectTxt = " Select acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo"
 			Try
-				Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+				Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
 			Catch ex As Exception
 				Throw ex
 			End Try
