@@ -545,7 +545,8 @@ Public Class ActPayVisa1
 , Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing _
 , Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
              ) As DataTable
-        Dim pcll As New ParameterCollection
+        Dim pcll As ParameterCollection = parParams
+        If pcll Is Nothing Then pcll = New ParameterCollection
         ' A key argument of 0 adds no parameter, in step with GetSelectSql, which adds no filter
         ' for it.
         If parAcmYear <> 0 Then pcll.Add(TableDBParameter.acmYear(parAcmYear))
@@ -579,14 +580,14 @@ Public Class ActPayVisa1
              , parWhereTxt _
              , parOrderTxt _
         )
-            dt = GetDBTable(CreateSqlCommand(sqlStr, pcll))
+            dt = GetDBTable(CreateSqlCommand(sqlStr, pcll, parSqlCm, parSqlCn, parSqlTrans))
             dt.TableName = TableName
             Return dt
         Catch ex As Exception
             Throw ex
         Finally
-            ' parSqlCn is handed to CloseCn on every exit, whether the query succeeded or failed.
-            CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
     ''' <summary>
@@ -698,7 +699,8 @@ Public Class ActPayVisa1
                           , Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing _
                           , Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                                  ) As DataTable
-        Dim pcll As New ParameterCollection
+        Dim pcll As ParameterCollection = parParams
+        If pcll Is Nothing Then pcll = New ParameterCollection
         If parAcmYear <> 0 Then pcll.Add(TableDBParameter.acmYear(parAcmYear))
         If parAcmNo <> 0 Then pcll.Add(TableDBParameter.acmNo(parAcmNo))
         If parAcpPayYear <> 0 Then pcll.Add(TableDBParameter.acpPayYear(parAcpPayYear))
@@ -731,13 +733,13 @@ Public Class ActPayVisa1
              , parWhereTxt _
              , parOrderTxt _
         )
-            dt = GetDBTable(CreateSqlCommand(sqlStr, pcll))
+            dt = GetDBTable(CreateSqlCommand(sqlStr, pcll, parSqlCm, parSqlCn, parSqlTrans))
             dt.TableName = TableName
             Return dt
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
     ''' <summary>
@@ -933,13 +935,13 @@ Public Class ActPayVisa1
     End Function
     ''' <summary>
     ''' Selects the twelve key columns only, through GetSelectDT, so the same filtering, ordering
-    ''' and table name apply there. The connection arguments are forwarded by name, and parSqlCn
-    ''' reaches CloseCn in GetSelectDT.
+    ''' and table name apply there. The parameter and connection arguments are forwarded by name,
+    ''' and parSqlCn reaches CloseCn in GetSelectDT unless a transaction comes with it.
     ''' </summary>
     Public Overloads Shared Function GetSelectDataForDDL(Optional ByVal parAcmYear As Integer = 0, Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcvNo As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcvNo1 As Integer = 0, Optional ByVal parAcmNo2 As Integer = 0, Optional ByVal parAcvNo2 As Integer = 0, Optional ByVal parAcvSubNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcvSubNo1 As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
         Dim sqlStr As String = " Select acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1"
         Try
-            Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parAcpPayNo1, parAcvSubNo1, sqlStr, parWhereTxt, parOrderTxt, parSqlCm:=parSqlCm, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
+            Return GetSelectDT(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, parAcpPayNo1, parAcvSubNo1, sqlStr, parWhereTxt, parOrderTxt, parParams:=parParams, parSqlCm:=parSqlCm, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
