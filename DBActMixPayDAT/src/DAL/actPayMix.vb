@@ -178,7 +178,7 @@ Public Class actPayMix
 
             Dim sql As String = GetSelectSql(parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNoPrv, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            Dim sqlCmd As SqlCommand = CreateSqlCommand(sql, params)
+            Dim sqlCmd As SqlCommand = CreateSqlCommand(sql, params, parSqlCm, parSqlCn, parSqlTrans)
             Dim rtnDT As DataTable = GetDBTable(sqlCmd)
             rtnDT.TableName = TableName
 
@@ -186,8 +186,9 @@ Public Class actPayMix
         Catch ex As Exception
             Throw ex
         Finally
-            ' Runs on success and on failure alike.
-            CloseCn(parSqlCn)
+            ' Runs on success and on failure alike; a connection that holds the caller's
+            ' transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
