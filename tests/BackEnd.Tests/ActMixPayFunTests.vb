@@ -90,6 +90,39 @@ Public Class ActMixPayFunTests
         Assert.Equal(0, MixDAL.ActPayVisa.GetSelectDT(113, 54002).Rows.Count)
     End Sub
 
+    Private Shared Function Pick(ByVal value As Integer) As MyDBTools.DBBaseTool.ParameterCollection
+        Return New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter("@parPick", value, SqlDbType.Int)}
+    End Function
+
+    <Fact>
+    Public Sub ReadsRunInTheCallersTransactionWithItsParameters()
+        ' As a page does within one unit of work: write, read on its connection or transaction with a
+        ' where text naming its own parameter, then commit.
+        Const Where As String = " And acpPayNoPrv = @parPick"
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            MixDAL.ActPay.InsertData(113, 54012, 113, 1, parAcpPayNoPrv:=1, parSqlCn:=cn, parSqlTrans:=trans)
+            MixDAL.ActPay.InsertData(113, 54012, 113, 2, parAcpPayNoPrv:=2, parSqlCn:=cn, parSqlTrans:=trans)
+            MixDAL.ActPay1.InsertData(113, 54012, 113, 2, 1, parAcpPayNoPrv:=2, parSqlCn:=cn, parSqlTrans:=trans)
+            MixDAL.ActPayVisa.InsertData(113, 54012, 113, 2, 1, 0, 0, 0, 0, 1, parAcpPayNoPrv:=2, parSqlCn:=cn, parSqlTrans:=trans)
+            MixDAL.ActPayVisa1.InsertData(113, 54012, 113, 2, 1, 0, 0, 0, 0, 1, 1, 1, parAcpPayNoPrv:=2, parSqlCn:=cn, parSqlTrans:=trans)
+
+            Assert.Equal({2}, Ints(MixDAL.ActPay.GetPrimaryKeyDataDT(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlCn:=cn, parSqlTrans:=trans), "acpPayNo"))
+            Assert.Equal({2}, Ints(MixDAL.ActPay.GetSelectDataForDDL(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlTrans:=trans), "acpPayNo"))
+            Assert.Equal({1}, Ints(MixDAL.ActPay1.GetPrimaryKeyDataDT(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlCn:=cn, parSqlTrans:=trans), "acpPayNo1"))
+            Assert.Equal({1}, Ints(MixDAL.ActPay1.GetSelectDataForDDL(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlTrans:=trans), "acpPayNo1"))
+            Assert.Equal({1}, Ints(MixDAL.ActPayVisa.GetSelectData(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlCn:=cn, parSqlTrans:=trans), "acvNo"))
+            Assert.Equal({1}, Ints(MixDAL.ActPayVisa.GetPrimaryKeyDataDT(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlCn:=cn, parSqlTrans:=trans), "acvNo"))
+            Assert.Equal({1}, Ints(MixDAL.ActPayVisa.GetSelectDataForDDL(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlTrans:=trans), "acvNo"))
+            Assert.Equal({1}, Ints(MixDAL.ActPayVisa1.GetPrimaryKeyDataDT(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlCn:=cn, parSqlTrans:=trans), "acvSubNo1"))
+            Assert.Equal({1}, Ints(MixDAL.ActPayVisa1.GetSelectDataForDDL(113, 54012, parWhereTxt:=Where, parParams:=Pick(2), parSqlTrans:=trans), "acvSubNo1"))
+            Assert.Equal(2, MixDAL.actPayMix.GetSelectDT(113, 54012, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(2, MixDAL.ActPay.GetSelectDT(113, 54012).Rows.Count)
+    End Sub
+
     <Fact>
     Public Sub MixedPayListSumsPaysAndPartPaysOfEachPriorPay()
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpMoney, acpPayName, acpPassFlag) VALUES (113, 54003, 113, 1, 1, 500, N'廠商甲', '1')")
