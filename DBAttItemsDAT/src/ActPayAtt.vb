@@ -321,11 +321,11 @@ Public Class ActPayAtt
             mySqlPmtCollection.Add(myPmt)
          End If
 
-         Return DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(CStr(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAtkCode, parAttNo, parSelectTxt, parWhereTxt, parOrderTxt)), mySqlPmtCollection, Nothing, Nothing, Nothing))
+         Return DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(CStr(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAtkCode, parAttNo, parSelectTxt, parWhereTxt, parOrderTxt)), mySqlPmtCollection, parSqlCm, parCn, parTrans))
       Catch ex As Exception
          Throw ex
       Finally
-         DBSQLTool.CloseCn(parCn)
+         If parTrans Is Nothing Then DBSQLTool.CloseCn(parCn)
       End Try
    End Function
 
