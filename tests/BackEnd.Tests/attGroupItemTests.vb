@@ -126,6 +126,17 @@ Public Class attGroupItemTests
         Assert.Equal({2}, ActPayAtt.GetSelectData(113, 33040, 113, 2, 0).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("attNo"))).ToArray())
         ActPayAtt.DeleteData(113, 33040, 113, 2, 0)
         Assert.Equal(0, ActPayAtt.GetSelectData(113, 33040).Rows.Count)
+
+        ' Read inside the caller's transaction, the item is seen and the transaction stays for the caller to commit.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            ActPayAtt.InsertData(113, 33040, 113, 2, 0, "K3301", 3, "M3301", 3, "原始憑證", "發票", "<b>統一發票</b>", parSqlCn:=cn, parSqlTrans:=trans)
+            Assert.Equal(1, ActPayAtt.GetSelectData(113, 33040, parCn:=cn, parTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, ActPayAtt.GetSelectData(113, 33040).Rows.Count)
+        ActPayAtt.DeleteData(113, 33040, 113, 2, 0)
     End Sub
 
     ' Job 7: a case's saved attachment items.
