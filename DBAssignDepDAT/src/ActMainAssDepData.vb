@@ -304,12 +304,12 @@ Public Class ActMainAssDepData
 
 
                 Dim strSQL As String = GetSelectSql(parAcmYear, parAcmNo, parAssNo, parDataFlag, parSelectTxt, parWhereTxt, parOrderTxt)
-                Return GetDBTable(CreateSqlCommand(strSQL, param))
+                Return GetDBTable(CreateSqlCommand(strSQL, param, parSqlCm, parSqlCn, parTrans))
             Catch ex As Exception
                 Throw ex
             End Try
         Finally
-            Call CloseCn(parSqlCn)
+            If parTrans Is Nothing Then Call CloseCn(parSqlCn)
         End Try
     End Function
 

@@ -65,7 +65,7 @@ Public Class ActPayAssDepData
             Dim parSQL As String
             parSQL = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, paracpAssDepCode, paracpAssUserID, parSelectTxt, parWhereTxt, parOrderTxt)
 
-                Dim cm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(parSQL, paraCollection, Nothing, Nothing, Nothing)
+                Dim cm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(parSQL, paraCollection, parSqlCm, parSqlCn, parTrans)
                 Dim dt As DataTable = DBSQLTool.GetDBTable(cm)
 
                 Return dt
@@ -73,7 +73,7 @@ Public Class ActPayAssDepData
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If parTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
