@@ -73,4 +73,18 @@ Public Class ActMainAssDepDataTests
         Assert.Equal("Y", ActPayAssDepData.DeleteData(113, 38011, 113, 1, 1, Nothing, "U38002"))
         Assert.Equal("1:D38003|2:D38001", Col(ActPayAssDepData.GetSelectData(113, 38011, parOrderTxt:="acpPayNo1"), "acpPayNo1", "acpAssDepCode"))
     End Sub
+
+    <Fact>
+    Public Sub ReadsInTheCallersTransactionLeaveItOpen()
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            ActMainAssDepData.InsertData(113, 38021, 1, "D38001", parAcmAssMoney:=100, parSqlCn:=cn, parSqlTrans:=trans)
+            ActPayAssDepData.InsertData(113, 38021, 113, 1, 1, "D38001", Nothing, 100, parSqlCn:=cn, parSqlTrans:=trans)
+            Assert.Equal("100", Col(ActMainAssDepData.GetSelectData(113, 38021, 1, parSqlCn:=cn, parTrans:=trans), "acmAssMoney"))
+            Assert.Equal("100", Col(ActPayAssDepData.GetSelectData(113, 38021, parSqlCn:=cn, parTrans:=trans), "acpAssMoney"))
+            trans.Commit()
+        End Using
+        Assert.Equal("100", Col(ActPayAssDepData.GetSelectData(113, 38021), "acpAssMoney"))
+    End Sub
 End Class
