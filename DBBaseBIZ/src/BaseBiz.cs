@@ -436,10 +436,10 @@ namespace DB.Base.BIZ
 				}
 
 				// A trailing 零 in the upper part is replaced by 萬, so 10000 gives 壹萬 before the
-				// lower part is added.
-				if (Operators.CompareString(Strings.Right(strTemp, 1), "零", false) == 0)
+				// lower part is added. A 零 straight after 億 stays, as the ten-thousands part is all zeros.
+				if (Operators.CompareString(Strings.Right(strTemp, 1), "零", false) == 0 && Operators.CompareString(Strings.Right(strTemp, 2), "億零", false) != 0)
 					strTemp = Strings.Left(strTemp, Strings.Len(strTemp) - 1) + "萬";
-				flag = false;
+				flag = Operators.CompareString(Strings.Right(strTemp, 2), "億零", false) == 0;
 
 				for (int i = intLen - 4 + 1, loopTo1 = intLen; i <= loopTo1; i++)
 				{
