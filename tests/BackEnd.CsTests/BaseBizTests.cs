@@ -37,6 +37,8 @@ namespace BackEnd.CsTests
             Assert.Equal("壹佰貳拾元", BaseBiz.WNumToChtNum(120));
             Assert.Equal("壹萬零伍拾元", BaseBiz.WNumToChtNum(10050));
             Assert.Equal("參萬伍仟元", BaseBiz.WNumToChtNum(35000));
+            Assert.Equal("壹億元", BaseBiz.WNumToChtNum(100000000));
+            Assert.Equal("壹億零伍佰元", BaseBiz.WNumToChtNum(100000500));
             Assert.Equal("一百一十三", BaseBiz.WNumToCNum(113));
             Assert.Equal("一百○五", BaseBiz.WNumToCNum(105));
             Assert.Equal("三百", BaseBiz.WNumToCNum(300));
