@@ -351,13 +351,13 @@ Public Class ActMain1Group
             ' from here.
             sqlstr = GetSelectSql(parAcmYear, parAcmNo, 0, 0, parAcmNo1, parSelectTxt, parWhereTxt, parOrderTxt)
 
-            resultDT = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(sqlstr, paramCollection))
+            resultDT = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(sqlstr, paramCollection, parSqlCm, parSqlCn, parSqlTrans))
             resultDT.TableName = ActMain1Group.TableName
             Return resultDT
         Catch ex As Exception
             Throw ex
         Finally
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -403,7 +403,8 @@ Public Class ActMain1Group
                                                 ) As DataTable
         Dim resultDT As DataTable
         Dim sqlstr As String
-        Dim paramCollection As New ParameterCollection
+        Dim paramCollection As ParameterCollection = parParams
+        If paramCollection Is Nothing Then paramCollection = New ParameterCollection
         Dim selectField As String
 
         '主要限定條件
@@ -417,13 +418,13 @@ Public Class ActMain1Group
         Try
             sqlstr = GetSelectSql(parAcmYear, parAcmNo, 0, 0, parAcmNo1, selectField, parWhereTxt, parOrderTxt)
 
-            resultDT = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(sqlstr, paramCollection))
+            resultDT = MyDBTools.DBSQLTool.GetDBTable(MyDBTools.DBSQLTool.CreateSqlCommand(sqlstr, paramCollection, parSqlCm, parSqlCn, parSqlTrans))
             resultDT.TableName = ActMain1Group.TableName
             Return resultDT
         Catch ex As Exception
             Throw ex
         Finally
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -536,7 +537,7 @@ Public Class ActMain1Group
         selectField = " Select M1.acmYear, M1.acmNo, M1.acmNo1"
 
         Try
-            Return GetSelectDT(parAcmYear, parAcmNo, parAcmNo1, selectField, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAcmYear, parAcmNo, parAcmNo1, selectField, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
