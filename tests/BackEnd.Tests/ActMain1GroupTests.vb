@@ -83,6 +83,32 @@ Public Class ActMain1GroupTests
     End Sub
 
     <Fact>
+    Public Sub ReadsTakeTheCallersParametersAndKeepItsTransaction()
+        CaseWithLines(35005, 1, 2, 3)
+        Grp.InsertData(113, 35005, 2, 1)
+        ' The caller's parameters serve its where text.
+        Dim params As New MyDBTools.DBBaseTool.ParameterCollection
+        params.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parTop", 1, SqlDbType.SmallInt))
+        Assert.Equal("2", CStr(Grp.GetPrimaryKeyDataDT(113, 35005, , , " And G.acmTopNo1 = @parTop ", , params).Rows(0)("acmNo1")))
+        params = New MyDBTools.DBBaseTool.ParameterCollection
+        params.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parTop", 1, SqlDbType.SmallInt))
+        Assert.Equal(1, Grp.GetSelectDataForDDL(113, 35005, , , " And G.acmTopNo1 = @parTop ", , params).Rows.Count)
+
+        ' Reads inside the caller's transaction see its row and leave the transaction to commit.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Grp.InsertData(113, 35005, 3, 2, parSqlCn:=cn, parSqlTrans:=trans)
+            Assert.Equal(2, CInt(Grp.GetSelectDT(113, 35005, 3, parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("acmTopNo1")))
+            Assert.Equal(2, Grp.GetPrimaryKeyDataDT(113, 35005, , , " And G.acmTopNo1 > 0 ", parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(2, GroupRows(35005))
+        Grp.DeleteData(113, 35005, 2)
+        Grp.DeleteData(113, 35005, 3)
+    End Sub
+
+    <Fact>
     Public Sub NextKeyIsTheHighestLineOrCaseOrYearPlusOne()
         CaseWithLines(35003, 1, 4)
         ' With year and case given: the next line of the case; a case without lines starts at 1.
