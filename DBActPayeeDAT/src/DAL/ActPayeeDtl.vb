@@ -556,7 +556,10 @@ Public Class ActPayeeDtl
     , Optional ByRef parSqlCn As System.Data.SqlClient.SqlConnection = Nothing _
     , Optional ByRef parSqlTrans As System.Data.SqlClient.SqlTransaction = Nothing _
     ) As System.Data.DataTable
-        Dim parParamsTmp As New DBBaseTool.ParameterCollection
+        Dim parParamsTmp As DBBaseTool.ParameterCollection = parParams
+        If parParamsTmp Is Nothing Then
+            parParamsTmp = New DBBaseTool.ParameterCollection
+        End If
         ' Unlike GetSelectDT, a zero aceYear is not added here, although the SQL always refers to
         ' @paraceYear.
         If parAceYear <> Nothing Then
@@ -575,15 +578,17 @@ Public Class ActPayeeDtl
             Dim ds As System.Data.DataTable = _
             DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand( _
              GetSelectSql(parAceYear, parAceNo, parAcdNo, parSelectTxtTmp, parWhereTxt, parOrderTxt), _
-             parParamsTmp))
+             parParamsTmp, _
+             parSqlCm, parSqlCn, parSqlTrans))
             ds.TableName = TableName
             Return ds
         Catch ex As Exception
             Throw ex
         Finally
-            ' The connection argument is handed to CloseCn when the query ends, even though the
-            ' query is built without it.
-            DBSQLTool.CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then
+                DBSQLTool.CloseCn(parSqlCn)
+            End If
         End Try
     End Function
     ''' <summary>
@@ -685,9 +690,7 @@ Public Class ActPayeeDtl
         Dim parSelectTxtTmp As String
         parSelectTxtTmp = " Select aceYear, aceNo, acdNo"
         Try
-            ' Nothing is passed for the parameter collection, so a parWhereTxt here cannot rely on
-            ' extra parameters.
-            Return GetSelectDT(parAceYear, parAceNo, parAcdNo, parSelectTxtTmp, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAceYear, parAceNo, parAcdNo, parSelectTxtTmp, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
