@@ -267,7 +267,10 @@ Public Class ActPayeeMain
         Return oDT
     End Function
     Public Shared Function GetPrimaryKeyDataDT(Optional ByVal parAceYear As Integer = 0, Optional ByVal parAceNo As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-        Dim tmpParams As New ParameterCollection
+        Dim tmpParams As ParameterCollection = parParams
+        If tmpParams Is Nothing Then
+            tmpParams = New ParameterCollection
+        End If
         If parAceYear <> 0 Then
             tmpParams.Add(TableDBParameter.aceYear(parAceYear))
         End If
@@ -277,14 +280,16 @@ Public Class ActPayeeMain
         Dim tmpSql As String = " Select aceYear, aceNo"
         Try
             Dim tmpSqlCmd As SqlCommand
-            tmpSqlCmd = CreateSqlCommand(GetSelectSql(parAceYear, parAceNo, tmpSql, parWhereTxt, parOrderTxt), tmpParams)
+            tmpSqlCmd = CreateSqlCommand(GetSelectSql(parAceYear, parAceNo, tmpSql, parWhereTxt, parOrderTxt), tmpParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim tmpDT As DataTable = GetDBTable(tmpSqlCmd)
             tmpDT.TableName = TableName
             Return tmpDT
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then
+                CloseCn(parSqlCn)
+            End If
         End Try
     End Function
     Public Shared Function GetPrimaryKeyEmptyDT() As DataTable
@@ -348,7 +353,7 @@ Public Class ActPayeeMain
     Public Shared Function GetSelectDataForDDL(Optional ByVal parAceYear As Integer = 0, Optional ByVal parAceNo As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
         Dim tmpSql As String = " Select aceYear, aceNo"
         Try
-            Return GetSelectDT(parAceYear, parAceNo, tmpSql, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parAceYear, parAceNo, tmpSql, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
