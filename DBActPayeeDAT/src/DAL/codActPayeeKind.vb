@@ -315,21 +315,22 @@ Public Class CodActPayeeKind
     End Function
 
     Public Shared Function GetPrimaryKeyDataDT(Optional ByVal parPekCode As String = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional parWhereTxt As String = Nothing, Optional parOrderTxt As String = Nothing, Optional ByRef parParams As DBBaseTool.ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
-        Dim params As New DBBaseTool.ParameterCollection
+        Dim params As DBBaseTool.ParameterCollection = parParams
+        If (params Is Nothing) Then params = New DBBaseTool.ParameterCollection
         ' Same test as <> Nothing: Nothing and "" both skip the parameter.
         If Not (parPekCode = Nothing) Then params.Add(DB.ActPayee.DAT.DataModule.codActPayeeKind.TableDBParameter.pekCode(parPekCode))
         Dim strSelectTxt As String = " Select pekCode"
 
         Try
             Dim strSQL As String = GetSelectSql(parPekCode, strSelectTxt, parWhereTxt, parOrderTxt)
-            Dim dr As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, Nothing, Nothing, Nothing)
+            Dim dr As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, parSqlCm, parSqlCn, parSqlTrans)
             Dim dt As DataTable = DBSQLTool.GetDBTable(dr)
             dt.TableName = TableName
             Return dt
         Catch ex As Exception
             Throw ex
         Finally
-            DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -351,7 +352,7 @@ Public Class CodActPayeeKind
         Dim params As New DBBaseTool.ParameterCollection
         If parPekCode <> Nothing Then params.Add(DB.ActPayee.DAT.DataModule.codActPayeeKind.TableDBParameter.pekCode(parPekCode))
         ' With a code given, Max covers only that one row, so the result is that code plus one.
-        Dim strSelectTxt As String = " Select Max(pekCode) As pekCode"
+        Dim strSelectTxt As String = " Select Max(Right(Replicate('0', 40) + RTrim(pekCode), 40)) As pekCode"
 
         Try
             Dim strSQL As String = GetSelectSql(parPekCode, strSelectTxt)
@@ -385,7 +386,7 @@ Public Class CodActPayeeKind
         Dim strSelectTxt As String = " Select pekCode, REPLICATE ('　', pekLevel - 1 ) + pekCode + ' ' +pekName "
 
         Try
-            Return GetSelectDT(parPekCode:=parPekCode, parSelectTxt:=strSelectTxt, parWhereTxt:=parWhereTxt, parOrderTxt:=parOrderTxt, parSqlCm:=parSqlCm, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
+            Return GetSelectDT(parPekCode:=parPekCode, parSelectTxt:=strSelectTxt, parWhereTxt:=parWhereTxt, parOrderTxt:=parOrderTxt, parParams:=parParams, parSqlCm:=parSqlCm, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
