@@ -4,7 +4,7 @@ Imports DB.ActPayee.DAT.DAL
 ''' <summary>
 ''' Part 051 (payee batches: header, lines, payee kinds, import from a travel batch, batch numbers,
 ''' approval, editing work tables, payment notices). Batches 51001 to 51099; a year of its own for each
-''' test (151 to 157) where a job reads a whole year; payee kinds 15A, 51A to 51C; cash batches 5101 to 5199.
+''' test (151 to 157) where a job reads a whole year; payee kinds 15A, 51A to 51D, 5109 and 51010; cash batches 5101 to 5199.
 ''' </summary>
 <Collection("Database")>
 Public Class ActPayeeMainTests
@@ -329,5 +329,45 @@ Public Class ActPayeeMainTests
         dt = actPayeeSqlFun.GetActPayeeForEMailDT(155, 51045)
         dt.DefaultView.Sort = "明細號"
         Assert.Equal({"三月加班", "155年3月份加班費五一"}, Column(dt.DefaultView.ToTable(), "出差日期備註"))
+    End Sub
+
+    <Fact>
+    Public Sub KeyReadsKeepTheCallersTransactionAndParameters()
+        Dim no As Func(Of MyDBTools.DBBaseTool.ParameterCollection) = Function() New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter("@parKey", 51060, SqlDbType.Int)}
+        Dim code As Func(Of MyDBTools.DBBaseTool.ParameterCollection) = Function() New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter("@parKey", "51D", SqlDbType.VarChar)}
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            ActPayeeMain.InsertData(153, 51060, parSqlCn:=cn, parSqlTrans:=trans)
+            ActPayeeDtl.InsertData(153, 51060, 1, parSqlCn:=cn, parSqlTrans:=trans)
+            CodActPayeeKind.InsertData("51D", "獎金五一", 1, parSqlCn:=cn, parSqlTrans:=trans)
+            ' The key reads run in the caller's transaction, which stays open for its commit.
+            Assert.Equal(1, ActPayeeMain.GetPrimaryKeyDataDT(153, 51060, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPayeeDtl.GetPrimaryKeyDataDT(153, 51060, 1, parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, CodActPayeeKind.GetPrimaryKeyDataDT("51D", parSqlCn:=cn, parSqlTrans:=trans).Rows.Count)
+            ' The key and list reads take the caller's parameters for its where text; a caller may pass
+            ' the transaction alone.
+            Assert.Equal(1, ActPayeeMain.GetPrimaryKeyDataDT(153, parWhereTxt:=" And aceNo = @parKey", parParams:=no(), parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPayeeDtl.GetPrimaryKeyDataDT(153, parWhereTxt:=" And aceNo = @parKey", parParams:=no(), parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, CodActPayeeKind.GetPrimaryKeyDataDT(parWhereTxt:=" And pekCode = @parKey", parParams:=code(), parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPayeeMain.GetSelectDataForDDL(153, parWhereTxt:=" And aceNo = @parKey", parParams:=no(), parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, ActPayeeDtl.GetSelectDataForDDL(153, parWhereTxt:=" And aceNo = @parKey", parParams:=no(), parSqlTrans:=trans).Rows.Count)
+            Assert.Equal(1, CodActPayeeKind.GetSelectDataForDDL(parWhereTxt:=" And pekCode = @parKey", parParams:=code(), parSqlTrans:=trans).Rows.Count)
+            trans.Commit()
+        End Using
+        Assert.Equal(1, Db.Exec("DELETE FROM actPayeeDtl WHERE aceYear = 153 AND aceNo = 51060"))
+        Assert.Equal(1, Db.Exec("DELETE FROM actPayeeMain WHERE aceYear = 153 AND aceNo = 51060"))
+        Assert.Equal(1, Db.Exec("DELETE FROM codActPayeeKind WHERE pekCode = '51D'"))
+    End Sub
+
+    <Fact>
+    Public Sub TheNextPayeeKindCodeFollowsTheHighestCodeAsANumber()
+        CodActPayeeKind.InsertData("5109", "伙食五一", 1)
+        CodActPayeeKind.InsertData("51010", "交通五一", 1)
+        ' The shorter 5109 is not the highest code; the kinds of letters and digits other tests keep
+        ' are shorter still.
+        Assert.Equal("51011", CodActPayeeKind.GetMaxPKCode())
+        CodActPayeeKind.DeleteData("5109")
+        CodActPayeeKind.DeleteData("51010")
     End Sub
 End Class
