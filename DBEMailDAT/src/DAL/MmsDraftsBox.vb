@@ -458,7 +458,10 @@ Public Class MmsDraftsBox
             Optional ByRef parSqlTrans As SqlTransaction = Nothing _
       ) As DataTable
 
-        Dim pParams As New ParameterCollection
+        Dim pParams As ParameterCollection = parParams
+        If pParams Is Nothing Then
+            pParams = New ParameterCollection
+        End If
         If Not (parDraftsNo = Nothing) Then
             pParams.Add(TableDBParameter.draftsNo(parDraftsNo))
         End If
@@ -474,9 +477,8 @@ Public Class MmsDraftsBox
         Catch ex As Exception
             Throw ex
         Finally
-            ' CloseCn is called on parSqlCn on every exit, including when the caller supplied the
-            ' connection.
-            DBSQLTool.CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -547,7 +549,7 @@ Public Class MmsDraftsBox
         Dim strSql As String = _
  " Select LTrim(draftsNo), mailFrom"
         Try
-            Return GetSelectDT(parDraftsNo, strSql, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parDraftsNo, strSql, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
