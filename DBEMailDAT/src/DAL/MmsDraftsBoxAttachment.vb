@@ -271,9 +271,12 @@ Public Class MmsDraftsBoxAttachment
     End Function
 
     Public Shared Function GetPrimaryKeyDataDT(Optional ByVal parDraftsNo As Integer = 0, Optional parAttNo As Integer = 0, Optional parSelectTxt As String = vbNullString, Optional parWhereTxt As String = vbNullString, Optional parOrderTxt As String = vbNullString, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-        Dim params As New ParameterCollection
+        Dim params As ParameterCollection = parParams
         Dim sSql As String
         Dim dt As DataTable
+        If params Is Nothing Then
+            params = New ParameterCollection
+        End If
 
         If parDraftsNo <> 0 Then
             params.Add(TableDBParameter.draftsNo(parDraftsNo))
@@ -281,8 +284,7 @@ Public Class MmsDraftsBoxAttachment
         If parAttNo <> 0 Then
             params.Add(TableDBParameter.attNo(parAttNo))
         End If
-        ' Only the two key columns are selected here. This method always builds its own parameter
-        ' collection.
+        ' Only the two key columns are selected here.
         sSql = " Select draftsNo, attNo"
         Try
             sSql = GetSelectSql(parDraftsNo, parAttNo, sSql, parWhereTxt, parOrderTxt)
@@ -293,7 +295,7 @@ Public Class MmsDraftsBoxAttachment
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -370,9 +372,7 @@ Public Class MmsDraftsBoxAttachment
         ' gives the value "5:2", shown with attFileName.
         sSelectText = " Select LTrim(draftsNo) + ':' + LTrim(attNo), attFileName"
         Try
-            ' Nothing is passed for the parameters, so GetSelectDT builds a fresh collection for
-            ' the key filters.
-            GetSelectDTForDDL = GetSelectDT(parDraftsNo, parAttNo, sSelectText, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            GetSelectDTForDDL = GetSelectDT(parDraftsNo, parAttNo, sSelectText, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
