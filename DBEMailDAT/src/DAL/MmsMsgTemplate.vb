@@ -309,9 +309,10 @@ Namespace DAL
                                             , Optional ByRef parSqlCm As SqlCommand = Nothing _
                                             , Optional ByRef parSqlCn As SqlConnection = Nothing _
                                             , Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
-            Dim pa_Col As New ParameterCollection
+            Dim pa_Col As ParameterCollection = parParams
             Dim sqlCmd As SqlCommand
 
+            If pa_Col Is Nothing Then pa_Col = New ParameterCollection
             If parMmtNo <> Nothing Then pa_Col.Add(TableDBParameter.mmtNo(parMmtNo))
 
             ' Always overwritten, so the result holds only the mmtNo column whatever the caller
@@ -333,9 +334,8 @@ Namespace DAL
             Catch ex As Exception
                 Throw ex
             Finally
-                ' parSqlCn is handed to CloseCn on every exit, including a connection the caller
-                ' supplied.
-                DBSQLTool.CloseCn(parSqlCn)
+                ' A connection that holds the caller's transaction stays open for the caller.
+                If parSqlTrans Is Nothing Then DBSQLTool.CloseCn(parSqlCn)
             End Try
 
         End Function
@@ -408,7 +408,7 @@ Namespace DAL
             strSQLSelText = " Select LTrim(mmtNo), mmtSubject"
             Try
                 Return GetSelectDT(parMmtNo, strSQLSelText, parWhereTxt, parOrderTxt _
-                                    , Nothing, parSqlCm, parSqlCn, parSqlTrans)
+                                    , parParams, parSqlCm, parSqlCn, parSqlTrans)
             Catch ex As Exception
                 Throw ex
             End Try
