@@ -434,8 +434,10 @@ Optional ByRef parSqlTrans As SqlTransaction = Nothing)
                                      Optional ByRef parSqlCn As SqlConnection = Nothing,
                                      Optional ByRef parSqlTrans As SqlTransaction = Nothing
         ) As DataTable
-        ' A fresh collection is used, so parParams is never read here.
-        Dim params As New ParameterCollection
+        Dim params As ParameterCollection = parParams
+        If params Is Nothing Then
+            params = New ParameterCollection
+        End If
         If parMailYear <> Nothing Then
             params.Add(DataModule.mmsOutBox.TableDBParameter.mailYear(parMailYear))
         End If
@@ -453,9 +455,8 @@ Optional ByRef parSqlTrans As SqlTransaction = Nothing)
         Catch ex As Exception
             Throw ex
         Finally
-            ' The connection is handed to CloseCn on every exit, including a connection the caller
-            ' passed in.
-            CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
 
     End Function
@@ -541,9 +542,8 @@ Optional ByRef parSqlTrans As SqlTransaction = Nothing)
         Dim sqlSQL As String
         sqlSQL = " Select mailYear, mailNo"
         Try
-            ' Nothing replaces the caller's parameter collection, so parWhereTxt here can't refer
-            ' to caller parameters. parSelectTxt is overridden by the key columns.
-            Return GetSelectDT(parMailYear, parMailNo, sqlSQL, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            ' parSelectTxt is overridden by the key columns.
+            Return GetSelectDT(parMailYear, parMailNo, sqlSQL, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
