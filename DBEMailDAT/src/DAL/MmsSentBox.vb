@@ -434,7 +434,8 @@ Public Class MmsSentBox
                                 Optional ByRef parSqlCn As SqlConnection = Nothing,
                                 Optional ByRef parSqlTrans As SqlTransaction = Nothing
                                 ) As DataTable
-        Dim pCol As New ParameterCollection
+        Dim pCol As ParameterCollection = parParams
+        If pCol Is Nothing Then pCol = New ParameterCollection
         If parMailSentNo <> 0 Then
             pCol.Add(TableDBParameter.mailSentNo(parMailSentNo))
 
@@ -455,9 +456,8 @@ Public Class MmsSentBox
         Catch ex As Exception
             Throw ex
         Finally
-            ' CloseCn is called with parSqlCn here even when the caller passed that connection in,
-            ' which GetSelectDT does not do.
-            Call CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then Call CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -542,7 +542,7 @@ Public Class MmsSentBox
             Return GetSelectDT(parMailSentNo,
                         sql,
                         parWhereTxt,
-                        parOrderTxt, Nothing,
+                        parOrderTxt, parParams,
                         parSqlCm,
                         parSqlCn,
                         parSqlTrans)
