@@ -472,7 +472,10 @@ Public Class MmsTrashBox
         Dim I_Params As ParameterCollection
         Dim I_Sql As String
 
-        I_Params = New ParameterCollection
+        I_Params = parParams
+        If I_Params Is Nothing Then
+            I_Params = New ParameterCollection
+        End If
         If parTrashNo <> 0 Then
             I_Params.Add(DataModule.mmsTrashBox.TableDBParameter.trashNo(parTrashNo))
         End If
@@ -486,9 +489,8 @@ Public Class MmsTrashBox
         Catch ex As Exception
             Throw ex
         Finally
-            ' This closes parSqlCn in every case, including a connection the caller passed in and
-            ' still means to use.
-            CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -570,7 +572,7 @@ Public Class MmsTrashBox
         I_Sql = " Select trashNo"
 
         Try
-            I_DT = GetSelectDT(parTrashNo, I_Sql, parWhereTxt, parOrderTxt, Nothing, parSqlCm, parSqlCn, parSqlTrans)
+            I_DT = GetSelectDT(parTrashNo, I_Sql, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
             Return I_DT
 
         Catch ex As Exception
