@@ -319,7 +319,10 @@ mailYear , mailNo , attNo
         Dim sSql As String
         Dim sSQLCm As SqlCommand
         '==================================================
-        sSqlParamS = New ParameterCollection
+        sSqlParamS = parParams
+        If sSqlParamS Is Nothing Then
+            sSqlParamS = New ParameterCollection
+        End If
         If parMailYear <> Nothing Then
             sSqlParamS.Add(TableDBParameter.mailYear(parMailYear))
         End If
@@ -339,8 +342,8 @@ mailYear , mailNo , attNo
         Catch ex As Exception
             Throw ex
         Finally
-            ' parSqlCn is passed to CloseCn on every path, even when the caller supplied it.
-            CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -425,14 +428,14 @@ mailYear , mailNo , attNo
     End Function
 
     ''' <summary>
-    ''' Returns only the key columns. parSelectTxt and parParams are ignored.
+    ''' Returns only the key columns. parSelectTxt is ignored.
     ''' </summary>
     Public Shared Function GetSelectDataForDDL(Optional ByVal parMailYear As Integer = Nothing, Optional ByVal parMailNo As Integer = Nothing, Optional ByVal parAttNo As Integer = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As DataTable
         Dim sSql As String
 
         sSql = " Select mailYear, mailNo, attNo"
         Try
-            Return GetSelectDT(parMailYear, parMailNo, parAttNo, sSql, parWhereTxt, parOrderTxt, parSqlCm:=parSqlCm, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
+            Return GetSelectDT(parMailYear, parMailNo, parAttNo, sSql, parWhereTxt, parOrderTxt, parParams, parSqlCm:=parSqlCm, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
