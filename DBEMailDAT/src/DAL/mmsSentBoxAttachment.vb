@@ -268,12 +268,13 @@ Public Class mmsSentBoxAttachment
 
 #Region "Primary Key"
     ''' <summary>
-    ''' parSelectTxt and parParams are ignored. Only the two key columns are selected.
+    ''' parSelectTxt is ignored. Only the two key columns are selected.
     ''' </summary>
     Public Shared Function GetPrimaryKeyDataDT( _
                         Optional ByVal parMailSentNo As Integer = 0, Optional ByVal parAttNo As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, _
                       Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
-        Dim Params As New ParameterCollection
+        Dim Params As ParameterCollection = parParams
+        If Params Is Nothing Then Params = New ParameterCollection()
         If parMailSentNo <> 0 Then Params.Add(TableDBParameter.mailSentNo(parMailSentNo))
         If parAttNo <> 0 Then Params.Add(TableDBParameter.attNo(parAttNo))
         Dim SqlTxt As String = " Select mailSentNo, attNo"
@@ -285,8 +286,8 @@ Public Class mmsSentBoxAttachment
         Catch ex As Exception
             Throw ex
         Finally
-            ' CloseCn runs on parSqlCn even when the caller supplied that connection.
-            CloseCn(parSqlCn)
+            ' A connection that holds the caller's transaction stays open for the caller.
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
     ''' <summary>
@@ -350,14 +351,14 @@ Public Class mmsSentBoxAttachment
 #End Region
 
     ''' <summary>
-    ''' parSelectTxt and parParams are ignored. Only the key pair is returned, through GetSelectDT.
+    ''' parSelectTxt is ignored. Only the key pair is returned, through GetSelectDT.
     ''' </summary>
     Public Shared Function GetSelectDataForDDL( _
                         Optional ByVal parMailSentNo As Integer = 0, Optional ByVal parAttNo As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, _
                       Optional ByRef parParams As ParameterCollection = Nothing, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As DataTable
         Dim SqlTxt As String = " Select mailSentNo, attNo"
         Try
-            Return GetSelectDT(parMailSentNo, parAttNo, SqlTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return GetSelectDT(parMailSentNo, parAttNo, SqlTxt, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
         Catch ex As Exception
             Throw ex
         End Try
