@@ -362,7 +362,10 @@ Public Class mmsTrashBoxAttachment
                     , Optional ByRef parSqlTrans As SqlTransaction = Nothing _
                 ) As DataTable
         '設定 parameter 的 value
-        Dim pc_and_para As New ParameterCollection
+        Dim pc_and_para As ParameterCollection = parParams
+        If pc_and_para Is Nothing Then
+            pc_and_para = New ParameterCollection
+        End If
         If parTrashNo <> 0 Then
             pc_and_para.Add(TableDBParameter.trashNo(parTrashNo))
         End If
@@ -382,7 +385,7 @@ Public Class mmsTrashBoxAttachment
             Throw ex
         Finally
             '關閉資料庫連線
-            MyDBTools.DBSQLTool.CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then MyDBTools.DBSQLTool.CloseCn(parSqlCn)
         End Try
     End Function
 #End Region
@@ -487,7 +490,7 @@ Public Class mmsTrashBoxAttachment
         Dim strSelect As String = " Select trashNo, attNo"
 
         Try
-            Return mmsTrashBoxAttachment.GetSelectDT(parTrashNo, parAttNo, strSelect, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+            Return mmsTrashBoxAttachment.GetSelectDT(parTrashNo, parAttNo, strSelect, parWhereTxt, parOrderTxt, parParams, parSqlCm, parSqlCn, parSqlTrans)
 
         Catch ex As Exception
             Throw ex
