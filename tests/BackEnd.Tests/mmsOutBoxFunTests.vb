@@ -296,6 +296,62 @@ Public Class mmsOutBoxFunTests
         Assert.Equal(0, mmsMsgTemplateFun.GetSelectDTByMmtAliasName("T36001").Rows.Count)
     End Sub
 
+    ''' <summary>The caller's own parameter for a where text " And column = @parText".</summary>
+    Private Shared Function TextParam() As MyDBTools.DBBaseTool.ParameterCollection
+        Return New MyDBTools.DBBaseTool.ParameterCollection From {MyDBTools.DBSQLTool.GetSqlParameter("@parText", "keys 36013", SqlDbType.NVarChar)}
+    End Function
+
+    <Fact>
+    Public Sub KeyAndListReadsRunInsideTheCallersTransactionWithItsParameters()
+        Const Subject As String = " And mailSubject = @parText", FileName As String = " And attFileName = @parText"
+        ' mmsTrashBoxAttachment.InsertData leaves trashNo out of its column list, so this row is written directly.
+        Db.Exec("Insert Into mmsTrashBoxAttachment (trashNo, attNo, mailYear, mailNo, attFileName) Values (36013, 1, @p0, 36013, 'keys 36013')", Year)
+        ' As a page does in one unit of work: write, read the keys on its transaction with its own where parameter, then commit.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            OutBox.InsertData(Year, 36013, parMailSubject:="keys 36013", parSqlCn:=cn, parSqlTrans:=trans)
+            OutAtt.InsertData(Year, 36013, 1, "keys 36013", ".txt", "x", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.MmsSentBox.InsertData(0, Year, 36013, parMailSubject:="keys 36013", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.MmsTrashBox.InsertData(0, Year, 36013, parMailSubject:="keys 36013", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.MmsDraftsBox.InsertData(0, parMailSubject:="keys 36013", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.MmsMsgTemplate.InsertData(36013, "keys", parMmtAliasName:="keys 36013", parSqlCn:=cn, parSqlTrans:=trans)
+            Dim sentNo As Integer = CInt(DAL.MmsSentBox.GetPrimaryKeyDataDT(parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
+            Dim trashNo As Integer = CInt(DAL.MmsTrashBox.GetPrimaryKeyDataDT(parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
+            Dim draftsNo As Integer = CInt(DAL.MmsDraftsBox.GetPrimaryKeyDataDT(parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))
+            DAL.mmsSentBoxAttachment.InsertData(sentNo, 1, Year, 36013, "keys 36013", parSqlCn:=cn, parSqlTrans:=trans)
+            DAL.MmsDraftsBoxAttachment.InsertData(draftsNo, 1, "keys 36013", ".txt", {120}, parSqlCn:=cn, parSqlTrans:=trans)
+
+            Assert.Equal({36013, 36013, sentNo, trashNo, draftsNo, 36013},
+                         {CInt(OutBox.GetPrimaryKeyDataDT(Year, parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("mailNo")),
+                          CInt(OutBox.GetSelectDataForDDL(Year, parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("mailNo")),
+                          CInt(DAL.MmsSentBox.GetSelectDataForDDL(parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0)),
+                          CInt(DAL.MmsTrashBox.GetSelectDataForDDL(parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0)),
+                          CInt(DAL.MmsDraftsBox.GetSelectDTForDDL(parWhereTxt:=Subject, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0)),
+                          CInt(DAL.MmsMsgTemplate.GetSelectDTForDDL(parWhereTxt:=" And mmtAliasName = @parText", parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows(0)(0))})
+            Assert.Equal({1, 1, 1, 1, 1, 1, 1, 1},
+                         {OutAtt.GetPrimaryKeyDataDT(Year, parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          OutAtt.GetSelectDataForDDL(Year, parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          DAL.mmsSentBoxAttachment.GetPrimaryKeyDataDT(parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          DAL.mmsSentBoxAttachment.GetSelectDataForDDL(parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          DAL.mmsTrashBoxAttachment.GetPrimaryKeyDataDT(parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          DAL.mmsTrashBoxAttachment.GetSelectDataForDDL(parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          DAL.MmsDraftsBoxAttachment.GetPrimaryKeyDataDT(parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count,
+                          DAL.MmsDraftsBoxAttachment.GetSelectDTForDDL(parWhereTxt:=FileName, parParams:=TextParam(), parSqlCn:=cn, parSqlTrans:=trans).Rows.Count})
+            ' Given the transaction alone, the read takes its connection and leaves it open too.
+            Assert.Equal(36013, CInt(DAL.MmsMsgTemplate.GetPrimaryKeyDataDT(parWhereTxt:=" And mmtAliasName = @parText", parParams:=TextParam(), parSqlTrans:=trans).Rows(0)(0)))
+            trans.Commit()
+        End Using
+
+        Assert.Equal(1, OutBox.GetSelectDT(Year, 36013).Rows.Count)
+        For Each table As String In {"mmsOutBoxAttachment", "mmsOutBox", "mmsSentBoxAttachment", "mmsSentBox", "mmsTrashBoxAttachment", "mmsTrashBox"}
+            Db.Exec("Delete From " & table & " Where mailNo = 36013")
+        Next
+        Db.Exec("Delete From MmsDraftsBoxAttachment Where attFileName = 'keys 36013'")
+        Db.Exec("Delete From mmsDraftsBox Where mailSubject = 'keys 36013'")
+        DAL.MmsMsgTemplate.DeleteData(36013)
+    End Sub
+
     <Fact>
     Public Sub SentBoxInsertTakesTheNextOutboxNumber()
         SignIn(115)
