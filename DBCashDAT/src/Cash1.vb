@@ -291,11 +291,11 @@ Public Class CashKind
             myparameters.Add(myparameter)
 
             Dim mySql As String = GetCashKindSql(parCsmKind, parcsCode, parcskUser, parModFlag)
-            Return GetDBTable(CreateSqlCommand(mySql, myparameters))
+            Return GetDBTable(CreateSqlCommand(mySql, myparameters, parSqlCm, parSqlCn, parSqlTrans))
         Catch Ex As Exception
             Throw Ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -331,11 +331,11 @@ Public Class CashKind
             ' value travels as a parameter. A missing or empty user is sent as NULL, and
             ' cupPassUser=NULL is never true, so no rows come back.
             Dim mySql As String = GetCashKindPassSql(Nothing, parModFlag, parCsmKind)
-            Return GetDBTable(CreateSqlCommand(mySql, myparameters))
+            Return GetDBTable(CreateSqlCommand(mySql, myparameters, parSqlCm, parSqlCn, parSqlTrans))
         Catch Ex As Exception
             Throw Ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -379,11 +379,11 @@ Public Class CashKind
             myparameters.Add(myparameter)
 
             Dim mySql As String = GetCashKindSetSql(parCsmKind, parSelectTxt, parWhereTxt, parOrderTxt)
-            Return GetDBTable(CreateSqlCommand(mySql, myparameters))
+            Return GetDBTable(CreateSqlCommand(mySql, myparameters, parSqlCm, parSqlCn, parSqlTrans))
         Catch Ex As Exception
             Throw Ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
@@ -408,11 +408,11 @@ Public Class CashKind
             Dim myparameters As New ParameterCollection '宣告參數集合
 
             Dim mySql As String = GetPersonSql()
-            Return GetDBTable(CreateSqlCommand(mySql, myparameters))
+            Return GetDBTable(CreateSqlCommand(mySql, myparameters, parSqlCm, parSqlCn, parSqlTrans))
         Catch Ex As Exception
             Throw Ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then CloseCn(parSqlCn)
         End Try
     End Function
 
