@@ -1357,11 +1357,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parSqlTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -1403,11 +1405,13 @@ Public Class CtrlSet
                                                           parWhereTxt, _
                                                           parOrderTxt, _
                                                           parcsCode), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parSqlTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -1443,11 +1447,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parSqlTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -1479,11 +1485,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parSqlTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -1525,11 +1533,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parSqlTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -1559,11 +1569,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parSqlTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -1673,12 +1685,14 @@ Public Class CtrlSet
                                                   parSelectTxt, _
                                                   parWhereTxt, _
                                                   parOrderTxt), _
-                                           vPc)))
+                                           vPc, parSqlCm, parSqlCn, parSqlTrans)))
       Return vDw + 1
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
 
   End Function
@@ -2086,12 +2100,14 @@ Public Class CtrlSet
 
 
       Return GetDBTable(CreateSqlCommand( _
-                                      GetSelectCashOrderNoSql(parcsCode, parcnPhase, parcskKind, parcnYear, parcsmNo, parcnOrderNo, parSelectTxt, parWhereTxt, parOrderTxt), vPc))
+                                      GetSelectCashOrderNoSql(parcsCode, parcnPhase, parcskKind, parcnYear, parcsmNo, parcnOrderNo, parSelectTxt, parWhereTxt, parOrderTxt), vPc, parSqlCm, parSqlCn, parSqlTrans))
 
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parSqlTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -2914,11 +2930,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 #End Region
@@ -2956,11 +2974,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 
@@ -2997,11 +3017,13 @@ Public Class CtrlSet
                                                           parSelectTxt, _
                                                           parWhereTxt, _
                                                           parOrderTxt), _
-                                          vPc))
+                                          vPc, parSqlCm, parSqlCn, parTrans))
     Catch ex As Exception
       Throw ex
     Finally
-      CloseCn(parSqlCn)
+      If parTrans Is Nothing Then
+        CloseCn(parSqlCn)
+      End If
     End Try
   End Function
 #End Region
