@@ -296,11 +296,13 @@ Public Class cashPayNameList
 
         Try
             Dim xSql As String = GetCashPayNameListSql(parCsmBatchNo, parCreateSDTime, parCreateEDTime, parPayCode)
-            Return GetDBTable(CreateSqlCommand(xSql, xParameters))
+            Return GetDBTable(CreateSqlCommand(xSql, xParameters, parSqlCm, parSqlCn, parSqlTrans))
         Catch ex As Exception
             Throw ex
         Finally
-            CloseCn(parSqlCn)
+            If parSqlTrans Is Nothing Then
+                CloseCn(parSqlCn)
+            End If
         End Try
     End Function
 End Class
