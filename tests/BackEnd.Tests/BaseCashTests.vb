@@ -106,6 +106,21 @@ Public Class BaseCashTests
     End Sub
 
     <Fact>
+    Public Sub ReadsInTheCallersTransactionLeaveItOpen()
+        Using cn = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal("Y", CtrlSet.InsertCashSortData("S46F", "出納科", parSqlCn:=cn, parSqlTrans:=trans))
+            Assert.Equal("出納科", CtrlSet.GetCashSortDT("S46F", parSqlCn:=cn, parSqlTrans:=trans).Rows(0)("csName"))
+            Assert.Empty(CashKind.GetCashKindDT("0", "S46F", "E46G", parSqlCn:=cn, parSqlTrans:=trans).Rows)
+            Assert.Empty(cashPayNameList.GetCashPayNameListDT(113, "", "", "", "46F", parSqlCn:=cn, parSqlTrans:=trans).Rows)
+            trans.Commit()
+        End Using
+        Assert.Equal("出納科", Db.Value("SELECT csName FROM cashSort WHERE csCode='S46F'"))
+        Assert.Equal("Y", CtrlSet.DeleteCashSortData("S46F"))
+    End Sub
+
+    <Fact>
     Public Sub ThePaymentGroupNumberIsSetAndChangedOnlyFromTheOldNumberGiven()
         AddPay(46002, 1)
         Assert.Equal("Y", BaseCash.UpdateActPayGroupNoData(113, 46002, 113, 1, "G46A"))
