@@ -43,7 +43,7 @@ Partial Public Class ReportFun
             StrSQL = StrSQL & "  WHERE " & actVKeySQL("PV", V)
             StrSQL = StrSQL & ") as acvMoney_Adj_PV" & vbCrLf
             StrSQL = StrSQL & SqlF1
-            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             StrSQL = StrSQL & "  WHERE " & actVKeySQL("PV1", V)
             StrSQL = StrSQL & ") as acvMoney_Adj_PV1" & vbCrLf
 
@@ -87,7 +87,7 @@ Partial Public Class ReportFun
             StrSQL = StrSQL & "  WHERE " & actV1KeySQL("PV", V1)
             StrSQL = StrSQL & " ) as acvMoney_Adj_PV" & vbCrLf
             StrSQL = StrSQL & SqlF1
-            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             StrSQL = StrSQL & "  WHERE " & actV1KeySQL("PV1", V1)
             StrSQL = StrSQL & ") as acvMoney_Adj_PV1" & vbCrLf
         End If
@@ -118,7 +118,7 @@ Partial Public Class ReportFun
             StrSQL = StrSQL & "  WHERE " & actV2KeySQL("PV", V2)
             StrSQL = StrSQL & " ) as acvMoney_Adj_PV" & vbCrLf
             StrSQL = StrSQL & SqlF1
-            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             StrSQL = StrSQL & "  WHERE " & actV2KeySQL("PV1", V2)
             StrSQL = StrSQL & ") as acvMoney_Adj_PV1" & vbCrLf
         End If
@@ -135,14 +135,14 @@ Partial Public Class ReportFun
         Dim SqlF1 As String = ",(SELECT Sum(IsNull(acvMoney,0)+ IsNull(acvAdjustMoney,0)) as acvMoney_Out FROM "
         StrSQL = "SELECT *" & vbCrLf
         StrSQL = StrSQL & SqlF1
-        StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+        StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
         StrSQL = StrSQL & "  WHERE " & actPVKeySQL("PV1", PV)
         StrSQL = StrSQL & ") as acvMoney_Out_PV1" & vbCrLf
         '冲差价
         If SumAdjFlag Then
             SqlF1 = ",(SELECT SUM(acvAdjustMoney) as acvMoney_Adj FROM "
             StrSQL = StrSQL & SqlF1
-            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(PFilterSQL <> "", "P1", ""), P1FilterSQL)
+            StrSQL = StrSQL & actPV1JoinP1SQL(, , "PV1", IIf(P1FilterSQL <> "", "P1", ""), P1FilterSQL)
             StrSQL = StrSQL & "  WHERE " & actPVKeySQL("PV1", PV)
             StrSQL = StrSQL & ") as acvMoney_Adj_PV1" & vbCrLf
         End If
@@ -424,7 +424,9 @@ Partial Public Class ReportFun
             StrSQL &= "AND B.bgtDate<=@EDate " & vbCrLf
         End If
         StrSQL &= "AND (ISNULL(B.bgtPlanCode,'')<>'' OR ISNULL(B.bgtOutlayCode,'')<>'') "
-        If bgtKind Then
+        If bgtKind = Nothing Then
+            ' No budget kind means no restriction.
+        ElseIf Not IsNumeric(bgtKind) OrElse CBool(bgtKind) Then
             StrSQL &= "AND B.bgtKind IN ('" & bgtKind & "') " & vbCrLf
         Else
             StrSQL &= "AND ISNULL(B.bgtKind,'0') NOT IN ('1','2')" & vbCrLf
