@@ -107,9 +107,7 @@ Partial Public Class ReportFun
         If UserRes1Flag = True Then
             isUnion = True
             msSql = msSql & "SELECT ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvPlanCode,PV.acvPlanCode),V2.acvPlanCode),V1.acvPlanCode),V.acvPlanCode) AS acvPlanCode" & vbCrLf
-            ' The first two sources here come from the payment rows. After them only V is
-            ' consulted for the outlay year.
-            msSql = msSql & "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayYear,PV.acvOutlayYear),V.acvOutlayYear),V.acvOutlayYear),V.acvOutlayYear) AS acvOutlayYear" & vbCrLf
+            msSql = msSql & "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayYear,PV.acvOutlayYear),V2.acvOutlayYear),V1.acvOutlayYear),V.acvOutlayYear) AS acvOutlayYear" & vbCrLf
             msSql = msSql & "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayCode,PV.acvOutlayCode),V2.acvOutlayCode),V1.acvOutlayCode),V.acvOutlayCode) AS acvOutlayCode" & vbCrLf
             msSql = msSql & "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvBgtSourceCode,PV.acvBgtSourceCode),V2.acvBgtSourceCode),V1.acvBgtSourceCode),V.acvBgtSourceCode) AS acvBgtSourceCode" & vbCrLf
             msSql = msSql & "      ,ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvAccKind,PV.acvAccKind),V2.acvAccKind),V1.acvAccKind),V.acvAccKind) AS acvAccKind" & vbCrLf
@@ -567,13 +565,11 @@ Partial Public Class ReportFun
                         msSql = msSql & "AND (M.acmDate<=@EDate OR (M.acmDate IS NULL AND  (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate)) " & vbCrLf
                     End If
 
-                    ' In this branch the composed header date must also fall inside the range,
-                    ' even when acmDate is set.
                     If SDate <> Nothing Then
-                        msSql = msSql & "AND (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate " & vbCrLf
+                        msSql = msSql & "AND (M.acmDate IS NOT NULL OR (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))>=@SDate) " & vbCrLf
                     End If
                     If EDate <> Nothing Then
-                        msSql = msSql & "AND  (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate " & vbCrLf
+                        msSql = msSql & "AND (M.acmDate IS NOT NULL OR (LTRIM(M.acmYear+1911)+'/'+RIGHT('0'+LTRIM(M.acmMonth),2)+'/'+RIGHT('0'+LTRIM(IsNull(M.acmDay,1)),2))<=@EDate) " & vbCrLf
                     End If
                 End If
             End If
@@ -917,8 +913,8 @@ Partial Public Class ReportFun
             ' The sub-payments are matched on the full PV key, including pay year, pay number and
             ' sub number.
             msSql = msSql & " ,(SELECT Sum(IsNull(acvMoney,0)+ IsNull(acvAdjustMoney,0)) FROM ActPayVisa1 PV1 " & vbCrLf
-            ' P1 is joined only when a date is given.
-            If SDate <> Nothing OrElse EDate <> Nothing Then
+            ' P1 is joined only when a date or a sub-payment pass state is given.
+            If SDate <> Nothing OrElse EDate <> Nothing OrElse UnitPassFlagP <> Nothing Then
                 msSql = msSql & "  JOIN ActPay1 P1 ON P1.acmYear=PV1.acmYear AND P1.acmNo=IsNull(PV1.acmNoPrv,PV1.acmNo) AND P1.acpPayYear=PV1.acpPayYear AND P1.acpPayNo=PV1.acpPayNo AND P1.acpPayNo1=PV1.acpPayNo1" & vbCrLf
                 If UnitPassFlagP <> Nothing Then
                     msSql = msSql & "AND ISNULL(P1.acpPassFlag,'0')='" & UnitPassFlagP & "' " & vbCrLf
