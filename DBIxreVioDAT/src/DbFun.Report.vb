@@ -217,7 +217,12 @@ Partial Public Class ReportFun
             If c >= Ilen Then Exit For
         Next L
         '測試有無指定分組數
-        If c = 0 Then Return 0 '指定的關鍵組數為0組,傳回0
+        If c = 0 Then '指定的關鍵組數為0組,傳回0
+            Cmd.Dispose()
+            Cmd = Nothing
+            SqlDbHelper.CloseConn(cn)
+            Return 0
+        End If
 
         ReDim vlen2(c - 1)
         For L = 0 To c - 1
@@ -229,15 +234,15 @@ Partial Public Class ReportFun
         ' give 2+1+3 = 6.
         vKey = 0 : For L = 0 To UBound(vlen2) : vKey = vKey + (vlen2(L) - 1) : Next L
 
-        ' Only levels 0 to vKey-1 are probed. With GetParentFlag the range shifts by one, so level
-        ' 0, the item's own codes, is skipped.
-        Var_Low = 0 : Var_High = vKey - 1
+        ' Levels 0 to vKey are probed. With GetParentFlag the range starts at 1, so level 0, the
+        ' item's own codes, is skipped.
+        Var_Low = 0 : Var_High = vKey
         ReDim vItemLen(UBound(vlen2))
 
         '二分逐次比較
 
         Vc = 0 : Var_Sum = 0
-        If GetParentFlag Then Var_Low = Var_Low + 1 : Var_High = Var_High + 1
+        If GetParentFlag Then Var_Low = Var_Low + 1
 
         Do While Var_Low <= Var_High
             If GetParentFlag Then
@@ -309,9 +314,9 @@ Partial Public Class ReportFun
         ' On success the ByRef codes are returned as "year:code" with the year used for the
         ' lookup.
         If acvOutlayYear > 0 Then
-            If base_plnPlanCode <> "" Then base_plnPlanCode = acvOutlayYear & ":" & base_plnPlanCode
-            If base_oulOutlayCode <> "" Then base_oulOutlayCode = acvOutlayYear & ":" & base_oulOutlayCode
-            If base_acvBizCode <> "" Then base_acvBizCode = acvOutlayYear & ":" & base_acvBizCode
+            If base_plnPlanCode <> "" Then base_plnPlanCode = acvOutlayYear & ":" & PlanCode
+            If base_oulOutlayCode <> "" Then base_oulOutlayCode = acvOutlayYear & ":" & OutlayCode
+            If base_acvBizCode <> "" Then base_acvBizCode = acvOutlayYear & ":" & BizCode
         End If
 
         Return Var_Sum
