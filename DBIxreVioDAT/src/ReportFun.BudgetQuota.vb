@@ -204,9 +204,9 @@ Partial Public Class ReportFun
         Next
 
         LowerX = 0
-        ' Without GetParentFlag the all-empty step is never tried. With it, both bounds shift
-        ' by one, so the exact combination is skipped and the all-empty step is included.
-        UpperX = TotalNoValLen - 1
+        ' Steps 0 to TotalNoValLen are tried. With GetParentFlag the search starts at 1, so the
+        ' exact combination is skipped.
+        UpperX = TotalNoValLen
 
         Dim loopNoValArr(UBound(LoopLengthArr)) As Integer
         ReturnVal = 0
@@ -214,7 +214,6 @@ Partial Public Class ReportFun
 
         If GetParentFlag Then
             LowerX += 1
-            UpperX += 1
         End If
 
         ' Binary search over broadening steps: a zero total moves to broader steps, a non-zero
