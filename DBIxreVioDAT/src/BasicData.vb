@@ -755,9 +755,10 @@ Public Class BasicData
                 End If
             Next
             ' A trailing 零 in the upper part becomes 萬. For example, 100000 gives "壹拾萬" and
-            ' then, after the last step, "壹拾萬元".
-            If Right(MB2, 1) = "零" Then MB2 = Left(MB2, Len(MB2) - 1) & "萬"
-            MB4 = False
+            ' then, after the last step, "壹拾萬元". A 零 straight after 億 stays, as the
+            ' ten-thousands part is all zeros, and the last four digits add no second 零.
+            If Right(MB2, 1) = "零" AndAlso Right(MB2, 2) <> "億零" Then MB2 = Left(MB2, Len(MB2) - 1) & "萬"
+            MB4 = (Right(MB2, 2) = "億零")
             For i = thisLen - 4 + 1 To thisLen Step 1
                 If CDbl(Mid(thisChar, i, 1)) = 0 Then
                     If MB4 Then
