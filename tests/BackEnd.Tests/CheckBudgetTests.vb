@@ -50,9 +50,12 @@ Public Class CheckBudgetTests
     End Sub
 
     ''' <summary>"kind:resFlag:money" of the rows of a pay-detail query for one case, deepest stage first.</summary>
-    Private Shared Function Lines(ByVal acmNo As Integer, ByVal sql As String, Optional ByVal wordNum As String = "") As String()
-        Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable("SELECT acvMoney_Kind, acvMoney_ResFlag, acvMoney FROM (" & sql & ") EV WHERE EV.acmNo=" & acmNo,
-                                                          {New SqlParameter("@acmYear", CObj(113)), New SqlParameter("@parAcmWordNum", wordNum)})
+    Private Shared Function Lines(ByVal acmNo As Integer, ByVal sql As String, Optional ByVal wordNum As String = "",
+                                  Optional ByVal sDate As Object = Nothing, Optional ByVal eDate As Object = Nothing) As String()
+        Dim prms As New List(Of SqlParameter) From {New SqlParameter("@acmYear", CObj(113)), New SqlParameter("@parAcmWordNum", wordNum)}
+        If sDate IsNot Nothing Then prms.Add(New SqlParameter("@SDate", SqlDbType.DateTime) With {.Value = sDate})
+        If eDate IsNot Nothing Then prms.Add(New SqlParameter("@EDate", SqlDbType.DateTime) With {.Value = eDate})
+        Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable("SELECT acvMoney_Kind, acvMoney_ResFlag, acvMoney FROM (" & sql & ") EV WHERE EV.acmNo=" & acmNo, prms)
         Dim rows As New List(Of String)
         For Each r As DataRow In dt.Select("", "acvMoney_Kind DESC")
             rows.Add(r(0) & ":" & r(1) & ":" & CDec(r(2)).ToString("0"))
@@ -174,6 +177,49 @@ Public Class CheckBudgetTests
         Assert.Equal({"11:1:300", "1:3:200"}, Lines(44051, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 113, Kind3Res11Flag:=False)))
     End Sub
 
+    <Fact>
+    Public Sub PayDetailRowsOfAnAwardCarryTheAwardsOutlayYear()
+        ' A visa line of outlay year 113 and an award of it, unpaid, booked to outlay year 112.
+        Visa(44201, "K44Y", "Q44PY", "Q44OY", 1000)
+        Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 44201, 0, 1, 3, 20)")
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, 44201, 1, 0, 0, 1, 1, 'Q44PY', 112, 800)")
+        Dim awardYear = Function(sql As String) CInt(ToolsFun.MsDbFun.GetDbTable("SELECT acvOutlayYear FROM (" & sql & ") EV WHERE EV.acmNo=44201 AND EV.acvMoney_Kind=3",
+                                                                                 {New SqlParameter("@acmYear", CObj(113))}).Rows(0)(0))
+
+        Assert.Equal({112, 112, 112}, {awardYear(CheckBudget.GetPayDetailSQL(, , 113)), awardYear(CheckBudget.GetPayDetailSQLV2(, , 113)), awardYear(ReportFun._GetPayDetailSQL(Nothing, Nothing, 0, 113))})
+    End Sub
+
+    <Fact>
+    Public Sub InlinePayDetailFiltersTheLeftOversAsItFiltersTheirRows()
+        ' A case dated 113/3/5 though booked in month 7, paid 300 on 113/4/10.
+        Visa(44211, "K44Z", "Q44PZ", "Q44OZ", 1000)
+        Db.Exec("UPDATE actMain SET acmDate='2024-03-05', acmMonth=7 WHERE acmYear=113 AND acmNo=44211")
+        Pay(44211, 1, "Q44PZ", "Q44OZ", 300)
+        ' Within March and April by its date, the case keeps what its payment left of it.
+        Assert.Equal({"11:1:300", "1:11:700"}, Lines(44211, ReportFun._GetPayDetailSQL("113/04/30", "113/03/01", 0, 113), sDate:=#3/1/2024#, eDate:=#4/30/2024#))
+
+        ' A transfer of 100 that is not passed: with passed transfers only, the payment keeps all of its 300.
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayMonth, acpPayDay, acpPassFlag) VALUES (113, 44211, 113, 1, 1, 5, 20, '0')")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvPlanCode, acvMoney) " &
+                "VALUES (113, 44211, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 'Q44PZ', 100)")
+        Assert.Equal({"11:1:300", "1:11:700"}, Lines(44211, ReportFun._GetPayDetailSQL(Nothing, Nothing, 0, 113, PassMode:="7")))
+    End Sub
+
+    <Fact>
+    Public Sub FilteringOnThePaymentsStateKeepsItsTransfersWithoutTheirOwnFilter()
+        ' A passed payment of 300 and a transfer of 100 from it whose own record is not written.
+        Visa(44221, "K44W", "Q44PW", "Q44OW", 1000)
+        Pay(44221, 1, "Q44PW", "Q44OW", 300)
+        Db.Exec("UPDATE actPay SET acpPassFlag='1' WHERE acmYear=113 AND acmNo=44221")
+        Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1, acvPlanCode, acvMoney) " &
+                "VALUES (113, 44221, 113, 1, 1, 0, 0, 0, 0, 1, 1, 1, 'Q44PW', 100)")
+
+        ' Asking for passed payments only changes nothing for a passed one.
+        Assert.Equal(Lines(44221, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 113)), Lines(44221, ReportFun.GetPayDetailSQL(Nothing, Nothing, 0, 113, PassMode:="6")))
+        ' A budget-line join with no budget kind leaves the kind open.
+        Assert.DoesNotContain("bgtKind", ReportFun.GetBgtDtlBaseSQL())
+    End Sub
+
     ' ---------- 4. temp / cache tables ----------
 
     <Fact>
@@ -265,6 +311,18 @@ Public Class CheckBudgetTests
         Assert.Equal({"113:Q44LA", "113:Q44L"}, {plan, planV1})
         Assert.Equal({7000.0, 1000.0, 6000.0}, {parentVal, childVal, leftOver})
         Assert.Equal(1, childCnt)
+        ' The code as the lookup hands it back, year and all, keeps one year.
+        Assert.Equal(7000.0, ReportFun.GetHaveBgtVal("113/12/31", Nothing, -1, -1, 113, "K44L", 0, Nothing, Nothing, Nothing, Nothing, Nothing, plan))
+        Assert.Equal("113:Q44LA", plan)
+    End Sub
+
+    <Fact>
+    Public Sub LookupsWithoutCodesFindTheBudgetOfTheYear()
+        ' Year 144 holds this line alone.
+        Db.Exec("INSERT INTO bgtBudget (bgtYear, bgtNo, bgtIndepFlag, bgtMoney) VALUES (144, 44231, '0', 900)")
+
+        Assert.Equal(900.0, ReportFun.GetHaveBgtVal(Nothing, Nothing, -1, -1, 144))
+        Assert.Equal(900.0, ReportFun.GetHaveBgtValV1(Nothing, Nothing, -1, -1, 144))
     End Sub
 
     <Fact>
@@ -387,6 +445,7 @@ Public Class CheckBudgetTests
     Public Sub UtilitiesWriteAmountsInWordsNameADepartmentAndClearAReportLine()
         Assert.Equal("壹拾貳萬參仟肆佰伍拾陸元", BasicData.CChtNum(123456))
         Assert.Equal("壹拾萬元", BasicData.CChtNum(100000))
+        Assert.Equal("壹億元", BasicData.CChtNum(100000000))
         Assert.Equal("三百○五", BasicData.NumberToBigNum("305"))
 
         Db.Exec("INSERT INTO RptDtl08 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayNo1, acvSubNo1) VALUES " &
