@@ -251,15 +251,15 @@ Public Class BaseSQL
         Return v_Str
     End Function
     Public Shared Function GetAllActPayNoPrvDT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer _
-                                                , Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parSqlCn As SqlConnection = Nothing) As DataTable
+                                                , Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing) As DataTable
         Dim v_Str As String
         v_Str = GetAllActPayNoPrvSQL(parAcmYear, parAcmNo, parAcmNo1)
-        Return GetDBTable(v_Str)
+        Return GetDBTable(v_Str, Nothing, parSqlCn, parSqlTrans)
     End Function
     Public Shared Function GetNewAcpPayNoPrv(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer _
-                                                , Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parSqlCn As SqlConnection = Nothing) As Integer
+                                                , Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing) As Integer
         Dim v_Int As Integer
-        v_Int = Val(GetDBVal(GetAllActPayNoPrvSQL(parAcmYear, parAcmNo, parAcmNo1)) & "")
+        v_Int = Val(GetDBVal(GetAllActPayNoPrvSQL(parAcmYear, parAcmNo, parAcmNo1), Nothing, parSqlCn, parSqlTrans) & "")
         Return v_Int + 1
     End Function
 
@@ -446,13 +446,13 @@ Public Class BaseSQL
             & "   Where IsNull(IsNull(P1.acpPayNoPrv, P.acpPayNoPrv),0) >0" _
             & " And P.acmYear=" & parAcmYear & " And P.acmNo=" & parAcmNo & vbCrLf
         If parAcpPayYear > 0 Then
-            v_Str += " And acpPayYear = " & parAcpPayYear & vbCrLf
+            v_Str += " And P.acpPayYear = " & parAcpPayYear & vbCrLf
         End If
         If parAcpPayNoPrv > 0 Then
-            v_Str += " And IsNull(PV1.acpPayNoPrv, PV.acpPayNoPrv) = " & parAcpPayNoPrv & vbCrLf
+            v_Str += " And IsNull(P1.acpPayNoPrv, P.acpPayNoPrv) = " & parAcpPayNoPrv & vbCrLf
         End If
         If parAcmNo1 > 0 Then
-            v_Str += " And IsNull(PV1.acmNo1, PV.acmNo1)=" & parAcmNo1
+            v_Str += " And IsNull(P1.acmNo1, P.acmNo1)=" & parAcmNo1
         End If
 
         Return v_Str
@@ -622,7 +622,7 @@ Public Class BaseSQL
         End If
         v_Str += " ) DS " & vbCrLf _
             & "   Left Join actMain M   " & vbCrLf _
-            & "   On M.acmYear= DS.acmYear And M.acmNo=DS.acmNoPrv " & vbCrLf _
+            & "   On M.acmYear= DS.acmYear And M.acmNo=IsNull(DS.acmNoPrv, DS.acmNo) " & vbCrLf _
             & "  Left Join codAccKindName K On IsNull(DS.acvAccKind, '') = K.accKind " & vbCrLf _
             & "  Left Join codBgtOrigin BO On   IsNull(DS.acvBgtSourceCode, '') = BO.orgCode  " & vbCrLf _
             & "  Left Join codPlanCode PN On   IsNull( DS.acvPlanCode,'') = PN.plnPlanCode   And IsNull(DS.acvOutlayYear,'') = PN.codCodeVer   " & vbCrLf _
