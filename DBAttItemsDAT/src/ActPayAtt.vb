@@ -19,7 +19,7 @@ Public Class ActPayAtt
                                      Optional ByVal parOldAcmNo As Integer = Nothing, _
                                      Optional ByVal parOldAcpPayYear As Integer = Nothing, _
                                      Optional ByVal parOldAcpPayNo As Integer = Nothing, _
-                                     Optional ByVal parOldAcpPayNo1 As Integer = Nothing, _
+                                     Optional ByVal parOldAcpPayNo1 As Integer = -1, _
                                      Optional ByVal parOldAtkCode As String = Nothing, _
                                      Optional ByVal parOldAttNo As Integer = Nothing, _
                                      Optional ByRef parSqlCm As SqlCommand = Nothing, _
@@ -55,7 +55,7 @@ Public Class ActPayAtt
       myPmt.Value = IIf(parAcpPayNo > Nothing, parAcpPayNo, SqlTypes.SqlInt16.Null)
       mySqlPmtCollection.Add(myPmt)
       myPmt = New SqlParameter("@parOldAcpPayNo1", SqlDbType.SmallInt, 0)
-      myPmt.Value = IIf(parOldAcpPayNo1 > -1, parOldAcpPayNo1, IIf(parAcpPayNo1 > Nothing, parAcpPayNo1, SqlTypes.SqlInt16.Null))
+      myPmt.Value = IIf(parOldAcpPayNo1 > -1, parOldAcpPayNo1, IIf(parAcpPayNo1 > -1, parAcpPayNo1, SqlTypes.SqlInt16.Null))
       mySqlPmtCollection.Add(myPmt)
       myPmt = New SqlParameter("@parAcpPayNo1", SqlDbType.SmallInt, 0)
       myPmt.Value = IIf(parAcpPayNo1 > -1, parAcpPayNo1, SqlTypes.SqlInt16.Null)
