@@ -91,7 +91,7 @@ Public Class MixBatchFun
         Dim vMaxNum As String
 
         vSql = "SELECT MAX(CAST(mixWordNum As int)) From vw_MixBatchNum A WHERE mixYear=" & parMixYear
-        vMaxNum = DBSQLTool.GetDBVal(vSql) & ""
+        vMaxNum = DBSQLTool.GetDBVal(vSql, , Conn, Transaction) & ""
         If vMaxNum = "" Then
             If parWithYearFlag Then
                 vMaxNum = CStr(parMixYear) & "000"
