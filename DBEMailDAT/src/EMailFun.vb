@@ -28,9 +28,9 @@ Public Class EMailFun
                 .MailSubjectEncoding = MailFun.GetEMailContentEncoding(parDataRow(mmsOutBox.TableColName.mailSubjectEncoding))
 
                 .MailReadNotification = MyTools.BooleanTool.StringToBoolean(parDataRow(mmsOutBox.TableColName.mailReadNotification))
-                ' CInt of a Boolean gives -1 for True and 0 for False, so a set flag reaches the
-                ' helper as -1.
-                .MailDeliveryNotification = CInt(MyTools.BooleanTool.StringToBoolean(parDataRow(mmsOutBox.TableColName.mailDeliveryNotification)))
+                ' Val reads the leading digits, so "2" gives 2, while empty, DBNull or non-numeric
+                ' text gives 0.
+                .MailDeliveryNotification = CInt(Val(parDataRow(mmsOutBox.TableColName.mailDeliveryNotification).ToString & ""))
                 .MailPriority = MailFun.GetEMailPriority(parDataRow(mmsOutBox.TableColName.mailPriority))
 
                 .MailAttachment = MailFun.GetEMailAttachments(parDataRow, False)
