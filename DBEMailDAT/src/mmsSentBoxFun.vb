@@ -92,9 +92,9 @@ Public Class mmsSentBoxFun
             .Append("       , mailModifyUser, mailModifyDTime, mailAppointmentDTime " & vbCrLf)
             .Append("   From mmsSentBox " & vbCrLf)
             ' mailSentNo is not in the column list, so the new row gets a fresh identity, which
-            ' the trailing IDENT_CURRENT reads back.
+            ' the trailing SCOPE_IDENTITY reads back.
             .Append("   Where 1=1 And mailSentNo = @parMailSentNo" & vbCrLf)
-            .Append("   ; Select IDENT_CURRENT('MmsSentBox')  " & vbCrLf)
+            .Append("   ; Select SCOPE_IDENTITY()  " & vbCrLf)
         End With
         '----------------------------------------------------------------------------------
         '取得欲新增之單筆資料資料
@@ -163,7 +163,7 @@ Public Class mmsSentBoxFun
             .Append("       , mailModifyUser, mailModifyDTime, mailAppointmentDTime " & vbCrLf)
             .Append("   From mmsSentBox " & vbCrLf)
             .Append("   Where 1=1 And mailSentNo = @parMailSentNo" & vbCrLf)
-            .Append("   ; Select IDENT_CURRENT('MmsSentBox')  " & vbCrLf)
+            .Append("   ; Select SCOPE_IDENTITY()  " & vbCrLf)
         End With
         '----------------------------------------------------------------------------------
         '取得欲新增之單筆資料資料
@@ -208,7 +208,15 @@ Public Class mmsSentBoxFun
         ' True when this call had to open the connection and transaction itself. Only then does it
         ' commit, roll back and close them.
         Dim blnNewTrans As Boolean = MyDBTools.DBSQLTool.CheckConnection(parSqlCn, parSqlTrans)
-        Dim dtSent As DataTable = DB.EMail.DAT.DAL.MmsSentBox.GetSelectDT(parMailSentNo, , , , , , parSqlCn, parSqlTrans)
+        Dim dtSent As DataTable = Nothing
+        Try
+            dtSent = DB.EMail.DAT.DAL.MmsSentBox.GetSelectDT(parMailSentNo, , , , , , parSqlCn, parSqlTrans)
+        Catch
+            If blnNewTrans = True Then
+                MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlTrans)
+            End If
+            Throw
+        End Try
 
         ' This check runs before the Try, so the connection is closed here by hand and the
         ' exception reaches the caller.
@@ -219,7 +227,15 @@ Public Class mmsSentBoxFun
             Throw New Exception("找不到指定郵件資料，請確認寄件備份系統號。")
         End If
 
-        Dim dtAttachment As DataTable = DB.EMail.DAT.DAL.mmsSentBoxAttachment.GetSelectDT(parMailSentNo, , , , , , , parSqlCn, parSqlTrans)
+        Dim dtAttachment As DataTable = Nothing
+        Try
+            dtAttachment = DB.EMail.DAT.DAL.mmsSentBoxAttachment.GetSelectDT(parMailSentNo, , , , , , , parSqlCn, parSqlTrans)
+        Catch
+            If blnNewTrans = True Then
+                MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlTrans)
+            End If
+            Throw
+        End Try
         Dim objMail As System.Net.Mail.MailMessage = Nothing
         Dim objSMTP As System.Net.Mail.SmtpClient
         Try
@@ -240,6 +256,8 @@ Public Class mmsSentBoxFun
         Catch ex As Exception
             If blnNewTrans = True Then
                 parSqlTrans.Rollback()
+            Else
+                Throw
             End If
             MyWebTools.WebMsgBox.Show(ex.Message)
         Finally
