@@ -290,10 +290,18 @@ Public Class ActMainAssDepData
                     pPara = New SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
                     pPara.Value = parAcmYear
                     param.Add(pPara)
+                Else
+                    pPara = New SqlParameter("@parAcmYear", SqlDbType.SmallInt, 0)
+                    pPara.Value = System.Data.SqlTypes.SqlInt16.Null
+                    param.Add(pPara)
                 End If
                 If (parAcmNo > 0) Then
                     pPara = New SqlParameter("@parAcmNo", SqlDbType.Int, 0)
                     pPara.Value = parAcmNo
+                    param.Add(pPara)
+                Else
+                    pPara = New SqlParameter("@parAcmNo", SqlDbType.Int, 0)
+                    pPara.Value = System.Data.SqlTypes.SqlInt32.Null
                     param.Add(pPara)
                 End If
                 If (parAssNo > 0) Then
