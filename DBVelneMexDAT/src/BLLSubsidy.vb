@@ -7,9 +7,11 @@ Public Class BLLSubsidy
     Dim objCn As SqlConnection
     Dim objTrans As SqlTransaction
     Dim objCm As SqlCommand
+    Dim objOwnCn As Boolean
 
     Sub New()
         objCn = NewConn()
+        objOwnCn = True
     End Sub
     Sub New(ByVal parCn As SqlConnection, Optional ByVal parTrans As SqlTransaction = Nothing, Optional ByVal parCm As SqlCommand = Nothing)
         objCn = parCn
@@ -44,7 +46,7 @@ Public Class BLLSubsidy
         Catch ex As System.Exception
             Throw ex
         Finally
-            CloseConn(objCn)
+            If objOwnCn Then CloseConn(objCn)
         End Try
     End Function
 
