@@ -158,6 +158,8 @@ Public Class AutoBidAdjToBgt
             ' All statements run as one batch on the caller's connection and transaction. The
             ' staging table is a local temp table, so it is visible only on that same connection.
             GetDbExec(lastSQL, Nothing, parSqlCn, parSqlTrans, -1)
+        Else
+            GetDbExec(" Drop Table " & BudgetTable, Nothing, parSqlCn, parSqlTrans, -1)
         End If
     End Sub
 
