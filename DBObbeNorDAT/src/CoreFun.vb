@@ -76,7 +76,7 @@ Public Class CoreFun
                     "      ,   ( " & vbCrLf & _
                     "           Select Max(acpUnitPassFlag) " & vbCrLf & _
                     "              From (" & vbCrLf & _
-                    "                      Select Max(IsNull(acpPassFlag,'0')) As acpUnitPassFlag From actPay PD  " & vbCrLf & _
+                    "                      Select Max(IsNull(acpUnitPassFlag,'0')) As acpUnitPassFlag From actPay PD  " & vbCrLf & _
                     "                          Where PD.acmYear=IsNull(M1.acmYear, M.acmYear) And PD.acmNo=IsNull(M1.acmNo, M.acmNo) " & vbCrLf & _
                     "                              And IsNull(PD.acmNo1,0)=IsNull(M1.acmNo1,0)  " & vbCrLf & _
                     "                              And IsNull(PD.acpPayNoPrv,0)>0  And IsNull(PD.acpAutoPrePayFlag, '0')='0' " & vbCrLf & _
