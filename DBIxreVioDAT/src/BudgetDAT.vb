@@ -108,7 +108,7 @@ Public Class BudgetDAT
             End If
         End If
         If parBudgetNo <> Nothing Then
-            paramText = " and  A.bgtNo ='" & Replace(parBudgetNo, "'", "''") & "'  "
+            paramText &= " and  A.bgtNo ='" & Replace(parBudgetNo, "'", "''") & "'  "
         End If
         If parYear <> Nothing Then
             paramText &= " and A.bgtYear =" & Val(parYear) & "  "
@@ -146,7 +146,9 @@ Public Class BudgetDAT
         Dim AccKind As String = parAccKind
         Dim lboPlan As String
 
-        lboPlan = DB.IxreVio.DAT.BudgetDAT.GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource)
+        If parPlanCode <> Nothing Then
+            lboPlan = DB.IxreVio.DAT.BudgetDAT.GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource)
+        End If
 
         ReportFun.GetHaveBgtVal(Nothing, Nothing, -1, -1, parAcmYear, Nothing, parOulYear, parBgtSource, parAccKind, _
                                 parBgtDepCode, parWorkDepCode, parBizCode, parPlanCode, parOulCode, False, Nothing)
@@ -202,6 +204,8 @@ Public Class BudgetDAT
                 Else
                     reSult = "OK"
                 End If
+            Else
+                reSult = "OK"
             End If
         End If
 
@@ -280,6 +284,7 @@ Public Class BudgetDAT
             '沒有超出計算
 
             If Val(DT.Rows(0)("累計分配數") & "") > 0 Then
+                reSult = "OK"
             Else
                 If parCheckMonth = True Then
                     If BudgetDAT.CheckBgtMonth(parAcmYear, Nothing, parPlanCode, parOulYear, parOulCode, parBizCode, parBgtSource, parAccKind, parBgtDepCode, parWorkDepCode) > 0 Then
