@@ -270,8 +270,7 @@ Partial Public Class ReportFun
                 GetCmd.Dispose()
                 GetCmd = Nothing
                 CloseConn(CurConn)
-                GetHaveBgtValV1 = 0
-                Exit Function
+                Throw
             End Try
 
             If ResultVal = 0 Then
@@ -487,11 +486,11 @@ Partial Public Class ReportFun
 
 
         Try
-            ' The query runs only when this method created Params. Build-only calls and errors
-            ' both return 0.
-            If Params_Init_As_New Then Return CDbl(GetDbVal(SQL, Params, Nothing, Nothing, -1))
+            ' The query runs only when this method created Params. Build-only calls return 0
+            ' and errors are passed on.
+            If Params_Init_As_New Then Return CDbl(GetDef(GetDbVal(SQL, Params, Nothing, Nothing, -1), 0))
         Catch ex As Exception
-
+            Throw
         End Try
         Return 0
     End Function
