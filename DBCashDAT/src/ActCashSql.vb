@@ -52,8 +52,8 @@ Public Class ActCashSql
         If parJoinCash1 = "1" Then
             strSqlText &= " ,ISNULL(C1.csmPassFlag,'0') AS csmPassFlag,ISNULL(C1.csmRejectCause,'0') AS csmRejectCause,ISNULL(C1.csmReturnFlag,'0') AS csmReturnFlag " & vbNewLine
             strSqlText &= " ,C1.csmNo AS csmNo1 " & vbNewLine
-            strSqlText &= " ,M.acmWordNum AS acmWordNum1 " & vbNewLine
         End If
+        strSqlText &= " ,M.acmWordNum AS acmWordNum1 " & vbNewLine
         ' in other place will check if the ocvsobno is reject or return. So, if there is one other record in cashDtl1, then it is reject->return.
         strSqlText &= "        , (SELECT COUNT(csmNo) FROM cashDtl1 WHERE PV.acmYear = acmYear AND PV.acmNo = acmNo " & vbNewLine _
                    & "                                                   AND PV.acvNo = acvNo " & vbNewLine _
@@ -106,8 +106,8 @@ Public Class ActCashSql
                     & "          ON PV.acmYear = PV1.acmYear AND  PV.acmNo =IsNull(PV1.acmNoPrv, PV1.acmNo) " & vbNewLine _
                     & "                              AND PV.acpPayYear = PV1.acpPayYear AND  PV.acpPayNo = PV1.acpPayNo " & vbNewLine _
                     & "                              AND PV.acvNo=PV1.acvNo AND PV.acmNo1=PV1.acmNo1 " & vbNewLine _
-                    & "                              AND PV.acvNo1=PV.acvNo1 AND PV.acmNo2=PV.acmNo2 " & vbNewLine _
-                    & "                              AND PV.acvNo2=PV.acvNo2 AND PV.acvSubNo=PV1.acvSubNo " & vbNewLine _
+                    & "                              AND PV.acvNo1=PV1.acvNo1 AND PV.acmNo2=PV1.acmNo2 " & vbNewLine _
+                    & "                              AND PV.acvNo2=PV1.acvNo2 AND PV.acvSubNo=PV1.acvSubNo " & vbNewLine _
                     & "                              --AND P." & SqlCommentText(parUnitFilter) & " IN (" & SqlCommentText(parUnitNo) & ") " & vbNewLine _
                     & "                              Join  actMain M ON PV.acmYear = M.acmYear AND IsNull(PV.acmNoPrv, PV.acmNo) = M.acmNo  --AND  ISNULL(M.acmProdVisaKind, '0') = '1'  " & vbNewLine _
                     & "                              LEFT JOIN actMain1 M1 ON PV.acmYear = M1.acmYear AND IsNull(PV.acmNoPrv, PV.acmNo) = M1.acmNo AND PV.acmNo1=M1.acmNo1 " & vbNewLine _
@@ -381,7 +381,7 @@ Public Class ActCashSql
             strSqlText &= " And M.csmNo=" & parCsmNo
         End If
         If parDate <> Nothing Then
-            strSqlText &= " And ( csmSDate >= '" & Replace(parDate, "'", "''") & "'  And   csmEDate <= '" & Replace(parDate, "'", "''") & "' ) "
+            strSqlText &= " And ( csmSDate <= '" & Replace(parDate, "'", "''") & "'  And   csmEDate >= '" & Replace(parDate, "'", "''") & "' ) "
         End If
 
         If parCsmMonth <> Nothing Then
@@ -543,7 +543,7 @@ Public Class ActCashSql
             strSqlText &= "FROM cashMain CM INNER JOIN cashDtl C ON CM.csmYear=C.csmYear AND CM.csmNo=C.csmNo " & vbNewLine _
                         & "                  LEFT JOIN (cashMain1 CM1 INNER JOIN cashDtl1 C1 ON CM1.csmYear=C1.csmYear AND CM1.csmNo=C1.csmNo) " & vbNewLine _
                         & "                        ON  " & vbNewLine _
-                        & "                           C.acmNo=C1.acmNo AND C.acvNo=C1.acvNo AND C.acmNo1=C1.acmNo1 " & vbNewLine _
+                        & "                           C.acmYear=C1.acmYear AND C.acmNo=C1.acmNo AND C.acvNo=C1.acvNo AND C.acmNo1=C1.acmNo1 " & vbNewLine _
                         & "                       AND C.acvNo1=C1.acvNo1 AND C.acmNo2=C1.acmNo2 AND C.acvNo2=C1.acvNo2 " & vbNewLine _
                         & "                       AND C.acpPayYear=C1.acpPayYear AND C.acpPayNo=C1.acpPayNo AND C.acvSubNo=C1.acvSubNo " & vbNewLine _
                         & "                       AND ISNULL(C.acpPayNo1,0)=ISNULL(C1.acpPayNo1,0) " & vbNewLine _
@@ -633,14 +633,14 @@ Public Class ActCashSql
                 strSqlText &= " ) "
                 If parDetailPass = False Then
                     If parIsCash = "1" Then
-                        strSqlText &= "  Or  ( C.csmYear=" & parAcmYear & " And C1.csmNo Is Null)  ) "
+                        strSqlText &= "  Or  ( C.csmYear=" & parAcmYear & " And C1.csmNo Is Null) "
                         strSqlText &= "OR (SELECT TOP 1 CASE WHEN ISNULL(m1.csmPassFlag,'0')='1' and ISNULL(d1.csmReturnFlag,'0')='0' THEN 0 ELSE 1 END " & vbNewLine _
                                     & " FROM cashMain1 m1 inner join cashDtl1 d1 on m1.csmYear=d1.csmYear and m1.csmNo=d1.csmNo " & vbNewLine _
                                     & " WHERE d1.acmYear=C1.acmYear and d1.acmNo=C1.acmNo and d1.acvNo=C1.acvNo and d1.acmNo1=C1.acmNo1 " & vbNewLine _
                                     & "   and d1.acvNo1=C1.acvNo1 and d1.acmNo2=C1.acmNo2 and d1.acvNo2=C1.acvNo2 " & vbNewLine _
                                     & "   and d1.acpPayYear=C1.acpPayYear and d1.acpPayNo=C1.acpPayNo " & vbNewLine _
                                     & "   and d1.acvSubNo=C1.acvSubNo and d1.acpPayNo1=C1.acpPayNo1 " & vbNewLine _
-                                    & "   and d1.acvSubNo1=C1.acvSubNo1 order by d1.csmYear,d1.csmNo desc)=0 " & vbNewLine
+                                    & "   and d1.acvSubNo1=C1.acvSubNo1 order by d1.csmYear,d1.csmNo desc)=0 ) " & vbNewLine
                     ElseIf tmpCreateUser = "1" Then
                         strSqlText &= "  Or  ( C1.csmYear=" & parAcmYear & " And C1.csmNo Is Null)  ) "
                     Else
@@ -794,7 +794,7 @@ Public Class ActCashSql
             strSqlText &= " AND ISNULL(O.csCode,(SELECT csCode FROM cashOrderNo WHERE cnPhase='1' AND cskKind='0' AND csmNo=CM1.csmNo AND cnYear=CM1.csmYear)) IN (" & SqlLiteralList(parCsCode) & ") " & vbNewLine
         End If
         If parCreateUser <> Nothing Then
-            strSqlText &= " AND (CreateUser='" & Replace(parCreateUser, "'", "''") & "' OR CreateUser='" & Replace(parCreateUser, "'", "''") & "') "
+            strSqlText &= " AND (CI.CreateUser='" & Replace(parCreateUser, "'", "''") & "' OR CM1.CreateUser='" & Replace(parCreateUser, "'", "''") & "') "
         End If
         Select Case parStatus
             Case "1"
