@@ -13,7 +13,7 @@ Public Class BaseFun
         Dim sql As String = "SELECT MAX(CAST(csmBatchNo As int))" & _
         " From " & parTableName & " A WHERE  csmYear=" & parCsmYear
         Dim strTmp As String = sql
-        Dim returnStr As String = ToolsFun.MsDbFun.GetDbVal(strTmp) & ""
+        Dim returnStr As String = ToolsFun.MsDbFun.GetDbVal(strTmp, , Conn, Transaction) & ""
         If returnStr = "" Then
             If parWithYearFlag Then
                 returnStr = parCsmYear & "000"
@@ -119,7 +119,7 @@ Public Class BaseFun
                 .Clear()
                 .Add(New SqlParameter("@parCsmPassFlag", parCsmPassFlag & ""))
                 .Add(New SqlParameter("@parcsmPassDTime", DateTime.Now))
-                .Add(New SqlParameter("@parcsmPassUser", parCsmPassUser))
+                .Add(New SqlParameter("@parcsmPassUser", IIf(parCsmPassUser Is Nothing, DBNull.Value, parCsmPassUser)))
                 .Add(New SqlParameter("@parcsmPassDate", IIf(parCsmPassDate <> Nothing, parCsmPassDate, DBNull.Value)))
                 .Add(New SqlParameter("@parcsmPassMemo", IIf(parCsmPassMemo <> Nothing, parCsmPassMemo, DBNull.Value)))
 
@@ -178,7 +178,7 @@ Public Class BaseFun
                 .Clear()
                 .Add(New SqlParameter("@parCsmUnitPassFlag", parCsmUnitPassFlag & ""))
                 .Add(New SqlParameter("@parcsmUnitPassDTime", DateTime.Now))
-                .Add(New SqlParameter("@parcsmUnitPassUser", parCsmUnitPassUser))
+                .Add(New SqlParameter("@parcsmUnitPassUser", IIf(parCsmUnitPassUser Is Nothing, DBNull.Value, parCsmUnitPassUser)))
                 .Add(New SqlParameter("@parcsmUnitPassDate", IIf(parCsmUnitPassDate <> Nothing, parCsmUnitPassDate, DBNull.Value)))
                 .Add(New SqlParameter("@parcsmUnitPassMemo", IIf(parCsmUnitPassMemo <> Nothing, parCsmUnitPassMemo, DBNull.Value)))
 
