@@ -90,6 +90,7 @@ Public Class CtrlSet
     vSqlTxt += "  Where 1=1 " & vbCrLf
     vSqlTxt += "                And csCode = @parcsCode " & vbCrLf
     vSqlTxt += "                And csuKind = @parcsuKind " & vbCrLf
+    vSqlTxt += "                And csuPassUser = @parOldcsuPassUser " & vbCrLf
 
     Return vSqlTxt
   End Function
@@ -1612,6 +1613,13 @@ Public Class CtrlSet
     vSqlTxt += "AND cnPhase=@parcnPhase " & vbCrLf
     vSqlTxt += "AND cskKind=@parcskKind " & vbCrLf
     vSqlTxt += "AND cnYear=@parcnYear " & vbCrLf
+    If parcsCode <> Nothing Then
+      vSqlTxt += "AND csCode=@parcsCode " & vbCrLf
+    End If
+
+    If parWhereTxt <> Nothing Then
+      vSqlTxt += parWhereTxt
+    End If
 
 
     Return vSqlTxt
@@ -1734,6 +1742,7 @@ Public Class CtrlSet
     vSqlTxt += "                And cnPhase = @parcnPhase " & vbCrLf
     vSqlTxt += "                And cskKind = @parcskKind " & vbCrLf
     vSqlTxt += "                AND cnYear=@parcnYear " & vbCrLf
+    vSqlTxt += "                And csmNo = @parcsmNo " & vbCrLf
 
 
     Return vSqlTxt
@@ -2143,6 +2152,7 @@ Public Class CtrlSet
     vSqlTxt += "               Where 1=1 " & vbCrLf
     vSqlTxt += "                   And csuKind = @parcsuKind " & vbCrLf
     vSqlTxt += "                   And csuUser = @parcsuUser " & vbCrLf
+    vSqlTxt += "                   And (@parcsuUnit IS NULL OR csuUnit = @parcsuUnit) " & vbCrLf
 
     Return vSqlTxt
   End Function
@@ -2155,6 +2165,7 @@ Public Class CtrlSet
     vSqlTxt += "               Where 1=1 " & vbCrLf
     vSqlTxt += "                   And cupKind = @parcupKind " & vbCrLf
     vSqlTxt += "                   And cupCskUser = @parcupCskUser " & vbCrLf
+    vSqlTxt += "                   And (@parcupPassUser IS NULL OR cupPassUser = @parcupPassUser) " & vbCrLf
 
     Return vSqlTxt
   End Function
@@ -2198,6 +2209,7 @@ Public Class CtrlSet
     vSqlTxt += "                      , cupCskUser = @parcupCskUser " & vbCrLf
     vSqlTxt += "  Where 1=1 " & vbCrLf
     vSqlTxt += "                And cupKind = @parOldcupKind And cupPassUser = @parOldcupPassUser " & vbCrLf
+    vSqlTxt += "                And cupCskUser = @parOldcupCskUser " & vbCrLf
 
     Return vSqlTxt
   End Function
