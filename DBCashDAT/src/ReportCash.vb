@@ -265,7 +265,7 @@ Public Class ReportCash
 
         ' Cash-in without a batch has csmNo 0, so it sorts ahead of every batch, and each batch's
         ' subtotal row follows its own lines.
-        strSql4 &= " ) DS Order By csmNo, OrderFlag, CashDate "
+        strSql4 &= " ) DS Order By csmNo, OrderFlag, DS.CashDate "
 
         Dim cm As New SqlClient.SqlCommand
         With cm
@@ -278,10 +278,10 @@ Public Class ReportCash
                 ' @parSDate and @parEDate take the caller's strings, not strSDate/strEDate. The
                 ' provider converts them to DateTime when the command runs.
                 .Add(New SqlClient.SqlParameter("@parSDate", SqlDbType.DateTime))
-                cm.Parameters("@parSDate").Value = parSDate
+                cm.Parameters("@parSDate").Value = If(String.IsNullOrEmpty(parSDate), CObj(DBNull.Value), parSDate)
 
                 .Add(New SqlClient.SqlParameter("@parEDate", SqlDbType.DateTime))
-                cm.Parameters("@parEDate").Value = parEDate
+                cm.Parameters("@parEDate").Value = If(String.IsNullOrEmpty(parEDate), CObj(DBNull.Value), parEDate)
 
                 .Add(New SqlClient.SqlParameter("@parCDate", SqlDbType.NVarChar))
                 cm.Parameters("@parCDate").Value = strCDate
@@ -300,12 +300,12 @@ Public Class ReportCash
                 End If
 
                 If parPlanCode <> Nothing Then
-                    .Add(New SqlClient.SqlParameter("@parPlanCode", SqlDbType.SmallInt))
+                    .Add(New SqlClient.SqlParameter("@parPlanCode", SqlDbType.VarChar))
                     cm.Parameters("@parPlanCode").Value = parPlanCode
                 End If
 
                 If parOulCode <> Nothing Then
-                    .Add(New SqlClient.SqlParameter("@parOulCode", SqlDbType.SmallInt))
+                    .Add(New SqlClient.SqlParameter("@parOulCode", SqlDbType.VarChar))
                     cm.Parameters("@parOulCode").Value = parOulCode
                 End If
 
@@ -585,15 +585,15 @@ Public Class ReportCash
                         "                               - (Select IsNull(Sum(csmMoney),0) From cashMain1 where csmNo<@parCsmNo And csmYear=@parCsmYear ) " & vbCrLf & _
                         "                   From CashIn  " & vbCrLf & _
                         "                   Where IsNull(csmYear, cinYear)=@parCsmYear " & vbCrLf & _
-                        "                               And cinDate < (Select csmSDate From cashMain1 Where csmYear=IsNull(csmYear, cinYear)  And csmNo=@parCsmNo ) " & vbCrLf & _
+                        "                               And cinDate < (Select csmSDate From cashMain1 Where csmYear=@parCsmYear  And csmNo=@parCsmNo ) " & vbCrLf & _
                         "           ) As 上期結存  " & vbCrLf & _
                         "          , (  " & vbCrLf & _
                         "               Select  " & vbCrLf & _
                         "                       IsNull(Sum(cinMoney),0)  " & vbCrLf & _
                         "                   From CashIn  " & vbCrLf & _
                         "                   Where IsNull(csmYear, cinYear)=@parCsmYear " & vbCrLf & _
-                        "                               And cinDate >= (Select Top 1 csmSDate From cashMain1 where csmYear=IsNull(csmYear, cinYear) And csmNo=@parCsmNo )  " & vbCrLf & _
-                        "                               And cinDate <= (Select Top 1 csmEDate From cashMain1 where csmYear=IsNull(csmYear, cinYear) And csmNo=@parCsmNo )  " & vbCrLf & _
+                        "                               And cinDate >= (Select Top 1 csmSDate From cashMain1 where csmYear=@parCsmYear And csmNo=@parCsmNo )  " & vbCrLf & _
+                        "                               And cinDate <= (Select Top 1 csmEDate From cashMain1 where csmYear=@parCsmYear And csmNo=@parCsmNo )  " & vbCrLf & _
                         "           ) as 本期收入 " & vbCrLf & _
                         "           , ( " & vbCrLf & _
                         "               Select " & vbCrLf & _
@@ -603,10 +603,10 @@ Public Class ReportCash
                         "           , (  " & vbCrLf & _
                         "               Select  " & vbCrLf & _
                         "                       IsNull(Sum(cinMoney),0)  " & vbCrLf & _
-                        "                               - (Select IsNull(Sum(csmMoney),0) From cashMain1 where csmNo<=@parCsmNo) " & vbCrLf & _
+                        "                               - (Select IsNull(Sum(csmMoney),0) From cashMain1 where csmNo<=@parCsmNo And csmYear=@parCsmYear) " & vbCrLf & _
                         "                   From CashIn   " & vbCrLf & _
                         "                   Where IsNull(csmYear, cinYear)=@parCsmYear " & vbCrLf & _
-                        "                               And cinDate <= (Select csmEDate From cashMain1 where csmYear=IsNull(csmYear, cinYear) And csmNo=@parCsmNo)  " & vbCrLf & _
+                        "                               And cinDate <= (Select csmEDate From cashMain1 where csmYear=@parCsmYear And csmNo=@parCsmNo)  " & vbCrLf & _
                         "               ) as 本期結存 "
 
         Dim cm As New SqlClient.SqlCommand
