@@ -90,7 +90,7 @@ Public Class ReportCash1
                 "      , ISNULL((SELECT SUM(cinMoney) FROM cashIn CI INNER JOIN cashOrderNo CO ON CO.cnPhase='2' AND CO.cskKind='" & parCsmKind & "' AND CO.csCode IN (" & parCsCode & ") AND CI.cinYear=CO.cnYear AND CI.cinNo=CO.csmNo AND CI.cinDate < @parSDate),0) As MoneyIn " & vbCrLf & _
                 "      , 0 As  MoneyOut " & vbCrLf & _
                 "      , ISNULL(SUM(PV.acvMoney),0) AS MoneyOut1 " & vbCrLf & _
-                "      , ISNULL((SELECT SUM(cinMoney) FROM cashIn CI INNER JOIN cashOrderNo CO ON CO.cnPhase='2' AND CO.cskKind='" & parCsmKind & "' AND CO.csCode IN (" & parCsCode & ") AND CI.cinYear=CO.cnYear AND CI.cinNo=CO.csmNo AND CI.cinDate < @parSDate )-SUM(PV.acvMoney),0)  As MoneyLeft " & vbCrLf & _
+                "      , ISNULL((SELECT SUM(cinMoney) FROM cashIn CI INNER JOIN cashOrderNo CO ON CO.cnPhase='2' AND CO.cskKind='" & parCsmKind & "' AND CO.csCode IN (" & parCsCode & ") AND CI.cinYear=CO.cnYear AND CI.cinNo=CO.csmNo AND CI.cinDate < @parSDate ),0)-ISNULL(SUM(PV.acvMoney),0)  As MoneyLeft " & vbCrLf & _
                 "      , '' As csmInFlag " & vbCrLf & _
                 "      , '' As acvPlanCode, '' As PlanName " & vbCrLf & _
                 "      , '' As OulCode1,  '' As OulName1 " & vbCrLf & _
@@ -386,7 +386,7 @@ Public Class ReportCash1
         qrySelAll &= qrySum & vbCrLf & IIf(If(qrySum, "") <> "", "UNION", "") & vbCrLf
         qrySelAll &= qryIn & vbCrLf & IIf(If(qryIn, "") <> "", " Union ALL", "") & vbCrLf & qryEx & vbCrLf
 
-        qrySelAll &= " ) DS Order By csmNo, OrderFlag, CashDate "
+        qrySelAll &= " ) DS Order By csmNo, OrderFlag, DS.CashDate "
 
         Dim SqlCm As New SqlClient.SqlCommand()
 
@@ -399,13 +399,13 @@ Public Class ReportCash1
                 SqlCm.Parameters("@parCsmYear").Value = parCsmYear
 
                 .Add(New SqlClient.SqlParameter("@parSDate", SqlDbType.DateTime))
-                SqlCm.Parameters("@parSDate").Value = parSDate '起始撥交日
+                SqlCm.Parameters("@parSDate").Value = IIf(If(S1, "") <> "", S1, DBNull.Value) '起始撥交日
 
                 .Add(New SqlClient.SqlParameter("@parSDateText", SqlDbType.NVarChar))
                 SqlCm.Parameters("@parSDateText").Value = If(parSDate, "")
 
                 .Add(New SqlClient.SqlParameter("@parEDate", SqlDbType.DateTime))
-                SqlCm.Parameters("@parEDate").Value = parEDate '截止撥交日
+                SqlCm.Parameters("@parEDate").Value = IIf(If(S2, "") <> "", S2, DBNull.Value) '截止撥交日
 
                 If parWorkUnitNo <> Nothing Then
                     .Add(New SqlClient.SqlParameter("@parWorkUnitNo", SqlDbType.VarChar))
@@ -507,7 +507,7 @@ Public Class ReportCash1
             "                ) AS PreMoney, " & vbCrLf & _
             "                (SELECT ISNULL(SUM(cinMoney),0) " & vbCrLf & _
             "                 FROM CashIn INNER JOIN cashOrderNo O ON O.cnPhase='2' AND O.cskKind='" & parCsmKind & "' " & vbCrLf & _
-            "                  AND cinNo=O.csmNo AND O.csCode IN (" & parCsCode & ") " & vbCrLf & _
+            "                  AND O.cnYear=cinYear AND cinNo=O.csmNo AND O.csCode IN (" & parCsCode & ") " & vbCrLf & _
             "                 WHERE CONVERT(CHAR(10),cinDate,111) > ISNULL((SELECT CONVERT(CHAR(10),csmEDate,111) FROM cashMain1 WHERE csmYear=@parCsmYear " & vbCrLf & _
             "															     AND csmNo=( " & vbCrLf & _
             "															  SELECT TOP 1 csmNo FROM cashOrderNo O WHERE O.cnPhase='1' " & vbCrLf & _
@@ -620,7 +620,7 @@ Public Class ReportCash1
             "                ) AS PreMoney, " & vbCrLf & _
             "                (SELECT ISNULL(SUM(cinMoney),0) " & vbCrLf & _
             "                 FROM CashIn INNER JOIN cashOrderNo O ON O.cnPhase='2' AND O.cskKind='" & parCsmKind & "' " & vbCrLf & _
-            "                  AND cinNo=O.csmNo AND O.csCode IN (" & parCsCode & ") " & vbCrLf & _
+            "                  AND O.cnYear=cinYear AND cinNo=O.csmNo AND O.csCode IN (" & parCsCode & ") " & vbCrLf & _
             "                 WHERE CONVERT(CHAR(10),cinDate,111) > ISNULL((SELECT CONVERT(CHAR(10),csmEDate,111) FROM cashMain1 WHERE csmYear=@parCsmYear " & vbCrLf & _
             "															     AND csmNo=( " & vbCrLf & _
             "															  SELECT TOP 1 csmNo FROM cashOrderNo O WHERE O.cnPhase='1' " & vbCrLf & _
@@ -874,7 +874,7 @@ Public Class ReportCash1
                   "			   , YEAR(CM.csmSDate)-1911 AS cYear " & vbCrLf & _
                   "		FROM  cashMain1 CM " & vbCrLf & _
                   "		   --要 JOIN cashOrderNo 表抓取 個別的 No 號。 In 105/08/25" & vbCrLf & _
-                  "		   JOIN  cashOrderNo CO ON CM.csmYear = CO.cnYear And  CM.csmNo = CO.csmNo And CM.csmKind = CO.cskKind" & vbCrLf & _
+                  "		   JOIN  cashOrderNo CO ON CO.cnPhase='1' And CM.csmYear = CO.cnYear And  CM.csmNo = CO.csmNo And CM.csmKind = CO.cskKind" & vbCrLf & _
                   "		   JOIN  cashDtl1 CD On CM.csmYear = CD.csmYear And  CM.csmNo = CD.csmNo " & vbCrLf & _
                   "		   JOIN  actPayVisa PV On CD.acmYear = PV.acmYear And CD.acmNo = PV.acmNo And  CD.acvNo = PV.acvNo " & vbCrLf & _
                   "						   And CD.acmNo1=PV.acmNo1 And CD.acvNo1=PV.acvNo1 And CD.acmNo2=PV.acmNo2 And CD.acvNo2=PV.acvNo2 " & vbCrLf & _
@@ -1023,7 +1023,7 @@ Public Class ReportCash1
                    "		FROM  cashMain1 CM " & vbCrLf & _
                    "		   JOIN  cashDtl1 CD ON CM.csmYear = CD.csmYear AND  CM.csmNo = CD.csmNo " & vbCrLf & _
                    "		   --要 JOIN cashOrderNo 表抓取 個別的 No 號。 In 105/08/25" & vbCrLf & _
-                   "		   JOIN  cashOrderNo CO ON CM.csmYear = CO.cnYear And  CM.csmNo = CO.csmNo And CM.csmKind = CO.cskKind" & vbCrLf & _
+                   "		   JOIN  cashOrderNo CO ON CO.cnPhase='1' And CM.csmYear = CO.cnYear And  CM.csmNo = CO.csmNo And CM.csmKind = CO.cskKind" & vbCrLf & _
                    "		   JOIN  actPayVisa PV ON CD.acmYear = PV.acmYear AND CD.acmNo = PV.acmNo AND  CD.acvNo = PV.acvNo " & vbCrLf & _
                    "						   And CD.acmNo1=PV.acmNo1 And CD.acvNo1=PV.acvNo1 And CD.acmNo2=PV.acmNo2 And CD.acvNo2=PV.acvNo2 " & vbCrLf & _
                    "						   And CD.acpPayYear = PV.acpPayYear AND CD.acpPayNo = PV.acpPayNo  AND CD.acvSubNo = PV.acvSubNo " & vbCrLf & _
