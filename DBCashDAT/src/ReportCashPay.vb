@@ -63,14 +63,14 @@ Public Class ReportCashPay
 
             '3.取得『零用金支用清單』-上期結存資料
             Dim dtmTest As New DateTime
-            ' When parsing fails, dtmTest stays DateTime.MinValue, whose month is 1. An empty or
+            ' When parsing fails, dtmTest stays DateTime.MinValue, which falls on 1 January. An empty or
             ' unreadable start date therefore skips the prior-balance row. GetPreviousDataSql uses
             ' @csmSDate1 without checking it, so that row must only be added after a date has
             ' parsed.
             DateTime.TryParse(csmSDate1, dtmTest)
-            ' A January start gets no prior-balance row. Every subquery is limited to a single
+            ' A start on 1 January gets no prior-balance row. Every subquery is limited to a single
             ' year, so nothing of that year lies before it.
-            If dtmTest.Month > 1 Then
+            If dtmTest.DayOfYear > 1 Then
                 strSql = strSql & _
                          "UNION ALL " & vbCrLf & _
                          "--#region 上期結存 " & vbCrLf & _
@@ -228,7 +228,7 @@ Public Class ReportCashPay
                    "		       AND CD1.acmNo1=CD.acmNo1 AND CD1.acvNo1=CD.acvNo1 " & vbCrLf & _
                    "		       AND CD1.acmNo2=CD.acmNo2 AND CD1.acvNo2=CD.acvNo2 " & vbCrLf & _
                    "		       AND CD1.acpPayYear=CD.acpPayYear AND CD1.acpPayNo=CD.acpPayNo " & vbCrLf & _
-                   "		       AND ISNULL(CD1.acpPayNo1,0)=ISNULL(CD1.acpPayNo1,0) AND ISNULL(CD1.csmReturnFlag,'0')<>'1') AS ReturnFlag " & vbCrLf & _
+                   "		       AND ISNULL(CD1.acpPayNo1,0)=ISNULL(CD.acpPayNo1,0) AND ISNULL(CD1.csmReturnFlag,'0')<>'1') AS ReturnFlag " & vbCrLf & _
                    "          -- 2014.06.03：Add " & vbCrLf & _
                    "          , ISNULL(ISNULL(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum) AS acmWordNum " & vbCrLf & _
                    "          , CM.csmPayDate  -- 2014.06.05：Add " & vbCrLf & _
