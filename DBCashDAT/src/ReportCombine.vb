@@ -384,10 +384,11 @@ Public Class SearchAcmWordNum
         SqlCmd.Parameters.AddWithValue("@cskUser", cskUser)
         Dim DT As New DataTable
         Try
-            ' Exceptions are swallowed here, so a failed query returns an empty table that
-            ' looks the same as no match.
+            ' Exceptions are passed on to the caller, so a failed query is not returned as an
+            ' empty table that looks the same as no match.
             DT = ToolsFun.MsDbFun.GetDbTable(SqlCmd)
         Catch ex As Exception
+            Throw
         End Try
 
         Return DT
