@@ -39,9 +39,10 @@ Public Class ShowReport
         Dim stylePage As String
         Dim dataClass As String = ""
         Dim ds As New Data.DataSet
+        Dim exported As Boolean = False
 
-        ' Names matched here also start with Cash01 or Cash02, so the six-character Select below
-        ' runs for them as well and replaces dt.
+        ' Names matched here also start with Cash01 or Cash02. The six-character Select below
+        ' runs for Cash01-1 as well and replaces dt; Cash02-1 and Cash02-2 export here and skip it.
         If parReportName.Length >= 8 Then
             Select Case LCase(parReportName.Substring(0, 8))
                 Case LCase("Cash01-1")
@@ -50,6 +51,7 @@ Public Class ShowReport
                 Case LCase("Cash02-1")
                     dt = CashRptClass.GetCash02DT(parCsmYear, parCsmNo, parCsCode, parReportName)
                     dataClass = "1"
+                    exported = True
                     If dt.Rows.Count > 0 Then
                         ExcelHelper.ShowExcelObj.ShowExcel(dt, parReportName & ".xls", stylePage, True, , True, , , , dataClass)
                     Else
@@ -58,6 +60,7 @@ Public Class ShowReport
                 Case LCase("Cash02-2")
                     dt = CashRptClass.GetCash02DT(parCsmYear, parCsmNo, parCsCode, parReportName)
                     dataClass = "1"
+                    exported = True
                     If dt.Rows.Count > 0 Then
                         ExcelHelper.ShowExcelObj.ShowExcel(dt, parReportName & ".xls", stylePage, True, , True, , , , dataClass)
                     Else
@@ -66,7 +69,7 @@ Public Class ShowReport
             End Select
         End If
 
-        If parReportName.Length >= 6 Then
+        If parReportName.Length >= 6 AndAlso Not exported Then
             Select Case LCase(parReportName.Substring(0, 6))
                 Case LCase("Cash03")
                     dt = CashRptClass.GetCash03DT(parCsmYear, parCsmNo, parCsmKind)
@@ -124,7 +127,11 @@ Public Class ShowReport
                     dt = ReportCashPay.GetCash02PayDT(parCsmYear, parCsmNo, parCsmKind, parCsCode, Nothing)
                     ' RptCash05PayDT exports on its own, and its DataSet is what this function
                     ' returns.
-                    ds = RptCash05PayDT(parReportName, dt, parAccNo)
+                    If dt.Rows.Count > 0 Then
+                        ds = RptCash05PayDT(parReportName, dt, parAccNo)
+                    Else
+                        ToolsFun.WebMsgFun.Show("找不到該筆資料列印。")
+                    End If
                 Case LCase("TrCash")
                     dt = CashRptClass.GetTrCashDT(parCsmYear, parCsmNo, parCsCode)
                     dataClass = "1"
