@@ -59,10 +59,11 @@ Public Class cashPayName1
                   "    FROM cashPayName1 PN1  " & vbCrLf &
                   "         LEFT JOIN cashOrderNo O ON O.cnYear=PN1.csmYear AND O.csmNo=PN1.csmNo  --2015.02.13" & vbCrLf &
                   "    WHERE csmPayNameKind='3' " & vbCrLf &
-                  "    --  AND CreateUser=@cskUser " & vbCrLf
+                  "      AND PN1.csmYear=@csmYear " & vbCrLf &
+                  "      AND PN1.CreateUser=@cskUser " & vbCrLf
         strSql += ") D2 " & vbCrLf &
                   "WHERE 1=1 " & vbCrLf
-        ' The second branch takes every csmPayNameKind '3' row with no year, kind, user or
+        ' The second branch takes the user's csmPayNameKind '3' rows for the year, with no kind or
         ' category filter, and sets csmPassFlag to '1'. strWhereTxt is the only filter over both
         ' branches. It must start with AND, refer to D2 columns, and is pasted as raw SQL, so
         ' values must go in as parameters.
@@ -92,7 +93,7 @@ Public Class cashPayName1
             sWhere += "  AND D2.CreateDTime>=@csmSDate " & vbCrLf
         End If
         If String.IsNullOrEmpty(csmEDate) = False Then
-            sWhere += "  AND D2.CreateDTime<=@csmEDate " & vbCrLf
+            sWhere += "  AND D2.CreateDTime<DATEADD(DAY,1,CAST(@csmEDate AS DATE)) " & vbCrLf
         End If
         If String.IsNullOrEmpty(csmBatchNo) = False Then
             ' D2.csmBatchNo is the column carried by PN1.*, not the computed BatchNo.
