@@ -248,8 +248,8 @@ Public Class cashPayNameList1
         End Try
     End Sub
     ''' <summary>
-    ''' The summary is joined by year and main number only. So when several batches share a main
-    ''' number, each list row repeats once per summary row.
+    ''' The summary is joined by year, main number and batch number. So when several batches share
+    ''' a main number, each list row appears once, with its own batch's summary.
     ''' </summary>
     Private Shared Function GetEmailListSql() As String
         Dim strReturn As String = "SELECT PNL1.* " & vbCrLf
@@ -259,7 +259,7 @@ Public Class cashPayNameList1
         ' sendFlag is '0' while no send date is recorded and '1' once a notice has gone out.
         strReturn &= "       ,(CASE ISNULL(PNL1.csmEMailSendDate,'') WHEN '' THEN '0' ELSE '1' END) AS sendFlag " & vbCrLf
         strReturn &= "FROM cashPayNameList1 PNL1 INNER JOIN cashPayName1 PN1 " & vbCrLf
-        strReturn &= "  ON PNL1.csmYear=PN1.csmYear AND PNL1.csmMainNo=PN1.csmMainNo " & vbCrLf
+        strReturn &= "  ON PNL1.csmYear=PN1.csmYear AND PNL1.csmMainNo=PN1.csmMainNo AND PNL1.csmNo=PN1.csmNo " & vbCrLf
         strReturn &= "WHERE PNL1.csmYear=@csmYear AND PNL1.csmMainNo=@csmMainNo " & vbCrLf
         Return strReturn
     End Function
@@ -334,6 +334,7 @@ Public Class cashPayNameList1
                             empMemo = rowTemp.Item("csmPayMemo").ToString
                             Double.TryParse(rowTemp.Item("csmBillAmount"), empBillAmount)
 
+                            Try
                             Dim To_addresses As New List(Of Net.Mail.MailAddress)
                             Dim newTo As New Net.Mail.MailAddress(empMail, empName)
                             To_addresses.Add(newTo)
@@ -344,7 +345,6 @@ Public Class cashPayNameList1
                                 "<p>總計：" & empBillAmount.ToString("#,#") & "元</p>" & _
                                 "<p>撥存日期：" & csmBillDateTxt & "</p>" & _
                                 "<p>◎請於撥存日期下午3時30分後盡速補登存簿，確認款項是否已匯入您的帳戶</p></body></html>"
-                            Try
                                 ' A send failure is shown and recorded in ErrMsg, and the loop
                                 ' moves on to the next payee. That row keeps no send date, so a
                                 ' later run without ReSend tries it again.
