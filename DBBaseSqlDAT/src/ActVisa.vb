@@ -93,8 +93,8 @@ Public Class ActVisa
             '本段文本框内，由 CodeSmith 自动生成 GetSelectSql 代码
         End If
         '本段文本框内，由 CodeSmith 自动生成 GetSelectSql 代码
-        SqlTxt &= "  From actVisa V " & vbCrLf
-        SqlTxt &= "          Join actMain M On  V.acmYear = " & parAcmYear & " And M.acmYear=DS.acmYear And M.acmNo=V.acmNo " & vbCrLf
+        SqlTxt &= "  From " & parTableName & " V " & vbCrLf
+        SqlTxt &= "          Join actMain M On M.acmYear=V.acmYear And M.acmNo=V.acmNo " & vbCrLf
         If SqlTxt.IndexOf("WD.") > 0 Then
             SqlTxt &= " LEFT OUTER JOIN codDepartName WD ON M.acmWorkUnitNo = WD.dptCode " & vbCrLf
         End If
@@ -127,10 +127,10 @@ Public Class ActVisa
         End If
         SqlTxt &= "                                Where 1=1 " & vbCrLf
         If parAcmYear > 0 Then
-            SqlTxt &= " And acmYear =  @paracmYear"
+            SqlTxt &= " And V.acmYear =  @paracmYear"
         End If
         If parAcmNo > 0 Then
-            SqlTxt &= " And acmNo =  @paracmNo"
+            SqlTxt &= " And V.acmNo =  @paracmNo"
         End If
         If parAcvNo > 0 Then
             SqlTxt &= " And acvNo =  @paracvNo"
@@ -188,6 +188,16 @@ Public Class ActVisa
         SqlTxt &= "                   , V.acvPlanCateCode, PC.plnCateName, IsNull(PN.plnAliasNo, plnPlanCode) As plnAliasNo  " & vbCrLf
         SqlTxt &= "                   , V.acvCostKind, CK.cskName As CostKindName  " & vbCrLf
         SqlTxt &= "       From actVisa V " & vbCrLf
+        SqlTxt &= "          Join actMain M On M.acmYear=V.acmYear And M.acmNo=V.acmNo " & vbCrLf
+        SqlTxt &= " LEFT OUTER JOIN codDepartName BD On IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)   = BD.dptCode " & vbCrLf
+        SqlTxt &= " LEFT OUTER JOIN codDepartName BDV On V.acvBgtDepCode = BDV.dptCode " & vbCrLf
+        SqlTxt &= " Left Join codOutlayCode O On IsNull(  V.acvOutlayCode,'') = O.oulOutlayCode And IsNull(V.acvOutlayYear,0) = O.codCodeVer  " & vbCrLf
+        SqlTxt &= " Left Join codPlanCode PN On IsNull(V.acvPlanCode,'') = PN.plnPlanCode And IsNull(V.acvOutlayYear,0) = PN.codCodeVer " & vbCrLf
+        SqlTxt &= " Left Join codBgtOrigin BO On   IsNull( V.acvBgtSourceCode,'') = BO.orgCode " & vbCrLf
+        SqlTxt &= " Left Join codAccKindName K On   IsNull( V.acvAccKind,'') = K.accKind " & vbCrLf
+        SqlTxt &= " Left Join codBizName BZ On  IsNull(V.acvBizCode,'') = BZ.BizCode And IsNull(V.acvOutlayYear,0) = BZ.codCodeVer " & vbCrLf
+        SqlTxt &= " Left Join codPlanCategory PC On   PC.plnCateCode=IsNull(V.acvPlanCateCode,'')  " & vbCrLf
+        SqlTxt &= " Left Join codCostKind CK On  CK.cskCode= V.acvCostKind " & vbCrLf
         SqlTxt &= "       Where V.acmYear=" & parAcmYear & " And V.acmNo=" & parAcmNo & vbCrLf
         SqlTxt &= "   Union " & vbCrLf
         SqlTxt &= "       Select  " & vbCrLf
@@ -201,9 +211,19 @@ Public Class ActVisa
         SqlTxt &= "                   , VM.acvPlanCateCode, PC.plnCateName, IsNull(PN.plnAliasNo, plnPlanCode) As plnAliasNo  " & vbCrLf
         SqlTxt &= "                   , VM.acvCostKind, CK.cskName As CostKindName  " & vbCrLf
         SqlTxt &= "  From actVisa VM " & vbCrLf
+        SqlTxt &= "          Join actMain M On M.acmYear=VM.acmYear And M.acmNo=VM.acmNo " & vbCrLf
+        SqlTxt &= " LEFT OUTER JOIN codDepartName BD On IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)   = BD.dptCode " & vbCrLf
+        SqlTxt &= " LEFT OUTER JOIN codDepartName BDV On VM.acvBgtDepCode = BDV.dptCode " & vbCrLf
+        SqlTxt &= " Left Join codOutlayCode O On IsNull(  VM.acvOutlayCode,'') = O.oulOutlayCode And IsNull(VM.acvOutlayYear,0) = O.codCodeVer  " & vbCrLf
+        SqlTxt &= " Left Join codPlanCode PN On IsNull(VM.acvPlanCode,'') = PN.plnPlanCode And IsNull(VM.acvOutlayYear,0) = PN.codCodeVer " & vbCrLf
+        SqlTxt &= " Left Join codBgtOrigin BO On   IsNull( VM.acvBgtSourceCode,'') = BO.orgCode " & vbCrLf
+        SqlTxt &= " Left Join codAccKindName K On   IsNull( VM.acvAccKind,'') = K.accKind " & vbCrLf
+        SqlTxt &= " Left Join codBizName BZ On  IsNull(VM.acvBizCode,'') = BZ.BizCode And IsNull(VM.acvOutlayYear,0) = BZ.codCodeVer " & vbCrLf
+        SqlTxt &= " Left Join codPlanCategory PC On   PC.plnCateCode=IsNull(VM.acvPlanCateCode,'')  " & vbCrLf
+        SqlTxt &= " Left Join codCostKind CK On  CK.cskCode= VM.acvCostKind " & vbCrLf
         SqlTxt &= "       Where VM.acmYear=" & parAcmYear & " And VM.acmNo=" & parAcmNo & vbCrLf
         SqlTxt &= " ) V " & vbCrLf
-        SqlTxt &= "          Join actMain M On  V.acmYear = " & parAcmYear & " And M.acmYear=DS.acmYear And M.acmNo=V.acmNo " & vbCrLf
+        SqlTxt &= "          Join actMain M On M.acmYear=V.acmYear And M.acmNo=V.acmNo " & vbCrLf
         If SqlTxt.IndexOf("WD.") > 0 Then
             SqlTxt &= " LEFT OUTER JOIN codDepartName WD ON M.acmWorkUnitNo = WD.dptCode " & vbCrLf
         End If
@@ -236,10 +256,10 @@ Public Class ActVisa
         End If
         SqlTxt &= "                                Where 1=1 " & vbCrLf
         If parAcmYear > 0 Then
-            SqlTxt &= " And acmYear =  @paracmYear"
+            SqlTxt &= " And V.acmYear =  @paracmYear"
         End If
         If parAcmNo > 0 Then
-            SqlTxt &= " And acmNo =  @paracmNo"
+            SqlTxt &= " And V.acmNo =  @paracmNo"
         End If
         If parAcvNo > 0 Then
             SqlTxt &= " And acvNo =  @paracvNo"
@@ -352,7 +372,7 @@ Public Class ActVisa
         _Out.Value = IIf(parInspect <> Nothing, parInspect, DBNull.Value) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
         _Param.Add(_Out) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
         _Out = New SqlParameter("@parAcvPassAdjustMoney", SqlDbType.Money, 0) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
-        _Out.Value = IIf(parAcvPassAdjustMoney > 0D, parAcvPassAdjustMoney, SqlMoney.Null) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
+        _Out.Value = IIf(parAcvPassAdjustMoney <> 0D, parAcvPassAdjustMoney, SqlMoney.Null) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
         _Param.Add(_Out) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
         _Out = New SqlParameter("@parAcvNextYearFlag", SqlDbType.VarChar, 0) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
         _Out.Value = IIf(parAcvNextYearFlag <> Nothing, parAcvNextYearFlag, DBNull.Value) '本段文本框内，由 CodeSmith 自动生成 EditData 代码
@@ -480,7 +500,7 @@ Public Class ActVisa
         _Out.Value = IIf(parInspect <> Nothing, parInspect, DBNull.Value) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
         _Param.Add(_Out) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
         _Out = New SqlParameter("@parAcvPassAdjustMoney", SqlDbType.Money, 0) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
-        _Out.Value = IIf(parAcvPassAdjustMoney > 0D, parAcvPassAdjustMoney, SqlMoney.Null) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
+        _Out.Value = IIf(parAcvPassAdjustMoney <> 0D, parAcvPassAdjustMoney, SqlMoney.Null) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
         _Param.Add(_Out) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
         _Out = New SqlParameter("@parAcvNextYearFlag", SqlDbType.VarChar, 0) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
         _Out.Value = IIf(parAcvNextYearFlag <> Nothing, parAcvNextYearFlag, DBNull.Value) '本段文本框内，由 CodeSmith 自动生成 InsertData 代码
