@@ -55,7 +55,8 @@ Partial Public Class BaseAct
         Dim sql As String
         ' Every listed column is overwritten on each call, so any optional argument the caller
         ' leaves out clears that column to NULL. Pass the current value of each field that must be
-        ' kept.
+        ' kept. The money, quantity, memo and sub-memo columns are the exception: when their
+        ' argument is left out they keep their stored value.
         sql = " Update actMainProd Set " & vbCrLf _
                           & "  acmProdAssFlag = @paracmProdAssFlag " & vbCrLf _
                           & " , acmProdAssDate = @paracmProdAssDate , acmProdAssDTime = @paracmProdAssDTime " & vbCrLf _
@@ -69,6 +70,10 @@ Partial Public Class BaseAct
                           & " , acmProdFactory = @paracmProdFactory , acmProdFactory1 = @paracmProdFactory1 " & vbCrLf _
                           & " , acmProdFactory2 = @paracmProdFactory2 , acmProdFactory3 = @paracmProdFactory3 " & vbCrLf _
                           & " , acmProdChkDate = @paracmProdChkDate " & vbCrLf _
+                          & " , acmProdMoney = COALESCE(@parAcmProdMoney, acmProdMoney) , acmProdMemo = COALESCE(@parAcmProdMemo, acmProdMemo) " & vbCrLf _
+                          & " , acmProdMoney1 = COALESCE(@parAcmProdMoney1, acmProdMoney1) , acmProdMoney2 = COALESCE(@parAcmProdMoney2, acmProdMoney2) " & vbCrLf _
+                          & " , acmProdMoney3 = COALESCE(@parAcmProdMoney3, acmProdMoney3) , acmProdQry = COALESCE(@parAcmProdQry, acmProdQry) " & vbCrLf _
+                          & " , acmProdSubMemo = COALESCE(@parAcmProdSubMemo, acmProdSubMemo) " & vbCrLf _
                           & "  , acmProdMethod=@parAcmProdMethod , acmProdResult=@parAcmProdResult " & vbCrLf _
                           & " Where 1=1 " & vbCrLf _
                           & " And acmYear = @paracmYear And acmNo = @paracmNo " & vbCrLf _
