@@ -32,6 +32,8 @@ Partial Public Class BaseAct
 & "                   , AN.laName As inspectName " & vbCrLf
         strSql &= " From ("
 
+        Dim bWordNum As Boolean = If(parVisaStageFlag, "") <> "0" AndAlso If(parVisaStageFlag, "") <> "" AndAlso parAcmWordNum <> Nothing
+
         strSql &= " Select  " & vbCrLf _
 & "                    V.acmYear, V.acmNo, V.acvNo, V.acvBgtYear, V.acvBgtMonth, V.acvPlanCode " & vbCrLf _
 & "                  , V.acvOutlayYear, V.acvOutlayCode, V.acvBgtSourceCode, V.acvAccKind " & vbCrLf _
@@ -43,7 +45,7 @@ Partial Public Class BaseAct
 & "                   , V.acvPlanCateCode " & vbCrLf _
 & "                   , V.acvCostKind  " & vbCrLf _
 & "       From actVisa V " & vbCrLf _
-& "       Where V.acmYear=" & parAcmYear & " And V.acmNo=" & parAcmNo & "" & vbCrLf _
+& "       Where V.acmYear=" & parAcmYear & If(bWordNum, "", " And V.acmNo=" & parAcmNo) & "" & vbCrLf _
 & "   Union " & vbCrLf _
 & "       Select  " & vbCrLf _
 & "                    VM.acmYear, VM.acmNo, VM.acvNo, VM.acvBgtYear, VM.acvBgtMonth, VM.acvPlanCode " & vbCrLf _
@@ -56,7 +58,7 @@ Partial Public Class BaseAct
 & "                   , VM.acvPlanCateCode  " & vbCrLf _
 & "                   , VM.acvCostKind  " & vbCrLf _
 & "  From actVisaMore VM " & vbCrLf _
-& "       Where VM.acmYear=" & parAcmYear & " And VM.acmNo=" & parAcmNo & "" & vbCrLf _
+& "       Where VM.acmYear=" & parAcmYear & If(bWordNum, "", " And VM.acmNo=" & parAcmNo) & "" & vbCrLf _
 & " ) V " & vbCrLf _
 & "          Join actMain M On  M.acmYear = " & parAcmYear & " And M.acmYear=V.acmYear And M.acmNo=V.acmNo " & vbCrLf
 
@@ -143,6 +145,15 @@ Partial Public Class BaseAct
 
         If parAccKindCode <> Nothing Then
             strSql = strSql & " And acvAccKind='" & Replace(parAccKindCode, "'", "''") & "'"
+        End If
+        If parAcvMemo <> Nothing Then
+            strSql = strSql & " And acvMemo='" & Replace(parAcvMemo, "'", "''") & "'"
+        End If
+        If parAcvMoney <> 0 Then
+            strSql = strSql & " And acvMoney=" & parAcvMoney.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        End If
+        If parAcvPrePayFlag <> Nothing Then
+            strSql = strSql & " And acvPrePayFlag='" & Replace(parAcvPrePayFlag, "'", "''") & "'"
         End If
         If parWhereTxt <> Nothing Then
             strSql &= parWhereTxt
