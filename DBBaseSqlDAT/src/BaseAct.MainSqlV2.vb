@@ -460,6 +460,7 @@ Partial Public Class BaseAct
 
             ' Stage "32" adds no filters of its own; only parWhereTxt applies.
             Case "32" '抽查
+                selectTxt &= " And ( 1=1 " & vbCrLf
             Case Else
         End Select
 
