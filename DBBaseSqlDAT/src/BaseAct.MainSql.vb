@@ -265,7 +265,7 @@ Partial Public Class BaseAct
                 vSQL = vSQL & " M.acmVisaKindCode=VK.vskCode "
             End If
         End If
-        If vSQL.IndexOf("VK.") > 0 Then
+        If vSQL.IndexOf("PM.") > 0 Then
             vSQL = vSQL & " Left Join codProdMethod PM On " & vbCrLf
             If Val(parVisaStageFlag) <= 1 Then
                 vSQL = vSQL & " M.acmProdMethodCode=PM.pcmCode "
