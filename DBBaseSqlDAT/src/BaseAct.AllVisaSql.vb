@@ -325,7 +325,7 @@ Partial Public Class BaseAct
                             strSQL = strSQL & "                      Select MD.acmNo From ActMain MD Where MD.acmYear =M.acmYear " & vbCrLf
                             strSQL = strSQL & "                                                      And IsNull(IsNull(NULLIF (MD.acmTopWordNum, ''), NULLIF (MD.acmSourWordNum, '')), MD.acmWordNum) In " & vbCrLf
                             strSQL = strSQL & "                                          (" & vbCrLf
-                            strSQL = strSQL & "                                              Select IsNull(IsNull(NULLIF (MD.acmTopWordNum, ''), NULLIF (MD.acmSourWordNum, '')), MD.acmWordNum) From actMain MM Where  MM.acmYear=M.acmYear " & vbCrLf
+                            strSQL = strSQL & "                                              Select IsNull(IsNull(NULLIF (MM.acmTopWordNum, ''), NULLIF (MM.acmSourWordNum, '')), MM.acmWordNum) From actMain MM Where  MM.acmYear=M.acmYear " & vbCrLf
                             strSQL = strSQL & "                                                          And MM.acmNo=" & parAcmNoPrv & vbCrLf
                             strSQL = strSQL & "                                          ) " & vbCrLf
                             strSQL = strSQL & "                  )" & vbCrLf
@@ -335,7 +335,7 @@ Partial Public Class BaseAct
                             strSQL = strSQL & "                      Select MD.acmNo From ActMain MD Where MD.acmYear =M.acmYear " & vbCrLf
                             strSQL = strSQL & "                                                      And IsNull(IsNull(NULLIF (MD.acmTopWordNum, ''), NULLIF (MD.acmSourWordNum, '')), MD.acmWordNum) In " & vbCrLf
                             strSQL = strSQL & "                                          (" & vbCrLf
-                            strSQL = strSQL & "                                              Select IsNull(IsNull(NULLIF (MD.acmTopWordNum, ''), NULLIF (MD.acmSourWordNum, '')), MD.acmWordNum) From actMain MM Where  MM.acmYear=M.acmYear " & vbCrLf
+                            strSQL = strSQL & "                                              Select IsNull(IsNull(NULLIF (MM.acmTopWordNum, ''), NULLIF (MM.acmSourWordNum, '')), MM.acmWordNum) From actMain MM Where  MM.acmYear=M.acmYear " & vbCrLf
                             strSQL = strSQL & "                                                          And MM.acmNo=" & parAcmNo & vbCrLf
                             strSQL = strSQL & "                                          ) " & vbCrLf
                             strSQL = strSQL & "                  )" & vbCrLf
@@ -380,7 +380,7 @@ Partial Public Class BaseAct
             End If
             strSQL = strSQL & "                          GROUP BY   IsNull(IsNull(NULLIF (acmTopWordNum, ''), NULLIF (acmSourWordNum, '')), acmWordNum), Z.acmYear " & vbCrLf
             strSQL = strSQL & "          ) X On    " & vbCrLf
-            strSQL = strSQL & "                      X.acmWordNum = IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum),  M.acmWordNum)  " & vbCrLf
+            strSQL = strSQL & "                      X.acmWordNum = IsNull(IsNull(NULLIF (M.acmTopWordNum, ''), NULLIF (M.acmSourWordNum, '')),  M.acmWordNum)  " & vbCrLf
             strSQL = strSQL & "            AND X.acmyear = M.acmYear      " & vbCrLf
         End If
 
@@ -1023,7 +1023,7 @@ Partial Public Class BaseAct
                     strSQL = strSQL & " M.acmYear, M.acmWordNum Desc, M.acmNo Desc "
 
                 Case "1"   '生單中
-                    strSQL = strSQL & " IsNull(M1.acmYear, M.acmYear), X.acmWordNum Desc, IsNull(M1.acmNo, X.acmNo),  IsNull(M1.acmNo1, 0)  Desc "
+                    strSQL = strSQL & " M.acmYear, X.acmWordNum Desc, X.acmNo "
                 Case "2"
                     strSQL = strSQL & " IsNull(M1.acmYear, M.acmYear), X.acmWordNum Desc, IsNull(M1.acmNo, X.acmNo),  IsNull(M1.acmNo1, 0)  Desc "
                 Case "3"
