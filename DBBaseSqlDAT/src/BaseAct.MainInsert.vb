@@ -210,7 +210,7 @@ Partial Public Class BaseAct
                         ' The pass time is always the local clock at insert, sent as
                         ' "yyyy/MM/dd HH:mm:ss" text.
                         .Add(New SqlParameter("@paracmPassDTime", IIf(Trim(parAcmPassFlag & "") = "1", Format(DateTime.Now, "yyyy/MM/dd HH:mm:ss"), DBNull.Value)))
-                        .Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag & "") = "1", parAcmPassUser, DBNull.Value)))
+                        .Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag & "") = "1", IIf(parAcmPassUser Is Nothing, DBNull.Value, parAcmPassUser), DBNull.Value)))
                         ' A pass money of 0 is stored as NULL, the same as the other money
                         ' fields.
                         .Add(New SqlParameter("@parAcmPassMoney", IIf(Val(parAcmPassMoney) = 0, SqlMoney.Null, Val(parAcmPassMoney))))
