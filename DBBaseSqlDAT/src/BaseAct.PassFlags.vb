@@ -166,7 +166,7 @@ Partial Public Class BaseAct
                 Else
                     .Add(New SqlParameter("@parAcmPassDTime", CDate(Date.Now)))
                 End If
-                .Add(New SqlParameter("@parAcmPassUser", CType(parAcmPassUser, String)))
+                .Add(New SqlParameter("@parAcmPassUser", IIf(parAcmPassUser IsNot Nothing, parAcmPassUser, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmPassDate", IIf(parAcmPassDate <> Nothing, parAcmPassDate, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmpassMoney", IIf(parAcmPassMoney = -1, SqlTypes.SqlMoney.Null, CDbl(parAcmPassMoney))))
                 .Add(New SqlParameter("@parAcmPassMemo", IIf(parAcmPassMemo <> Nothing, parAcmPassMemo, DBNull.Value)))
@@ -241,9 +241,9 @@ Partial Public Class BaseAct
                 Else
                     .Add(New SqlParameter("@parAcmUnitPassDTime", CDate(Date.Now)))
                 End If
-                .Add(New SqlParameter("@parAcmUnitPassUser", CType(parAcmUnitPassUser, String)))
+                .Add(New SqlParameter("@parAcmUnitPassUser", IIf(parAcmUnitPassUser IsNot Nothing, parAcmUnitPassUser, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmUnitPassDate", IIf(parAcmUnitPassDate <> Nothing, parAcmUnitPassDate, DBNull.Value)))
-                .Add(New SqlParameter("@parAcmModifyUser", CType(Replace(parAcmUnitPassUser, "-(代)", ""), String)))
+                .Add(New SqlParameter("@parAcmModifyUser", IIf(parAcmUnitPassUser IsNot Nothing, Replace(parAcmUnitPassUser, "-(代)", ""), DBNull.Value)))
                 .Add(New SqlParameter("@parAcmUnitPassMoney", IIf(parAcmUnitPassMoney = -1, SqlTypes.SqlMoney.Null, CDbl(parAcmUnitPassMoney))))
                 .Add(New SqlParameter("@parAcmUnitPassMemo", IIf(parAcmUnitPassMemo <> Nothing, parAcmUnitPassMemo, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmYear", CType(parAcmYear, Integer)))
