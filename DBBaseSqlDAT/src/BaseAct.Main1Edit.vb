@@ -206,15 +206,15 @@ Partial Public Class BaseAct
                     ' With flag "1" and no user given, an empty string is stored, not NULL.
                     .Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag & "") = "1", parAcmPassUser & "", DBNull.Value)))
                     .Add(New SqlParameter("@paracmPassMoney", IIf(Val(parAcmPassMoney & "") = 0, SqlTypes.SqlMoney.Null, Val(parAcmPassMoney))))
-                    .Add(New SqlParameter("@paracmPassMemo", IIf(parAcmPassMemo & "" = " ", DBNull.Value, parAcmPassMemo)))
+                    .Add(New SqlParameter("@paracmPassMemo", IIf(Trim(parAcmPassMemo & "") = "", DBNull.Value, parAcmPassMemo)))
                 End If
                 .Add(New SqlParameter("@paracmFinalKind", IIf(Trim(parAcmFinalKind & "") = "", DBNull.Value, parAcmFinalKind)))
                 .Add(New SqlParameter("@paracmFinalDate", IIf(Trim(parAcmFinalDate & "") = "", DBNull.Value, parAcmFinalDate)))
                 .Add(New SqlParameter("@parinspect", IIf(Trim(parInspect & "") = "", DBNull.Value, parInspect)))
                 .Add(New SqlParameter("@parAcmSubsidyCode", IIf(Trim(parAcmSubsidyCode & "") = "", DBNull.Value, parAcmSubsidyCode)))
                 .Add(New SqlParameter("@parAcmUserModifyDTime", Date.Now))
-                .Add(New SqlParameter("@parAcmRequireDepCode", IIf(parAcmRequireDepCode & "" = " ", DBNull.Value, parAcmRequireDepCode)))
-                .Add(New SqlParameter("@parAcmRequireUserName", IIf(parAcmRequireUserName & "" = " ", DBNull.Value, parAcmRequireUserName)))
+                .Add(New SqlParameter("@parAcmRequireDepCode", IIf(Trim(parAcmRequireDepCode & "") = "", DBNull.Value, parAcmRequireDepCode)))
+                .Add(New SqlParameter("@parAcmRequireUserName", IIf(Trim(parAcmRequireUserName & "") = "", DBNull.Value, parAcmRequireUserName)))
                 ' Hours of zero or less are saved as NULL.
                 .Add(New SqlParameter("@parAcmPayHour", IIf(Val(parAcmPayHour & "") > 0, parAcmPayHour, DBNull.Value)))
                 vStr = StrToDate(parAcmReturnDate, 0)
