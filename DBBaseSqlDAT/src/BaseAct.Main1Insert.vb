@@ -207,7 +207,7 @@ Partial Public Class BaseAct
 
                 .Parameters.Add(New SqlClient.SqlParameter("@paracmProdKind", IIf(IIf(Trim(parAcmProdKind & "") = "", "", parAcmProdKind) = "", DBNull.Value, parAcmProdKind)))
                 .Parameters.Add(New SqlClient.SqlParameter("@paracmPayName", IIf(IIf(Trim(parAcmPayName & "") = "", "", parAcmPayName) = "", DBNull.Value, parAcmPayName)))
-                .Parameters.Add(New SqlClient.SqlParameter("@paracmPayReMoney", IIf(parAcmProdKind = 0, SqlTypes.SqlMoney.Null, parAcmPayReMoney)))
+                .Parameters.Add(New SqlClient.SqlParameter("@paracmPayReMoney", IIf(parAcmPayReMoney = 0, SqlTypes.SqlMoney.Null, parAcmPayReMoney)))
                 .Parameters.Add(New SqlClient.SqlParameter("@paracmPayReMemo", IIf(IIf(Trim(parAcmPayReMemo & "") = "", "", parAcmPayReMemo) = "", DBNull.Value, parAcmPayReMemo)))
 
                 ' The create and modify timestamps and users are set only when a non-blank create
