@@ -224,7 +224,7 @@ Partial Public Class BaseAct
         & "                      , acvFinalKind=@parAcvFinalKind, acvFinalDate=@parAcvFinalDate" _
         & "        Where   acmYear=@paracmYear And acmNo= @paracmNo And acvNo=@paracvNo" _
         & "  And acmNo1=@paracmNo1 And acvNo1=@paracvNo1 And acmNo2=@parAcmNo2 And acvNo2=@parAcvNo2" _
-        & " and acmNoPrv= @paracmNoPrv"
+        & " and (acmNoPrv= @paracmNoPrv Or (acmNoPrv Is Null And @paracmNoPrv Is Null))"
 
         With parSqlCm
             .CommandText = strSQL
@@ -392,6 +392,12 @@ Partial Public Class BaseAct
                 End Try
             End With
         Else
+            If isReSqlTrans Then
+                parTrans.Rollback()
+                parSqlCm.Dispose()
+                parCn.Close()
+                parCn.Dispose()
+            End If
             ' The text says there is no key value to delete.
             Throw New Exception("沒有Key值可以刪除。")
         End If
