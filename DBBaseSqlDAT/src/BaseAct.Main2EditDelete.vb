@@ -292,15 +292,19 @@ Partial Public Class BaseAct
                                    parAcmPassDate), _
                                DBNull.Value)))
 
-            ' Date.Today carries no time of day, so this column holds midnight of the pass date.
+            ' A pass time that is not given is stored as the current date and time.
             .Parameters.Add(New SqlParameter("@paracmPassDTime", _
                                    IIf(Trim(parAcmPassFlag & "") = "1", _
-                                       Date.Today, _
+                                       IIf(parAcmPassDTime & "" = "", _
+                                           Date.Now, _
+                                           parAcmPassDTime), _
                                        DBNull.Value)))
 
             .Parameters.Add(New SqlParameter("@paracmPassUser", _
                                    IIf(Trim(parAcmPassFlag & "") = "1", _
-                                       parAcmPassUser, _
+                                       IIf(parAcmPassUser & "" = "", _
+                                           DBNull.Value, _
+                                           parAcmPassUser), _
                                        DBNull.Value)))
 
             .Parameters.Add(New SqlParameter("@paracmProdCaseNum", _
@@ -390,7 +394,7 @@ Partial Public Class BaseAct
                                                   parAcmDate)))
 
             .Parameters.Add(New SqlParameter("@parAcmProdNumBidNo", _
-                                            IIf(parAcmProdNumBidNo & "" <> "", _
+                                            IIf(parAcmProdNumBidNo <> 0, _
                                                 parAcmProdNumBidNo, _
                                                 SqlTypes.SqlChars.Null)))
 
