@@ -188,7 +188,7 @@ Partial Public Class BaseAct
                 .Add(New SqlParameter("@paracmPassDate", IIf(Trim(parAcmPassFlag) = "1", IIf(parAcmPassDate = "", Format(DateTime.Today, "yyyy/MM/dd"), parAcmPassDate), DBNull.Value)))            '結報日期
                 ' DateTime.Today carries no time of day, so this value is always midnight.
                 .Add(New SqlParameter("@paracmPassDTime", IIf(Trim(parAcmPassFlag) = "1", DateTime.Today, DBNull.Value)))          '新增 - 日期時間   
-                .Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag) = "1", parAcmPassUser, DBNull.Value)))            '新增 - 人員 
+                .Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag) = "1" AndAlso parAcmPassUser IsNot Nothing, parAcmPassUser, DBNull.Value)))            '新增 - 人員 
                 .Add(New SqlParameter("@paracmProdCaseNum", IIf(parAcmProdCaseNum = "", DBNull.Value, parAcmProdCaseNum)))            '產業合作案編號
                 .Add(New SqlParameter("@paracmProdCaseName", IIf(parAcmProdCaseName = "", DBNull.Value, parAcmProdCaseName)))                    '產學計畫案名稱
                 ' This uses If rather than IIf. IIf evaluates both branches, so it would call
