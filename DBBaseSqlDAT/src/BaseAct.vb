@@ -311,6 +311,12 @@ Partial Public Class BaseAct
         ' This line is reached only when the year or voucher number is not positive, because
         ' every path inside the Try returns or throws. A zero key therefore never runs a
         ' delete.
+        If MyBool Then
+            parTrans.Rollback()
+            parSqlCm.Dispose()
+            parCn.Close()
+            parCn.Dispose()
+        End If
         Throw New Exception("沒有Key值可以刪除。")
 
     End Function
