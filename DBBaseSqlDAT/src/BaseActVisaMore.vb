@@ -379,7 +379,7 @@ Public Class BaseActVisaMore
                    & "                  And PV1.acmNo1=PV.acmNo1  And PV1.acvNo1=PV.acvNo1  " & vbCrLf _
                    & "                  And PV1.acmNo2=PV.acmNo2  And PV1.acvNo2=PV.acvNo2   " & vbCrLf
         End If
-        If strSQL.IndexOf("MA.") > 0 AndAlso parVisaStageFlag = "1" Then
+        If (strSQL.IndexOf("MA.") > 0 OrElse parWorkUnitNo <> Nothing) AndAlso parVisaStageFlag = "1" Then
             strSQL &= "Left Join actMainAss MA On MA.acmYear=M.acmYear" _
                 & " And MA.acmNo=M.acmNo"
         End If
@@ -862,8 +862,7 @@ Public Class BaseActVisaMore
                     strSQL &= " M.acmYear, M.acmWordNum Desc, M.acmNo Desc "
                 Case "1"
                     '20161230 当分单为最后一分单时 acmword head为 1
-                    strSQL &= " IsNull(M1.acmYear, M.acmYear), X.acmWordNum Desc, IsNull(M1.acmNo, X.acmNo), " _
-                           & " IsNull(M1.acmNo1, 0)  Desc  "
+                    strSQL &= " M.acmYear, X.acmWordNum Desc, X.acmNo "
                 Case "2"
                     strSQL &= " IsNull(M1.acmYear, M.acmYear), X.acmWordNum Desc, IsNull(M1.acmNo, X.acmNo), " _
                            & " IsNull(M1.acmNo1, 0)  Desc  "
