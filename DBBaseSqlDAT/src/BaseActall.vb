@@ -129,7 +129,7 @@ Partial Public Class BaseAct
             ' stored as a typed int null. A budget year or month of 0 cannot be saved.
             .Parameters.Add(New SqlParameter("@paracmBgtYear", IIf(Val(parAcmBgtYear) = 0, SqlTypes.SqlInt32.Null, parAcmBgtYear)))
             .Parameters.Add(New SqlParameter("@paracmBgtMonth", IIf(Val(parAcmBgtMonth) = 0, SqlTypes.SqlInt32.Null, parAcmBgtMonth)))
-            .Parameters.Add(New SqlParameter("@paracmBgtAcmNo", IIf(CStr(parAcmBgtAcmNo) = "", SqlTypes.SqlInt32.Null, parAcmBgtAcmNo)))
+            .Parameters.Add(New SqlParameter("@paracmBgtAcmNo", IIf(Val(parAcmBgtAcmNo) = 0, SqlTypes.SqlInt32.Null, parAcmBgtAcmNo)))
             .Parameters.Add(New SqlParameter("@paracmBgtUnitNo", IIf(parAcmBgtUnitNo = "", DBNull.Value, parAcmBgtUnitNo)))
             .Parameters.Add(New SqlParameter("@paracmBgtUnitSubNo", IIf(parAcmBgtUnitSubNo = "", DBNull.Value, parAcmBgtUnitSubNo)))
             .Parameters.Add(New SqlParameter("@paracmWord", IIf(parAcmWord = "", DBNull.Value, parAcmWord)))
@@ -207,9 +207,8 @@ Partial Public Class BaseAct
                 ' If no usable pass date is supplied, today's date is used, formatted yyyy/MM/dd.
                 ' For example, flag "1" with an empty date stores today's date as that string.
                 .Parameters.Add(New SqlParameter("@paracmPassDate", IIf(Trim(parAcmPassFlag) = "1", IIf(tmpMarkDate = "", Format(Date.Today, "yyyy/MM/dd"), tmpMarkDate), DBNull.Value)))
-                ' Date.Today carries no time of day, so acmPassDTime is stored at midnight of the
-                ' current day.
-                .Parameters.Add(New SqlParameter("@paracmPassDTime", IIf(Trim(parAcmPassFlag) = "1", Date.Today, DBNull.Value)))
+                ' acmPassDTime takes the local clock date and time at call time.
+                .Parameters.Add(New SqlParameter("@paracmPassDTime", IIf(Trim(parAcmPassFlag) = "1", DateTime.Now, DBNull.Value)))
                 .Parameters.Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag) = "1", parAcmPassUser, DBNull.Value)))
                 .Parameters.Add(New SqlParameter("@parAcmPassMoney", IIf(Val(parAcmPassMoney) = 0, SqlTypes.SqlMoney.Null, Val(parAcmPassMoney))))
                 .Parameters.Add(New SqlParameter("@parAcmPassMemo", IIf(parAcmPassMemo = "", DBNull.Value, parAcmPassMemo)))
