@@ -749,9 +749,9 @@ Public Class BaseCash
                     .Add(New SqlParameter("@parCsmPassUser", IIf(parCsmPassUser = "", DBNull.Value, parCsmPassUser)))
                 Else
                     '20140706Modifyby：UI不會傳csmPassFlag為空的情況，故修改條件（原本parCsmPassFlag = "" then parCsmPassFlag = "0" else parCsmPassFlag = "1"）                         
-                    .Add(New SqlParameter("@parCsmPassFlag", IIf(parCsmPassFlag = "", "0", "1")))
-                    ' In this branch the flag is "0" only for an empty or Nothing value and
-                    ' "1" for anything else, while date, time and user are always NULL.
+                    .Add(New SqlParameter("@parCsmPassFlag", "0"))
+                    ' In this branch the flag is always "0", while date, time and user are
+                    ' always NULL.
                     .Add(New SqlParameter("@parCsmPassDate", SqlTypes.SqlDateTime.Null))
                     .Add(New SqlParameter("@parCsmPassDTime", SqlTypes.SqlDateTime.Null))
                     .Add(New SqlParameter("@parCsmPassUser", DBNull.Value))
@@ -877,7 +877,7 @@ Public Class BaseCash
                         .Add(New SqlParameter("@parCsmPassUser", IIf(parCsmPassUser = "", DBNull.Value, parCsmPassUser)))
                     Else
                         '20140706Modifyby：UI不會傳csmPassFlag為空的情況，故修改條件（原本parCsmPassFlag = "" then parCsmPassFlag = "0" else parCsmPassFlag = "1"）                         
-                        .Add(New SqlParameter("@parCsmPassFlag", IIf(parCsmPassFlag = "", "0", "1")))
+                        .Add(New SqlParameter("@parCsmPassFlag", "0"))
                         .Add(New SqlParameter("@parCsmPassDate", SqlTypes.SqlDateTime.Null))
                         .Add(New SqlParameter("@parCsmPassDTime", SqlTypes.SqlDateTime.Null))
                         .Add(New SqlParameter("@parCsmPassUser", DBNull.Value))
@@ -1133,9 +1133,9 @@ Public Class BaseCash
                 .Add(New SqlParameter("@parCinYear", parCinYear))
                 .Add(New SqlParameter("@parCinNo", parCinNo))
                 .Add(New SqlParameter("@parModifyDTime", DateTime.Now))
-                ' parModifyUser goes in exactly as given. Unlike the cashMain deletes, an
-                ' empty value is not mapped to DBNull.
-                .Add(New SqlParameter("@parModifyUser", parModifyUser))
+                ' parModifyUser goes in as given, and Nothing stores NULL. Unlike the cashMain
+                ' deletes, an empty value is not mapped to DBNull.
+                .Add(New SqlParameter("@parModifyUser", If(parModifyUser Is Nothing, CObj(DBNull.Value), parModifyUser)))
 
             End With
 
@@ -1218,9 +1218,9 @@ Public Class BaseCash
                 .Add(New SqlParameter("@parcinMoney", Val(parCinMoney)))
                 .Add(New SqlParameter("@parcinMemo", IIf(parCinMemo = "", DBNull.Value, parCinMemo)))
                 .Add(New SqlParameter("@parModifyDTime", DateTime.Now))
-                ' parModifyUser goes in exactly as given, with no mapping of empty or Nothing
-                ' to DBNull.
-                .Add(New SqlParameter("@parModifyUser", parModifyUser))
+                ' parModifyUser goes in as given, and Nothing stores NULL; an empty value is
+                ' not mapped to DBNull.
+                .Add(New SqlParameter("@parModifyUser", If(parModifyUser Is Nothing, CObj(DBNull.Value), parModifyUser)))
             End With
 
             Try
@@ -1310,9 +1310,9 @@ Public Class BaseCash
                     ' The create and modify stamps come from separate DateTime.Now calls, so
                     ' they can differ by a few ticks.
                     .Add(New SqlParameter("@parCreateDTime", DateTime.Now))
-                    .Add(New SqlParameter("@parCreateUser", parModifyUser))
+                    .Add(New SqlParameter("@parCreateUser", If(If(parCreateUser, parModifyUser), CObj(DBNull.Value))))
                     .Add(New SqlParameter("@parModifyDTime", DateTime.Now))
-                    .Add(New SqlParameter("@parModifyUser", parModifyUser))
+                    .Add(New SqlParameter("@parModifyUser", If(parModifyUser Is Nothing, CObj(DBNull.Value), parModifyUser)))
                 End With
 
                 .CommandText = trSemt
