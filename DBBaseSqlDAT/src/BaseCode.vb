@@ -34,7 +34,7 @@ Public Class BaseCode
         SqlStr &= "                                       End ) As acpPayYear1 " & vbCrLf '12-5更新付款步驟
         SqlStr &= "                               , PV1.acpPayNo1, PV1.acvSubNo1 " & vbCrLf ' 付款案號
         SqlStr &= "                               , ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvPlanCode,PV.acvPlanCode),V2.acvPlanCode),V1.acvPlanCode),V.acvPlanCode) AS acvPlanCode " & vbCrLf
-        SqlStr &= "                               , ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayYear,PV.acvOutlayYear),V.acvOutlayYear),V.acvOutlayYear),V.acvOutlayYear) AS acvOutlayYear " & vbCrLf
+        SqlStr &= "                               , ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayYear,PV.acvOutlayYear),V2.acvOutlayYear),V1.acvOutlayYear),V.acvOutlayYear) AS acvOutlayYear " & vbCrLf
         SqlStr &= "                               , ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvOutlayCode,PV.acvOutlayCode),V2.acvOutlayCode),V1.acvOutlayCode),V.acvOutlayCode) AS acvOutlayCode " & vbCrLf
         SqlStr &= "                               , ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvBgtSourceCode,PV.acvBgtSourceCode),V2.acvBgtSourceCode),V1.acvBgtSourceCode),V.acvBgtSourceCode) AS acvBgtSourceCode  " & vbCrLf
         SqlStr &= "                               , ISNULL(ISNULL(ISNULL(ISNULL(PV1.acvAccKind,PV.acvAccKind),V2.acvAccKind),V1.acvAccKind),V.acvAccKind) AS acvAccKind  " & vbCrLf
@@ -193,6 +193,8 @@ Public Class BaseCode
         ' outer join are filtered by their own year.
         If acmYear > 0 Then
             SqlStr &= " WHERE ISNULL(V.acmYear,PV.acmYear)=@acmYear "
+        Else
+            SqlStr &= " WHERE 1=1 "
         End If
 
 
@@ -346,7 +348,7 @@ Public Class BaseCode
         End If
         If parPlanCode <> Nothing Then SqlStr &= " And acvPlanCode Like @parPlanCode  "  ' 傳入的計畫代號
         If SDate <> Nothing OrElse EDate <> Nothing Then
-            If parAcmMemo <> Nothing Then SqlStr &= " And  IsNull(V.acmMemo, M.acmMemo) Like @parAcmMemo "  ' 傳入的摘要
+            If parAcmMemo <> Nothing Then SqlStr &= " And  IsNull(acvMemo, acmMemo) Like @parAcmMemo "  ' 傳入的摘要
         Else
             If parAcmMemo <> Nothing Then SqlStr &= " And  acmMemo Like @parAcmMemo "  ' 傳入的摘要
         End If
