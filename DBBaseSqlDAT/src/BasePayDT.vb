@@ -43,7 +43,7 @@ Public Class BasePayDT
         Dim tmpSql As String = Nothing
 
         tmpSql = BasePaySql.GetAllPayVisaSql(parAcmYear, parAcmNoPrv, parAcmNo, parAcmNo1, parAcmNo2, parAcpPayYear, parAcpPayNo,
-                                             parAcvNo, parAcvNo1, parAcvNo2, parAcvBgtYear, parAcvBgtMonth, parAcmWordNum, parAcmPassFlag,
+                                             parAcvNo1, parAcvNo2, parAcvSubNo, parAcvBgtYear, parAcvBgtMonth, parAcmWordNum, parAcmPassFlag,
                                              parSAcvMonth, parEAcvMonth, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmKidNum,
                                              parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag)
 
