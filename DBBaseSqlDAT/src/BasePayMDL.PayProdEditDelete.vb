@@ -94,9 +94,10 @@ Partial Public Class BasePayMDL
 
         ' Every column in this SET list is written on each call, so an argument left out, or
         ' passed as Nothing or "", stores NULL over the current value; callers must pass back
-        ' every value they want to keep. The row is matched on the four voucher keys alone, so
-        ' every row sharing them is changed, and a row whose key column holds NULL is never
-        ' matched by "=".
+        ' every value they want to keep. The money, quantity, memo and sub-memo columns are the
+        ' exception: when their argument is left out they keep their stored value. The row is
+        ' matched on the four voucher keys alone, so every row sharing them is changed, and a
+        ' row whose key column holds NULL is never matched by "=".
         strSql = " Update actPayProd Set " & vbCrLf _
                & "  acmProdAssFlag = @paracmProdAssFlag " & vbCrLf _
                & " , acmProdAssDate = @paracmProdAssDate , acmProdAssDTime = @paracmProdAssDTime " & vbCrLf _
@@ -110,6 +111,10 @@ Partial Public Class BasePayMDL
                & " , acmProdFactory = @paracmProdFactory , acmProdFactory1 = @paracmProdFactory1 " & vbCrLf _
                & " , acmProdFactory2 = @paracmProdFactory2 , acmProdFactory3 = @paracmProdFactory3 " & vbCrLf _
                & " , acmProdChkDate = @paracmProdChkDate " & vbCrLf _
+               & " , acmProdMoney = COALESCE(@parAcmProdMoney, acmProdMoney) , acmProdMemo = COALESCE(@parAcmProdMemo, acmProdMemo) " & vbCrLf _
+               & " , acmProdMoney1 = COALESCE(@parAcmProdMoney1, acmProdMoney1) , acmProdMoney2 = COALESCE(@parAcmProdMoney2, acmProdMoney2) " & vbCrLf _
+               & " , acmProdMoney3 = COALESCE(@parAcmProdMoney3, acmProdMoney3) , acmProdQry = COALESCE(@parAcmProdQry, acmProdQry) " & vbCrLf _
+               & " , acmProdSubMemo = COALESCE(@parAcmProdSubMemo, acmProdSubMemo) " & vbCrLf _
                & "  , acmProdMethod=@parAcmProdMethod , acmProdResult=@parAcmProdResult " & vbCrLf _
                & " , acmProdDate =@parAcmProdDate " & vbCrLf _
                & " Where 1=1 " & vbCrLf _
