@@ -46,7 +46,7 @@ Partial Public Class BasePayMDL
             strSQL = strSQL & ", acpMarkUnitSubNo, acpMarkUserNo, acpMoney, acpMemo " & vbCrLf
             strSQL = strSQL & ", acpPayCnt, acpProdVisaKind, acpGroupNo " & vbCrLf
             strSQL = strSQL & " , acpCreateDTime, acpCreateUser, acpModifyDTime, acpModifyUser " & vbCrLf
-            strSQL = strSQL & ", acpPassFlag, acpPassDate, acpPassDTime , acpPassUser , acmNo1 " & vbCrLf
+            strSQL = strSQL & ", acpPassFlag, acpPassDate, acpPassDTime , acpPassUser , acmNo1 , acpPassMoney, acpPassBat, acpPassMemo " & vbCrLf
             strSQL = strSQL & ", acpPayName, acpUnitPassFlag, acpUnitPassDate, acpUnitPassDTime " & vbCrLf
             strSQL = strSQL & " , acpUnitPassUser, acpUnitPassMoney, acpUnitPassMemo " & vbCrLf
             strSQL = strSQL & " , acmDate, acpEtcPayment, acpSubMemo, acpAutoPrePayFlag " & vbCrLf
@@ -59,7 +59,7 @@ Partial Public Class BasePayMDL
             strSQL = strSQL & ", @paracpMarkUnitSubNo, @paracpMarkUserNo, @paracpMoney, @paracpMemo" & vbCrLf
             strSQL = strSQL & ", @paracpPayCnt, @paracpProdVisaKind, @paracpGroupNo" & vbCrLf
             strSQL = strSQL & ", @paracpCreateDTime, @paracpCreateUser, @paracpModifyDTime, @paracpModifyUser" & vbCrLf
-            strSQL = strSQL & " , @paracpPassFlag, @paracpPassDate, @paracpPassDTime, @paracpPassUser , @parAcmNo1 " & vbCrLf
+            strSQL = strSQL & " , @paracpPassFlag, @paracpPassDate, @paracpPassDTime, @paracpPassUser , @parAcmNo1 , @paracpPassMoney, @paracpPassBat, @parAcpPassMemo " & vbCrLf
             strSQL = strSQL & ", @paracpPayName " & vbCrLf
             strSQL = strSQL & " , @parAcpUnitPassFlag,  @parAcpUnitPassDate " & vbCrLf
             strSQL = strSQL & "    ,  @parAcpUnitPassDTime,  @parAcpUnitPassUser " & vbCrLf
@@ -108,7 +108,7 @@ Partial Public Class BasePayMDL
                 ' The creation time comes from this machine's clock at insert. The modify
                 ' columns always start out NULL.
                 .Add(New SqlParameter("@paracpCreateDTime", DateTime.Now))
-                .Add(New SqlParameter("@paracpCreateUser", parAcpCreateUser))
+                .Add(New SqlParameter("@paracpCreateUser", IIf(parAcpCreateUser = "", DBNull.Value, parAcpCreateUser)))
                 .Add(New SqlParameter("@paracpModifyDTime", DBNull.Value))
                 .Add(New SqlParameter("@paracpModifyUser", DBNull.Value))
                 ' An empty pass flag is stored as "0".
