@@ -207,14 +207,19 @@ Partial Public Class BasePayMDL
 
         Dim mybeginTransFlag As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
 
+        Try
         ' When the year or voucher number is 0 or negative, nothing is deleted and no error is
         ' raised.
         If (parAcmYear > 0 And parAcmNo > 0) Then
 
             ' A line that has acmNoPrv set is matched on that value, and otherwise on its own
-            ' acmNo. Every line of the given voucher and payment year/number is deleted.
+            ' acmNo. Lines of the given voucher and payment year/number are deleted, narrowed by
+            ' the optional numbers when they are given.
             Dim vSql As String = " Delete From actPayVisa Where acmYear = @paracmYear and IsNull(acmNoPrv,acmNo)=@paracmNo  "
             vSql &= " And acpPayYear=@paracpPayYear and acpPayNo=@paracpPayNo "
+            If parAcmNo1 > -1 Then vSql &= " And acmNo1=@paracmNo1 "
+            If paracvSubNo > 0 Then vSql &= " And acvSubNo=@paracvSubNo "
+            If parAcvNo > 0 Then vSql &= " And acvNo=@parAcvNo "
             With parSqlCm
                 .CommandText = vSql
                 .Parameters.Clear()
@@ -227,12 +232,23 @@ Partial Public Class BasePayMDL
                     If paracvSubNo > 0 Then .Add(New SqlClient.SqlParameter("@paracvSubNo", paracvSubNo))
                     If parAcvNo > 0 Then .Add(New SqlClient.SqlParameter("@parAcvNo", parAcvNo))
                 End With
-                ' This runs on whatever command ChecMSDbCon supplied. No commit or rollback is
-                ' done here, so the change is bound to the surrounding transaction.
+                ' This runs on whatever command ChecMSDbCon supplied. Commit or rollback is
+                ' done here only when this call set up the transaction itself.
                 .ExecuteNonQuery()
                 .Parameters.Clear()
             End With
         End If
+            If mybeginTransFlag Then parTrans.Commit()
+        Catch ex As Exception
+            If mybeginTransFlag Then parTrans.Rollback()
+            Throw
+        Finally
+            If mybeginTransFlag Then
+                parSqlCm.Dispose()
+                parCn.Close()
+                parCn.Dispose()
+            End If
+        End Try
 
     End Sub
 
