@@ -129,14 +129,28 @@ Partial Public Class BasePayMDL
                 .Add(New SqlParameter("@paracvFinalKind",
                            IIf((parAcvFinalKind Is Nothing) OrElse (parAcvFinalKind = ""), DBNull.Value, parAcvFinalKind)))
                 ' CDate throws on text it cannot parse, and this happens before the Try block
-                ' below, so no rollback or close happens here. acvTranDTime is handled
+                ' below, so the failure is handled here the same way. acvTranDTime is handled
                 ' differently further down.
                 If parAcvFinalDate Is Nothing OrElse (parAcvFinalDate = "") Then
                     .Add(New SqlParameter("@paracvFinalDate", DBNull.Value))
                 Else
                     ' The date is sent as text in a fixed yyyy/MM/dd HH:mm:ss layout,
                     ' independent of the client culture.
-                    .Add(New SqlParameter("@paracvFinalDate", Format(CDate(parAcvFinalDate), "yyyy/MM/dd HH:mm:ss")))
+                    Dim myAcvFinalDate As Date
+                    Try
+                        myAcvFinalDate = CDate(parAcvFinalDate)
+                    Catch ex As Exception
+                        If needTrans Then
+                            parTrans.Rollback()
+                            Show(ex.Message)
+                            parSqlCm.Dispose()
+                            parCn.Close()
+                            parCn.Dispose()
+                            Exit Sub
+                        End If
+                        Throw
+                    End Try
+                    .Add(New SqlParameter("@paracvFinalDate", Format(myAcvFinalDate, "yyyy/MM/dd HH:mm:ss")))
                 End If
                 ' An adjustment of exactly 0 becomes NULL, so "no adjustment" and "zero
                 ' adjustment" cannot be told apart when the row is read. For example, 0 is
@@ -228,6 +242,10 @@ Partial Public Class BasePayMDL
             .CommandText = "Delete From actPayVisaGBA " &
                "Where acmYear = @paracmYear and acmNoPrv=@paracmNoPrv " &
                " And acpPayYear=@paracpPayYear and acpPayNo=@paracpPayNo "
+            If parAcvNo > 0 Then
+                .CommandText = .CommandText &
+                   " And acvNo=@parAcvNo "
+            End If
             ' parAcvSubNo, parAcvNo1 and parAcvNo2 filter only when greater than 0. parAcmNo1
             ' and parAcmNo2 filter when greater than -1, so 0 is a valid filter value for
             ' those two. Leaving all of them at their defaults deletes every row for the year,
@@ -255,12 +273,18 @@ Partial Public Class BasePayMDL
             ' Each condition here must match the one that added its clause above. A clause
             ' whose parameter is missing fails at execution.
             With .Parameters
+                If .Count > 0 Then
+                    .Clear()
+                End If
                 .Add(New SqlParameter("@paracmYear", parAcmYear))
                 .Add(New SqlParameter("@paracmNoPrv", parAcmNoPrv))
                 ' A payment year of 0 or less falls back to acmYear. For example,
                 ' parAcpPayYear 0 with parAcmYear 113 matches acpPayYear 113.
                 .Add(New SqlParameter("@paracpPayYear", IIf(Val(parAcpPayYear) > 0, parAcpPayYear, parAcmYear)))
                 .Add(New SqlParameter("@paracpPayNo", parAcpPayNo))
+                If parAcvNo > 0 Then
+                    .Add(New SqlParameter("@parAcvNo", parAcvNo))
+                End If
                 If parAcvSubNo > 0 Then
                     .Add(New SqlParameter("@parAcvSubNo", parAcvSubNo))
                 End If
