@@ -130,7 +130,7 @@ Partial Public Class BasePayMDL
                , V.acvMoney, V.acvMemo, V.inspect  
                , V.acvBgtDepCode  
     From actVisa V 
-           Join actMain M On M.acmYear=V.acmYear And M.acmNo=V.acmNo  
+           Join actMain M On M.acmYear=V.acmYear And M.acmNo=IsNull(V.acmNoPrv, V.acmNo)  
       Where IsNull(acmAutoPrePayFlag,'0')='1' And M.acmYear=" & parAcmYear & " And IsNulL(V.acmNoPrv, V.acmNo)=" & parAcmNoPrv
         End If
 
