@@ -77,6 +77,7 @@ Public Class BaseReport
                 If parSqlCm Is Nothing Then
                     vSqlCm = New SqlClient.SqlCommand
                     vSqlCm.Connection = parTrans.Connection
+                    vSqlCm.Dispose()
                     vSqlCm = parTrans.Connection.CreateCommand()
                     vSqlCm.Transaction = parTrans
                 Else
@@ -102,8 +103,10 @@ Public Class BaseReport
                     Throw ex
                 End If
             Finally
-                If parTrans Is Nothing AndAlso parSqlCm Is Nothing Then
+                If parSqlCm Is Nothing Then
                     vSqlCm.Dispose()
+                End If
+                If parTrans Is Nothing AndAlso parSqlCm Is Nothing Then
                     oSqlCn.Close()
                     oSqlCn.Dispose()
                 End If
