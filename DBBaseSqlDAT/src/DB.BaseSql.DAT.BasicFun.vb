@@ -99,7 +99,7 @@ Public Class BasicActFun
 
         Dim OldWordNum As String
         Dim myCn As SqlConnection = Nothing, myTrans As SqlTransaction = Nothing
-        OldWordNum = MsDbFun.GetDbVal(rSqlStr, Nothing, myCn, myTrans, -1) & ""
+        OldWordNum = MsDbFun.GetDbVal(rSqlStr, Nothing, Conn, Transaction, -1) & ""
 
         If OldWordNum = "" Then OldWordNum = acmYear & "00000"
 
@@ -214,6 +214,9 @@ Public Class BasicActFun
               "           Where M.acmYear=@parAcmYear And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum)=@parAcmWordNum " & vbCrLf &
               "               And IsNull(MA.assWorkUnitNo, M.acmWorkUnitNo)=@parWorkDepCode" &
               "           GROUP BY  M.acmYear, IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum), ISNULL(MA.assWorkUnitNo, M.acmWorkUnitNo)"
+        If parSqlCm Is Nothing Then parSqlCm = New SqlCommand()
+        If parSqlCn IsNot Nothing Then parSqlCm.Connection = parSqlCn
+        If parSqlTrans IsNot Nothing Then parSqlCm.Transaction = parSqlTrans
         parSqlCm.Parameters.Clear()
         parSqlCm.CommandText = Sql
         Dim dt As DataTable
