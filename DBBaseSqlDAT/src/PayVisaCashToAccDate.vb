@@ -65,6 +65,13 @@ Public Class PayVisaCashToAccDate
         ' Any match means the ledger already used one of these lines in a voucher. The method
         ' stops here, before the deletes, so nothing is removed once the ledger has used it.
         If tmpDt.Rows.Count > 0 Then
+            If tmpHasTrans Then
+                parSqlTrans.Rollback()
+                parSqlTrans.Dispose()
+                parSqlCm.Dispose()
+                parSqlCn.Close()
+                parSqlCn.Dispose()
+            End If
             Throw New Exception("[傳送至會計系統訊息]本報支(" & tmpDt.Rows(0)("acpPayNo") & ")明細(" & tmpDt.Rows(0)("acvNo") & "-" & tmpDt.Rows(0)("acvSubNo") & ")科目已開立傳票(" & tmpDt.Rows(0)("F_MakeCode") & ")(" & tmpDt.Rows(0)("FK_VisaNo") & ")作業,無法變更(" & tmpDt.Rows(0)("acmYear") & "-" & tmpDt.Rows(0)("acmNo") & ")!!")
         End If
 
@@ -83,7 +90,7 @@ Public Class PayVisaCashToAccDate
         tmpSql += ";"
         tmpSql += " Delete " & tmpPKey & "_AbateRelation FROM actPayVisa PV  
                    Join " & tmpPKey & "_AbateRelation D ON D.PFK_MainNo=PV.FK_VisaNo  
-                           AND D.PFK_DetailNo=PV.acvSubNo*100+PV.acpPayNo AND D.PFK_VouKind=1 AND PV.acpPayYear=" & parAcmYear & "
+                           AND D.PFK_DetailNo=ISNULL(PV.FK_DetailNo,PV.acvSubNo*100+PV.acpPayNo) AND D.PFK_VouKind=1 AND PV.acpPayYear=" & parAcmYear & "
                            AND D.PFK_GroupMainNo=PV.FK_VisaNo AND D.PFK_GroupDetailNo=ISNULL(PV.FK_DetailNo,PV.acvSubNo*100+PV.acpPayNo) 
                            AND D.PFK_GroupVouKind=1 
        Where 1=1 " & tmpWhere
