@@ -69,6 +69,7 @@ Public Class PayVisaToAccData
                "               Join " & strAcmYearSys & "_AccMain M ON D.PFK_MainNo=M.PK_MainNo AND D.F_VouKind=M.F_VouKind  " & vbCrLf &
                "       Where 1=1 " & CondSql
         Dim tmpDT As DataTable
+        Try
         With parSqlCm
             .CommandText = sqlExec & vbCrLf & tmpExistDataSql
         End With
@@ -131,7 +132,6 @@ Public Class PayVisaToAccData
         ' FK_VisaNo is cleared they would match nothing.
         tmpExistDataSql &= " Update actPayVisa Set FK_VisaNo=Null, FK_DetailNo=Null    " & vbCrLf & _
             "          From actPayVisa PV  Where 1=1 " & CondSql
-        Try
             parSqlCm.CommandText = sqlExec & vbCrLf & tmpExistDataSql
             ToolsFun.MsDbFun.GetDbExec(parSqlCm, parSqlCn, parSqlTrans, -1)
 
@@ -633,7 +633,7 @@ Public Class PayVisaToAccData
             .AppendLine("       " & vbTab & "And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1")
             .AppendLine("       " & vbTab & "And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV.acvNo2")
             .AppendLine("       " & vbTab & "And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo And PV1.acvSubNo=PV.acvSubNo")
-            .AppendLine("       " & vbTab & "And IsNull(PV1.acvMoney, 0) <>0")
+            .AppendLine("       " & vbTab & "Where IsNull(PV1.acvMoney, 0) <>0")
             .AppendLine("   Union All")
             .AppendLine("       Select ")
             .AppendLine("           PV1.acmYear, PV1.acmNo, PV1.acvNo, PV1.acmNo1, PV1.acvNo1, PV1.acmNo2, PV1.acvNo2")
@@ -661,7 +661,7 @@ Public Class PayVisaToAccData
             .AppendLine("            And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1")
             .AppendLine("            And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV.acvNo2")
             .AppendLine("            And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo And PV1.acvSubNo=PV.acvSubNo")
-            .AppendLine("            And IsNull(PV1.acvAdjustMoney, 0) <>0" & vbTab)
+            .AppendLine("            Where IsNull(PV1.acvAdjustMoney, 0) <>0" & vbTab)
             .AppendLine("       ) PV")
             If parCsmNo > 0 Then
                 .AppendLine("        Join cashDtl1 CD On CD.acmYear =PV.acmYear And CD.acmNo=PV.acmNo And CD.acvNo=PV.acvNo ")
