@@ -21,6 +21,10 @@ Public Class codBizCode
         vSql &= "   From  codBizName  A  Where 1=1 "
         If parCodCodeVer = 0 Then parCodCodeVer = WebDateFun.GetWorkCYear()
         vSql &= " and codCodeVer =" & parCodCodeVer
+        If parDepCode <> Nothing Then
+            vSql &= " and A.BizCode in (Select dpzBizCode From " & parTableName & " Where dpzDepCode ='" & _
+                parDepCode.Replace("'", "''") & "' and codCodeVer =" & parCodCodeVer & ") "
+        End If
 
 
         If parBizCode <> Nothing Then
