@@ -92,6 +92,10 @@ Public Class codOutlayCodeSQL
 
         ExistFilter = " W.acmYear=" & WorkYear
 
+        If oulYear <> 0 Then
+            ExistFilter = ExistFilter & " AND A.codCodeVer=" & oulYear
+        End If
+
 
         If DateStr <> Nothing Then
             Dim d1, d2 As String
@@ -106,7 +110,7 @@ Public Class codOutlayCodeSQL
                 d2 = WebDateFun.StrToDate(DateStr, 31)
             End If
 
-            ExistFilter = ExistFilter & "  AND (ISNULL( A.oulCreateDate,'')" & "<=" & "'" & d2 & "' AND ( ISNULL(A.oulStopFlag,'')" & "<>" & "'Y' OR A.joulStopDate>'" & d1 & "') "
+            ExistFilter = ExistFilter & "  AND (ISNULL( A.oulCreateDate,'')" & "<=" & "'" & d2 & "' AND ( ISNULL(A.oulStopFlag,'')" & "<>" & "'Y' OR A.joulStopDate>'" & d1 & "')) "
         End If
 
         If Code <> Nothing Then
