@@ -69,6 +69,7 @@ Public Class codPlanCodeSQL
         '年度
         if WorkYear = 0 then WorkYear =  GetWorkCYear(DateStr)
         FltStr = " W.acmYear=" & WorkYear
+        If oulYear <> 0 Then FltStr += " AND A.codCodeVer=" & oulYear
         '时点
         If DateStr <> Nothing Then
             Dim StartDate As String
