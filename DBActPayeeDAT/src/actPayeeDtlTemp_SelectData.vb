@@ -70,7 +70,7 @@ Partial Public Class actPayeeDtlTemp
         Try
 
             Dim theSql As String = GetSelectSql(parTableName, parAceYear, parAceNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt)
-            Dim mySelCm As SqlClient.SqlCommand = CreateSqlCommand(theSql, myDBParams)
+            Dim mySelCm As SqlClient.SqlCommand = CreateSqlCommand(theSql, myDBParams, parSqlCm, parSqlCn, parSqlTrans)
             retDT = GetDBTable(mySelCm)
             retDT.TableName = parTableName & "Select"
             Return retDT
