@@ -482,7 +482,7 @@ Public Class actPayVisaMix
         End If
         ' The Where on M turns this left join into a required match. A row whose acmNoPrv is null,
         ' or whose main record is missing, is dropped. The plan, PN plan and business lookups
-        ' match a null acvOutlayYear to a code version of ''. The outlay, PN plan and PN outlay
+        ' match a null acvOutlayYear to a code version of ''. The outlay and PN outlay
         ' joins compare acvOutlayYear as it is, so a null there finds no name.
         mySql = mySql _
            & " ) DS " & vbCrLf _
@@ -492,7 +492,7 @@ Public Class actPayVisaMix
            & "  Left Join codBgtOrigin BO On   IsNull(DS.acvBgtSourceCode, '') = BO.orgCode  " & vbCrLf _
            & "  Left Join codPlanCode PN On   IsNull( DS.acvPlanCode,'') = PN.plnPlanCode   And IsNull(DS.acvOutlayYear,'') = PN.codCodeVer   " & vbCrLf _
            & "  Left Join codOutlayCode O On  DS.acvOutlayCode = O.oulOutlayCode   And DS.acvOutlayYear = O.codCodeVer   " & vbCrLf _
-           & "  Left Join codPlanCodePN PNN On   IsNull(DS.acvPlanCodePN,'') = PNN.plnPlanCode And DS.acvOutlayYear = PNN.codCodeVer   " & vbCrLf _
+           & "  Left Join codPlanCodePN PNN On   IsNull(DS.acvPlanCodePN,'') = PNN.plnPlanCode And IsNull(DS.acvOutlayYear,'') = PNN.codCodeVer   " & vbCrLf _
            & "  Left Join codOutlayCodePN OPN On  DS.acvOutlayCodePN = OPN.oulOutlayCode   And DS.acvOutlayYear = OPN.codCodeVer   " & vbCrLf _
            & "  Left Join codBizName BZ On  IsNull(DS.acvBizCode,'' ) = BZ.BizCode  And IsNull(DS.acvOutlayYear, '') = BZ.codCodeVer   " & vbCrLf _
            & "  Left Join codDepartName WD On  WD.dptCode  = IsNull(M.acmWorkUnitNo, '')  " & vbCrLf _
