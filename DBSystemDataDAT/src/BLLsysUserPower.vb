@@ -6,9 +6,11 @@ Public Class BLLsysUserPower
 	Private objCn As SqlConnection
 	Private objTrans As SqlTransaction
     Private objCm As SqlCommand
+	Private objOwnCn As Boolean
 
 	Public Sub New()
 		objCn = DBSQLTool.NewCn(Nothing)
+		objOwnCn = True
 	End Sub
 
 	Public Sub New(ByVal parCn As SqlConnection, Optional ByVal parTrans As SqlTransaction = Nothing, Optional ByVal parCm As SqlCommand = Nothing)
@@ -228,7 +230,7 @@ Public Class BLLsysUserPower
 		Catch ex As Exception
 			Throw ex
 		Finally
-			DBSQLTool.CloseCn(objCn)
+			If objOwnCn Then DBSQLTool.CloseCn(objCn)
 		End Try
 
 
@@ -264,7 +266,7 @@ Public Class BLLsysUserPower
 		Catch ex As Exception
 			Throw ex
 		Finally
-			ToolsFun.MsDbFun.CloseConn(objCn)
+			If objOwnCn Then ToolsFun.MsDbFun.CloseConn(objCn)
 		End Try
 
 
@@ -300,7 +302,7 @@ Public Class BLLsysUserPower
 		Catch ex As Exception
 			Throw ex
 		Finally
-			ToolsFun.MsDbFun.CloseConn(objCn)
+			If objOwnCn Then ToolsFun.MsDbFun.CloseConn(objCn)
 		End Try
 
 
