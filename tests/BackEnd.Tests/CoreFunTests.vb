@@ -47,6 +47,17 @@ Public Class CoreFunTests
     End Sub
 
     <Fact>
+    Public Sub OutsideModFlags2And3BothEndsOfThePayFlagsReadTheUnitPassFlag()
+        AddCase(43005, "W43005", "1")
+        ' Passed in general but not by the unit; the other-part row agrees with the unit flag.
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpPayNoPrv, acpPassFlag, acpUnitPassFlag) VALUES (113, 43005, 113, 1, 1, 1, '1', '0')")
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acmNo1, acpPayNoPrv, acpPassFlag) VALUES (113, 43005, 113, 1, 1, 1, 1, '0')")
+        Dim flag As String = Nothing
+        Assert.Equal("OK", CoreFun.ChkSearchAcmWordNumP(113, "W43005", 0, "1", "", "", "0", parSortPassFlag:=flag))
+        Assert.Equal("0", flag)
+    End Sub
+
+    <Fact>
     Public Sub TheHistoryListFindsOnlyTheSignedInUsersOwnOrAssignedCases()
         AddCase(43004, "W43004", "1")
         Db.Exec("INSERT INTO actMain1Ass (acmYear, acmNo, acmNo1, assNo, assWorkUnitNo, assWorkUserNo) VALUES (113, 43004, 1, 1, NULL, 'E43B')")
