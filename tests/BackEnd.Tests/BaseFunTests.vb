@@ -37,6 +37,21 @@ Public Class BaseFunTests
         Assert.Equal({"S2:社福補助"}, Rows(one, "SubCatCode", "SubCatName"))
     End Sub
 
+    <Fact>
+    Public Sub ACategoryReadLeavesTheCallersConnectionAndTransactionOpen()
+        Db.Exec("INSERT INTO codSubsidyCatName (codCodeVer, SubCatCode, SubCatName, SubCatLevel) VALUES ('943', 'S1', N'教育補助', 1)")
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Equal({"S1"}, Rows(New BLLSubsidy(cn, trans).GetSelectData(943), "SubCatCode"))
+            Using cm As New SqlCommand("INSERT INTO codSubsidyCatName (codCodeVer, SubCatCode, SubCatName, SubCatLevel) VALUES ('943', 'S2', N'社福補助', 1)", cn, trans)
+                cm.ExecuteNonQuery()
+            End Using
+            trans.Commit()
+        End Using
+        Assert.Equal({"S1", "S2"}, Rows(New BLLSubsidy().GetSelectData(943), "SubCatCode"))
+    End Sub
+
     ' ---------- 2. outlay codes per subsidy category ----------
 
     <Fact>
