@@ -300,6 +300,17 @@ Public Class ActPayTests
     End Sub
 
     <Fact>
+    Public Sub PayLinesOfTheirOwnCaseHaveNoPriorCaseNumber()
+        ' A pay line under its own case leaves acmNoPrv NULL; the batch still finds it through the case.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum) VALUES (113, 31801, 'W31801')")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpMoney) VALUES (113, 31801, 113, 1, 1, 90)")
+        Assert.Equal("Y", ActPayVisa.InsertData(113, 31801, 113, 1, 1, 0, 0, 0, 0, 1, parAcvMoney:=90, parAcpPayNoPrv:=1))
+        Dim row As DataRow = BaseSQL.GetAllPayDataDT(113, 31801, 113, 1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({90D, 90D}, {CDec(row("acvMoney")), CDec(row("acpMoney"))})
+        Assert.Equal("W31801", row("acmWordNum"))
+    End Sub
+
+    <Fact>
     Public Sub NextPartPayNumber()
         For Each no1 In {1, 2, 5}
             Assert.Equal("Y", ActPay1.InsertData(113, 31501, 113, 1, no1))
