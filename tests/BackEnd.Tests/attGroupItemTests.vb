@@ -139,6 +139,15 @@ Public Class attGroupItemTests
         ActPayAtt.DeleteData(113, 33040, 113, 2, 0)
     End Sub
 
+    <Fact>
+    Public Sub PartPayAttachmentIsEditedWithoutItsOldPartNumber()
+        ' Without an old part pay number the row is found by the part pay number it keeps.
+        ActPayAtt.InsertData(113, 33060, 113, 1, 1, "K3301", 1, "M3301", 1, "原始憑證", "發票", "<b>統一發票</b>")
+        Assert.Equal("Y", ActPayAtt.UpdateData(113, 33060, 113, 1, 1, "K3301", 1, "M3301", 1, parAcpAttMemo:="影本"))
+        Assert.Equal("影本", ActPayAtt.GetSelectData(113, 33060, 113, 1, 1).Rows.Cast(Of DataRow)().Single()("acpAttMemo"))
+        ActPayAtt.DeleteData(113, 33060, 113, 1, 1)
+    End Sub
+
     ' Job 7: a case's saved attachment items.
     <Fact>
     Public Sub CaseAttachmentInsertReadUpdateDelete()
