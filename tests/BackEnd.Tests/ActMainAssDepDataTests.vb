@@ -49,6 +49,8 @@ Public Class ActMainAssDepDataTests
         Assert.Equal("D38001|D38002", Col(ActMainAssDepData.GetSelectData(113, 38002, parDataFlag:="1", parWhereTxt:=OurDeps), "acmAssDepCode"))
         Assert.Equal("D38003", Col(ActMainAssDepData.GetSelectData(113, 38002, parDataFlag:="0", parWhereTxt:=OurDeps), "acmAssDepCode"))
         Assert.Equal("D38002:200", Col(ActMainAssDepData.GetSelectData(113, 38002, 2), "acmAssDepCode", "acmAssMoney"))
+        ' Without a case every department is offered as not yet assigned.
+        Assert.Equal("D38001:0|D38002:0|D38003:0", Col(ActMainAssDepData.GetSelectData(parWhereTxt:=OurDeps), "acmAssDepCode", "DataFlag"))
     End Sub
 
     <Fact>
