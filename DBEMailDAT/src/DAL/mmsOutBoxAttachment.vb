@@ -136,9 +136,9 @@ mailYear , mailNo , attNo
         sSqlParamS.Add(TableDBParameter.attFileName(parAttFileName))
         sSqlParamS.Add(TableDBParameter.attExtension(parAttExtension))
         ' The content string is stored as its UTF-8 bytes, so a non-ASCII character such as "é"
-        ' takes 2 bytes. parAttContent must not be Nothing, because Encoding.GetBytes(String)
-        ' throws on null. attLength is stored as passed and is not derived from these bytes.
-        Dim sAttContentByte As Byte() = System.Text.Encoding.UTF8.GetBytes(parAttContent)
+        ' takes 2 bytes. A parAttContent of Nothing gives no bytes, which attContent stores as
+        ' null. attLength is stored as passed and is not derived from these bytes.
+        Dim sAttContentByte As Byte() = System.Text.Encoding.UTF8.GetBytes(If(parAttContent, ""))
         sSqlParamS.Add(TableDBParameter.attContent(sAttContentByte))
         sSqlParamS.Add(TableDBParameter.attContentType(parAttContentType))
         sSqlParamS.Add(TableDBParameter.attLength(parAttLength))
@@ -181,7 +181,7 @@ mailYear , mailNo , attNo
 
         sSqlParamS.Add(TableDBParameter.attFileName(parAttFileName))
         sSqlParamS.Add(TableDBParameter.attExtension(parAttExtension))
-        Dim sAttContentByte As Byte() = System.Text.Encoding.UTF8.GetBytes(parAttContent)
+        Dim sAttContentByte As Byte() = System.Text.Encoding.UTF8.GetBytes(If(parAttContent, ""))
         sSqlParamS.Add(TableDBParameter.attContent(sAttContentByte))
         sSqlParamS.Add(TableDBParameter.attContentType(parAttContentType))
         sSqlParamS.Add(TableDBParameter.attLength(parAttLength))
