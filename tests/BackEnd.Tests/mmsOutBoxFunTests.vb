@@ -304,8 +304,7 @@ Public Class mmsOutBoxFunTests
     <Fact>
     Public Sub KeyAndListReadsRunInsideTheCallersTransactionWithItsParameters()
         Const Subject As String = " And mailSubject = @parText", FileName As String = " And attFileName = @parText"
-        ' mmsTrashBoxAttachment.InsertData leaves trashNo out of its column list, so this row is written directly.
-        Db.Exec("Insert Into mmsTrashBoxAttachment (trashNo, attNo, mailYear, mailNo, attFileName) Values (36013, 1, @p0, 36013, 'keys 36013')", Year)
+        DAL.mmsTrashBoxAttachment.InsertData(36013, 1, Year, 36013, "keys 36013")
         ' As a page does in one unit of work: write, read the keys on its transaction with its own where parameter, then commit.
         Using cn As SqlConnection = Db.Connection()
             cn.Open()

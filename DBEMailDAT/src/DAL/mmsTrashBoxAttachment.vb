@@ -47,18 +47,16 @@ Public Class mmsTrashBoxAttachment
 
     Public Shared Function GetInsertSql() As String
         Dim strInsertSql As String = " Insert Into " & TableName & " ( " & vbCrLf
-        strInsertSql &= "attNo , mailYear , mailNo" & vbCrLf
+        strInsertSql &= "trashNo , attNo , mailYear , mailNo" & vbCrLf
         strInsertSql &= " , attFileName , attExtension , attContent" & vbCrLf
         strInsertSql &= " , attContentType , attLength , attMemo" & vbCrLf
         strInsertSql &= " , attDesc                       " & vbCrLf
         strInsertSql &= "                                  ) Values (" & vbCrLf
-        strInsertSql &= "@parattNo , @parmailYear , @parmailNo" & vbCrLf
+        strInsertSql &= "@partrashNo , @parattNo , @parmailYear , @parmailNo" & vbCrLf
         strInsertSql &= " , @parattFileName , @parattExtension , @parattContent" & vbCrLf
         strInsertSql &= " , @parattContentType , @parattLength , @parattMemo" & vbCrLf
         strInsertSql &= " , @parattDesc                       " & vbCrLf
         strInsertSql &= "                            )"
-        ' trashNo is not in the column list, so its value comes from the table's identity. The
-        ' statement then reads the table's current identity into @parNewtrashNo.
         strInsertSql &= " ; Select @parNewtrashNo =IDENT_CURRENT('" & mmsTrashBoxAttachment.TableName & "') "
         Return strInsertSql
     End Function
@@ -217,6 +215,7 @@ Public Class mmsTrashBoxAttachment
         pc_and_para.Add(TableDBParameter.attLength(parAttLength))
         pc_and_para.Add(TableDBParameter.attMemo(parAttMemo))
         pc_and_para.Add(TableDBParameter.attDesc(parAttDesc))
+        pc_and_para.Add(MyDBTools.DBSQLTool.GetSqlParameter("@parNewtrashNo", 0, SqlDbType.Int))
 
 
         pbol_InLocalTransaction = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, pc_and_para, GetInsertSql)
