@@ -119,10 +119,10 @@ Public Class mmsOutBoxFun
             .Append("       , mailModifyUser, mailModifyDTime, mailAppointmentDTime " & vbCrLf)
             .Append("   From mmsOutBox " & vbCrLf)
             .Append("   Where 1=1 And mailYear = @parmailYear And mailNo = @parmailNo " & vbCrLf)
-            ' The new mmsSentBox row's number is read back as IDENT_CURRENT for the table,
-            ' which is its last identity value from any session; GetDBVal returns it so the
-            ' attachment copy below can be keyed to that row.
-            .Append("   ; Select IDENT_CURRENT('MmsSentBox')  " & vbCrLf)
+            ' The new mmsSentBox row's number is read back as SCOPE_IDENTITY, the identity
+            ' value this insert made; GetDBVal returns it so the attachment copy below can be
+            ' keyed to that row.
+            .Append("   ; Select SCOPE_IDENTITY()  " & vbCrLf)
 
         End With
 
@@ -135,7 +135,7 @@ Public Class mmsOutBoxFun
         mParam.Add(TableDBParameter.mailSentDTime(Format(Now, "yyyy/MM/dd HH:mm:ss")))
 
 
-        ' The last statement of the batch is the IDENT_CURRENT select, so its value is what
+        ' The last statement of the batch is the SCOPE_IDENTITY select, so its value is what
         ' GetDBVal returns.
         mSentNo = CInt(MyDBTools.DBSQLTool.GetDBVal(mSql.ToString, mParam, parSqlCn, parSqlTrans))
 
@@ -222,7 +222,7 @@ Public Class mmsOutBoxFun
             .Append("       , mailModifyUser, mailModifyDTime, mailAppointmentDTime " & vbCrLf)
             .Append("   From mmsOutBox " & vbCrLf)
             .Append("   Where 1=1 And mailYear = @parmailYear And mailNo = @parmailNo " & vbCrLf)
-            .Append("   ; Select IDENT_CURRENT('MmsSentBox')  " & vbCrLf)
+            .Append("   ; Select SCOPE_IDENTITY()  " & vbCrLf)
 
         End With
 
@@ -318,7 +318,7 @@ Public Class mmsOutBoxFun
             .Append("       , mailModifyUser, mailModifyDTime, mailAppointmentDTime " & vbCrLf)
             .Append("   From mmsOutBox " & vbCrLf)
             .Append("   Where 1=1 And mailYear = @parmailYear And mailNo = @parmailNo " & vbCrLf)
-            .Append("   ; Select IDENT_CURRENT('mmsTrashBox')  " & vbCrLf)
+            .Append("   ; Select SCOPE_IDENTITY()  " & vbCrLf)
         End With
 
 
@@ -408,8 +408,14 @@ Public Class mmsOutBoxFun
             mParam.Add(GetSqlParameter("@parMailGroupCode", parMailGroupCode, SqlDbType.VarChar))
         End If
 
-        Dim mDT As DataTable = DAL.MmsOutBox.GetSelectDT(parMailYear, parMailNo, Nothing, mWhere _
+        Dim mDT As DataTable
+        Try
+            mDT = DAL.MmsOutBox.GetSelectDT(parMailYear, parMailNo, Nothing, mWhere _
                                                        , Nothing, mParam, Nothing, parSqlCn, parSqlTrans)
+        Catch
+            If mCurrCn Then CloseCn(parSqlCn, parSqlTrans)
+            Throw
+        End Try
 
         Dim mRtnMsg As String = ""
         mSmtpClientFrom = False
