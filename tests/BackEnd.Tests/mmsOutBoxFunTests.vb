@@ -352,6 +352,30 @@ Public Class mmsOutBoxFunTests
     End Sub
 
     <Fact>
+    Public Sub AnAttachmentIsSavedWithoutContent()
+        Assert.Equal("Y", OutAtt.InsertData(Year, 36014, 1, "empty", ".txt"))
+        Assert.Equal("Y", OutAtt.UpdateData(Year, 36014, 1, "still empty", ".txt"))
+        Dim att As DataRow = OutAtt.GetSelectDT(Year, 36014, 1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("still empty", att("attFileName"))
+        Assert.True(IsDBNull(att("attContent")))
+        OutAtt.DeleteData(Year, 36014, 1)
+    End Sub
+
+    <Fact>
+    Public Sub ResendingInsideTheCallersTransactionReportsAFailure()
+        DAL.MmsSentBox.InsertData(0, Year, 36015, "office@example.org", "not an address", parMailSubject:="resend 36015")
+        Dim sentNo As Integer = CInt(Sent(36015).Single()("mailSentNo"))
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Assert.Throws(Of FormatException)(Sub() mmsSentBoxFun.ReSentMail(sentNo, cn, trans))
+            trans.Rollback()
+        End Using
+        Assert.Single(Sent(36015))
+        DAL.MmsSentBox.DeleteData(sentNo)
+    End Sub
+
+    <Fact>
     Public Sub SentBoxInsertTakesTheNextOutboxNumber()
         SignIn(115)
         OutBox.InsertData(115, 36300, parMailSubject:="seed")
