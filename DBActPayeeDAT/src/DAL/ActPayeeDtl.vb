@@ -470,7 +470,7 @@ Public Class ActPayeeDtl
             Dim ds As System.Data.DataTable = _
             DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand( _
             GetSelectSql(parAceYear, parAceNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt _
-            ), parParamsTmp))
+            ), parParamsTmp, parSqlCm, parSqlCn, parSqlTrans))
             ' The name lets the table be handed straight back to AutoUpdateDataToDBSrv.
             ds.TableName = TableName
             Return ds
@@ -560,11 +560,9 @@ Public Class ActPayeeDtl
         If parParamsTmp Is Nothing Then
             parParamsTmp = New DBBaseTool.ParameterCollection
         End If
-        ' Unlike GetSelectDT, a zero aceYear is not added here, although the SQL always refers to
+        ' As in GetSelectDT, a zero aceYear is added too, because the SQL always refers to
         ' @paraceYear.
-        If parAceYear <> Nothing Then
-            parParamsTmp.Add(DB.ActPayee.DAT.DataModule.actPayeeDtl.TableDBParameter.aceYear(parAceYear))
-        End If
+        parParamsTmp.Add(DB.ActPayee.DAT.DataModule.actPayeeDtl.TableDBParameter.aceYear(parAceYear))
         If parAceNo <> Nothing Then
             parParamsTmp.Add(DB.ActPayee.DAT.DataModule.actPayeeDtl.TableDBParameter.aceNo(parAceNo))
         End If
