@@ -618,9 +618,7 @@ Public Class ActPayeeDtl
     , Optional ByRef parSqlTrans As System.Data.SqlClient.SqlTransaction = Nothing _
     ) As String
         Dim parParams As New DBBaseTool.ParameterCollection
-        If parAceYear <> Nothing Then
-            parParams.Add(DB.ActPayee.DAT.DataModule.actPayeeDtl.TableDBParameter.aceYear(parAceYear))
-        End If
+        parParams.Add(DB.ActPayee.DAT.DataModule.actPayeeDtl.TableDBParameter.aceYear(parAceYear))
         If parAceNo <> Nothing Then
             parParams.Add(DB.ActPayee.DAT.DataModule.actPayeeDtl.TableDBParameter.aceNo(parAceNo))
         End If
