@@ -226,7 +226,7 @@ Public Class ActPayeeMain
         End If
         Try
             Dim tmpSqlCmd As SqlCommand
-            tmpSqlCmd = CreateSqlCommand(GetSelectSql(parAceYear, parAceNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParams)
+            tmpSqlCmd = CreateSqlCommand(GetSelectSql(parAceYear, parAceNo, parSelectTxt, parWhereTxt, parOrderTxt), tmpParams, parSqlCm, parSqlCn, parSqlTrans)
             Dim tmpDT As DataTable = GetDBTable(tmpSqlCmd)
             tmpDT.TableName = TableName
             Return tmpDT
@@ -271,9 +271,7 @@ Public Class ActPayeeMain
         If tmpParams Is Nothing Then
             tmpParams = New ParameterCollection
         End If
-        If parAceYear <> 0 Then
-            tmpParams.Add(TableDBParameter.aceYear(parAceYear))
-        End If
+        tmpParams.Add(TableDBParameter.aceYear(parAceYear))
         If parAceNo <> 0 Then
             tmpParams.Add(TableDBParameter.aceNo(parAceNo))
         End If
@@ -314,9 +312,7 @@ Public Class ActPayeeMain
         Dim tmpParams As New ParameterCollection
         Dim tmpSql As String
         Dim tmpCode As String
-        If parAceYear <> 0 Then
-            tmpParams.Add(TableDBParameter.aceYear(parAceYear))
-        End If
+        tmpParams.Add(TableDBParameter.aceYear(parAceYear))
         If parAceNo <> 0 Then
             tmpParams.Add(TableDBParameter.aceNo(parAceNo))
         End If
