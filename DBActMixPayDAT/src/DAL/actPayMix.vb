@@ -240,10 +240,11 @@ Public Class actPayMix
                                            , ByVal parAcmNo As Integer _
                                            , Optional ByVal parAcmNo1 As Integer = Nothing _
                                            , Optional ByVal parSqlCn As SqlConnection = Nothing _
+                                           , Optional ByVal parSqlTrans As SqlTransaction = Nothing _
                                              ) As Integer
         ' When no value comes back, the & "" yields an empty string and Val gives 0, so the first
         ' number is 1.
-        Dim rtnNo As Integer = Val(GetDBVal(GetAllActPayNoPrvSQL(parAcmYear, parAcmNo, parAcmNo1)) & "")
+        Dim rtnNo As Integer = Val(GetDBVal(GetAllActPayNoPrvSQL(parAcmYear, parAcmNo, parAcmNo1), , parSqlCn, parSqlTrans) & "")
         Return rtnNo + 1
     End Function
 
