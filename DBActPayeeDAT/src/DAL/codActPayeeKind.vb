@@ -268,9 +268,9 @@ Public Class CodActPayeeKind
 
         Try
             Dim strSQL As String = GetSelectSql(parPekCode, parSelectTxt, parWhereTxt, parOrderTxt)
-            ' Nothing is passed for command, connection and transaction, so the query runs on its
-            ' own and the ByRef connection arguments play no part.
-            Dim dr As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, Nothing, Nothing, Nothing)
+            ' The caller's command, connection and transaction are passed, so the query runs in its
+            ' unit of work.
+            Dim dr As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, parSqlCm, parSqlCn, parSqlTrans)
             Dim dt As DataTable = DBSQLTool.GetDBTable(dr)
             ' The table is named after the database table, and AutoUpdateDataToDBSrv takes its
             ' target table from this name.
