@@ -361,6 +361,16 @@ Public Class ActPayeeMainTests
     End Sub
 
     <Fact>
+    Public Sub KeyReadsWithoutAYearReadYearZero()
+        ' The year filter is always written, so with no year given the reads look in year 0, where
+        ' no batch is kept: no keys, and numbering starts at 1.
+        Assert.Equal(0, ActPayeeMain.GetPrimaryKeyDataDT(parAceNo:=51001).Rows.Count)
+        Assert.Equal(0, ActPayeeDtl.GetPrimaryKeyDataDT(parAceNo:=51006).Rows.Count)
+        Assert.Equal("1", ActPayeeMain.GetMaxPKCode())
+        Assert.Equal("1", ActPayeeDtl.GetMaxPKCode())
+    End Sub
+
+    <Fact>
     Public Sub TheNextPayeeKindCodeFollowsTheHighestCodeAsANumber()
         CodActPayeeKind.InsertData("5109", "伙食五一", 1)
         CodActPayeeKind.InsertData("51010", "交通五一", 1)
