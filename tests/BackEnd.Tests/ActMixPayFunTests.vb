@@ -238,6 +238,16 @@ Public Class ActMixPayFunTests
     End Sub
 
     <Fact>
+    Public Sub APayLineWithoutAnOutlayYearFindsItsPnPlanUnderAnEmptyCodeVersion()
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo) VALUES (113, 54014)")
+        Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 54014, 113, 1, 1)")
+        Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acmNoPrv, acvPlanCodePN, acpPayNoPrv) VALUES (113, 54014, 113, 1, 1, 0, 0, 0, 0, 1, 54014, 'N054', 1)")
+        Db.Exec("INSERT INTO codPlanCodePN (plnPlanCode, codCodeVer, plnPlanName, plnAliasNo) VALUES ('N054', '', N'專案五四', 54)")
+        Dim line As DataRow = MixDAL.actPayVisaMix.GetAllPayDataDT(113, 54014, 113, 1).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"專案五四", "54"}, {line("PlanNamePN").ToString(), line("plnAliasNoPN").ToString()})
+    End Sub
+
+    <Fact>
     Public Sub AccountantPassFlagOnPaysAndPartPaysOfOnePayment()
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv, acpPassMoney, acpPassMemo, acpPassBat) VALUES (113, 54007, 113, 1, 1, 10, N'舊', 3)")
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 54007, 113, 2, 2)")
