@@ -480,14 +480,14 @@ Public Class actPayVisaMix
            & " Union All " _
            & GetActPayVisa1Data(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNoPrv, parAcmNo1)
         End If
-        ' The Where on M turns this left join into a required match. A row whose acmNoPrv is null,
-        ' or whose main record is missing, is dropped. The plan, PN plan and business lookups
+        ' The Where on M turns this left join into a required match. A row whose main record is
+        ' missing is dropped; a null acmNoPrv falls back to acmNo. The plan, PN plan and business lookups
         ' match a null acvOutlayYear to a code version of ''. The outlay and PN outlay
         ' joins compare acvOutlayYear as it is, so a null there finds no name.
         mySql = mySql _
            & " ) DS " & vbCrLf _
            & "   Left Join actMain M   " & vbCrLf _
-           & "   On M.acmYear= DS.acmYear And M.acmNo=DS.acmNoPrv " & vbCrLf _
+           & "   On M.acmYear= DS.acmYear And M.acmNo=IsNull(DS.acmNoPrv, DS.acmNo) " & vbCrLf _
            & "  Left Join codAccKindName K On IsNull(DS.acvAccKind, '') = K.accKind " & vbCrLf _
            & "  Left Join codBgtOrigin BO On   IsNull(DS.acvBgtSourceCode, '') = BO.orgCode  " & vbCrLf _
            & "  Left Join codPlanCode PN On   IsNull( DS.acvPlanCode,'') = PN.plnPlanCode   And IsNull(DS.acvOutlayYear,'') = PN.codCodeVer   " & vbCrLf _
