@@ -275,13 +275,13 @@ Public Class ReportCash
                 .Add(New SqlClient.SqlParameter("@parCsmYear", SqlDbType.SmallInt))
                 cm.Parameters("@parCsmYear").Value = parCsmYear
 
-                ' @parSDate and @parEDate take the caller's strings, not strSDate/strEDate. The
-                ' provider converts them to DateTime when the command runs.
+                ' @parSDate and @parEDate take the converted strSDate/strEDate, so a date in the
+                ' local calendar works too; a missing date is sent as NULL.
                 .Add(New SqlClient.SqlParameter("@parSDate", SqlDbType.DateTime))
-                cm.Parameters("@parSDate").Value = If(String.IsNullOrEmpty(parSDate), CObj(DBNull.Value), parSDate)
+                cm.Parameters("@parSDate").Value = If(String.IsNullOrEmpty(strSDate), CObj(DBNull.Value), strSDate)
 
                 .Add(New SqlClient.SqlParameter("@parEDate", SqlDbType.DateTime))
-                cm.Parameters("@parEDate").Value = If(String.IsNullOrEmpty(parEDate), CObj(DBNull.Value), parEDate)
+                cm.Parameters("@parEDate").Value = If(String.IsNullOrEmpty(strEDate), CObj(DBNull.Value), strEDate)
 
                 .Add(New SqlClient.SqlParameter("@parCDate", SqlDbType.NVarChar))
                 cm.Parameters("@parCDate").Value = strCDate
@@ -295,7 +295,7 @@ Public Class ReportCash
                 End If
 
                 If parWorkUnitNo <> Nothing Then
-                    .Add(New SqlClient.SqlParameter("@parWorkUnitNo", SqlDbType.SmallInt))
+                    .Add(New SqlClient.SqlParameter("@parWorkUnitNo", SqlDbType.VarChar))
                     cm.Parameters("@parWorkUnitNo").Value = parWorkUnitNo
                 End If
 
