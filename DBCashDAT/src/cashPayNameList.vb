@@ -141,7 +141,7 @@ Public Class cashPayNameList
         xSql += " csmPayKind, L.csmCheckNo " & vbCrLf
         ' This reads cashPayNameList1 and cashPayName1, not the cashPayNameList and cashPayName
         ' tables written above. Any filter on M drops list rows that have no header row.
-        xSql += " FROM [cashPayNameList1] L left join cashPayName1 M on m.csmYear =L.csmYear and m.csmMainNo =L.csmMainNo " & vbCrLf
+        xSql += " FROM [cashPayNameList1] L left join cashPayName1 M on m.csmYear =L.csmYear and m.csmMainNo =L.csmMainNo and m.csmNo =L.csmNo " & vbCrLf
         xSql += " WHERE (L.[csmYear] = @parCsmYear) " & vbCrLf
         ' Each filter here must be added under the same condition as its parameter in
         ' GetCashPayNameListDT, or the command will reference an undeclared parameter.
@@ -149,12 +149,12 @@ Public Class cashPayNameList
             xSql += " AND M.csmBatchNo = @parCsmBatchNo "
         End If
         If parCreateSDTime <> "" Then
-            ' The bounds are passed as strings. If CreateDTime holds a time of day, an end value
-            ' with a date only means midnight, so rows created later that day are excluded.
+            ' The bounds are passed as strings. Both are inclusive: the end bound takes in the
+            ' whole end day, whatever time of day CreateDTime holds.
             xSql += " AND M.CreateDTime >= @parCreateSDTime "
         End If
         If parCreateEDTime <> "" Then
-            xSql += " AND M.CreateDTime <= @parCreateEDTime "
+            xSql += " AND M.CreateDTime < DATEADD(DAY,1,CAST(@parCreateEDTime AS DATE)) "
         End If
         If parPayCode <> "" Then
             xSql += " AND L.payCode = @parPayCode "
