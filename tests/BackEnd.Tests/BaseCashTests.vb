@@ -3,8 +3,8 @@ Imports DB.Cash.DAT
 ''' <summary>
 ''' Part 046 (DB.Cash.DAT): petty-cash, e-payment and vendor-payment batches. Keys: acmNo and cinNo
 ''' 46001.., csmNo 4601.. (csmNo is a smallint; no other part that touches the cash tables uses that
-''' range), csmYear 113; the batch-number test numbers in year 146, which no other part uses, as
-''' its numbers run over the whole year.
+''' range), csmYear 113 (112 where a number must exist in two years); the batch-number test numbers
+''' in year 146, which no other part uses, as its numbers run over the whole year.
 ''' </summary>
 <Collection("Database")>
 Public Class BaseCashTests
@@ -26,6 +26,10 @@ Public Class BaseCashTests
     Private Shared Sub AddPay(ByVal acmNo As Integer, ByVal payNo As Integer, Optional ByVal payName As String = Nothing)
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMemo, acpPayName, acpPassFlag, acpBgtUnitNo) VALUES (113, @p0, 113, @p1, 0, N'付款', @p2, '1', 'U46A')", acmNo, payNo, payName)
     End Sub
+
+    Private Shared Function Joined(ByVal sql As String) As String
+        Return String.Join(",", Rows(sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray)).OrderBy(Function(x) x, StringComparer.Ordinal))
+    End Function
 
 
     <Fact>
@@ -238,7 +242,7 @@ Public Class BaseCashTests
         Assert.Equal({"零用金", "否"}, {kindSet("cskKindName"), kindSet("cskUnitPass")})
         Assert.Equal("U46A", CtrlSet.GetSelectUnitData("0", "E46A").Rows(0)("csuUnit"))
 
-        ' Order numbers count per phase, kind and year.
+        ' Order numbers count per sort code, phase, kind and year.
         Assert.Equal(1, CtrlSet.GetMaxCnOrderNoData("1", "0", "", 146, "S46A"))
         Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46A", "1", "0", 4620, 146, 1, "B46A"))
         Assert.Equal(2, CtrlSet.GetMaxCnOrderNoData("1", "0", "", 146, "S46A"))
@@ -455,5 +459,86 @@ Public Class BaseCashTests
         Dim ledger As DataTable = ReportCash.GetCash01DT(113, "2024/11/01", "2024/11/30", "U46A")
         Assert.Equal({"11/10:撥補:", "11/5:文具:600"}, ledger.Select("MoneyOut IS NOT NULL OR CashMemo='撥補'").Select(Function(r) $"{r("CashDate")}:{r("CashMemo")}:{If(IsDBNull(r("MoneyOut")), "", CDec(r("MoneyOut")).ToString("0"))}").OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
         Assert.Empty(ReportCash.GetCash01DT(113, "2024/11/01", "2024/11/30", "U46B").Select("MoneyOut IS NOT NULL"))
+    End Sub
+
+    <Fact>
+    Public Sub AChangeToOneSettingRowLeavesTheOthersOfTheSameKindAndUser()
+        CtrlSet.InsertUnitData("0", "U46C", "E46H") : CtrlSet.InsertUnitData("0", "U46D", "E46H")
+        Assert.Equal("Y", CtrlSet.DeleteUnitData("0", "E46H", "U46C"))
+        Assert.Equal("U46D", Joined("SELECT csuUnit FROM cashKindUnit WHERE csuUser='E46H'"))
+
+        ' E46J approves for both E46H and E46I; only E46H's approver changes.
+        CtrlSet.InsertUserPassData("0", "E46H", "E46J") : CtrlSet.InsertUserPassData("0", "E46H", "E46K") : CtrlSet.InsertUserPassData("0", "E46I", "E46J")
+        Assert.Equal("Y", CtrlSet.DeleteUserPassData("0", "E46H", "E46K"))
+        Assert.Equal("Y", CtrlSet.UpdateUserPassData("0", "E46H", "E46L", parOldcupCskUser:="E46H", parOldcupPassUser:="E46J"))
+        Assert.Equal("E46H:E46L,E46I:E46J", Joined("SELECT cupCskUser, cupPassUser FROM cashKindUserPass WHERE cupCskUser IN ('E46H','E46I')"))
+
+        CtrlSet.InsertCashSortUserData("S46G", "E46J", "0") : CtrlSet.InsertCashSortUserData("S46G", "E46K", "0")
+        Assert.Equal("Y", CtrlSet.UpdateCashSortUserData("S46G", "E46L", "0", parOldcsuPassUser:="E46K"))
+        Assert.Equal("E46J,E46L", Joined("SELECT csuPassUser FROM cashSortUser WHERE csCode='S46G'"))
+
+        ' Order numbers: one batch is renumbered, and the next number counts per sort code.
+        CtrlSet.InsertCashOrderNoData("S46G", "1", "0", 4680, 146, 1) : CtrlSet.InsertCashOrderNoData("S46G", "1", "0", 4681, 146, 2)
+        Assert.Equal("Y", CtrlSet.UpdateCashOrderNoData("S46G", "1", "0", 4681, 5, 146))
+        Assert.Equal("4680:1,4681:5", Joined("SELECT csmNo, cnOrderNo FROM cashOrderNo WHERE csCode='S46G'"))
+        Assert.Equal(1, CtrlSet.GetMaxCnOrderNoData("1", "0", "", 146, "S46H"))
+    End Sub
+
+    <Fact>
+    Public Sub BatchesAreFoundByADateInTheirPeriodCashInByItsCreatorAndLinesOfPaymentKindTwo()
+        Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4683, "113/03/01", "113/03/15"))
+        Assert.Equal("Y", CtrlSet.InsertCashOrderNoData("S46G", "0", "0", 4683, 113))
+        Assert.Equal({4683}, ActCashDT.GetCashMainDT(113, parDate:="2024/03/10", parCsmKind:="0").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("csmNo"))))
+
+        Assert.Equal("Y", BaseCash.InsertCashInData(113, 46084, parCinDate:="113/03/05", parCinMoney:=100, parModifyUser:="E46M"))
+        Assert.Equal({46084}, ActCashDT.GetCashInDT(113, parStatus:="2", parCreateUser:="E46M").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("cinNo"))))
+
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmKidNum) VALUES (113, 46084, 'W46084', 'Gen')")
+        AddPay(46084, 1)
+        AddPayLine(46084, 1, 1, 700)
+        Assert.Single(ActCashDT.GetCashDtlDT(113, 0, parStatus:="2", parOrderTxt:="acmWordNum", parPaymentKind:="2").Select("acmNo=46084"))
+    End Sub
+
+    <Fact>
+    Public Sub TheReportsKeepToTheYearAndTakeLocalDatesAndLetterCodes()
+        ' Batch 4601 of phase 1 exists in 112 and 113; the status of 113's leaves 112's out.
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmKind, csmSDate, csmEDate, csmMoney) VALUES (112, 4601, '0', '2023-02-01', '2023-02-28', 9000)")
+        Db.Exec("INSERT INTO cashMain1 (csmYear, csmNo, csmKind, csmSDate, csmEDate, csmMoney) VALUES (113, 4601, '0', '2024-02-01', '2024-02-29', 500)")
+        Assert.Equal("Y", BaseCash.InsertCashInData(113, 46085, parCinDate:="113/02/10", parCinMoney:=300))
+        Dim status As DataRow = ReportCash.GetCashStatusDT(113, 4601).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({300D, 500D}, {CDec(status("本期收入")), CDec(status("本期支出"))})
+        Assert.Equal(CDec(status("上期結存")) + 300D - 500D, CDec(status("本期結存")))
+
+        ' The ledger by work unit, plan and outlay code, with dates in the local calendar.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmKidNum, acmWorkUnitNo) VALUES (113, 46086, 'W46086', 'Gen', 'U46E')")
+        AddPay(46086, 1)
+        AddPayLine(46086, 1, 1, 450, "郵資")
+        Assert.Equal("Y", BaseCash.InsertCashMainData(113, 4686, "113/02/05", "113/02/05"))
+        Assert.Equal("Y", BaseCash.InsertCashDtlData(113, 4686, 113, 46086, 1, 0, 0, 0, 0, 113, 1, 1))
+        Dim spent = ReportCash.GetCash01DT(113, "113/02/01", "113/02/29", Nothing, "U46E", "P46%", "O46%").Select("MoneyOut IS NOT NULL")
+        Assert.Equal({"2/5:郵資:450"}, spent.Select(Function(r) $"{r("CashDate")}:{r("CashMemo")}:{CDec(r("MoneyOut")):0}"))
+
+        ' A payment list with no rows is reported as such.
+        WebContext.Open()
+        Assert.Equal(0, ShowReport.PrintExcel("Cash05", 113, 4699, parCsmKind:="1", parCsCode:="S46Z").Tables.Count)
+    End Sub
+
+    <Fact>
+    Public Sub BatchesSharingAMainNumberListAndNotifyEachPayeeOnce()
+        For Each b In {New With {.No = 4687, .DNo = 1, .Code = "46087"}, New With {.No = 4688, .DNo = 2, .Code = "46088"}}
+            Db.Exec("INSERT INTO cashPayName1 (csmYear, csmMainNo, csmNo, csmBillFlag, csmBillDate, CreateDTime) VALUES (113, 46087, @p0, '1', '2024-10-31', '2024-10-31 15:00')", b.No)
+            Db.Exec("INSERT INTO cashPayNameList1 (csmYear, csmMainNo, csmNo, csmDNo, payCode, csmEMail, csmPayMemo, csmBillAmount) VALUES (113, 46087, @p0, @p1, @p2, @p3, N'差旅費', 800)", b.No, b.DNo, b.Code, $"payee{b.Code}@example.org")
+        Next
+        Assert.Single(cashPayNameList.GetCashPayNameListDT(113, "", "", "2024/10/31", "46087").Rows)
+
+        WebContext.Open()
+        Assert.Equal("", cashPayNameList1.EmailSendBill(113, 46087, "0"))
+        Assert.Equal({1, 1}, {Mails.Take("payee46087@example.org").Count, Mails.Take("payee46088@example.org").Count})
+
+        ' A user's own entries of kind 3 are listed for the year asked, the end day included.
+        Db.Exec("INSERT INTO cashPayName1 (csmYear, csmMainNo, csmNo, csmPayNameKind, CreateUser, CreateDTime) VALUES (113, 46089, 4689, '3', 'E46N', '2024-10-31 15:00')")
+        Db.Exec("INSERT INTO cashPayName1 (csmYear, csmMainNo, csmNo, csmPayNameKind, CreateUser, CreateDTime) VALUES (113, 46090, 4690, '3', 'E46P', '2024-10-30 09:00')")
+        Db.Exec("INSERT INTO cashPayName1 (csmYear, csmMainNo, csmNo, csmPayNameKind, CreateUser, CreateDTime) VALUES (112, 46091, 4691, '3', 'E46N', '2023-10-30 09:00')")
+        Assert.Equal({46089}, cashPayName1.SelectCashPayName1DT(113, "9", "E46N", "", "", "2024/10/31", "", "").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("csmMainNo"))))
     End Sub
 End Class
