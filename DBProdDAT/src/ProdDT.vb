@@ -76,7 +76,7 @@ Public Class ProdDT
 
         Dim dt As DataTable
         Dim sql As String = ProdSql.GetAllPayVisaSql(parAcmYear, parAcmNoPrv, parAcmNo, parAcmNo1, _
-         parAcmNo2, parAcpPayYear, parAcpPayNo, parAcvNo, parAcvNo1, parAcvNo2, parAcvBgtYear, parAcvBgtMonth, parAcmWordNum, _
+         parAcmNo2, parAcpPayYear, parAcpPayNo, parAcvNo1, parAcvNo2, parAcvSubNo, parAcvBgtYear, parAcvBgtMonth, parAcmWordNum, _
          parAcmPassFlag, parSAcvMonth, parEAcvMonth, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, _
          parAcmKidNum, parSelectTxt, parWhereTxt, parOrderTxt, parVisaStageFlag)
 
