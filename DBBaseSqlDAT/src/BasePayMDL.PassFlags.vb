@@ -275,7 +275,7 @@ Partial Public Class BasePayMDL
                 myParameter.Value = DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss")
 
                 parSqlCm.Parameters.Add(myParameter)
-                .Add(New SqlParameter("@parAcpUnitPassUser", parAcpUnitPassUser))
+                .Add(New SqlParameter("@parAcpUnitPassUser", IIf(parAcpUnitPassUser = "", DBNull.Value, parAcpUnitPassUser)))
                 If parAcpUnitPassMemo <> Nothing Then
                     .Add(New SqlParameter("@parAcpUnitPassMemo", parAcpUnitPassMemo))
                 End If
