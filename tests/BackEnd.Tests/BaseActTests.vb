@@ -694,4 +694,55 @@ Public Class BaseActTests
             Next
         End Try
     End Sub
+
+    ' ---------- 12. payment, list, posting and cash cases ----------
+
+    <Fact>
+    Public Sub APassedPaymentKeepsItsApprovalAndLosesOnlyTheLineNamed()
+        WebContext.Open()
+        AddRequest(50029)
+        ' Saved as passed: the approval amount, batch and memo are kept with the flag.
+        Ok(BasePayMDL.InsertActPayData(113, 50029, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=5000, paracpPassFlag:="1", parAcpPassDate:="113/04/03",
+                                       parAcpPassMoney:=4800, parAcpPassBat:=7, parAcpPassMemo:="付款", parAcpPassUser:="U5001"))
+        Assert.Equal("1|4800|7|付款", Row("SELECT acpPassFlag, acpPassMoney, acpPassBat, acpPassMemo FROM actPay WHERE acmYear = 113 AND acmNo = 50029 AND acpPayNo = 1"))
+        ' Of its two lines only sub-number 2 is deleted, and the delete stays.
+        BasePayMDL.InsertActPayVisaData(113, 50029, 113, 1, 1, 0, 0, 0, 0, 1, 50029, parAcvPlanCode:="P50001", parAcvMoney:=3000)
+        BasePayMDL.InsertActPayVisaData(113, 50029, 113, 1, 1, 0, 0, 0, 0, 2, 50029, parAcvPlanCode:="P50001", parAcvMoney:=2000)
+        BasePayMDL.DeleteActPayVisaData(113, 50029, 113, 1, paracvSubNo:=2)
+        Assert.Equal("1|3000", Row("SELECT COUNT(*), SUM(acvMoney) FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50029"))
+    End Sub
+
+    <Fact>
+    Public Sub TheResignStageOfTheMoreLinesListsTheCaseOfTheAssignedUnit()
+        WebContext.Open()
+        AddRequest(50030)
+        Db.Exec("INSERT INTO actVisaMore (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 50030, 1, 800)")
+        Db.Exec("INSERT INTO actMainAss (acmYear, acmNo, assWorkUnitNo) VALUES (113, 50030, 'D50030')")
+        ' Re-sign stage, by the handling unit the case is assigned to, in the default order.
+        Dim resign As DataRow = BaseActVisaMore.GetAllVisaMoreDT(113, parAcmNo:=50030, parWorkUnitNo:="D50030", parVisaStageFlag:="1").Rows.Cast(Of DataRow).Single()
+        Assert.Equal("50030|11350030|12000", String.Join("|", resign("acmNo"), resign("acmWordNum"), Text(resign("acmMoney"))))
+    End Sub
+
+    <Fact>
+    Public Sub ALineWithItsOwnDetailNumberIsTakenBackWhole()
+        WebContext.Open()
+        AddPaidCase(50031)
+        ' The line keeps the detail number an earlier post gave it.
+        Db.Exec("UPDATE actPayVisa SET FK_DetailNo = 7 WHERE acmYear = 113 AND acmNo = 50031")
+        PayVisaCashToAccDate.ChkAccExchNo(113, 50031, parAcpPayYear:=113, parAcpPayNo:=1)
+        Dim visaNo As Integer = CInt(Db.Value("SELECT FK_VisaNo FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50031"))
+        Assert.Equal(1, AccCount("_AbateRelation", "PFK_MainNo = @p0 AND PFK_DetailNo = 7", visaNo))
+        Assert.Equal("", PayVisaCashToAccDate.DeleteAccVisaData(113, 50031, parAcpPayYear:=113, parAcpPayNo:=1))
+        Assert.Equal(0, AccCount("_AbateRelation", "PFK_MainNo = @p0", visaNo))
+    End Sub
+
+    <Fact>
+    Public Sub ARejectedCashBatchStaysRejected()
+        WebContext.Open()
+        Ok(BaseCash.InsertCashMain1Data(150, 5017, "1", "150/05/01", "150/05/31", "B5017", "退件", 1, 800, parCsmPassFlag:="0"))
+        Assert.Equal("0", Row("SELECT csmPassFlag FROM cashMain1 WHERE csmYear = 150 AND csmNo = 5017"))
+        Ok(BaseCash.EditCashMain1Data(150, 5017, "1", "150/05/01", "150/05/31", "B5017", "退件二", 1, 800, parCsmPassFlag:="0"))
+        Assert.Equal("0|退件二", Row("SELECT csmPassFlag, csmMemo FROM cashMain1 WHERE csmYear = 150 AND csmNo = 5017"))
+        Ok(BaseCash.DeleteCashMain1Data(150, 5017, parUserName:="林美華"))
+    End Sub
 End Class
