@@ -829,10 +829,8 @@ Optional ByVal parModFlag As String = "4") As String
                     .Add(New SqlClient.SqlParameter("@parCsmPassDTime", Date.Now))
                     .Add(New SqlClient.SqlParameter("@parCsmPassUser", IIf(parCsmPassUser & "" = "", DBNull.Value, parCsmPassUser)))
                 Else
-                    ' Here an empty or Nothing flag stores "0", and any other non-empty value
-                    ' stores "1". For example, "0" is stored as "1", with the date, time and user
-                    ' cleared.
-                    .Add(New SqlClient.SqlParameter("@parCsmPassFlag", IIf(parCsmPassFlag & "" = "", "0", "1")))
+                    ' Here the flag stores "0", with the date, time and user cleared.
+                    .Add(New SqlClient.SqlParameter("@parCsmPassFlag", "0"))
                     .Add(New SqlClient.SqlParameter("@parCsmPassDate", SqlTypes.SqlDateTime.Null))
                     .Add(New SqlClient.SqlParameter("@parCsmPassDTime", SqlTypes.SqlDateTime.Null))
                     .Add(New SqlClient.SqlParameter("@parCsmPassUser", DBNull.Value))
@@ -1479,7 +1477,7 @@ Optional ByVal parModFlag As String = "4") As String
                 .Add(New SqlClient.SqlParameter("@parcinMoney", Val(parCinMoney)))
                 .Add(New SqlClient.SqlParameter("@parcinMemo", IIf(parCinMemo & "" = "", DBNull.Value, parCinMemo)))
                 .Add(New SqlClient.SqlParameter("@parModifyDTime", Date.Now))
-                .Add(New SqlClient.SqlParameter("@parModifyUser", parModifyUser))
+                .Add(New SqlClient.SqlParameter("@parModifyUser", If(parModifyUser Is Nothing, CObj(DBNull.Value), parModifyUser)))
             End With
         End With
         Try
@@ -1578,9 +1576,9 @@ Optional ByVal parModFlag As String = "4") As String
                     .Add(New SqlClient.SqlParameter("@parcinMoney", Val(parCinMoney)))
                     .Add(New SqlClient.SqlParameter("@parcinMemo", IIf(parCinMemo & "" = "", DBNull.Value, parCinMemo)))
                     .Add(New SqlClient.SqlParameter("@parCreateDTime", Date.Now))
-                    .Add(New SqlClient.SqlParameter("@parCreateUser", parModifyUser))
+                    .Add(New SqlClient.SqlParameter("@parCreateUser", If(If(parCreateUser, parModifyUser), CObj(DBNull.Value))))
                     .Add(New SqlClient.SqlParameter("@parModifyDTime", Date.Now))
-                    .Add(New SqlClient.SqlParameter("@parModifyUser", parModifyUser))
+                    .Add(New SqlClient.SqlParameter("@parModifyUser", If(parModifyUser Is Nothing, CObj(DBNull.Value), parModifyUser)))
                 End With
 
                 parSqlCm.CommandText = StrSQL
