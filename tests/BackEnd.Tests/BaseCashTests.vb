@@ -541,4 +541,13 @@ Public Class BaseCashTests
         Db.Exec("INSERT INTO cashPayName1 (csmYear, csmMainNo, csmNo, csmPayNameKind, CreateUser, CreateDTime) VALUES (112, 46091, 4691, '3', 'E46N', '2023-10-30 09:00')")
         Assert.Equal({46089}, cashPayName1.SelectCashPayName1DT(113, "9", "E46N", "", "", "2024/10/31", "", "").Rows.Cast(Of DataRow).Select(Function(r) CInt(r("csmMainNo"))))
     End Sub
+    <Fact>
+    Public Sub ARejectedBatchStaysRejectedAndACashInKeepsItsCreator()
+        Assert.Equal("Y", BaseCash.InsertCashMain1Data(113, 4695, "0", "113/04/01", "113/04/30", "095", "退件", 1, 100, parCreateUser:="E46A"))
+        Assert.Equal("Y", BaseCash.EditCashMain1Data(113, 4695, "0", "113/04/01", "113/04/30", "095", "退件", 1, 100, parModifyUser:="E46B", parCsmPassFlag:="0", parModFlag:="5"))
+        Assert.Equal("0", Db.Value("SELECT csmPassFlag FROM cashMain1 WHERE csmYear=113 AND csmNo=4695"))
+        Assert.Equal("Y", BaseCash.InsertCashInData(113, 46095, parCinDate:="113/05/03", parCinMoney:=10, parCreateUser:="E46A", parModifyUser:="E46B"))
+        Assert.Equal("E46A", Db.Value("SELECT CreateUser FROM cashIn WHERE cinYear=113 AND cinNo=46095"))
+        Db.Exec("DELETE FROM cashMain1 WHERE csmYear=113 AND csmNo=4695; DELETE FROM cashIn WHERE cinYear=113 AND cinNo=46095")
+    End Sub
 End Class
