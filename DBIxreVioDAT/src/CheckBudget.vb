@@ -915,7 +915,7 @@ Public Class CheckBudget
         If parOulYear = 0 Then parOulYear = parAcmYear
         Dim bgtBgtSource As String = parBgtSource
         Dim bgtAccKind As String = parAccKind, acvPlanCode_Add1 As String = Nothing
-        acvPlanCode_Add1 = GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource, parCn)
+        If parPlanCode <> Nothing Then acvPlanCode_Add1 = GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource, parCn)
 
         Dim yBgtVal As Double = 0, yAllocateVal As Double = 0, yVoucherVal As Double = 0
         If parGetUpLevel Then
@@ -1074,7 +1074,7 @@ Public Class CheckBudget
         If parOulYear = 0 Then parOulYear = parAcmYear
         Dim bgtBgtSource As String = parBgtSource
         Dim bgtAccKind As String = parAccKind, acvPlanCode_Add1 As String = Nothing
-        acvPlanCode_Add1 = GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource, parCn, parTrans)
+        If parPlanCode <> Nothing Then acvPlanCode_Add1 = GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource, parCn, parTrans)
 
         Dim yBgtVal As Double = 0, yAllocateVal As Double = 0, yVoucherVal As Double = 0, yPayVal As Double = 0
         If parGetUpLevel Then
@@ -1198,7 +1198,7 @@ Public Class CheckBudget
         If parOulYear = 0 Then parOulYear = parAcmYear
         Dim bgtBgtSource As String = parBgtSource
         Dim bgtAccKind As String = parAccKind, acvPlanCode_Add1 As String = Nothing
-        acvPlanCode_Add1 = GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource, parCn, parTrans)
+        If parPlanCode <> Nothing Then acvPlanCode_Add1 = GetMonthBudgetPlan(parAcmYear, parPlanCode, parAccKind, parBgtSource, parCn, parTrans)
 
         Dim yBgtVal As Double = 0, yAllocateVal As Double = 0, yVoucherVal As Double = 0, yPayVal As Double = 0
         If parGetUpLevel Then
