@@ -474,14 +474,14 @@ Partial Public Class ReportFun
 
         '預留月份範圍
         If SMonth >= 0 Then
-            ' Vouchers from an earlier year count as month 1, a later budget year as month 12,
+            ' Vouchers of an earlier budget year count as month 1, a later budget year as month 12,
             ' and the same year uses the budget month or the main month. -1 disables each
             ' bound.
-            SQL &= " AND  ((V.acmYear<M.acmYear And 1>=" & SMonth & ") OR (ISNULL(V.acvBgtYear,V.acmYear)=M.acmYear And ISNULL(V.acvBgtMonth,M.acmMonth)>=" & SMonth & ") OR (V.acvBgtYear>M.acmYear And 12>=" & SMonth & ") ) " & vbCrLf
+            SQL &= " AND  ((V.acvBgtYear<M.acmYear And 1>=" & SMonth & ") OR (ISNULL(V.acvBgtYear,V.acmYear)=M.acmYear And ISNULL(V.acvBgtMonth,M.acmMonth)>=" & SMonth & ") OR (V.acvBgtYear>M.acmYear And 12>=" & SMonth & ") ) " & vbCrLf
         End If
         '預留月份範圍
         If EMonth >= 0 Then
-            SQL &= " AND  ((V.acmYear<M.acmYear And 1<=" & EMonth & ") OR (ISNULL(V.acvBgtYear,V.acmYear)=M.acmYear And ISNULL(V.acvBgtMonth,M.acmMonth)<=" & EMonth & ") OR (V.acvBgtYear>M.acmYear And 12<=" & EMonth & ") ) " & vbCrLf
+            SQL &= " AND  ((V.acvBgtYear<M.acmYear And 1<=" & EMonth & ") OR (ISNULL(V.acvBgtYear,V.acmYear)=M.acmYear And ISNULL(V.acvBgtMonth,M.acmMonth)<=" & EMonth & ") OR (V.acvBgtYear>M.acmYear And 12<=" & EMonth & ") ) " & vbCrLf
         End If
 
 
