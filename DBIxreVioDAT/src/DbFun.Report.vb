@@ -301,7 +301,7 @@ Partial Public Class ReportFun
                 Cmd.Dispose()
                 Cmd = Nothing
                 SqlDbHelper.CloseConn(cn)
-                Return 0
+                Throw
             End Try
 
         Loop
