@@ -281,7 +281,7 @@ Partial Public Class ReportFun
         End If
         StrSQL = StrSQL & " " & PV1 & vbCrLf
         If JoinSQL <> "" Then
-            StrSQL = StrSQL & JoinSQL
+            StrSQL = StrSQL & JoinSQL & vbCrLf
         End If
         If P1 = "" And P1FilterSQL <> "" Then P1 = "P1"
         If P1 <> "" Then
