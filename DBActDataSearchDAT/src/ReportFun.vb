@@ -1042,7 +1042,7 @@ Partial Public Class ReportFun
             End If
             SQL = SQL & " EV JOIN ActMain M ON M.acmYear=EV.acmYear AND M.acmNo=EV.acmNoPrv" & vbCrLf
             If SMonth >= 0 AndAlso SDateChkMarkFlag = False Then
-                SQL = SQL & "AND  ((EV.acmYear<M.acmYear And 1>=" & SMonth & ") OR (ISNULL(EV.acvBgtYear,EV.acmYear)=M.acmYear And ISNULL(EV.acvBgtMonth,M.acmMonth)>=" & SMonth & ") OR (EV.acvBgtYear>M.acmYear And 12>=" & SMonth & ") ) " & vbCrLf
+                SQL = SQL & "AND  ((EV.acvBgtYear<M.acmYear And 1>=" & SMonth & ") OR (ISNULL(EV.acvBgtYear,EV.acmYear)=M.acmYear And ISNULL(EV.acvBgtMonth,M.acmMonth)>=" & SMonth & ") OR (EV.acvBgtYear>M.acmYear And 12>=" & SMonth & ") ) " & vbCrLf
             End If
             If EMonth >= 0 Then
                 SQL = SQL & "AND  ((EV.acmYear<M.acmYear And 1<=" & EMonth & ") Or (EV.acvBgtYear<M.acmYear And 1<=" & EMonth & ")  OR (ISNULL(EV.acvBgtYear,EV.acmYear)=M.acmYear And ISNULL(EV.acvBgtMonth,M.acmMonth)<=" & EMonth & ") OR (EV.acvBgtYear>M.acmYear And 12<=" & EMonth & ") ) " & vbCrLf
