@@ -8,7 +8,7 @@ Partial Public Class ReportFun
     ''' <summary>
     ''' Sums the voucher amounts of budget-kind 1 entries that match the given filters. If the
     ''' caller passes its own Params, this only builds SQL and Params and returns 0. A failed query
-    ''' also returns 0.
+    ''' throws.
     ''' </summary>
     Public Shared Function GetUpYearVal(Optional ByVal acmYear As Integer = 0, _
                                 Optional ByVal acmTeaCode As String = Nothing, _
@@ -158,27 +158,27 @@ Partial Public Class ReportFun
             SQL &= "AND ISNULL(ISNULL(ISNULL(NULLIF(M.acmTopWordNum,''),NULLIF(acmSourWordNum,'')),M.acmWordNum),'')+'-'+LTRIM(ISNULL(acvNo,0)) LIKE ISNULL(NULLIF(@acmWordNum,''),'%') " & vbCrLf
         End If
 
-        ' The month range maps each voucher to one month. Earlier-year vouchers count as month 1,
+        ' The month range maps each voucher to one month. Earlier budget years count as month 1,
         ' later budget years as month 12, and the same year uses the budget month or the main
         ' month. With SMonth 3, an earlier-year voucher (month 1) drops out. -1 disables either
         ' bound.
         If SMonth >= 0 Then
-            SQL &= "AND  ((V.acmYear<M.acmYear And 1>=" & SMonth & ") " & _
+            SQL &= "AND  ((V.acvBgtYear<M.acmYear And 1>=" & SMonth & ") " & _
                     "OR (ISNULL(V.acvBgtYear,V.acmYear)=M.acmYear And ISNULL(V.acvBgtMonth,M.acmMonth)>=" & SMonth & ") " & _
                     "OR (V.acvBgtYear>M.acmYear And 12>=" & SMonth & ") ) " & vbCrLf
         End If
         If EMonth >= 0 Then
-            SQL &= "AND  ((V.acmYear<M.acmYear And 1<=" & EMonth & ") " & _
+            SQL &= "AND  ((V.acvBgtYear<M.acmYear And 1<=" & EMonth & ") " & _
                     "OR (ISNULL(V.acvBgtYear,V.acmYear)=M.acmYear And ISNULL(V.acvBgtMonth,M.acmMonth)<=" & EMonth & ") " & _
                     "OR (V.acvBgtYear>M.acmYear And 12<=" & EMonth & ") ) " & vbCrLf
         End If
 
         Try
             If blnIsNew Then
-                Return CDbl(MsDbFun.GetDbVal(SQL, Params, Nothing, Nothing, -1))
+                Return CDbl(StrFun.GetDef(MsDbFun.GetDbVal(SQL, Params, Nothing, Nothing, -1), 0))
             End If
         Catch ex As Exception
-
+            Throw
         End Try
         Return 0
     End Function
