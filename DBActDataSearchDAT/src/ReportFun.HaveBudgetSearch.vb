@@ -9,7 +9,7 @@ Partial Public Class ReportFun
     ''' <summary>
     ''' Finds the first non-zero budget total by trying each code and then its broader parent codes.
     ''' On success the ByRef biz, plan and outlay codes come back prefixed with the fiscal year as
-    ''' "year:code". Returns 0 if nothing matches or the query throws.
+    ''' "year:code". Returns 0 if nothing matches; a failed query throws.
     ''' </summary>
     Overloads Shared Function GetHaveBgtVal(Optional ByRef EDateStr As String = Nothing, Optional ByRef SDateStr As String = Nothing, Optional ByVal EMonth As Integer = -1, Optional ByVal SMonth As Integer = -1, Optional ByVal acmYear As Integer = 0, Optional ByRef acmTeaCode As String = Nothing, Optional ByRef acvOutlayYear As Integer = 0, Optional ByRef acvBgtSourceCode As String = Nothing, Optional ByRef acvAccKind As String = Nothing, Optional ByRef acmBgtUnitNo As String = Nothing, Optional ByRef acmWorkUnitNo As String = Nothing, Optional ByRef base_acvBizCode As String = Nothing, Optional ByRef base_plnPlanCode As String = Nothing, Optional ByRef base_oulOutlayCode As String = Nothing, Optional ByVal GetParentFlag As Boolean = False, Optional ByVal CheckOrder As String = Nothing) As Double
         Dim selfConn As SqlConnection = NewConn(Nothing, Nothing)
@@ -267,13 +267,12 @@ Partial Public Class ReportFun
                         top = IdxNum - 1
                     End If
                 Catch ex As Exception
-                    ' Any query failure ends the search with 0 after releasing the command and
-                    ' connection.
+                    ' Any query failure ends the search and is passed on after releasing the
+                    ' command and connection.
                     RunCommand.Dispose()
                     RunCommand = Nothing
                     CloseConn(selfConn)
-                    getRetval = 0
-                    Return getRetval
+                    Throw
                 End Try
             Loop
             RunCommand.Dispose()
