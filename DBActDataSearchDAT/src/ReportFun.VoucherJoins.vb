@@ -30,7 +30,7 @@ Partial  Public Class ReportFun
         End If
         SQL &= " " & PV1 & vbCrLf
 
-        If JoinSQL <> "" Then SQL &= JoinSQL
+        If JoinSQL <> "" Then SQL &= JoinSQL & vbCrLf
         ' A filter needs the payment alias, so it is restored when filter text is given; otherwise
         ' an empty P1 skips the payment join.
         If P1 = "" AndAlso P1FilterSQL <> "" Then P1 = "P1"
