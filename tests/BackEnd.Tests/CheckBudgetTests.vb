@@ -290,6 +290,21 @@ Public Class CheckBudgetTests
         Assert.Equal("0;超出總預算 (-200) 元", BudgetDAT.CheckOverBudgetV1(parEDate:="113/12/31", parAcmYear:=113, parPlanCode:="Q44PK", parOulYear:=113, parOulCode:="Q44OK"))
     End Sub
 
+    <Fact>
+    Public Sub OlderChecksPassAnAllocatedBudgetAndNeedNoPlan()
+        Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel, oulOutlayName) VALUES ('113', 'Q44OV', 1, N'用途五')")
+        Budget(44241, "K44V", "Q44PV", "Q44OV", 1000)
+        Months(44241, 500)
+        Visa(44241, "K44V", "Q44PV", "Q44OV", 300)
+
+        ' Within the budget, with an allocation made.
+        Assert.Equal("OK", BudgetDAT.CheckOverBudget(parEDate:="113/12/31", parAcmYear:=113, parPlanCode:="Q44PV", parOulYear:=113, parOulCode:="Q44OV", parMoney:=100))
+        Assert.Equal("OK", BudgetDAT.CheckOverBudgetV1(parEDate:="113/12/31", parAcmYear:=113, parPlanCode:="Q44PV", parOulYear:=113, parOulCode:="Q44OV", parMoney:=100))
+        ' By the outlay alone, without a plan code.
+        Assert.Equal("OK", BudgetDAT.CheckOverBudget(parEDate:="113/12/31", parAcmYear:=113, parOulYear:=113, parOulCode:="Q44OV", parMoney:=100))
+        Assert.Equal("OK", CheckBudget.CheckOverBudget(parEMonth:=12, parAcmYear:=113, parOulCode:="Q44OV", parMoney:=100))
+    End Sub
+
     ' ---------- 7. budget lookups ----------
 
     <Fact>
@@ -375,6 +390,22 @@ Public Class CheckBudgetTests
         ' The expense register lists the payment against what is left of its visa.
         Dim book As DataRow = ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K44R").Rows(0)
         Assert.Equal({"113044121", "1000", "300", "700"}, {book("動支編號"), CDec(book("簽證金額")).ToString("0"), CDec(book("實支金額")).ToString("0"), CDec(book("動支餘額")).ToString("0")})
+    End Sub
+
+    <Fact>
+    Public Sub MonthRangesCountACaseOfAnEarlierBudgetYearAsJanuary()
+        ' A case of 113 of budget kind 1, booked to the budget of 112/12.
+        Db.Exec("INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnLevel, plnPlanName) VALUES ('113', 'Q44T', 1, N'計畫丁')")
+        Visa(44261, "K44T", "Q44T", "Q44TA", 400, wordNum:="113044261")
+        Db.Exec("UPDATE actVisa SET acvBgtYear=112, acvBgtMonth=12 WHERE acmYear=113 AND acmNo=44261")
+        Db.Exec("UPDATE actMain SET acmBgtKind='1' WHERE acmYear=113 AND acmNo=44261")
+
+        ' January to June holds it; March to June does not.
+        Assert.Equal(1, ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K44T", EMonth:=6, SMonth:=1).Rows.Count)
+        Assert.Equal(0, ReportFun.GetPayBookDT("", "113/12/31", Nothing, 113, "K44T", EMonth:=6, SMonth:=3).Rows.Count)
+        Assert.Equal(400.0, ReportFun.GetUpYearVal(113, "K44T", EMonth:=6, SMonth:=1))
+        Assert.Equal(0.0, ReportFun.GetUpYearVal(113, "K44T", EMonth:=6, SMonth:=3))
+        Assert.Equal(400D, CDec(ReportFun.GetPayGroupDT("計", "113/12/31", Nothing, 113, "K44T", OtherFieldKind:=1, EMonth:=6, SMonth:=1).Rows(0)("會簽數")))
     End Sub
 
     <Fact>
