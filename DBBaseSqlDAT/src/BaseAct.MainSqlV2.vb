@@ -246,9 +246,7 @@ Partial Public Class BaseAct
             End If
         End If
 
-        ' The codProdMethod join is keyed off "VK." because the stage "0" select list uses VK
-        ' and PM together.
-        If selectTxt.IndexOf("VK.") > 0 Then
+        If selectTxt.IndexOf("PM.") > 0 Then
             selectTxt &= " Left Join codProdMethod PM On " & vbCrLf
             If Val(parVisaStageFlag) <= 1 Then
                 selectTxt &= " M.acmProdMethodCode=PM.pcmCode "
