@@ -83,6 +83,12 @@ Partial Public Class BaseAct
                End Try
            End With
        Else
+           If lsCallTrans Then
+               parTrans.Rollback()
+               parSqlCm.Dispose()
+               parCn.Close()
+               parCn.Dispose()
+           End If
            Throw New Exception("沒有Key值可以刪除。")
        End If
        Return errMsg
