@@ -242,14 +242,14 @@ Partial Public Class BaseAct
                     ' Nothing stores today's date, not NULL.
                     .Parameters.Add(New SqlClient.SqlParameter("@paracmPassDate", IIf(IIf(RtnStr & "" = "", "", RtnStr) = "", Format(Date.Today.Date, "yyyy/MM/dd"), RtnStr)))
                     .Parameters.Add(New SqlClient.SqlParameter("@paracmPassDTime", Date.Now))
-                    ' Inside this branch the flag is always "1", so the condition always holds and
-                    ' the given pass user is used as is.
-                    .Parameters.Add(New SqlClient.SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag & "") = "1", parAcmPassUser, DBNull.Value)))
+                    ' Inside this branch the flag is always "1", so the condition always holds; a
+                    ' pass user that is not given is stored as NULL.
+                    .Parameters.Add(New SqlClient.SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag & "") = "1", IIf(parAcmPassUser Is Nothing, DBNull.Value, parAcmPassUser), DBNull.Value)))
 
                 Else
-                    ' The flag itself is passed as given. The date, time and user are forced to
-                    ' NULL regardless of what the caller supplied for them.
-                    .Parameters.Add(New SqlClient.SqlParameter("@paracmPassFlag", parAcmPassFlag))
+                    ' The flag itself is passed as given, Nothing as NULL. The date, time and user are
+                    ' forced to NULL regardless of what the caller supplied for them.
+                    .Parameters.Add(New SqlClient.SqlParameter("@paracmPassFlag", IIf(parAcmPassFlag Is Nothing, DBNull.Value, parAcmPassFlag)))
                     .Parameters.Add(New SqlClient.SqlParameter("@paracmPassDate", DBNull.Value))
                     .Parameters.Add(New SqlClient.SqlParameter("@paracmPassDTime", DBNull.Value))
                     .Parameters.Add(New SqlClient.SqlParameter("@paracmPassUser", DBNull.Value))
@@ -259,15 +259,14 @@ Partial Public Class BaseAct
                 ' apart in the column.
                 .Parameters.Add(New SqlClient.SqlParameter("@paracmPassMoney", IIf(Val(parAcmPassMoney & "") = 0, SqlTypes.SqlMoney.Null, Val(parAcmPassMoney))))
 
-                ' Only a value of exactly one space maps to NULL. For example, "" and "  " are
-                ' passed through unchanged.
-                .Parameters.Add(New SqlClient.SqlParameter("@paracmPassMemo", IIf(parAcmPassMemo & "" = " ", DBNull.Value, parAcmPassMemo)))
+                ' A memo that is not given, empty or only spaces is stored as NULL.
+                .Parameters.Add(New SqlClient.SqlParameter("@paracmPassMemo", IIf(Trim(parAcmPassMemo & "") = "", DBNull.Value, parAcmPassMemo)))
 
                 .Parameters.Add(New SqlClient.SqlParameter("@parAcmUserModifyDTime", Date.Now))
 
-                ' Same single-space rule as the pass memo: only " " becomes NULL.
-                .Parameters.Add(New SqlClient.SqlParameter("@parAcmRequireDepCode", IIf(parAcmRequireDepCode & "" = " ", DBNull.Value, parAcmRequireDepCode)))
-                .Parameters.Add(New SqlClient.SqlParameter("@parAcmRequireUserName", IIf(parAcmRequireUserName & "" = " ", DBNull.Value, parAcmRequireUserName)))
+                ' Same blank rule as the pass memo.
+                .Parameters.Add(New SqlClient.SqlParameter("@parAcmRequireDepCode", IIf(Trim(parAcmRequireDepCode & "") = "", DBNull.Value, parAcmRequireDepCode)))
+                .Parameters.Add(New SqlClient.SqlParameter("@parAcmRequireUserName", IIf(Trim(parAcmRequireUserName & "") = "", DBNull.Value, parAcmRequireUserName)))
 
                 ' Only a positive pay hour is stored. For example, 0 or -3 is stored as NULL.
                 .Parameters.Add(New SqlClient.SqlParameter("@parAcmPayHour", IIf(Val(parAcmPayHour & "") > 0, parAcmPayHour, DBNull.Value)))
