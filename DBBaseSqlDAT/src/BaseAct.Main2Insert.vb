@@ -186,8 +186,8 @@ Partial Public Class BaseAct
                 ' date falls back to today's date as a yyyy/MM/dd string. Any other flag value
                 ' leaves the date, time and user NULL.
                 .Add(New SqlParameter("@paracmPassDate", IIf(Trim(parAcmPassFlag) = "1", IIf(parAcmPassDate = "", Format(DateTime.Today, "yyyy/MM/dd"), parAcmPassDate), DBNull.Value)))            '結報日期
-                ' DateTime.Today carries no time of day, so this value is always midnight.
-                .Add(New SqlParameter("@paracmPassDTime", IIf(Trim(parAcmPassFlag) = "1", DateTime.Today, DBNull.Value)))          '新增 - 日期時間   
+                ' A pass time that is not given is stored as the current date and time.
+                .Add(New SqlParameter("@paracmPassDTime", IIf(Trim(parAcmPassFlag) = "1", IIf(parAcmPassDTime & "" = "", DateTime.Now, parAcmPassDTime), DBNull.Value)))          '新增 - 日期時間   
                 .Add(New SqlParameter("@paracmPassUser", IIf(Trim(parAcmPassFlag) = "1" AndAlso parAcmPassUser IsNot Nothing, parAcmPassUser, DBNull.Value)))            '新增 - 人員 
                 .Add(New SqlParameter("@paracmProdCaseNum", IIf(parAcmProdCaseNum = "", DBNull.Value, parAcmProdCaseNum)))            '產業合作案編號
                 .Add(New SqlParameter("@paracmProdCaseName", IIf(parAcmProdCaseName = "", DBNull.Value, parAcmProdCaseName)))                    '產學計畫案名稱
@@ -207,9 +207,8 @@ Partial Public Class BaseAct
                 .Add(New SqlParameter("@paracmPayName", IIf(Trim(parAcmPayName) = "", DBNull.Value, parAcmPayName)))        '付款人名稱
                 .Add(New SqlParameter("@parAcmSubsidyCode", IIf(Trim(parAcmSubsidyCode) = "", DBNull.Value, parAcmSubsidyCode)))        '補助項目代碼
                 .Add(New SqlParameter("@parAcmDate", IIf(Trim(parAcmDate) = "", DBNull.Value, parAcmDate)))
-                ' An Integer converts to a non-empty string, so the number is always stored, the
-                ' default 0 included.
-                .Add(New SqlParameter("@parAcmProdNumBidNo", IIf(CType(parAcmProdNumBidNo, String) <> "", parAcmProdNumBidNo, SqlTypes.SqlChars.Null)))
+                ' A bid number of 0 (not given) is stored as NULL.
+                .Add(New SqlParameter("@parAcmProdNumBidNo", IIf(parAcmProdNumBidNo <> 0, parAcmProdNumBidNo, SqlTypes.SqlChars.Null)))
                 ' Nothing <> "" is False in VB, so both Nothing and "" are stored as NULL.
                 .Add(New SqlParameter("@parAcmSubMemo", IIf(parAcmSubMemo <> "", parAcmSubMemo, SqlTypes.SqlChars.Null)))
 
