@@ -198,6 +198,15 @@ Partial Public Class BaseAct
         If parAccKindCode <> Nothing Then
             tSqlTxt &= " And acvAccKind='" & Replace(parAccKindCode, "'", "''") & "'" & vbCrLf
         End If
+        If parAcvMemo <> Nothing Then
+            tSqlTxt &= " And V1.acvMemo='" & Replace(parAcvMemo, "'", "''") & "'" & vbCrLf
+        End If
+        If parAcvMoney <> 0 Then
+            tSqlTxt &= " And V1.acvMoney=" & parAcvMoney.ToString(System.Globalization.CultureInfo.InvariantCulture) & vbCrLf
+        End If
+        If parAcvPrePayFlag <> Nothing Then
+            tSqlTxt &= " And V1.acvPrePayFlag='" & Replace(parAcvPrePayFlag, "'", "''") & "'" & vbCrLf
+        End If
 
         If parWhereTxt <> Nothing Then
             tSqlTxt &= parWhereTxt
