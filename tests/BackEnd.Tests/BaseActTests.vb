@@ -745,4 +745,41 @@ Public Class BaseActTests
         Assert.Equal("0|退件二", Row("SELECT csmPassFlag, csmMemo FROM cashMain1 WHERE csmYear = 150 AND csmNo = 5017"))
         Ok(BaseCash.DeleteCashMain1Data(150, 5017, parUserName:="林美華"))
     End Sub
+
+    ' ---------- 13. values the writes were given, and the filters of the line lists ----------
+
+    <Fact>
+    Public Sub TheProductMoneyThePayReturnMoneyAndAnAwardLineWithoutPriorNumberAreWritten()
+        WebContext.Open()
+        ' An edit writes the product money it is given and keeps the memo it is not given.
+        Ok(BaseAct.InsertActMainProdData(113, 50201, parAcmProdCaseName:="影印機採購", parAcmProdMoney:=80000, parAcmProdMemo:="一台"))
+        Ok(BaseAct.EditActMainProdData(113, 50201, parAcmProdCaseName:="影印機採購", parAcmProdMoney:=75000))
+        Assert.Equal("75000|一台", Row("SELECT acmProdMoney, acmProdMemo FROM actMainProd WHERE acmYear = 113 AND acmNo = 50201"))
+        ' A re-sign without a product kind keeps its pay-return money.
+        Ok(BaseAct.InsertActMain1Data(113, 50201, 1, 4, 1, "2024/04/01", parAcmPayReMoney:=800))
+        Assert.Equal("800", Row("SELECT acmPayReMoney FROM actMain1 WHERE acmYear = 113 AND acmNo = 50201 AND acmNo1 = 1"))
+        ' An award line stored without a prior number is found by its edit.
+        Ok(BaseAct.InsertActVisa2Data(113, 50201, 1, 1, 1, 1, 1, 113, 4, parAcvMoney:=3400))
+        Ok(BaseAct.EditActVisa2Data(113, 50201, 1, 1, 1, 1, 1, 113, 4, parAcvMoney:=3300))
+        Assert.Equal("3300", Row("SELECT acvMoney FROM actVisa2 WHERE acmYear = 113 AND acmNo = 50201"))
+    End Sub
+
+    <Fact>
+    Public Sub TheLineListsFollowTheWordNumberTheStageAndTheGivenFilters()
+        WebContext.Open()
+        AddRequest(50202)
+        AddRequest(50203)
+        Db.Exec("UPDATE actMain SET acmSourWordNum = '11350202' WHERE acmYear = 113 AND acmNo = 50203")
+        AddRequest(50204)
+        Db.Exec("UPDATE actMain SET acmTopWordNum = '' WHERE acmYear = 113 AND acmNo = 50204")
+        Ok(BaseAct.EditActVisaData(113, 50204, 1, 113, 3, parAcvPlanCode:="P50001", parAcvOutlayYear:=113, parAcvOutlayCode:="O50001", parAcvMoney:=9000, parAcvMemo:="影印紙"))
+        Dim nos = Function(dt As DataTable) String.Join("|", dt.Rows.Cast(Of DataRow).Select(Function(r) r("acmNo")).Distinct())
+        ' Stage 31 with a case number lists the lines of every case under that case's word number, and no others.
+        Assert.Equal("50202|50203", nos(BaseAct.GetAllVisaDT(113, parAcmNo:=50203, parVisaStageFlag:="31")))
+        ' Stage 1 lists a case whose top word number is stored empty, in its default order.
+        Assert.Equal("50204", nos(BaseAct.GetAllVisaDT(113, parAcmNo:=50204, parVisaStageFlag:="1")))
+        ' The line list of a later stage given a word number shows every case under it; a memo keeps only its lines.
+        Assert.Equal("50202|50203", nos(BaseAct.GetActVisaDT(113, 50203, parAcmWordNum:="11350202", parVisaStageFlag:="1")))
+        Assert.Equal("50204/", nos(BaseAct.GetActVisaDT(113, 50204, parAcvMemo:="影印紙")) & "/" & nos(BaseAct.GetActVisaDT(113, 50204, parAcvMemo:="文具")))
+    End Sub
 End Class
