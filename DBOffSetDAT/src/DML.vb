@@ -88,9 +88,9 @@ Public Class DML
                ' The create and modify times are both read from the clock at call time. The
                ' modify user starts out equal to parAcpCreateUser.
                .Add(New SqlParameter("@paracpCreateDTime", Date.Now))
-               .Add(New SqlParameter("@paracpCreateUser", parAcpCreateUser))
+               .Add(New SqlParameter("@paracpCreateUser", IIf((parAcpCreateUser & "") = "", System.DBNull.Value, parAcpCreateUser)))
                .Add(New SqlParameter("@paracpModifyDTime", Date.Now))
-               .Add(New SqlParameter("@paracpModifyUser", parAcpCreateUser))
+               .Add(New SqlParameter("@paracpModifyUser", IIf((parAcpCreateUser & "") = "", System.DBNull.Value, parAcpCreateUser)))
                ' A blank flag is stored as "0". Other text is stored as given, so a value such as
                ' "2" is written but still takes the NULL branch below.
                .Add(New SqlParameter("@paracpPassFlag", IIf((parAcpPassFlag & "") = "", "0", parAcpPassFlag)))
