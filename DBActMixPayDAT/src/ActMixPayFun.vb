@@ -315,7 +315,7 @@ Public Class ActMixPayFun
                 strSQL += " M.acmVisaKindCode=VK.vskCode "
             End If
         End If
-        If strSQL.IndexOf("VK.") > 0 Then
+        If strSQL.IndexOf("PM.") > 0 Then
             strSQL += " Left Join codProdMethod PM On " & vbCrLf
             If Val(parVisaStageFlag) <= 1 Then
                 strSQL += " M.acmProdMethodCode=PM.pcmCode "
