@@ -139,16 +139,14 @@ Partial Public Class BaseAct
                     ' default, is stored as NULL.
                     .Add(New SqlParameter("@paracmBgtYear", IIf(Val(parAcmBgtYear & "") = 0, SqlInt32.Null, parAcmBgtYear)))
                     .Add(New SqlParameter("@paracmBgtMonth", IIf(Val(parAcmBgtMonth & "") = 0, SqlInt32.Null, parAcmBgtMonth)))
-                    ' An Integer joined with "" is never empty (0 gives "0"), so this test
-                    ' never picks NULL and a budget number of 0 is stored as 0. Compare the
-                    ' year and month above, where Val turns 0 into NULL.
-                    .Add(New SqlParameter("@paracmBgtAcmNo", IIf(parAcmBgtAcmNo & "" = "", SqlInt32.Null, parAcmBgtAcmNo)))
+                    ' As with the year and month above, a budget number of 0 is stored as NULL.
+                    .Add(New SqlParameter("@paracmBgtAcmNo", IIf(Val(parAcmBgtAcmNo & "") = 0, SqlInt32.Null, parAcmBgtAcmNo)))
                     .Add(New SqlParameter("@paracmBgtUnitNo", IIf(parAcmBgtUnitNo & "" = "", DBNull.Value, parAcmBgtUnitNo)))
                     .Add(New SqlParameter("@paracmBgtUnitSubNo", IIf(parAcmBgtUnitSubNo & "" = "", DBNull.Value, parAcmBgtUnitSubNo)))
                     .Add(New SqlParameter("@paracmWord", IIf(parAcmWord & "" = "", DBNull.Value, parAcmWord)))
                     .Add(New SqlParameter("@paracmWordNum", IIf(parAcmWordNum & "" = "", DBNull.Value, parAcmWordNum)))
-                    ' As with the budget number, an Integer joined with "" is never empty, so
-                    ' a sub number of 0 is stored as 0.
+                    ' An Integer joined with "" is never empty, so a sub number of 0 is stored
+                    ' as 0.
                     .Add(New SqlParameter("@paracmWordNumSubNo", IIf(parAcmWordNumSubNo & "" = "", DBNull.Value, parAcmWordNumSubNo)))
                     .Add(New SqlParameter("@paracmSourWordNum", IIf(parAcmSourWordNum & "" = "", DBNull.Value, parAcmSourWordNum)))
                     .Add(New SqlParameter("@paracmTopWordNum", IIf(parAcmTopWordNum & "" = "", DBNull.Value, parAcmTopWordNum)))
