@@ -209,26 +209,14 @@ Public Class mmsSentBoxFun
         ' commit, roll back and close them.
         Dim blnNewTrans As Boolean = MyDBTools.DBSQLTool.CheckConnection(parSqlCn, parSqlTrans)
         Dim dtSent As DataTable = Nothing
+        Dim dtAttachment As DataTable = Nothing
+        ' A failed read, or a number that finds no sent mail, closes the connection this call
+        ' opened and reaches the caller.
         Try
             dtSent = DB.EMail.DAT.DAL.MmsSentBox.GetSelectDT(parMailSentNo, , , , , , parSqlCn, parSqlTrans)
-        Catch
-            If blnNewTrans = True Then
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlTrans)
+            If dtSent.Rows.Count <= 0 Then
+                Throw New Exception("找不到指定郵件資料，請確認寄件備份系統號。")
             End If
-            Throw
-        End Try
-
-        ' This check runs before the Try, so the connection is closed here by hand and the
-        ' exception reaches the caller.
-        If dtSent.Rows.Count <= 0 Then
-            If blnNewTrans = True Then
-                MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlTrans)
-            End If
-            Throw New Exception("找不到指定郵件資料，請確認寄件備份系統號。")
-        End If
-
-        Dim dtAttachment As DataTable = Nothing
-        Try
             dtAttachment = DB.EMail.DAT.DAL.mmsSentBoxAttachment.GetSelectDT(parMailSentNo, , , , , , , parSqlCn, parSqlTrans)
         Catch
             If blnNewTrans = True Then
