@@ -237,7 +237,7 @@ sealed class Engine
         byte or sbyte or short or ushort or int or uint or long => System.Convert.ToInt64(v, CultureInfo.InvariantCulture),
         float or double => System.Convert.ToDouble(v, CultureInfo.InvariantCulture),
         decimal m => m == Math.Truncate(m) && Math.Abs(m) < 1e15m ? (object)(long)m : (double)m,
-        DateTime d => Convert2.DateText(d),
+        DateTime d => SqlConvert.DateText(d),
         Guid g => g.ToString().ToUpperInvariant(),
         char ch => ch.ToString(),
         _ => v
@@ -311,17 +311,17 @@ sealed class Engine
                 break;
             case RaiseErrorStatement re:
             {
-                string msg = Convert2.ToText(Scalar(re.FirstParameter, c)) ?? "";
+                string msg = SqlConvert.ToText(Scalar(re.FirstParameter, c)) ?? "";
                 var args = re.OptionalParameters.Select(p => Scalar(p, c)).ToArray();
                 int i = 0;
-                msg = Regex.Replace(msg, "%[-+ 0#]*\\d*(?:\\.\\d+)?[disuxXo]", m => i < args.Length ? Convert2.ToText(args[i++]) : m.Value);
+                msg = Regex.Replace(msg, "%[-+ 0#]*\\d*(?:\\.\\d+)?[disuxXo]", m => i < args.Length ? SqlConvert.ToText(args[i++]) : m.Value);
                 int sev = (int)System.Convert.ToInt64(Scalar(re.SecondParameter, c) ?? 16L, CultureInfo.InvariantCulture);
                 if (sev > 10) throw new SqlError(50000, msg, (byte)Math.Min(sev, 25));
                 break;
             }
             case ThrowStatement th:
                 if (th.ErrorNumber == null) throw c.S.LastError ?? new SqlError(50000, "THROW without an error.");
-                throw new SqlError((int)System.Convert.ToInt64(Scalar(th.ErrorNumber, c), CultureInfo.InvariantCulture), Convert2.ToText(Scalar(th.Message, c)));
+                throw new SqlError((int)System.Convert.ToInt64(Scalar(th.ErrorNumber, c), CultureInfo.InvariantCulture), SqlConvert.ToText(Scalar(th.Message, c)));
             case PrintStatement: break;
             case BeginTransactionStatement: BeginTran(c.S); break;
             case CommitTransactionStatement: CommitTran(c.S); break;
@@ -408,7 +408,7 @@ sealed class Engine
     };
 
     /// <summary>A value converted to a variable's or column's type on assignment.</summary>
-    static object Assignable(object v, SqlType t) => t == null ? v : Convert2.Convert(v, t, null, false);
+    static object Assignable(object v, SqlType t) => t == null ? v : SqlConvert.Convert(v, t, null, false);
 
     // ---------- SQL to SQLite ----------
 
@@ -495,7 +495,7 @@ sealed class Engine
         if (vals.All(v => v is long)) return SqlType.BigInt;
         if (vals.All(v => v is long or double)) return SqlType.Float;
         if (vals.All(v => v is byte[])) return SqlType.VarBinary;
-        if (vals.All(v => v is string s && Convert2.IsDateText(s))) return SqlType.DateTime;
+        if (vals.All(v => v is string s && SqlConvert.IsDateText(s))) return SqlType.DateTime;
         return SqlType.NVarChar;
     }
 
@@ -507,7 +507,7 @@ sealed class Engine
             var v = row[i];
             if (v == null) continue;
             if (t.IsNumeric && v is string s && !double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, out _)) return SqlType.NVarChar;
-            if (t.IsDate && (v is not string ds || Convert2.AsDate(ds) == null) && v is not long && v is not double) return SqlType.NVarChar;
+            if (t.IsDate && (v is not string ds || SqlConvert.AsDate(ds) == null) && v is not long && v is not double) return SqlType.NVarChar;
             if (t.IsBinary && v is not byte[]) return SqlType.NVarChar;
         }
         return t;
@@ -1070,9 +1070,9 @@ sealed class Engine
                 string name = pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value;
                 if (name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
                 {
-                    string text = Convert2.ToText(Scalar(pr.Parameters[0].ParameterValue, c));
+                    string text = SqlConvert.ToText(Scalar(pr.Parameters[0].ParameterValue, c));
                     var vars = new Dictionary<string, (SqlType, object)>(StringComparer.OrdinalIgnoreCase);
-                    var decls = pr.Parameters.Count > 1 ? ParamDecls(Convert2.ToText(Scalar(pr.Parameters[1].ParameterValue, c))) : new();
+                    var decls = pr.Parameters.Count > 1 ? ParamDecls(SqlConvert.ToText(Scalar(pr.Parameters[1].ParameterValue, c))) : new();
                     for (int i = 2; i < pr.Parameters.Count; i++)
                     {
                         var p = pr.Parameters[i];
@@ -1111,7 +1111,7 @@ sealed class Engine
             }
             case ExecutableStringList sl:
             {
-                string text = string.Concat(sl.Strings.Select(s => Convert2.ToText(Scalar(s, c))));
+                string text = string.Concat(sl.Strings.Select(s => SqlConvert.ToText(Scalar(s, c))));
                 Execute(c.S, text, null, c.Results, scoped: true);
                 Current = c.S;
                 break;

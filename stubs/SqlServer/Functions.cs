@@ -17,15 +17,15 @@ static class Functions
         cn.CreateFunction("tsql_add", (object a, object b) => Add(a, b), isDeterministic: true);
         // The last argument is the T-SQL type of the value converted, when known (1 for a date, as before; 0 or NULL: not known).
         cn.CreateFunction("tsql_convert", (string type, object v, object style, object from) =>
-            Convert2.Convert(v, SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type."), style == null ? null : (int)System.Convert.ToInt64(style, Inv),
+            SqlConvert.Convert(v, SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type."), style == null ? null : (int)System.Convert.ToInt64(style, Inv),
                 from is long l ? l != 0 : false, from as string), isDeterministic: true);
-        cn.CreateFunction("tsql_getdate", () => Convert2.DateText(DateTime.Now), isDeterministic: false);
+        cn.CreateFunction("tsql_getdate", () => SqlConvert.DateText(DateTime.Now), isDeterministic: false);
         cn.CreateFunction("tsql_datepart", (string part, object d) => DatePart(part, d), isDeterministic: true);
         cn.CreateFunction("tsql_dateadd", (string part, object n, object d) => DateAdd(part, n, d), isDeterministic: true);
         cn.CreateFunction("tsql_datediff", (string part, object a, object b) => DateDiff(part, a, b), isDeterministic: true);
         cn.CreateFunction("tsql_datename", (string part, object d) => DateName(part, d), isDeterministic: true);
-        cn.CreateFunction("tsql_eomonth", (object d) => { var x = Date(d); return x == null ? null : Convert2.DateText(new DateTime(x.Value.Year, x.Value.Month, DateTime.DaysInMonth(x.Value.Year, x.Value.Month))); }, isDeterministic: true);
-        cn.CreateFunction("tsql_isdate", (object v) => v is string s && s.Trim().Length > 0 && Convert2.TryParseDate(s, out _) ? 1L : 0L, isDeterministic: true);
+        cn.CreateFunction("tsql_eomonth", (object d) => { var x = Date(d); return x == null ? null : SqlConvert.DateText(new DateTime(x.Value.Year, x.Value.Month, DateTime.DaysInMonth(x.Value.Year, x.Value.Month))); }, isDeterministic: true);
+        cn.CreateFunction("tsql_isdate", (object v) => v is string s && s.Trim().Length > 0 && SqlConvert.TryParseDate(s, out _) ? 1L : 0L, isDeterministic: true);
         cn.CreateFunction("tsql_isnumeric", (object v) => v is long or double ? 1L : v is string s && double.TryParse(s.Trim().Replace(",", ""), NumberStyles.Any, Inv, out _) && s.Trim().Length > 0 ? 1L : 0L, isDeterministic: true);
         cn.CreateFunction("tsql_charindex", (object find, object s, object start) => CharIndex(find, s, start), isDeterministic: true);
         cn.CreateFunction("tsql_left", (object s, object n) => s == null || n == null ? null : Left(Text(s), System.Convert.ToInt32(n, Inv)), isDeterministic: true);
@@ -37,7 +37,7 @@ static class Functions
         cn.CreateFunction("tsql_space", (object n) => n == null ? null : new string(' ', Math.Max(0, System.Convert.ToInt32(n, Inv))), isDeterministic: true);
         cn.CreateFunction("tsql_str", (object v, object len, object dec) => Str(v, len, dec), isDeterministic: true);
         cn.CreateFunction("tsql_num", (object v) => v is string s ? (s.Trim().Length == 0 ? 0L : double.TryParse(s.Trim(), NumberStyles.Float, Inv, out _) ? Number(v) : v) : v, isDeterministic: true);
-        cn.CreateFunction("tsql_text", (object v) => Convert2.ToText(v), isDeterministic: true);
+        cn.CreateFunction("tsql_text", (object v) => SqlConvert.ToText(v), isDeterministic: true);
         cn.CreateFunction("tsql_floor", (object v) => v switch { null => null, long l => l, _ => (object)Math.Floor(System.Convert.ToDouble(v, Inv)) }, isDeterministic: true);
         cn.CreateFunction("tsql_ceiling", (object v) => v switch { null => null, long l => l, _ => (object)Math.Ceiling(System.Convert.ToDouble(v, Inv)) }, isDeterministic: true);
         cn.CreateFunction("tsql_round", (object v, object n, object trunc) => Round(v, n, trunc), isDeterministic: true);
@@ -59,7 +59,7 @@ static class Functions
         cn.CreateFunction("tsql_udf", (object[] args) => engine.CallFunction((string)args[0], args.Skip(1).ToArray()), isDeterministic: false);
     }
 
-    static string Text(object v) => Convert2.ToText(v);
+    static string Text(object v) => SqlConvert.ToText(v);
 
     /// <summary>T-SQL '+': text joins text, numbers add, a date plus a number moves by days; NULL when either side is NULL.</summary>
     public static object Add(object a, object b)
@@ -67,8 +67,8 @@ static class Functions
         if (a == null || b == null) return null;
         if (a is string sa && b is string sb) return sa + sb;
         if (a is byte[] ba && b is byte[] bb) return ba.Concat(bb).ToArray();
-        if (a is string da && Convert2.IsDateText(da) && b is long or double) return Convert2.DateText(DateTime.Parse(da, Inv).AddDays(System.Convert.ToDouble(b, Inv)));
-        if (b is string db && Convert2.IsDateText(db) && a is long or double) return Convert2.DateText(DateTime.Parse(db, Inv).AddDays(System.Convert.ToDouble(a, Inv)));
+        if (a is string da && SqlConvert.IsDateText(da) && b is long or double) return SqlConvert.DateText(DateTime.Parse(da, Inv).AddDays(System.Convert.ToDouble(b, Inv)));
+        if (b is string db && SqlConvert.IsDateText(db) && a is long or double) return SqlConvert.DateText(DateTime.Parse(db, Inv).AddDays(System.Convert.ToDouble(a, Inv)));
         object na = Number(a), nb = Number(b);
         if (na is long la && nb is long lb) return la + lb;
         return System.Convert.ToDouble(na, Inv) + System.Convert.ToDouble(nb, Inv);
@@ -88,10 +88,10 @@ static class Functions
         if (d == null) return null;
         if (d is string s)
         {
-            if (Convert2.TryParseDate(s, out var x)) return x;
+            if (SqlConvert.TryParseDate(s, out var x)) return x;
             throw new SqlError(241, "Conversion failed when converting date and/or time from character string.");
         }
-        return Convert2.AsDate(d);
+        return SqlConvert.AsDate(d);
     }
 
     static string Part(string p) => p.ToLowerInvariant() switch
@@ -141,7 +141,7 @@ static class Functions
             "dayofyear" or "day" or "weekday" => v.AddDays(i), "week" => v.AddDays(7 * i), "hour" => v.AddHours(i),
             "minute" => v.AddMinutes(i), "second" => v.AddSeconds(i), _ => v.AddMilliseconds(i)
         };
-        return Convert2.DateText(v);
+        return SqlConvert.DateText(v);
     }
 
     static object DateDiff(string part, object a, object b)

@@ -89,7 +89,7 @@ sealed class SqlError : Exception
 }
 
 /// <summary>Conversions with T-SQL rules over the values SQLite keeps.</summary>
-static class Convert2
+static class SqlConvert
 {
     public const string DateFormat = "yyyy-MM-dd HH:mm:ss.fff";
     static readonly CultureInfo Inv = CultureInfo.InvariantCulture;

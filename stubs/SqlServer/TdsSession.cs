@@ -351,7 +351,7 @@ sealed class TypeInfo
             case IntN:
             {
                 if (v == null) { w.Byte(0); return; }
-                long n = v is long l ? l : v is double d ? (long)Math.Truncate(d) : long.Parse(Convert2.ToText(v).Trim(), Inv);
+                long n = v is long l ? l : v is double d ? (long)Math.Truncate(d) : long.Parse(SqlConvert.ToText(v).Trim(), Inv);
                 w.Byte((byte)MaxLen);
                 if (MaxLen == 1) w.Byte((byte)n); else if (MaxLen == 2) w.Short((short)n); else if (MaxLen == 4) w.Int((int)n); else w.Long(n);
                 return;
@@ -375,7 +375,7 @@ sealed class TypeInfo
             case DecimalN:
             {
                 if (v == null) { w.Byte(0); return; }
-                decimal dec = v is long l2 ? l2 : v is double d2 ? (decimal)d2 : decimal.Parse(Convert2.ToText(v).Trim(), NumberStyles.Float, Inv);
+                decimal dec = v is long l2 ? l2 : v is double d2 ? (decimal)d2 : decimal.Parse(SqlConvert.ToText(v).Trim(), NumberStyles.Float, Inv);
                 var scaled = new BigInteger(Math.Round(dec * (decimal)Math.Pow(10, Scale), MidpointRounding.AwayFromZero));
                 var mag = BigInteger.Abs(scaled).ToByteArray(isUnsigned: true, isBigEndian: false);
                 var bytes = new byte[16];
@@ -385,7 +385,7 @@ sealed class TypeInfo
             }
             case DateTimeN:
             {
-                var d = Convert2.AsDate(v);
+                var d = SqlConvert.AsDate(v);
                 if (d == null) { w.Byte(0); return; }
                 var x = d.Value;
                 int days = (x.Date - Epoch1900).Days;
@@ -394,15 +394,15 @@ sealed class TypeInfo
                 return;
             }
             case BigVarBinary:
-                Plp(w, v == null ? null : v is byte[] b ? b : Encoding.Unicode.GetBytes(Convert2.ToText(v)));
+                Plp(w, v == null ? null : v is byte[] b ? b : Encoding.Unicode.GetBytes(SqlConvert.ToText(v)));
                 return;
             default:
-                Plp(w, v == null ? null : Encoding.Unicode.GetBytes(Convert2.ToText(v)));
+                Plp(w, v == null ? null : Encoding.Unicode.GetBytes(SqlConvert.ToText(v)));
                 return;
         }
     }
 
-    static double Number(object v) => v is long l ? l : v is double d ? d : double.Parse(Convert2.ToText(v).Trim(), NumberStyles.Float, Inv);
+    static double Number(object v) => v is long l ? l : v is double d ? d : double.Parse(SqlConvert.ToText(v).Trim(), NumberStyles.Float, Inv);
 
     static void Plp(TdsWriter w, byte[] data)
     {
@@ -487,7 +487,7 @@ sealed class TypeInfo
             case 0x3C: { int hi = r.Int(); uint lo = r.UInt(); return Money(((long)hi << 32) | lo); }
             case 0x7A: return Money(r.Int());
             case 0x3D: return DateTimeValue(r.Int(), r.UInt());
-            case 0x3A: return Convert2.DateText(Epoch1900.AddDays(r.UShort()).AddMinutes(r.UShort()));
+            case 0x3A: return SqlConvert.DateText(Epoch1900.AddDays(r.UShort()).AddMinutes(r.UShort()));
             case IntN:
             {
                 int len = r.Byte();
@@ -511,7 +511,7 @@ sealed class TypeInfo
             {
                 int len = r.Byte();
                 if (len == 0) return null;
-                if (len == 4) return Convert2.DateText(Epoch1900.AddDays(r.UShort()).AddMinutes(r.UShort()));
+                if (len == 4) return SqlConvert.DateText(Epoch1900.AddDays(r.UShort()).AddMinutes(r.UShort()));
                 return DateTimeValue(r.Int(), r.UInt());
             }
             case Guid: { int len = r.Byte(); return len == 0 ? null : new System.Guid(r.Bytes(16)).ToString().ToUpperInvariant(); }
@@ -530,7 +530,7 @@ sealed class TypeInfo
                 int len = r.Byte();
                 if (len == 0) return null;
                 var b = r.Bytes(3);
-                return Convert2.DateText(new DateTime(1, 1, 1).AddDays(b[0] | b[1] << 8 | b[2] << 16));
+                return SqlConvert.DateText(new DateTime(1, 1, 1).AddDays(b[0] | b[1] << 8 | b[2] << 16));
             }
             case Time: case DateTime2: case DateTimeOffset:
             {
@@ -541,9 +541,9 @@ sealed class TypeInfo
                 long units = 0;
                 for (int i = 0; i < timeLen; i++) units |= (long)b[i] << (8 * i);
                 var time = TimeSpan.FromTicks(units * (long)Math.Pow(10, 7 - Scale));
-                if (Type == Time) return Convert2.DateText(Epoch1900 + time);
+                if (Type == Time) return SqlConvert.DateText(Epoch1900 + time);
                 int days = b[timeLen] | b[timeLen + 1] << 8 | b[timeLen + 2] << 16;
-                return Convert2.DateText(new DateTime(1, 1, 1).AddDays(days) + time);
+                return SqlConvert.DateText(new DateTime(1, 1, 1).AddDays(days) + time);
             }
             case BigVarChar: case BigChar: case NVarChar: case NChar:
             {
@@ -571,7 +571,7 @@ sealed class TypeInfo
 
     static object Money(long m) => Engine.Store(m / 10000m);
 
-    static string DateTimeValue(int days, uint ticks) => Convert2.DateText(Epoch1900.AddDays(days).AddMilliseconds(Math.Round(ticks / 0.3)));
+    static string DateTimeValue(int days, uint ticks) => SqlConvert.DateText(Epoch1900.AddDays(days).AddMilliseconds(Math.Round(ticks / 0.3)));
 
     static byte[] ReadShortLen(TdsReader r)
     {
