@@ -91,14 +91,14 @@ Partial Public Class BaseAct
                 If parAcmPassDTime <> Nothing Then
                     .Add(New SqlParameter("@parAcmProdAssDTime", parAcmPassDTime))
                 Else
-                    .Add(New SqlParameter("@parAcmProdAssDTime", CDate(Now)))
+                    .Add(New SqlParameter("@parAcmProdAssDTime", Now))
                 End If
                 .Add(New SqlParameter("@parAcmModifyUser", IIf(parAcmPassUser <> Nothing, Replace(parAcmPassUser, "-(代)", ""), DBNull.Value)))
                 .Add(New SqlParameter("@parAcmProdAssMemo", IIf(parAcmProdAssMemo <> Nothing, parAcmProdAssMemo, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmProdAssMoney", IIf(parAcmProdAssMoney > -1, parAcmProdAssMoney, SqlTypes.SqlMoney.Null)))
-                .Add(New SqlParameter("@parAcmYear", CType(parAcmYear, Integer)))
-                .Add(New SqlParameter("@parAcmNo", CType(parAcmNo, Integer)))
-                .Add(New SqlParameter("@parAcmNo1", CType(parAcmNo1, Integer)))
+                .Add(New SqlParameter("@parAcmYear", parAcmYear))
+                .Add(New SqlParameter("@parAcmNo", parAcmNo))
+                .Add(New SqlParameter("@parAcmNo1", parAcmNo1))
             End With
 
             Try
@@ -158,23 +158,23 @@ Partial Public Class BaseAct
             With .Parameters
                 .Clear()
                 .Add(New SqlParameter("@parAcmPassFlag", If(parAcmPassFlag, "")))
-                .Add(New SqlParameter("@parAcmYear", CType(parAcmYear, Integer)))
-                .Add(New SqlParameter("@parAcmNo", CType(parAcmNo, Integer)))
+                .Add(New SqlParameter("@parAcmYear", parAcmYear))
+                .Add(New SqlParameter("@parAcmNo", parAcmNo))
 
                 If parAcmPassDTime <> Nothing Then
                     .Add(New SqlParameter("@parAcmPassDTime", parAcmPassDTime))
                 Else
-                    .Add(New SqlParameter("@parAcmPassDTime", CDate(Date.Now)))
+                    .Add(New SqlParameter("@parAcmPassDTime", Date.Now))
                 End If
                 .Add(New SqlParameter("@parAcmPassUser", IIf(parAcmPassUser IsNot Nothing, parAcmPassUser, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmPassDate", IIf(parAcmPassDate <> Nothing, parAcmPassDate, DBNull.Value)))
-                .Add(New SqlParameter("@parAcmpassMoney", IIf(parAcmPassMoney = -1, SqlTypes.SqlMoney.Null, CDbl(parAcmPassMoney))))
+                .Add(New SqlParameter("@parAcmpassMoney", IIf(parAcmPassMoney = -1, SqlTypes.SqlMoney.Null, parAcmPassMoney)))
                 .Add(New SqlParameter("@parAcmPassMemo", IIf(parAcmPassMemo <> Nothing, parAcmPassMemo, DBNull.Value)))
                 If parAcmNo1 > -1 Then
-                    .Add(New SqlParameter("@parAcmNo1", CType(parAcmNo1, Integer)))
+                    .Add(New SqlParameter("@parAcmNo1", parAcmNo1))
                 End If
                 If parAcmNo2 > -1 Then
-                    .Add(New SqlParameter("@parAcmNo2", CType(parAcmNo2, Integer)))
+                    .Add(New SqlParameter("@parAcmNo2", parAcmNo2))
                 End If
 
             End With
@@ -239,20 +239,20 @@ Partial Public Class BaseAct
                 If parAcmUnitPassDTime <> Nothing Then
                     .Add(New SqlParameter("@parAcmUnitPassDTime", parAcmUnitPassDTime))
                 Else
-                    .Add(New SqlParameter("@parAcmUnitPassDTime", CDate(Date.Now)))
+                    .Add(New SqlParameter("@parAcmUnitPassDTime", Date.Now))
                 End If
                 .Add(New SqlParameter("@parAcmUnitPassUser", IIf(parAcmUnitPassUser IsNot Nothing, parAcmUnitPassUser, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmUnitPassDate", IIf(parAcmUnitPassDate <> Nothing, parAcmUnitPassDate, DBNull.Value)))
                 .Add(New SqlParameter("@parAcmModifyUser", IIf(parAcmUnitPassUser IsNot Nothing, Replace(parAcmUnitPassUser, "-(代)", ""), DBNull.Value)))
-                .Add(New SqlParameter("@parAcmUnitPassMoney", IIf(parAcmUnitPassMoney = -1, SqlTypes.SqlMoney.Null, CDbl(parAcmUnitPassMoney))))
+                .Add(New SqlParameter("@parAcmUnitPassMoney", IIf(parAcmUnitPassMoney = -1, SqlTypes.SqlMoney.Null, parAcmUnitPassMoney)))
                 .Add(New SqlParameter("@parAcmUnitPassMemo", IIf(parAcmUnitPassMemo <> Nothing, parAcmUnitPassMemo, DBNull.Value)))
-                .Add(New SqlParameter("@parAcmYear", CType(parAcmYear, Integer)))
-                .Add(New SqlParameter("@parAcmNo", CType(parAcmNo, Integer)))
+                .Add(New SqlParameter("@parAcmYear", parAcmYear))
+                .Add(New SqlParameter("@parAcmNo", parAcmNo))
                 If parAcmNo1 > -1 Then
-                    .Add(New SqlParameter("@parAcmNo1", CType(parAcmNo1, Integer)))
+                    .Add(New SqlParameter("@parAcmNo1", parAcmNo1))
                 End If
                 If parAcmNo2 > -1 Then
-                    .Add(New SqlParameter("@parAcmNo2", CType(parAcmNo2, Integer)))
+                    .Add(New SqlParameter("@parAcmNo2", parAcmNo2))
                 End If
 
             End With
