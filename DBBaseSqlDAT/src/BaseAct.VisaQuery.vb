@@ -94,7 +94,7 @@ Partial Public Class BaseAct
         If parPlanCode <> Nothing Then
             If parPlanCode.IndexOf(":") > 0 Then
                 iOulYear = CInt(parPlanCode.Split(CChar(":"))(0))
-                strPlanCode = CStr(parPlanCode.Split(CChar(":"))(1))
+                strPlanCode = parPlanCode.Split(CChar(":"))(1)
             Else
                 If parOulYear > 0 Then
                     iOulYear = parOulYear
@@ -110,7 +110,7 @@ Partial Public Class BaseAct
         If parOulCode <> Nothing Then
             If parOulCode.IndexOf(":") > 0 Then
                 iOulYear = CInt(parOulCode.Split(CChar(":"))(0))
-                strOulCode = CStr(parOulCode.Split(CChar(":"))(1))
+                strOulCode = parOulCode.Split(CChar(":"))(1)
             Else
                 If parOulYear > 0 Then
                     iOulYear = parOulYear
@@ -130,7 +130,7 @@ Partial Public Class BaseAct
         If parAcvBizCode <> Nothing Then
             If parAcvBizCode.IndexOf(":") > 0 Then
                 iOulYear = CInt(parAcvBizCode.Split(CChar(":"))(0))
-                strBizCode = CStr(parAcvBizCode.Split(CChar(":"))(1))
+                strBizCode = parAcvBizCode.Split(CChar(":"))(1)
             Else
                 If parOulYear > 0 Then
                     iOulYear = parOulYear
