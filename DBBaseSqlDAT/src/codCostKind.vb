@@ -10,25 +10,22 @@ Public Class codCostKind
 #Region "codCostKind-Base"
 
     Public Shared Function GetDeleteSql() As String  '删除Sql 
-        Dim sql As String = " Delete From  codCostKind" & vbCrLf & _
+        Return " Delete From  codCostKind" & vbCrLf & _
            "               Where 1=1 " & vbCrLf & _
            "                   And cskCode = @parcskCode" & vbCrLf
-        Return sql
     End Function
 
     Public Shared Function GetEditSql() As String  '更新Sql 
-        Dim sql = " Update codCostKind Set " & vbCrLf & _
+        Return " Update codCostKind Set " & vbCrLf & _
            "               cskCode = @parcskCode, cskName = @parcskName " & vbCrLf & _
 ", cskAliasNo = @parcskAliasNo, cskAliasName = @parcskAliasName " & vbCrLf & _
 ", cskCreateDate = @parcskCreateDate, cskStopFlag = @parcskStopFlag, cskStopDate = @parcskStopDate " & vbCrLf & _
    "                    Where 1=1 " & vbCrLf & _
    "                And cskCode = @parOldcskCode" & vbCrLf
-
-        Return sql
     End Function
 
     Public Shared Function GetInsertSql() As String  '插入语句
-        Dim sql As String = " Insert Into codCostKind ( " & vbCrLf & _
+        Return " Insert Into codCostKind ( " & vbCrLf & _
                                        "cskCode , cskName , cskAliasNo" & vbCrLf & _
                                        " , cskAliasName , cskCreateDate , cskStopFlag" & vbCrLf & _
                                        " , cskStopDate                       " & vbCrLf & _
@@ -37,7 +34,6 @@ Public Class codCostKind
                                        " , @parcskAliasName , @parcskCreateDate , @parcskStopFlag" & vbCrLf & _
                                        " , @parcskStopDate                       " & vbCrLf & _
                                        "                            )"
-        Return sql
     End Function
 
 #End Region
