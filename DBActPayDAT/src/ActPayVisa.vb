@@ -15,7 +15,7 @@ Public Class ActPayVisa
         ' Every key part is compared with "=". A key part sent as NULL therefore matches no row
         ' under standard NULL comparison, and nothing is deleted. "Where 1=1" lets every condition
         ' start with And.
-        Dim strSQL As String = " Delete From  ActPayVisa" & vbCrLf & _
+        Return " Delete From  ActPayVisa" & vbCrLf & _
                                "               Where 1=1 " & vbCrLf & _
                                "                   And acmYear = @paracmYear" & vbCrLf & _
                                "                   And acmNo = @paracmNo" & vbCrLf & _
@@ -27,7 +27,6 @@ Public Class ActPayVisa
                                "                   And acmNo2 = @paracmNo2" & vbCrLf & _
                                "                   And acvNo2 = @paracvNo2" & vbCrLf & _
                                "                   And acvSubNo = @paracvSubNo" & vbCrLf
-        Return strSQL
     End Function
 
     ''' <summary>
@@ -37,7 +36,7 @@ Public Class ActPayVisa
         ' The SET list also rewrites the ten key parts, so a row can be moved to a new key. The
         ' WHERE clause finds the row by the @parOld values. Every column in the list is written,
         ' so a value the caller leaves out is stored as NULL rather than kept.
-        Dim strSQL As String = " Update ActPayVisa Set " & vbCrLf & _
+        Return " Update ActPayVisa Set " & vbCrLf & _
                                 "               acmYear = @paracmYear, acmNo = @paracmNo " & vbCrLf & _
                                 ", acpPayYear = @paracpPayYear, acpPayNo = @paracpPayNo " & vbCrLf & _
                                 ", acvNo = @paracvNo, acmNo1 = @paracmNo1 " & vbCrLf & _
@@ -64,7 +63,6 @@ Public Class ActPayVisa
                                 "                And acvNo = @parOldacvNo And acmNo1 = @parOldacmNo1" & vbCrLf & _
                                 "                And acvNo1 = @parOldacvNo1 And acmNo2 = @parOldacmNo2" & vbCrLf & _
                                 "                And acvNo2 = @parOldacvNo2 And acvSubNo = @parOldacvSubNo" & vbCrLf
-        Return strSQL
     End Function
 
     ''' <summary>
@@ -74,7 +72,7 @@ Public Class ActPayVisa
         ' The column list and the Values list must hold the same 41 names in the same order.
         ' Adding a column means adding it to both lists and adding a matching parameter in
         ' InsertData.
-        Dim strSQL As String = " Insert Into ActPayVisa ( " & vbCrLf & _
+        Return " Insert Into ActPayVisa ( " & vbCrLf & _
                                 "acmYear , acmNo , acpPayYear" & vbCrLf & _
                                 " , acpPayNo , acvNo , acmNo1" & vbCrLf & _
                                 " , acvNo1 , acmNo2 , acvNo2" & vbCrLf & _
@@ -105,7 +103,6 @@ Public Class ActPayVisa
                                 " , @paracvAccPayFlag , @paracvAccPayDate , @paracvPlanCateCode" & vbCrLf & _
                                 " , @paracvCostKind , @paracpPayNoPrv                       " & vbCrLf & _
                                 "                            )"
-        Return strSQL
     End Function
 
     ''' <summary>
