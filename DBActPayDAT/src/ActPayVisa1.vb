@@ -4,9 +4,7 @@ Imports MyDBTools.DBBaseTool
 
 Public Class ActPayVisa1
     Public Shared Function GetDeleteSql() As String
-        Dim strCmd As String
-
-        strCmd = " Delete From  ActPayVisa1
+        Return " Delete From  ActPayVisa1
                Where 1=1 
                    And acmYear = @paracmYear
                    And acmNo = @paracmNo
@@ -21,14 +19,10 @@ Public Class ActPayVisa1
                    And acpPayNo1 = @paracpPayNo1
                    And acvSubNo1 = @paracvSubNo1
 "
-
-        Return strCmd
     End Function
 
     Public Shared Function GetEditSql() As String
-        Dim strCmd As String
-
-        strCmd = " Update ActPayVisa1 Set 
+        Return " Update ActPayVisa1 Set 
                acmYear = @paracmYear, acmNo = @paracmNo 
 , acpPayYear = @paracpPayYear, acpPayNo = @paracpPayNo 
 , acvNo = @paracvNo, acmNo1 = @paracmNo1 
@@ -58,14 +52,10 @@ Public Class ActPayVisa1
                 And acvNo2 = @parOldacvNo2 And acvSubNo = @parOldacvSubNo
                 And acpPayNo1 = @parOldacpPayNo1 And acvSubNo1 = @parOldacvSubNo1
 "
-
-        Return strCmd
     End Function
 
     Public Shared Function GetInsertSql() As String
-        Dim strCmd As String
-
-        strCmd = " Insert Into ActPayVisa1 ( 
+        Return " Insert Into ActPayVisa1 ( 
 acmYear , acmNo , acpPayYear
  , acpPayNo , acvNo , acmNo1
  , acvNo1 , acmNo2 , acvNo2
@@ -96,8 +86,6 @@ acmYear , acmNo , acpPayYear
  , @paracvPassMoney , @paracpPayNoPrv , @paracvMemo1
  , @paracvBgtDepCode , @paracvCostKind , @paracvPlanCateCode
                             )"
-
-        Return strCmd
     End Function
 
     Public Shared Function GetSelectSql(ByVal parAcmYear As Integer, Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNoPrv As Integer = 0, Optional ByVal parAcvNo As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcvNo1 As Integer = 0, Optional ByVal parAcmNo2 As Integer = 0, Optional ByVal parAcvNo2 As Integer = 0, Optional ByVal parAcvSubNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcvSubNo1 As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As String
