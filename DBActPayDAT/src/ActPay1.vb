@@ -7,9 +7,7 @@ Public Class ActPay1
     ''' 刪除SQL
     ''' </summary>
     Public Shared Function GetDeleteSql() As String
-        Dim strSql As String
-
-        strSql = " Delete From  ActPay1
+        Return " Delete From  ActPay1
                Where 1=1 
                    And acmYear = @paracmYear
                    And acmNo = @paracmNo
@@ -17,17 +15,13 @@ Public Class ActPay1
                    And acpPayNo = @paracpPayNo
                    And acpPayNo1 = @paracpPayNo1
 "
-
-        Return strSql
     End Function
 
     ''' <summary>
     ''' 更新SQL
     ''' </summary>
     Public Shared Function GetEditSql() As String
-        Dim strSql As String
-
-        strSql = " Update ActPay1 Set 
+        Return " Update ActPay1 Set 
                acmYear = @paracmYear, acmNo = @paracmNo 
 , acpPayYear = @paracpPayYear, acpPayNo = @paracpPayNo 
 , acpPayNo1 = @paracpPayNo1, acpPayYear1 = @paracpPayYear1 
@@ -52,17 +46,13 @@ Public Class ActPay1
                 And acpPayYear = @parOldacpPayYear And acpPayNo = @parOldacpPayNo
                 And acpPayNo1 = @parOldacpPayNo1
 "
-
-        Return strSql
     End Function
 
     ''' <summary>
     ''' 新增SQL
     ''' </summary>
     Public Shared Function GetInsertSql() As String
-        Dim strSql As String
-
-        strSql = " Insert Into ActPay1 ( 
+        Return " Insert Into ActPay1 ( 
 acmYear , acmNo , acpPayYear
  , acpPayNo , acpPayNo1 , acpPayYear1
  , acpPayMonth , acpPayDay , acpMarkDate
@@ -91,8 +81,6 @@ acmYear , acmNo , acpPayYear
  , @paracpUnitPassUser , @paracpUnitPassMoney , @paracpUnitPassDate
  , @paracpUnitPassMemo , @paracpPayNoPrv                       
                             )"
-
-        Return strSql
     End Function
 
     ''' <summary>
