@@ -181,19 +181,15 @@ Public Class actPayName
         End Try
     End Function
     Public Shared Function GetDeleteSql()
-        Dim str As String
-
-        str = " Delete From  actPayName
+        Return " Delete From  actPayName
                Where 1=1 
                    And acmYear = @parAcmYear And acmNo = @parAcmNo 
                    And acpPayYear = @parAcpPayYear And acpPayNo = @parAcpPayNo 
                    And acpPayNo1=@parAcpPayNo1 
 "
-        Return str
     End Function
     Public Shared Function GetEditSql() As String
-        Dim str As String
-        str = " Update actPayName Set 
+        Return " Update actPayName Set 
    acmYear = @paracmYear, acmNo = @paracmNo 
 , acpPayYear = @paracpPayYear, acpPayNo = @paracpPayNo 
 , acnPayName = @paracnPayName, acnBankNo = @paracnBankNo 
@@ -204,12 +200,9 @@ Public Class actPayName
  And acmYear = @parOldacmYear And acmNo = @parOldacmNo
  And acpPayYear = @parOldacpPayYear And acpPayNo = @parOldacpPayNo And acnNameNo=@parAcnNameNo And acpPayNo1=@parOldAcpPayNo1 
 "
-        Return str
     End Function
     Public Shared Function GetInsertSql()
-        Dim str As String
-
-        str = " Insert Into actPayName ( 
+        Return " Insert Into actPayName ( 
 acmYear , acmNo , acpPayYear
  , acpPayNo , acnPayName , acnBankNo
  , acnBankName , acnDepositor , acnDepositorNo
@@ -220,7 +213,6 @@ acmYear , acmNo , acpPayYear
  , @parAcnBankName , @paracnDepositor , @paracnDepositorNo
  , @paracnMoney, @paracnNameNo, @parAcnPayMethod, @parAcpPayNo1                       
                             )"
-        Return str
     End Function
     Public Shared Function GetSelectSql(Optional ByVal parAcmYear As Integer = 0, Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
         Dim str As String
