@@ -167,23 +167,15 @@ Public Class codOutlayCodeSQL
     End Function
 
     Public Shared Function GetBasePreviousData(ByVal parAcmYear As Integer)
-        Dim sql As String
-
-
-        sql = " Select Distinct " & vbCrLf & _
+        Return " Select Distinct " & vbCrLf & _
            "               *    " & vbCrLf & _
            "           From (  " & vbCrLf & _
            "                " & GetBasePreviousSql(parAcmYear) & vbCrLf & _
            "                 ) DS "
-
-        Return sql
     End Function
 
     Public Shared Function GetBasePreviousSql(ByVal parAcmYear As Integer)
-        Dim sql As String
-
-
-        sql = "                Select " & vbCrLf & _
+        Return "                Select " & vbCrLf & _
               "                      IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo) As acmBgtUnitNo " & vbCrLf & _
               "                    , IsNull(M.acmWorkUnitNo,'') As acmWorkUnitNo " & vbCrLf & _
               "                    , V.acvOutlayYear, V.acvPlanCode, V.acvOutlayCode " & vbCrLf & _
@@ -196,8 +188,5 @@ Public Class codOutlayCodeSQL
               "                    , B.bgtBizCode As acvBizCode, B.bgtBgtSourceCode As acvBgtSourceCode, B.BgtAccKind As acvAccKind, B.bgtYear As acmYear " & vbCrLf & _
               "                From bgtBudget B " & vbCrLf & _
               "                Where B.bgtYear =" & parAcmYear & " And B.bgtOutlayYear < B.bgtYear " & vbCrLf
-
-
-        Return sql
     End Function
 End Class
