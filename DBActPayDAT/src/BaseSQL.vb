@@ -4,8 +4,7 @@ Public Class BaseSQL
     Public Shared Function GetActVisaReadyForPaySql(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer _
                                                     , Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcpPayYear As Integer = Nothing _
                                                     , Optional ByVal parAcpPayNoPrv As Integer = Nothing) As String
-        Dim v_Str As String
-        v_Str = " Select " & vbCrLf _
+        Return " Select " & vbCrLf _
             & "       IsNull(V1.acmYear, V.acmYear) As acmYear " & vbCrLf _
             & "       , IsNull(IsNull(V2.acmNo, V1.acmNo), V.acmNo) As acmNo" & vbCrLf _
             & "       , IsNull(IsNull(V2.acvNo, V1.acvNo), V.acvNo) As acvNo" & vbCrLf _
@@ -87,8 +86,6 @@ Public Class BaseSQL
             & "       Where 1=1 And V.acmYear=" & parAcmYear _
             & " And IsNull(IsNull(V2.acmNoPrv, V2.acmNo), IsNull(V.acmNoPrv, V.acmNo))=" & parAcmNo & vbCrLf _
             & "                 And IsNull(V1.acmNo1,0)=" & parAcmNo1
-
-        Return v_Str
     End Function
 
     Public Shared Function GetActPayVisaReadyForPaySQL(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer _
@@ -468,10 +465,8 @@ Public Class BaseSQL
                                                     , Optional ByVal parWhereTxt As String = Nothing _
                                                     , Optional ByVal parOrderTxt As String = Nothing _
                                                     , Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parAcvGroupPay As String = Nothing) As DataTable
-        Dim v_DT As DataTable
         Dim V_Str As String = GetActPayMixPayListSQL(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNoPrv, parAcmNo1, parAcpAutoPrePayFlag, parSelectTxt, parWhereTxt, parOrderTxt, parAcvGroupPay)
-        v_DT = GetDBTable(V_Str, Nothing, parSqlCn)
-        Return v_DT
+        Return GetDBTable(V_Str, Nothing, parSqlCn)
     End Function
     Public Shared Function GetActPayVisaData(ByVal parAcmYear As Integer _
                                                             , ByVal parAcmNo As Integer _
@@ -521,8 +516,7 @@ Public Class BaseSQL
                                                    , ByVal parAcpPayYear As Integer _
                                                    , ByVal parAcpPayNoPrv As Integer _
                                                    , Optional ByVal parAcmNo1 As Integer = 0) As String
-        Dim v_Str As String
-        v_Str = " Select " & vbCrLf _
+        Return " Select " & vbCrLf _
              & "      P1.acmYear, PV1.acmNo1 " & vbCrLf _
              & "      , P1.acpPayYear, P1.acpPayYear1, P1.acpPayNo " & vbCrLf _
              & "      , P1.acpPayNo1, P1.acpPayNoPrv " & vbCrLf _
@@ -565,8 +559,6 @@ Public Class BaseSQL
              & "                   And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo And PV1.acvSubNo=PV.acvSubNo " & vbCrLf _
              & "   Where P1.acmYear=" & parAcmYear & " And P1.acmNo=" & parAcmNo & vbCrLf _
              & "          And ISNULL(P1.acpPayYear1, P1.acpPayYear)=" & parAcpPayYear & " And P1.acpPayNoPrv=" & parAcpPayNoPrv & vbCrLf
-
-        Return v_Str
     End Function
 
     Public Shared Function GetAllPayDataSql(ByVal parAcmYear As Integer _
@@ -848,10 +840,8 @@ Public Class BaseSQL
                                                 , Optional ByVal parAcmNo1 As Integer = 0 _
                                                 , Optional parTableFlag As String = "0", Optional ByVal parSqlTrans As SqlTransaction = Nothing, Optional ByVal parSqlCn As SqlConnection = Nothing) As DataTable
         Dim v_Str As String
-        Dim v_Dt As DataTable
         v_Str = GetAllPayDataSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNoPrv, parAcmNo1, parTableFlag)
-        v_Dt = GetDBTable(v_Str, Nothing, parSqlCn, parSqlTrans)
-        Return v_Dt
+        Return GetDBTable(v_Str, Nothing, parSqlCn, parSqlTrans)
     End Function
 
     Public Shared Function GetNewAcpPayNo1DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer _
