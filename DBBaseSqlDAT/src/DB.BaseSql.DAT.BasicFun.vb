@@ -95,11 +95,9 @@ Public Class BasicActFun
         SqlStr = "SELECT MAX(CAST(acmWordNum as int)) FROM actMain A WHERE " _
             & " ( acmYear=" & acmYear & " Or acmYear=" & acmYear * -1 & " ) And (ISNULL(acmBgtKind,'0')='0'  Or IsNull(acmBgtAcmNo,0) =0 ) "
 
-        Dim rSqlStr As String = SqlStr
-
         Dim OldWordNum As String
         Dim myCn As SqlConnection = Nothing, myTrans As SqlTransaction = Nothing
-        OldWordNum = MsDbFun.GetDbVal(rSqlStr, Nothing, Conn, Transaction, -1) & ""
+        OldWordNum = MsDbFun.GetDbVal(SqlStr, Nothing, Conn, Transaction, -1) & ""
 
         If OldWordNum = "" Then OldWordNum = acmYear & "00000"
 
@@ -134,7 +132,7 @@ Public Class BasicActFun
 
         If acmYear <= 0 Then acmYear = WebDateFun.GetWorkCYear(acmYear, 0)
 
-        Dim SqlStr As String, OldWordNum As String
+        Dim SqlStr As String
         SqlStr = "SELECT TOP 1 A.acmWordNum FROM actMain A" _
                 & " LEFT JOIN actPay P ON A.acmYear=P.acmYear AND A.acmNo=P.acmNo AND P.acpPayKind<>'1'" _
                 & " WHERE A.acmYear=" & acmYear & " AND A.acmWorkUserNo='" & Replace(acmWorkUserNo, "'", "''") & "' AND A.acmKidNum='" & Replace(acmKidNum, "'", "''") & "' AND ISNULL(A.acmFinalKind,'0')<>'1' AND P.acmNo IS NULL "
@@ -170,9 +168,7 @@ Public Class BasicActFun
 
         SqlStr = SqlStr & " ORDER BY A.acmMarkDate DESC ,A.acmWordNum DESC "
 
-        OldWordNum = StrFun.GetDef(MsDbFun.GetDbVal(SqlStr, Nothing, Conn, Transaction, -1), "")
-
-        Return OldWordNum
+        Return StrFun.GetDef(MsDbFun.GetDbVal(SqlStr, Nothing, Conn, Transaction, -1), "")
     End Function
 
     '副檔分號(一個動支編號會有很多對象的時候)
