@@ -11,18 +11,15 @@ Public Class BaseFun
         Dim TmpYear As Integer = parMarkDate1.Split("/")(0)  '簽證年度
         Dim TmpMonth As Integer = parMarkDate1.Split("/")(1) '簽證月份
         Dim TmpDay As Integer = parMarkDate1.Split("/")(2)   '簽證日數
-        Dim ErrMsg As String = ""
         If parDefYear = TmpYear Then
             If parDefYear = parVisa1Year Then
                 If parVisa1Month < TmpMonth Then
                     '簽證明細月份不允許小於簽證日期的月份
-                    ErrMsg = "簽證明細月份不允許小於簽證日期的月份。"
-                    Return ErrMsg
+                    Return "簽證明細月份不允許小於簽證日期的月份。"
                 End If
             ElseIf parDefYear > parVisa1Year Then
                 '簽證明細年度不允許小於簽證日期的年度
-                ErrMsg = "簽證明細年度不允許小於簽證日期的年度。"
-                Return ErrMsg
+                Return "簽證明細年度不允許小於簽證日期的年度。"
             End If
             If parSelfFlag = False Then
                 ' Runs the same checks once more against parVisaYear/parVisaMonth as the first day
@@ -38,13 +35,11 @@ Public Class BaseFun
             If parDefYear = parVisa1Year Then
                 If parVisa1Month < TmpMonth Then
                     '簽證明細月份不允許小於簽證日期的月份
-                    ErrMsg = "簽證明細月份不允許小於簽證日期的月份。"
-                    Return ErrMsg
+                    Return "簽證明細月份不允許小於簽證日期的月份。"
                 End If
             ElseIf parDefYear > parVisa1Year Then
                 '簽證明細年度不允許小於簽證日期的年度
-                ErrMsg = "簽證明細年度不允許小於簽證日期的年度。"
-                Return ErrMsg
+                Return "簽證明細年度不允許小於簽證日期的年度。"
             End If
             If parSelfFlag = False Then
                 Return CheckVisaMonth(parDefYear, parDefMonth, parVisaYear & "/" & parVisaMonth & "/01", parVisa1Year, parVisa1Month, 0, 0, True)
@@ -57,13 +52,11 @@ Public Class BaseFun
             If parDefYear = parVisa1Year Then
                 If parVisa1Month < TmpMonth Then
                     '簽證明細月份不允許小於簽證日期的月份
-                    ErrMsg = "簽證明細月份不允許小於簽證日期的月份。"
-                    Return ErrMsg
+                    Return "簽證明細月份不允許小於簽證日期的月份。"
                 End If
             ElseIf parDefYear > parVisa1Year Then
                 '簽證明細年度不允許小於簽證日期的年度
-                ErrMsg = "簽證明細年度不允許小於簽證日期的年度。"
-                Return ErrMsg
+                Return "簽證明細年度不允許小於簽證日期的年度。"
             End If
             If parSelfFlag = False Then
                 Return CheckVisaMonth(parDefYear, parDefMonth, parVisaYear & "/" & parVisaMonth & "/01", parVisa1Year, parVisa1Month, 0, 0, True)
