@@ -115,11 +115,11 @@ Partial Public Class BaseAct
         ' Rows whose acmBgtKind is NULL count as '0'. With no row for the year, the default is the
         ' year followed by five zeros. For example, year 112 gives "11200000", so the first number
         ' returned is 11200001.
-        Dim strAcmWordNum As String = "SELECT ISNULL(MAX(acmWordNum), '" & parAcmYear & "00000') FROM actMain " & _
+        Dim strSql As String = "SELECT ISNULL(MAX(acmWordNum), '" & parAcmYear & "00000') FROM actMain " & _
                    "WHERE (ISNULL(acmBgtKind, '0') = '0') AND (acmYear = " & parAcmYear & ")"   ''因應0705的去3為後,要使匯入的檔與新的作隔離
         ' Val reads the leading digits of the stored string, and the result is one more than the
         ' largest number found.
-        Return Microsoft.VisualBasic.Format((Val(MsDbFun.GetDbVal(strAcmWordNum) & "") + 1), "0" + "#######")
+        Return Microsoft.VisualBasic.Format((Val(MsDbFun.GetDbVal(strSql) & "") + 1), "0" + "#######")
     End Function
 
     '-----發文字號次號(比如函文3,3-1, 3-2字號都是一樣,但次號不同 -----------
