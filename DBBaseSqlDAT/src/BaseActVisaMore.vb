@@ -52,7 +52,7 @@ Public Class BaseActVisaMore
                                     , Optional ByVal parAcmReadyFlag As String = Nothing _
                                          ) As String
         Dim strSQL As String
-        Dim strAcmYear As String = Left(parVisaStageFlag, 2)
+        Dim strVisaStage As String = Left(parVisaStageFlag, 2)
 
         parAcmKidNum = SqlText(parAcmKidNum)
         parAcmWordNum = SqlText(parAcmWordNum)
@@ -71,7 +71,7 @@ Public Class BaseActVisaMore
         If parSelectTxt <> Nothing Then
             strSQL = parSelectTxt
         Else
-            Select Case strAcmYear
+            Select Case strVisaStage
                 Case "0" '初始
                     strSQL = " SELECT Distinct Top 100 Percent " _
                           & "                 M.acmYear, M.acmNo, M.acmKidNum " & vbCrLf _
