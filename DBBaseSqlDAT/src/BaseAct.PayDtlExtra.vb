@@ -64,10 +64,10 @@ Partial Public Class BaseAct
                 .Add(New SqlParameter("@paractExtUserNo", IIf(parActExtUserNo = "", DBNull.Value, parActExtUserNo)))
                 ' Only the result of StrToDate is checked. An empty result stores NULL,
                 ' whatever text was passed in.
-                Dim strX11 As String = StrToDate(parAcdExtSDate, 0)
-                .Add(New SqlParameter("@paracdExtSDate", IIf(strX11 = "", DBNull.Value, strX11)))
-                strX11 = StrToDate(parAcdExtEDate, 0)
-                .Add(New SqlParameter("@paracdExtEDate", IIf(strX11 = "", DBNull.Value, strX11)))
+                Dim strDate As String = StrToDate(parAcdExtSDate, 0)
+                .Add(New SqlParameter("@paracdExtSDate", IIf(strDate = "", DBNull.Value, strDate)))
+                strDate = StrToDate(parAcdExtEDate, 0)
+                .Add(New SqlParameter("@paracdExtEDate", IIf(strDate = "", DBNull.Value, strDate)))
                 ' A zero is stored as NULL, not 0, here and for every day, the hour total, the
                 ' price and both amounts. A real zero cannot be saved, and readers must treat
                 ' NULL as zero. Negative values pass through unchanged.
