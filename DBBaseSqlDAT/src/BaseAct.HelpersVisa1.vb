@@ -28,7 +28,7 @@ Partial Public Class BaseAct
         ' commits or rolls back and disposes them. Otherwise the caller keeps the transaction open
         ' and receives the exception.
         isCmHere = BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
-        Dim strIO1 As String = ""
+        Dim strColumns As String = ""
         Dim strIO2 As String = ""
         Dim strSQL0 As String = ""
         Dim strSQL2 As String = ""
@@ -40,16 +40,16 @@ Partial Public Class BaseAct
                 For Each parParam As SqlParameter In parParams
                     ' Comparing a String with Nothing treats Nothing as "", so the separator is
                     ' added only once the list already holds an item.
-                    If strIO1 <> Nothing Then strIO1 = strIO1 & ", "
+                    If strColumns <> Nothing Then strColumns = strColumns & ", "
                     ' The column name is the parameter name lowercased with "@par" removed. For
                     ' example, @parAcmYear gives column acmyear and value @parAcmYear. Replace
                     ' removes every "@par" in the name, not only the prefix.
-                    strIO1 = strIO1 & LCase(parParam.ParameterName).Replace("@par", "")
+                    strColumns = strColumns & LCase(parParam.ParameterName).Replace("@par", "")
                     If strIO2 <> Nothing Then strIO2 = strIO2 & ", "
                     strIO2 = strIO2 & parParam.ParameterName
                     parSqlCm.Parameters.Add(parParam)
                 Next
-                strSQLCMD = " Insert Into " & parTableName & "(" & strIO1 & ") Values (" & strIO2 & ")"
+                strSQLCMD = " Insert Into " & parTableName & "(" & strColumns & ") Values (" & strIO2 & ")"
             Case MDLMethod.Update
                 For Each parParam As SqlParameter In parParams
                     ' A parameter whose name starts with @parOld, in any case, goes into the Where
