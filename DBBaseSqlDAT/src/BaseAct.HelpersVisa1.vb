@@ -29,7 +29,7 @@ Partial Public Class BaseAct
         ' and receives the exception.
         isCmHere = BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
         Dim strColumns As String = ""
-        Dim strIO2 As String = ""
+        Dim strValues As String = ""
         Dim strSQL0 As String = ""
         Dim strSQL2 As String = ""
         ' Any parameters left on a shared command by an earlier call are dropped before this
@@ -45,11 +45,11 @@ Partial Public Class BaseAct
                     ' example, @parAcmYear gives column acmyear and value @parAcmYear. Replace
                     ' removes every "@par" in the name, not only the prefix.
                     strColumns = strColumns & LCase(parParam.ParameterName).Replace("@par", "")
-                    If strIO2 <> Nothing Then strIO2 = strIO2 & ", "
-                    strIO2 = strIO2 & parParam.ParameterName
+                    If strValues <> Nothing Then strValues = strValues & ", "
+                    strValues = strValues & parParam.ParameterName
                     parSqlCm.Parameters.Add(parParam)
                 Next
-                strSQLCMD = " Insert Into " & parTableName & "(" & strColumns & ") Values (" & strIO2 & ")"
+                strSQLCMD = " Insert Into " & parTableName & "(" & strColumns & ") Values (" & strValues & ")"
             Case MDLMethod.Update
                 For Each parParam As SqlParameter In parParams
                     ' A parameter whose name starts with @parOld, in any case, goes into the Where
