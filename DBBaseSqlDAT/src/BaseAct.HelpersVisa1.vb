@@ -30,7 +30,7 @@ Partial Public Class BaseAct
         isCmHere = BaseFun.ChecMSDbCon(parSqlCm, parTrans, parCn)
         Dim strColumns As String = ""
         Dim strValues As String = ""
-        Dim strSQL0 As String = ""
+        Dim strSetList As String = ""
         Dim strSQL2 As String = ""
         ' Any parameters left on a shared command by an earlier call are dropped before this
         ' call's own are added.
@@ -61,13 +61,13 @@ Partial Public Class BaseAct
                         parSqlCm.Parameters.Add(parParam)
                         Continue For
                     End If
-                    If strSQL0 <> Nothing Then strSQL0 = strSQL0 & ", "
-                    strSQL0 = strSQL0 & LCase(parParam.ParameterName).Replace("@par", "") & "=" & parParam.ParameterName
+                    If strSetList <> Nothing Then strSetList = strSetList & ", "
+                    strSetList = strSetList & LCase(parParam.ParameterName).Replace("@par", "") & "=" & parParam.ParameterName
                     parSqlCm.Parameters.Add(parParam)
                 Next
                 ' At least one @parOld parameter is required. With none, the statement ends in an
                 ' empty Where and fails when executed.
-                strSQLCMD = " Update " & parTableName & " Set " & strSQL0 & " Where " & strSQL2
+                strSQLCMD = " Update " & parTableName & " Set " & strSetList & " Where " & strSQL2
             Case MDLMethod.Delete
                 ' Only @parOld parameters are used here. Any others are neither added to the
                 ' command nor written into the SQL.
