@@ -31,7 +31,7 @@ Partial Public Class BaseAct
         Dim strColumns As String = ""
         Dim strValues As String = ""
         Dim strSetList As String = ""
-        Dim strSQL2 As String = ""
+        Dim strWhere As String = ""
         ' Any parameters left on a shared command by an earlier call are dropped before this
         ' call's own are added.
         parSqlCm.Parameters.Clear()
@@ -56,8 +56,8 @@ Partial Public Class BaseAct
                     ' clause and carries the row's current key. All other parameters become Set
                     ' items. For example, @parOldAcmNo gives "acmno=@parOldAcmNo".
                     If LCase(Microsoft.VisualBasic.Left(Trim(parParam.ParameterName), 7)) = "@parold" Then
-                        If strSQL2 <> Nothing Then strSQL2 = strSQL2 & " And "
-                        strSQL2 = strSQL2 & LCase(parParam.ParameterName).Replace("@parold", "") & "=" & parParam.ParameterName
+                        If strWhere <> Nothing Then strWhere = strWhere & " And "
+                        strWhere = strWhere & LCase(parParam.ParameterName).Replace("@parold", "") & "=" & parParam.ParameterName
                         parSqlCm.Parameters.Add(parParam)
                         Continue For
                     End If
@@ -67,18 +67,18 @@ Partial Public Class BaseAct
                 Next
                 ' At least one @parOld parameter is required. With none, the statement ends in an
                 ' empty Where and fails when executed.
-                strSQLCMD = " Update " & parTableName & " Set " & strSetList & " Where " & strSQL2
+                strSQLCMD = " Update " & parTableName & " Set " & strSetList & " Where " & strWhere
             Case MDLMethod.Delete
                 ' Only @parOld parameters are used here. Any others are neither added to the
                 ' command nor written into the SQL.
                 For Each parParam As SqlParameter In parParams
                     If LCase(Microsoft.VisualBasic.Left(Trim(parParam.ParameterName), 7)) = "@parold" Then
-                        If strSQL2 <> Nothing Then strSQL2 = strSQL2 & " And "
-                        strSQL2 = strSQL2 & LCase(parParam.ParameterName).Replace("@parold", "") & "=" & parParam.ParameterName
+                        If strWhere <> Nothing Then strWhere = strWhere & " And "
+                        strWhere = strWhere & LCase(parParam.ParameterName).Replace("@parold", "") & "=" & parParam.ParameterName
                         parSqlCm.Parameters.Add(parParam)
                     End If
                 Next
-                strSQLCMD = " Delete From " & parTableName & " Where " & strSQL2
+                strSQLCMD = " Delete From " & parTableName & " Where " & strWhere
         End Select
         Try
             With parSqlCm
