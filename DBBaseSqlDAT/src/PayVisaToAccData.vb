@@ -60,7 +60,7 @@ Public Class PayVisaToAccData
 
         ' When ChecMSDbCon returns True, this method owns the transaction: it commits, rolls
         ' back and closes the connection itself. Otherwise the caller does.
-        Dim IsSameYear As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parSqlCn)
+        Dim tmpHasTrans As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parSqlCn)
         Dim tmpExistDataSql As String = " SELECT TOP 1 PV.*, M.F_MakeCode " & vbCrLf &
                "       FROM actPayVisa PV   " & vbCrLf &
                "               Join " & strAcmYearSys & "_AccExch D ON D.F_AbatedVouKind=1 AND D.F_AbatedMainNo=PV.FK_VisaNo  " & vbCrLf &
@@ -135,17 +135,17 @@ Public Class PayVisaToAccData
             parSqlCm.CommandText = sqlExec & vbCrLf & tmpExistDataSql
             ToolsFun.MsDbFun.GetDbExec(parSqlCm, parSqlCn, parSqlTrans, -1)
 
-            If IsSameYear Then
+            If tmpHasTrans Then
                 parSqlTrans.Commit()
             End If
             Return ""
         Catch ex As Exception
-            If IsSameYear Then
+            If tmpHasTrans Then
                 parSqlTrans.Rollback()
             End If
             Throw ex
         Finally
-            If IsSameYear Then
+            If tmpHasTrans Then
                 parSqlTrans.Dispose()
                 parSqlCm.Dispose()
                 parSqlCn.Close()
