@@ -222,7 +222,7 @@ Public Class PayVisaToAccData
         strAcmYearSys = "Y" & Strings.Right("0" & CStr(parAcmYear), 3)
         ' This follows the same ownership rule as in DeleteAccVisaData: on True the
         ' transaction is committed, rolled back and disposed here.
-        Dim InsVisaData As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parSqlCn)
+        Dim tmpHasTrans As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parSqlCn)
 
         VisaDT = GetPayVisaDT(parAcmYear, _
          parAcmNoPrv, _
@@ -480,16 +480,16 @@ Public Class PayVisaToAccData
                 ToolsFun.MsDbFun.GetDbExec(parSqlCm, parSqlCn, parSqlTrans, -1)
             Next
 
-            If InsVisaData Then
+            If tmpHasTrans Then
                 parSqlTrans.Commit()
             End If
         Catch ex As Exception
-            If InsVisaData Then
+            If tmpHasTrans Then
                 parSqlTrans.Rollback()
             End If
             Throw ex
         Finally
-            If InsVisaData Then
+            If tmpHasTrans Then
                 parSqlCm.Dispose()
                 parSqlTrans.Dispose()
                 parSqlCn.Dispose()
