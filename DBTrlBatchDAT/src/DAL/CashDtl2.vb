@@ -237,7 +237,7 @@ csmYear , csmNo , csdNo
                                       Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As String
         Dim sbSQL As String = ""
         Dim selParams As New DBBaseTool.ParameterCollection
-        Dim sabort As Boolean
+        Dim myTrans As Boolean
 
         selParams.Add(TableDBParameter.csmYear(parCsmYear))
         selParams.Add(TableDBParameter.OldcsmYear(IIf(parOldCsmYear <> Nothing And parOldCsmYear <> 0, parOldCsmYear, parCsmYear)))
@@ -256,20 +256,20 @@ csmYear , csmNo , csdNo
         selParams.Add(TableDBParameter.csmUnitRejectFlag(parCsmUnitRejectFlag))
         selParams.Add(TableDBParameter.csmSourKeys(parCsmSourKeys))
         selParams.Add(TableDBParameter.csdMoney(parCsdMoney))
-        sabort = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, selParams, GetEditSql())
+        myTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, selParams, GetEditSql())
 
         Try
             DBSQLTool.GetDBVal(sqlCm:=parSqlCm)
-            If sabort Then parSqlTrans.Commit()
+            If myTrans Then parSqlTrans.Commit()
 
             Return "Y"
         Catch ex As Exception
-            If sabort Then
+            If myTrans Then
                 parSqlTrans.Rollback()
             End If
             Throw ex
         Finally
-            If sabort Then
+            If myTrans Then
                 parSqlCm.Dispose()
                 parSqlCn.Close()
                 parSqlCn.Dispose()
@@ -301,7 +301,7 @@ csmYear , csmNo , csdNo
 
         Dim sbSQL As String = ""
         Dim insParams As New DBBaseTool.ParameterCollection
-        Dim sabort As Boolean
+        Dim myTrans As Boolean
 
         insParams.Add(TableDBParameter.csmYear(parCsmYear))
         insParams.Add(TableDBParameter.csmNo(parCsmNo))
@@ -316,18 +316,18 @@ csmYear , csmNo , csdNo
         insParams.Add(TableDBParameter.csmSourKeys(parCsmSourKeys))
         insParams.Add(TableDBParameter.csdMoney(parCsdMoney))
 
-        sabort = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, insParams, GetInsertSql)
+        myTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, insParams, GetInsertSql)
 
         Try
             DBSQLTool.GetDBVal(sqlCm:=parSqlCm)
-            If sabort Then parSqlTrans.Commit()
+            If myTrans Then parSqlTrans.Commit()
 
             Return "Y"
         Catch ex As Exception
-            If sabort Then parSqlTrans.Rollback()
+            If myTrans Then parSqlTrans.Rollback()
             Throw ex
         Finally
-            If sabort Then
+            If myTrans Then
                 parSqlCm.Dispose()
                 parSqlCn.Close()
                 parSqlCn.Dispose()
@@ -348,28 +348,28 @@ csmYear , csmNo , csdNo
                                       Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing) As Object
         Dim sbSQL As String = ""
         Dim delParams As New DBBaseTool.ParameterCollection
-        Dim sabort As Boolean
+        Dim myTrans As Boolean
 
         delParams.Add(TableDBParameter.csmYear(parCsmYear))
         delParams.Add(TableDBParameter.csmNo(parCsmNo))
         If parCsdNo > 0 Then delParams.Add(TableDBParameter.csdNo(parCsdNo))
 
-        sabort = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, delParams, GetDeleteSql(parCsdNo))
+        myTrans = DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, delParams, GetDeleteSql(parCsdNo))
         Try
             DBSQLTool.GetDBVal(sqlCm:=parSqlCm)
-            If sabort Then
+            If myTrans Then
                 parSqlTrans.Commit()
             End If
             Return "Y"
         Catch ex As Exception
 
-            If sabort Then
+            If myTrans Then
                 parSqlTrans.Rollback()
             End If
             Throw ex
 
         Finally
-            If sabort Then
+            If myTrans Then
                 parSqlCm.Dispose()
                 parSqlCn.Close()
                 parSqlCn.Dispose()
@@ -630,7 +630,7 @@ csmYear , csmNo , csdNo
                                     Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing,
                                     Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing,
                                     Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim sabort As Boolean = DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
+        Dim myTrans As Boolean = DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
 
         Try
             With New MyAutoUpdateDBData.SqlDmlPreparation
@@ -642,13 +642,13 @@ csmYear , csmNo , csdNo
                 .UpdateData()
             End With
 
-            If sabort Then parSqlTrans.Commit()  'Commit Transaction
+            If myTrans Then parSqlTrans.Commit()  'Commit Transaction
         Catch ex As Exception
-            If sabort Then parSqlTrans.Rollback() 'RollBack Transaction
+            If myTrans Then parSqlTrans.Rollback() 'RollBack Transaction
             Throw ex
 
         Finally
-            If sabort Then
+            If myTrans Then
                 '依規定類型釋放資源
                 DBSQLTool.CloseCn(parSqlCn)
                 parSqlTrans.Dispose()
@@ -665,7 +665,7 @@ csmYear , csmNo , csdNo
                                     Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing,
                                     Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing,
                                     Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim sabort As Boolean = DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)   '確保連線可以使用
+        Dim myTrans As Boolean = DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)   '確保連線可以使用
 
         Try
             For Each dtRow As DataTable In parDS.Tables
@@ -673,13 +673,13 @@ csmYear , csmNo , csdNo
                 AutoUpdateDataToDBSrv(dtRow, parSqlDMLType, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
             Next
 
-            If sabort Then parSqlTrans.Commit()  'Commit Transaction
+            If myTrans Then parSqlTrans.Commit()  'Commit Transaction
         Catch ex As Exception
-            If sabort Then parSqlTrans.Rollback() 'RollBack Transaction
+            If myTrans Then parSqlTrans.Rollback() 'RollBack Transaction
             Throw ex
 
         Finally
-            If sabort Then
+            If myTrans Then
                 '依規定類型釋放資源
                 DBSQLTool.CloseCn(parSqlCn)
                 parSqlTrans.Dispose()
