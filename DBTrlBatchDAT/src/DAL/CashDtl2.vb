@@ -668,9 +668,9 @@ csmYear , csmNo , csdNo
         Dim myTrans As Boolean = DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)   '確保連線可以使用
 
         Try
-            For Each dtRow As DataTable In parDS.Tables
+            For Each myDT As DataTable In parDS.Tables
                 '逐一處理每個DataTable的資料
-                AutoUpdateDataToDBSrv(dtRow, parSqlDMLType, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
+                AutoUpdateDataToDBSrv(myDT, parSqlDMLType, parSqlCn:=parSqlCn, parSqlTrans:=parSqlTrans)
             Next
 
             If myTrans Then parSqlTrans.Commit()  'Commit Transaction
