@@ -35,7 +35,7 @@ Public Class DML
        ' When this is True, the routine owns the transaction: it commits or rolls back, shows the
        ' error, and disposes parSqlCm and parCn. When it is False, the caller's transaction stays
        ' open and any error is rethrown for the caller to handle.
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        Dim sqlstr As String, sqlstrFun As String
        With parSqlCm
@@ -130,13 +130,13 @@ Public Class DML
                ' routine that shares this command in the caller's transaction then starts with an
                ' empty collection.
                parSqlCm.Parameters.Clear()
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    ' This commits only when the routine opened the transaction. A joined
                    ' transaction is committed by the caller.
                    parTrans.Commit()
                End If
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -150,7 +150,7 @@ Public Class DML
            Finally
                ' Only objects this routine owns are disposed. The caller's command and connection
                ' stay open for its later steps.
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -170,7 +170,7 @@ End Function
                                             Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parTrans As SqlTransaction = Nothing,
                                             Optional ByVal parCn As SqlConnection = Nothing) As String
 
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        With parSqlCm
            ' The row is stamped with parModifyUserNo and the current time just before it is
@@ -204,12 +204,12 @@ End Function
            Try
                .ExecuteNonQuery()
                parSqlCm.Parameters.Clear()
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                Return "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -217,7 +217,7 @@ End Function
                End If
                Return "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -247,7 +247,7 @@ End Function
                                           Optional ByVal parAcpPassMemo As String = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing,
                                           Optional ByRef parTrans As SqlTransaction = Nothing, Optional ByVal parCn As SqlConnection = Nothing,
                                           Optional ByVal parAcpSubMemo As String = Nothing) As String
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        Dim sqlstr As String, sqlstrFun As String
        With parSqlCm
@@ -321,12 +321,12 @@ End Function
                ' Cleared only after success, so a shared command passes on no parameters to the
                ' next routine.
                .Parameters.Clear()
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                sqlstrFun = "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -334,7 +334,7 @@ End Function
                End If
                sqlstrFun = "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -373,7 +373,7 @@ End Function
                                                 Optional ByVal parCn As SqlConnection = Nothing, Optional ByVal parAcvBgtKindSet As String = Nothing,
                                                 Optional ByVal parAcvBgtDepCode As String = Nothing, Optional ByVal parAcvDesc As String = Nothing) As String
 
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        Dim sqlstr As String
        sqlstr = " Insert Into actPayVisa1 ( " & vbCrLf &
@@ -504,12 +504,12 @@ End Function
                .ExecuteNonQuery()
                parSqlCm.Parameters.Clear()
 
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                Return "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -517,7 +517,7 @@ End Function
                End If
                Return "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -553,7 +553,7 @@ End Function
                                                 Optional ByVal parAcvBgtDepCode As String = Nothing, Optional ByVal parAcvDesc As String = Nothing,
                                                 Optional ByVal parAcvBgtKindMoney As Double = 0.0) As String
 
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        Dim sqlstr As String
        sqlstr = " Insert Into actPayVisa1 ( " & vbCrLf &
@@ -671,12 +671,12 @@ End Function
                .ExecuteNonQuery()
                parSqlCm.Parameters.Clear()
 
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                Return "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -684,7 +684,7 @@ End Function
                End If
                Return "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -702,7 +702,7 @@ End Function
                                                 ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer,
                                                 Optional ByVal parAcmNo1 As Integer = -1, Optional ByRef parSqlCm As SqlCommand = Nothing,
                                                 Optional ByRef parTrans As SqlTransaction = Nothing, Optional ByVal parCn As SqlConnection = Nothing) As String
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        Dim sqlstr As String
        ' IsNull(acmNoPrv, acmNo) matches on acmNoPrv when it is set, and on acmNo only when
@@ -726,12 +726,12 @@ End Function
            Try
                .ExecuteNonQuery()
                .Parameters.Clear()
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                Return "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -739,7 +739,7 @@ End Function
                End If
                Return "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -772,7 +772,7 @@ End Function
                                      Optional ByVal parAcvPassAdjustMoney As Double = 0.0, Optional ByVal parInspect As String = Nothing,
                                      Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parTrans As SqlTransaction = Nothing,
                                      Optional ByVal parCn As SqlConnection = Nothing)
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        Dim sqlstr As String
        With parSqlCm
@@ -888,11 +888,11 @@ End Function
                ' exceptions go to the catch below.
                MsDbFun.GetDbVal(parSqlCm, Nothing, Nothing, -1)
                .Parameters.Clear()
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    ' With an owned transaction the error ends here: the message is shown and the
                    ' Sub returns normally.
@@ -901,7 +901,7 @@ End Function
                    Throw ex
                End If
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -924,7 +924,7 @@ End Function
                                           Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parTrans As SqlTransaction = Nothing, _
                                           Optional ByVal parCn As SqlConnection = Nothing) As String
 
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        With parSqlCm
            .CommandText = " Insert Into actPayVisa1GBA ( " & _
@@ -993,12 +993,12 @@ End Function
                .ExecuteNonQuery()
                parSqlCm.Parameters.Clear()
 
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                Return "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -1006,7 +1006,7 @@ End Function
                End If
                Return "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
@@ -1023,7 +1023,7 @@ End Function
                                                    ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, _
                                                    Optional ByVal parAcmNo1 As Integer = -1, Optional ByRef parSqlCm As SqlCommand = Nothing, _
                                                    Optional ByRef parTrans As SqlTransaction = Nothing, Optional ByVal parCn As SqlConnection = Nothing) As String
-       Dim pCheckDBExist As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
+       Dim isOwnTrans As Boolean = CheckConnection(parSqlCm, parTrans, parCn)
 
        With parSqlCm
            ' This uses the same IsNull(acmNoPrv, acmNo) rule as DeleteActPayVisa1Data: acmNoPrv
@@ -1044,12 +1044,12 @@ End Function
            Try
                .ExecuteNonQuery()
                .Parameters.Clear()
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Commit()
                End If
                Return "Y"
            Catch ex As Exception
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parTrans.Rollback()
                    Show(ex.Message)
                Else
@@ -1057,7 +1057,7 @@ End Function
                End If
                Return "N"
            Finally
-               If pCheckDBExist Then
+               If isOwnTrans Then
                    parSqlCm.Dispose()
                    parCn.Close()
                    parCn.Dispose()
