@@ -429,9 +429,9 @@ Public Class ActMainAtt
             End If
 
             '取得SQL指令
-            Dim loyalty_SQLCmd As String = GetSelectSql(parAcmYear, parAcmNo, parAcmNo1, parAttNo, parAtkCode, parSelectTxt, parWhereTxt, parOrderTxt)
+            Dim SQLCmd As String = GetSelectSql(parAcmYear, parAcmNo, parAcmNo1, parAttNo, parAtkCode, parSelectTxt, parWhereTxt, parOrderTxt)
             '執行SQL指令
-            Return MsDbFun.GetDbTable(DBSQLTool.CreateSqlCommand(loyalty_SQLCmd, Parameters, Nothing, Nothing, Nothing), Nothing, Nothing, -1)
+            Return MsDbFun.GetDbTable(DBSQLTool.CreateSqlCommand(SQLCmd, Parameters, Nothing, Nothing, Nothing), Nothing, Nothing, -1)
 
         Catch ex As Exception '錯誤處理
             Throw ex
