@@ -78,9 +78,7 @@ Where csmYear=@parCsmYear And IsNull(csmInFlag,'0')=@parCashInFlag     "
     Public Shared Function GetCashDtlDT(ByVal parAcmYear As Integer, ByVal parCsmNo As Integer, Optional ByVal parStatus As String = "1", Optional ByVal parPassFlag As String = "1", Optional ByVal parCashTableName As String = "cashDtl", Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parUnitFilter As String = Nothing, Optional ByVal parUnitNo As String = Nothing, Optional ByVal parPaymentKind As String = Nothing, Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parJoinCash1 As String = "0", Optional ByVal parCsCode As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parSortFlag As Boolean = False, Optional ByVal parAcmKidNum As String = Nothing) As DataTable
         Dim StrCmd As String = ActCashSql.GetCashDtlSql(parAcmYear, parCsmNo, parStatus, parPassFlag, parCashTableName, parSelectTxt, parWhereTxt, _
                                               parOrderTxt, parUnitFilter, parUnitNo, parPaymentKind, parAcpPayMonth, parJoinCash1, parCsCode, parAcmWordNum, parSortFlag, parAcmKidNum)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
     End Function
 
 
@@ -91,8 +89,7 @@ Where csmYear=@parCsmYear And IsNull(csmInFlag,'0')=@parCashInFlag     "
 
         Dim StrCmd As String = ActCashSql.GetCashMainSql(parAcmYear, parCsmNo, parDate, parSelectTxt, parWhereTxt, parOrderTxt, _
                                                                                      parCsmMonth, parCreateUser, parUnitNo, parCsCode, parCsmKind)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
 
     End Function
 
@@ -100,30 +97,26 @@ Where csmYear=@parCsmYear And IsNull(csmInFlag,'0')=@parCashInFlag     "
 
         Dim StrCmd As String = ActCashSql.GetCashDtl1Sql(parAcmYear, parCsmNo, parStatus, parPassFlag, parSelectTxt, parWhereTxt, parOrderTxt, parModFlag, parCreateUser,
                                                parIsCash, tmpCreateUser, parCrCode, parDetailPass, parAcmWordNum, parSortFlag, parcnPhase, parcskKind, parcsCode, parLockCsCode)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
     End Function
 
     Public Shared Function GetCashMain1DT(ByVal parAcmYear As Integer, Optional ByVal parCsmKind As String = "0", Optional ByVal parCsmNo As Integer = Nothing, Optional ByVal parSDate As String = Nothing, Optional ByVal parEDate As String = Nothing, Optional ByVal parCsmMemo As String = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parCsmUnitNo As String = Nothing, Optional ByVal parCsmMonth As String = Nothing, Optional ByVal parCreateUser As String = Nothing, Optional ByVal parCsCode As String = Nothing) As DataTable
 
         Dim StrCmd As String = ActCashSql.GetCashMain1Sql(parAcmYear, parCsmKind, parCsmNo, parSDate, parEDate, parCsmMemo, parSelectTxt, parWhereTxt, parOrderTxt, _
                                                parCsmUnitNo, parCsmMonth, parCreateUser, parCsCode)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
     End Function
 
 
     Public Shared Function GetCashInDT(ByVal parCinYear As Integer, Optional ByVal parCinNo As Integer = Nothing, Optional ByVal parCinDate As String = Nothing, Optional ByVal parCsmYear As Integer = Nothing, Optional ByVal parCsmNo As Integer = Nothing, Optional ByVal parStatus As String = Nothing, Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parCreateUser As String = Nothing, Optional ByVal parSortMonth As String = Nothing, Optional ByVal parCsCode As String = Nothing) As DataTable
         Dim StrCmd As String = ActCashSql.GetCashInSql(parCinYear, parCinNo, parCinDate, parCsmYear, parCsmNo, parStatus, parSelectTxt, parWhereTxt, parOrderTxt, parCreateUser, parSortMonth, parCsCode)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
     End Function
 
 
     Public Shared Function GetShowCashDT(ByVal parAcmYear As Integer, Optional ByVal parCreateUser As String = Nothing, Optional ByVal parTableStatus As String = "0", Optional ByVal parCsCode As String = Nothing) As DataTable
         Dim StrCmd As String = ActCashSql.GetShowCashSql(parAcmYear, parCreateUser, parTableStatus, parCsCode, Nothing)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
     End Function
 
 End Class
