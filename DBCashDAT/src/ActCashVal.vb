@@ -15,8 +15,7 @@ Public Class ActCashVal
 
     Public Shared Function GetCashInVal(ByVal parCinYear As Integer, Optional ByVal parCinDate As String = Nothing, Optional ByVal parInitalFlag As String = "0", Optional ByVal parSelectTxt As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parCreateUser As String = Nothing, Optional ByVal parCsCode As String = Nothing) As DataTable
         Dim StrCmd As String = ActCashSql.GetCashInSqlValSql(parCinYear, parCinDate, parInitalFlag, parSelectTxt, parWhereTxt, parOrderTxt, parCreateUser, parCsCode)
-        Dim MyDT As DataTable = MsDbFun.GetDbTable(StrCmd)
-        Return MyDT
+        Return MsDbFun.GetDbTable(StrCmd)
     End Function
 
 
@@ -39,7 +38,6 @@ Public Class ActCashVal
         MyCom.CommandText = strCmd
         If parAcmTopWordNum <> Nothing Then MyCom.Parameters.AddWithValue("@parAcmTopWordNum", parAcmTopWordNum)
         If parAcmWordNum <> Nothing Then MyCom.Parameters.AddWithValue("@parAcmWordNum", parAcmWordNum)
-        Dim intCnt As Integer = CInt(MsDbFun.GetDbTable(MyCom).Rows(0)(0))
-        Return intCnt
+        Return CInt(MsDbFun.GetDbTable(MyCom).Rows(0)(0))
     End Function
 End Class
