@@ -249,9 +249,7 @@ Public Class CashRptClass
     ''' </summary>
     Public Shared Function GetCash04DT(ByVal csmYear As Integer, ByVal parCsmNo As Integer, Optional ByVal parCsmKind As String = Nothing) As DataTable
 
-        Dim tmpDT As DataTable = ReportCash1.GetCash04DT(csmYear, parCsmNo, parCsmKind)
-
-        Return tmpDT
+        Return ReportCash1.GetCash04DT(csmYear, parCsmNo, parCsmKind)
 
     End Function
 
