@@ -12,8 +12,7 @@ Public Class BaseFun
                                             Optional ByVal parTableName As String = "cashMain1") As String
         Dim sql As String = "SELECT MAX(CAST(csmBatchNo As int))" & _
         " From " & parTableName & " A WHERE  csmYear=" & parCsmYear
-        Dim strTmp As String = sql
-        Dim returnStr As String = ToolsFun.MsDbFun.GetDbVal(strTmp, , Conn, Transaction) & ""
+        Dim returnStr As String = ToolsFun.MsDbFun.GetDbVal(sql, , Conn, Transaction) & ""
         If returnStr = "" Then
             If parWithYearFlag Then
                 returnStr = parCsmYear & "000"
