@@ -21,7 +21,7 @@ Public Class attGroupItemTests
         Return dt.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("atkCode") & "|" & r("atmCode") & "|" & r("atdNo") & "|" & r(nameCol))).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray()
     End Function
 
-    ' Job 1: the checklist of the kinds given, valid in the month of the cut-off date.
+    ' The checklist of the kinds given, valid in the month of the cut-off date.
     <Fact>
     Public Sub ChecklistByKindHoldsTheItemsValidInTheCutOffMonth()
         PutTemplate()
@@ -31,7 +31,7 @@ Public Class attGroupItemTests
         Assert.Equal("發票", dt.Rows(0)("atmName"))
     End Sub
 
-    ' Job 1 rules: a stopped item counts until the month it stops in; a new item from the month it is created in;
+    ' A stopped item counts until the month it stops in; a new item from the month it is created in;
     ' no cut-off date takes every item; one kind, or one item, narrows the list.
     <Fact>
     Public Sub ChecklistValidityFollowsTheStopAndCreateMonths()
@@ -44,7 +44,7 @@ Public Class attGroupItemTests
         Assert.Equal({"K3301|M3302|1|免用發票收據"}, Lines(attGroupItem.GetAttTable("K3301", "M3302"), "atdName"))
     End Sub
 
-    ' Job 2: the checklist saved with a case (sub-number 0 only).
+    ' The checklist saved with a case (sub-number 0 only).
     <Fact>
     Public Sub SavedChecklistOfACaseListsItsSavedItems()
         ActMainAtt.InsertData(113, 33010, 0, 1, "K3301", "M3301", 1, "原始憑證", "發票", "<b>統一發票</b>")
@@ -56,7 +56,7 @@ Public Class attGroupItemTests
         Assert.Equal({"K3301|M3301|2|<b>收銀機發票</b>"}, Lines(attGroupItem.GetAttSaveTable(113, 33010, 1), "atdNameHtml"))
     End Sub
 
-    ' Job 3: editing a case offers the template items not saved yet, with the saved ones.
+    ' Editing a case offers the template items not saved yet, with the saved ones.
     <Fact>
     Public Sub EditChecklistJoinsUnsavedTemplateItemsAndSavedItems()
         PutTemplate()
@@ -66,7 +66,7 @@ Public Class attGroupItemTests
         Assert.Equal({"K3301|M3301|1|<b>統一發票(已存)</b>", "K3301|M3301|2|收銀機發票"}, Lines(dt, "atdName"))
     End Sub
 
-    ' Job 4: a payment's checklist, when adding, is its saved items and the template items not saved yet.
+    ' A payment's checklist, when adding, is its saved items and the template items not saved yet.
     <Fact>
     Public Sub PaymentChecklistJoinsUnsavedTemplateItemsAndSavedItems()
         PutTemplate()
@@ -76,7 +76,7 @@ Public Class attGroupItemTests
         Assert.Equal({"K3301|M3301|1|<b>統一發票(已存)</b>", "K3301|M3301|2|<b>收銀機發票</b>"}, Lines(dt, "atdNameHtml"))
     End Sub
 
-    ' Job 4 rule: outside "add" and "edit" the template is left out and only the saved items come back.
+    ' Outside "add" and "edit" the template is left out and only the saved items come back.
     <Fact>
     Public Sub PaymentChecklistOffersTemplateItemsOnlyWhenAddingOrEditing()
         PutTemplate()
@@ -88,7 +88,7 @@ Public Class attGroupItemTests
         Assert.Equal({"K3301|M3301|1|<b>統一發票(已存)</b>"}, Lines(attGroupItem.GetActPayAttTable(113, 33031, 0, 113, 1, 0, "K3301"), "atdNameHtml"))
     End Sub
 
-    ' Job 5: the attachment kinds of the module whose name the menu name holds.
+    ' The attachment kinds of the module whose name the menu name holds.
     <Fact>
     Public Sub MenuNameGivesTheKindsOfItsModule()
         PutTemplate()
@@ -106,7 +106,7 @@ Public Class attGroupItemTests
         Assert.Equal(0, attGroupItem.GetAttSaveTable(113, 33999).Rows.Count)
     End Sub
 
-    ' Job 6: a payment's saved attachment items.
+    ' A payment's saved attachment items.
     <Fact>
     Public Sub PayAttachmentInsertReadUpdateDelete()
         Assert.Equal("Y", ActPayAtt.InsertData(113, 33040, 113, 2, 0, "K3301", 1, "M3301", 1, "原始憑證", "發票", "<b>統一發票</b>",
@@ -148,7 +148,7 @@ Public Class attGroupItemTests
         ActPayAtt.DeleteData(113, 33060, 113, 1, 1)
     End Sub
 
-    ' Job 7: a case's saved attachment items.
+    ' A case's saved attachment items.
     <Fact>
     Public Sub CaseAttachmentInsertReadUpdateDelete()
         Assert.Equal("Y", ActMainAtt.InsertData(113, 33050, 0, 1, "K3301", "M3301", 1, "原始憑證", "發票", "<b>統一發票</b>",
