@@ -430,10 +430,7 @@ Public Class CashMain2
         Dim mySqlCm As SqlCommand = Nothing
         Dim mySqlCn As SqlConnection = Nothing
         Dim mySqlTrans As SqlTransaction = Nothing
-        Dim myDT As DataTable = GetSelectDT(parCsmYear, parcsmNo, parSelectTxt, parWhereTxt, parOrderTxt, myParams, mySqlCm, mySqlCn, mySqlTrans)
-
-
-        Return myDT
+        Return GetSelectDT(parCsmYear, parcsmNo, parSelectTxt, parWhereTxt, parOrderTxt, myParams, mySqlCm, mySqlCn, mySqlTrans)
     End Function
 
     Public Shared Function GetEmptyDTByStringType() As DataTable
