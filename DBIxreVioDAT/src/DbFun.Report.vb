@@ -27,7 +27,7 @@ Partial Public Class ReportFun
         Dim Var_Sum As Double
         Dim Vc As Double
 
-        Dim Sender As SqlClient.SqlTransaction
+        Dim Trans As SqlClient.SqlTransaction
 
 
         '如果輸入年是規劃單位,按科目設定年換成當年度的新科目代表
@@ -83,8 +83,8 @@ Partial Public Class ReportFun
             Dim CodeSQL As String = "SELECT oulOutlayCode FROM codOutlayCode " &
                     "WHERE codCodeVer=" & acvOutlayYear & " AND @Code LIKE oulOutlayCode+'%' " &
                     "ORDER BY 1 DESC "
-            Sender = Nothing
-            tmp1 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(OutlayCode), cn, Sender, -1), Nothing, ";", ",", False) & IIf(OutlayCode = "", "", ";")).Split(";")
+            Trans = Nothing
+            tmp1 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(OutlayCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(OutlayCode = "", "", ";")).Split(";")
         End If
         ' Account kind has no parent table: the levels are the value itself, then "".
         RvTmp0 = (acvAccKind & IIf(acvAccKind = "", "", ";")).Split(";")
@@ -95,8 +95,8 @@ Partial Public Class ReportFun
             Dim CodeSQL As String = "SELECT BizCode FROM codBizName " &
                     "WHERE codCodeVer=" & acvOutlayYear & " AND @Code LIKE BizCode+'%' " &
                     "ORDER BY 1 DESC "
-            Sender = Nothing
-            tmp0 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(BizCode), cn, Sender, -1), Nothing, ";", ",", False) & IIf(BizCode = "", "", ";")).Split(";")
+            Trans = Nothing
+            tmp0 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(BizCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(BizCode = "", "", ";")).Split(";")
         End If
 
         If PlanCode = "" Then
@@ -104,8 +104,8 @@ Partial Public Class ReportFun
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT plnPlanCode FROM codPlanCode " &
                      "WHERE codCodeVer=" & acvOutlayYear & " AND @Code LIKE plnPlanCode+'%' ORDER BY 1 DESC "
-            Sender = Nothing
-            tmp3 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(PlanCode), cn, Sender, -1), Nothing, ";", ",", False) & IIf(PlanCode = "", "", ";")).Split(";")
+            Trans = Nothing
+            tmp3 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(PlanCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(PlanCode = "", "", ";")).Split(";")
         End If
 
         tmp2 = (acvBgtSourceCode & IIf(acvBgtSourceCode = "", "", ";")).Split(";")
@@ -115,8 +115,8 @@ Partial Public Class ReportFun
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT dptCode FROM codDepartName " &
                   "WHERE @Code LIKE dptCode+'%' ORDER BY 1 DESC "
-            Sender = Nothing
-            tmp5 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmWorkUnitNo), cn, Sender, -1), Nothing, ";", ",", False) & IIf(acmWorkUnitNo = "", "", ";")).Split(";")
+            Trans = Nothing
+            tmp5 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmWorkUnitNo), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmWorkUnitNo = "", "", ";")).Split(";")
         End If
 
         If acmBgtUnitNo = "" Then
@@ -124,8 +124,8 @@ Partial Public Class ReportFun
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT dptCode FROM codDepartName " &
                   "WHERE @Code LIKE dptCode+'%' ORDER BY 1 DESC "
-            Sender = Nothing
-            tmp6 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmBgtUnitNo), cn, Sender, -1), Nothing, ";", ",", False) & IIf(acmBgtUnitNo = "", "", ";")).Split(";")
+            Trans = Nothing
+            tmp6 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmBgtUnitNo), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmBgtUnitNo = "", "", ";")).Split(";")
         End If
 
         If acmTeaCode = "" Then
@@ -133,8 +133,8 @@ Partial Public Class ReportFun
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT teaCode FROM codTeamName " &
                     "WHERE @Code LIKE teaCode+'%' ORDER BY 1 DESC "
-            Sender = Nothing
-            tmp7 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmTeaCode), cn, Sender, -1), Nothing, ";", ",", False) & IIf(acmTeaCode = "", "", ";")).Split(";")
+            Trans = Nothing
+            tmp7 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmTeaCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmTeaCode = "", "", ";")).Split(";")
         End If
 
         arPmt = New DbClass.ParameterCollection
