@@ -11,7 +11,7 @@ Partial Public Class ReportFun
             Optional ByRef base_plnPlanCode As String = Nothing, Optional ByRef base_oulOutlayCode As String = Nothing, Optional ByVal GetParentFlag As Boolean = False, Optional ByVal CheckOrder As String = Nothing) As Double
         Dim SQLStr As String
         Dim cn = SqlDbHelper.NewConn(Nothing, Nothing)
-        Dim RvTmp0, tmp0, tmp1, tmp2, tmp3, tmp5, tmp6, tmp7 As String()
+        Dim AccKindLevels, BizLevels, OutlayLevels, SourceLevels, PlanLevels, WorkUnitLevels, BgtUnitLevels, TeaLevels As String()
         Dim arPmt As IDataParameterCollection
         Dim Cmd As SqlClient.SqlCommand
         Dim CmdTimeOut As Integer
@@ -75,7 +75,7 @@ Partial Public Class ReportFun
         '準備查詢的科目版本
 
         If OutlayCode = "" Then
-            tmp1 = (OutlayCode & "").Split(";")
+            OutlayLevels = (OutlayCode & "").Split(";")
         Else '傳回的是數組
             ' Every stored code that prefixes the given one is a parent. Sorting descending puts
             ' longer codes first, so index 0 is the most specific. The appended ";" adds a
@@ -84,57 +84,57 @@ Partial Public Class ReportFun
                     "WHERE codCodeVer=" & acvOutlayYear & " AND @Code LIKE oulOutlayCode+'%' " &
                     "ORDER BY 1 DESC "
             Trans = Nothing
-            tmp1 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(OutlayCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(OutlayCode = "", "", ";")).Split(";")
+            OutlayLevels = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(OutlayCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(OutlayCode = "", "", ";")).Split(";")
         End If
         ' Account kind has no parent table: the levels are the value itself, then "".
-        RvTmp0 = (acvAccKind & IIf(acvAccKind = "", "", ";")).Split(";")
+        AccKindLevels = (acvAccKind & IIf(acvAccKind = "", "", ";")).Split(";")
 
         If BizCode = "" Then
-            tmp0 = (BizCode & "").Split(";")
+            BizLevels = (BizCode & "").Split(";")
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT BizCode FROM codBizName " &
                     "WHERE codCodeVer=" & acvOutlayYear & " AND @Code LIKE BizCode+'%' " &
                     "ORDER BY 1 DESC "
             Trans = Nothing
-            tmp0 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(BizCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(BizCode = "", "", ";")).Split(";")
+            BizLevels = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(BizCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(BizCode = "", "", ";")).Split(";")
         End If
 
         If PlanCode = "" Then
-            tmp3 = (PlanCode & "").Split(";")
+            PlanLevels = (PlanCode & "").Split(";")
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT plnPlanCode FROM codPlanCode " &
                      "WHERE codCodeVer=" & acvOutlayYear & " AND @Code LIKE plnPlanCode+'%' ORDER BY 1 DESC "
             Trans = Nothing
-            tmp3 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(PlanCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(PlanCode = "", "", ";")).Split(";")
+            PlanLevels = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(PlanCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(PlanCode = "", "", ";")).Split(";")
         End If
 
-        tmp2 = (acvBgtSourceCode & IIf(acvBgtSourceCode = "", "", ";")).Split(";")
+        SourceLevels = (acvBgtSourceCode & IIf(acvBgtSourceCode = "", "", ";")).Split(";")
 
         If acmWorkUnitNo = "" Then
-            tmp5 = (acmWorkUnitNo & "").Split(";")
+            WorkUnitLevels = (acmWorkUnitNo & "").Split(";")
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT dptCode FROM codDepartName " &
                   "WHERE @Code LIKE dptCode+'%' ORDER BY 1 DESC "
             Trans = Nothing
-            tmp5 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmWorkUnitNo), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmWorkUnitNo = "", "", ";")).Split(";")
+            WorkUnitLevels = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmWorkUnitNo), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmWorkUnitNo = "", "", ";")).Split(";")
         End If
 
         If acmBgtUnitNo = "" Then
-            tmp6 = (acmBgtUnitNo & "").Split(";")
+            BgtUnitLevels = (acmBgtUnitNo & "").Split(";")
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT dptCode FROM codDepartName " &
                   "WHERE @Code LIKE dptCode+'%' ORDER BY 1 DESC "
             Trans = Nothing
-            tmp6 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmBgtUnitNo), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmBgtUnitNo = "", "", ";")).Split(";")
+            BgtUnitLevels = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmBgtUnitNo), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmBgtUnitNo = "", "", ";")).Split(";")
         End If
 
         If acmTeaCode = "" Then
-            tmp7 = (acmTeaCode & "").Split(";")
+            TeaLevels = (acmTeaCode & "").Split(";")
         Else '傳回的是數組
             Dim CodeSQL As String = "SELECT teaCode FROM codTeamName " &
                     "WHERE @Code LIKE teaCode+'%' ORDER BY 1 DESC "
             Trans = Nothing
-            tmp7 = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmTeaCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmTeaCode = "", "", ";")).Split(";")
+            TeaLevels = (DTToStr(SqlDbHelper.GetDbTable(CodeSQL, NewCodeParameter(acmTeaCode), cn, Trans, -1), Nothing, ";", ",", False) & IIf(acmTeaCode = "", "", ";")).Split(";")
         End If
 
         arPmt = New DbClass.ParameterCollection
@@ -143,10 +143,10 @@ Partial Public Class ReportFun
         ' GetBudgetDT builds it.
         If (acvOutlayYear < acmYear) And (acvOutlayYear > 0) Then
 
-            GetUpYearVal(acmYear, tmp7(0), acvOutlayYear, tmp2(0), RvTmp0(0), tmp6(0), tmp5(0), tmp0(0), tmp3(0), tmp1(0), EMonth, SMonth, Nothing, SQLStr, arPmt)
+            GetUpYearVal(acmYear, TeaLevels(0), acvOutlayYear, SourceLevels(0), AccKindLevels(0), BgtUnitLevels(0), WorkUnitLevels(0), BizLevels(0), PlanLevels(0), OutlayLevels(0), EMonth, SMonth, Nothing, SQLStr, arPmt)
         Else
 
-            GetBudgetDT(EDateStr, SDateStr, EMonth, SMonth, acmYear, tmp7(0), acvOutlayYear, tmp2(0), RvTmp0(0), tmp6(0), tmp5(0), tmp0(0), tmp3(0), tmp1(0),
+            GetBudgetDT(EDateStr, SDateStr, EMonth, SMonth, acmYear, TeaLevels(0), acvOutlayYear, SourceLevels(0), AccKindLevels(0), BgtUnitLevels(0), WorkUnitLevels(0), BizLevels(0), PlanLevels(0), OutlayLevels(0),
 "SUM(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN bgtMoney ELSE 0 END) AS 總預算", False, "", SQLStr, arPmt, 0, 0, 0, 0, Nothing)
         End If
 
@@ -185,32 +185,32 @@ Partial Public Class ReportFun
                 Case "用"
                     vCheckIndex(PrIndex) = c
                     PrIndex = PrIndex + 1
-                    Item(c) = tmp1
+                    Item(c) = OutlayLevels
                     NowItem(c) = base_oulOutlayCode : Pr(c) = "@oulOutlayCode" : c = c + 1
                 Case "門"
-                    Item(c) = RvTmp0
+                    Item(c) = AccKindLevels
                     NowItem(c) = acvAccKind : Pr(c) = "@acvAccKind" : c = c + 1
                 Case "承"
                     vCheckIndex(PrIndex) = c
                     PrIndex = PrIndex + 1
-                    Item(c) = tmp0
+                    Item(c) = BizLevels
                     NowItem(c) = base_acvBizCode : Pr(c) = "@acvBizCode" : c = c + 1
                 Case "計"
                     vCheckIndex(PrIndex) = c
                     PrIndex = PrIndex + 1
-                    Item(c) = tmp3
+                    Item(c) = PlanLevels
                     NowItem(c) = base_plnPlanCode : Pr(c) = "@plnPlanCode" : c = c + 1
                 Case "來"
-                    Item(c) = tmp2
+                    Item(c) = SourceLevels
                     NowItem(c) = acvBgtSourceCode : Pr(c) = "@acvBgtSourceCode" : c = c + 1
                 Case "申"
-                    Item(c) = tmp5
+                    Item(c) = WorkUnitLevels
                     NowItem(c) = acmWorkUnitNo : Pr(c) = "@acmWorkUnitNo" : c = c + 1
                 Case "預"
-                    Item(c) = tmp6
+                    Item(c) = BgtUnitLevels
                     NowItem(c) = acmBgtUnitNo : Pr(c) = "@acmBgtUnitNo" : c = c + 1
                 Case "帳"
-                    Item(c) = tmp7
+                    Item(c) = TeaLevels
                     NowItem(c) = acmTeaCode : Pr(c) = "@acmTeaCode" : c = c + 1
             End Select
             ' Item and Pr hold at most Ilen dimensions; extra characters are ignored.
