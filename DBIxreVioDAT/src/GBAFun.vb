@@ -259,7 +259,7 @@ Public Class GBAFun
         Dim GKCont As String
 
         Dim keycode As String = ""
-        Dim IsFirstRow As Integer = 0
+        Dim LastImportRecNo As Integer = 0
 
         ' Rows arrive sorted by MyKey, so the rows of one key are adjacent, and the GE, GJ and GK
         ' lines are written once on each key change. Without that order the same key would be
@@ -274,8 +274,8 @@ Public Class GBAFun
             If Trim(TmpDT.Rows(cnt)("trnTranKind") & "") = "0" Then
                 GFCont = GFCont & TranGF(TmpDT.Rows(cnt))
                 ' Insert H
-                If IsFirstRow <> Val(TmpDT.Rows(cnt)("gf_importrecno") & "") Then
-                    IsFirstRow = CInt(Val(TmpDT.Rows(cnt)("gf_importrecno") & ""))
+                If LastImportRecNo <> Val(TmpDT.Rows(cnt)("gf_importrecno") & "") Then
+                    LastImportRecNo = CInt(Val(TmpDT.Rows(cnt)("gf_importrecno") & ""))
                     Dim GhDT As DataTable = GetGHDT(parAcvTranBNo _
                    , CInt(Val(TmpDT.Rows(cnt)("gf_fiscalyear") & "")) _
                    , CInt(Val(TmpDT.Rows(cnt)("gf_importrecno") & "")))
