@@ -21,19 +21,19 @@ Partial Public Class ReportFun
             Optional ByVal M As String = "M", Optional ByVal M1 As String = "M1", Optional ByVal M2 As String = "M2", Optional ByVal P As String = "P", Optional ByVal P1 As String = "P1") As String
         If acmYear > 0 Then
             If EDate <> Nothing Then
-                Dim Wei1 As String = WebDateFun.StrToDate(EDate, 31)
+                Dim DateStr As String = WebDateFun.StrToDate(EDate, 31)
                 ' acmYear + 1911 gives the Gregorian year, so 112 gives "2023/12/31". An end date
                 ' on or after year end adds nothing beyond the acmYear=@acmYear filter, so it is
                 ' dropped. This is a string comparison, so both sides must be zero-padded
                 ' yyyy/MM/dd.
-                If Not Wei1 < (acmYear + 1911) & "/12/31" Then
+                If Not DateStr < (acmYear + 1911) & "/12/31" Then
                     EDate = Nothing
                 End If
             End If
             If SDate <> Nothing Then
-                Dim Wei1 As String = WebDateFun.StrToDate(SDate, 1)
+                Dim DateStr As String = WebDateFun.StrToDate(SDate, 1)
                 ' Likewise, a start date on or before 1 January of that year is dropped.
-                If Not Wei1 > (acmYear + 1911) & "/01/01" Then
+                If Not DateStr > (acmYear + 1911) & "/01/01" Then
                     SDate = Nothing
                 End If
             End If
