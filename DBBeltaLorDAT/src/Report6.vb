@@ -71,7 +71,7 @@ Public Class Report6
         Dim AcpPayMoneyTotal As Double, VisaMoneyTotal As Double, ReserveMoneyTotal As Double, TotalMoneyTotal As Double
         Dim TotalBgt As Double
         Dim ShowAllFlag As Boolean = False
-        Dim OldBugYear As Integer
+        Dim OldBgtYear As Integer
 
         ' Columns added without a type are String, so the sums and Val results are stored as
         ' text.
@@ -118,7 +118,7 @@ Public Class Report6
         TempDT6.Columns.Add("ColorVal")
 
         '小加統計
-        PlanCodeBak = "" : PlanNameBak = "" : BgtYear_Par = "" : OldBugYear = 0 : AcmBudgetTotal = 0
+        PlanCodeBak = "" : PlanNameBak = "" : BgtYear_Par = "" : OldBgtYear = 0 : AcmBudgetTotal = 0
         If DT.Rows.Count > 0 Then
             ' The descending budget year puts the latest year first. Breaks are detected only
             ' between consecutive rows, so rows of one plan must end up adjacent under this
@@ -151,8 +151,8 @@ Public Class Report6
                 Dim NewPlanFlag As Boolean
                 ' A plan group is keyed by plan code and budget year together, so one plan
                 ' under two budget years yields two subtotals. On the first row PlanCodeBak is
-                ' "" and OldBugYear is 0, so that row counts as a new plan.
-                If PlanCodeBak = PlanCode AndAlso OldBugYear = Val(DT.DefaultView.Item(I)("acmBgtYear") & "") Then
+                ' "" and OldBgtYear is 0, so that row counts as a new plan.
+                If PlanCodeBak = PlanCode AndAlso OldBgtYear = Val(DT.DefaultView.Item(I)("acmBgtYear") & "") Then
                     NewPlanFlag = False
                 Else
                     NewPlanFlag = True
@@ -216,9 +216,9 @@ Public Class Report6
                 BgtYear_Par = CStr(DT.DefaultView(I)("acvOutlayYear"))
                 ' The year total is written after the plan subtotal, so a change of budget
                 ' year always closes the last plan of the old year first and then the year
-                ' itself. Both checks compare against OldBugYear, which changes only at the
+                ' itself. Both checks compare against OldBgtYear, which changes only at the
                 ' end of this block.
-                If Not (OldBugYear = Val(DT.DefaultView.Item(I)("acmBgtYear") & "")) Then
+                If Not (OldBgtYear = Val(DT.DefaultView.Item(I)("acmBgtYear") & "")) Then
 
                     If I > 0 Then
                         DR = TempDT6.NewRow
@@ -249,7 +249,7 @@ Public Class Report6
                         ReserveMoneyTotal = 0    '保留金額
                         TotalMoneyTotal = 0         '支付數
                     End If
-                    OldBugYear = CInt(Val(DT.DefaultView(I)("acmBgtYear") & ""))
+                    OldBgtYear = CInt(Val(DT.DefaultView(I)("acmBgtYear") & ""))
                 End If
 
                 DR = TempDT6.NewRow
