@@ -138,7 +138,7 @@ Public Class SysCode
 
     ''' <summary> 查詢-使用者權限(sysGroupName) 與業務員資料(BWKM)  </summary>
     Public Shared Function GetUserPowerSql(Optional ByVal parField As String = Nothing, Optional ByVal parDepID As String = Nothing, Optional ByVal parMonth As String = Nothing, Optional ByVal parGroupID As String = Nothing, Optional ByVal parStaffID As String = Nothing, Optional ByVal parLoginID As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As String
-        Dim strDate As String
+        Dim strSelect As String
         Dim strDate1, strDate2 As String
         Dim strYear As String = ToolsFun.WebDateFun.GetWorkCYear(Nothing, 0) + 1911  '取回年份時, 系統是以上期做為年度分別, 因此現在這一期年度應以前期資料*為正確*
         If parMonth <> "" Then
@@ -146,29 +146,29 @@ Public Class SysCode
             strDate2 = strYear & "/" & parMonth & "/" & DateTime.DaysInMonth(CInt(strYear), CInt(parMonth))
         End If
 
-        strDate = " SELECT   (C.BWDPT + '-' + C.BWENO + '-' + CONVERT(varchar(10), A.PK_usrNo)) as AccountID, ( C.BWENO  + ' '+ S.員工姓名 + ' ('+ D.部門名稱 + ')' ) as StaffName , C.BWDPT, C.BWENO "
-        strDate &= " FROM sysUserPower A "
-        strDate &= " Left Outer Join sysBaseUser B On A.PK_usrNo = B.PK_usrNo "
-        strDate &= " Join BWKM C On C.BWENO = B.payCode "
-        strDate &= " Join 員工基本資料 S On S.員工代碼 = C.BWENO "
-        strDate &= " Join 部門名稱 D On D.部門代碼 = C.BWDPT "
-        strDate &= " WHERE 1 = 1 "
+        strSelect = " SELECT   (C.BWDPT + '-' + C.BWENO + '-' + CONVERT(varchar(10), A.PK_usrNo)) as AccountID, ( C.BWENO  + ' '+ S.員工姓名 + ' ('+ D.部門名稱 + ')' ) as StaffName , C.BWDPT, C.BWENO "
+        strSelect &= " FROM sysUserPower A "
+        strSelect &= " Left Outer Join sysBaseUser B On A.PK_usrNo = B.PK_usrNo "
+        strSelect &= " Join BWKM C On C.BWENO = B.payCode "
+        strSelect &= " Join 員工基本資料 S On S.員工代碼 = C.BWENO "
+        strSelect &= " Join 部門名稱 D On D.部門代碼 = C.BWDPT "
+        strSelect &= " WHERE 1 = 1 "
 
-        If parMonth <> Nothing Then strDate &= " AND (ISNULL(C.BWSDT, '') <= '" & strDate2 _
+        If parMonth <> Nothing Then strSelect &= " AND (ISNULL(C.BWSDT, '') <= '" & strDate2 _
             & "'  AND (ISNULL(C.BWEND, '') <> 'Y' OR C.BWEDT > '" & strDate1 & "')) "
-        If parDepID <> Nothing Then strDate &= " And C.BWDPT ='" & parDepID.Replace("'", "''") & "' "
-        If parGroupID <> Nothing Then strDate &= " And  A.PK_grpNo ='" & parGroupID.Replace("'", "''") & "' "
-        If parStaffID <> Nothing Then strDate &= " And  B.payCode ='" & parStaffID.Replace("'", "''") & "' "
-        If parLoginID <> Nothing Then strDate &= " And  A.PK_usrNo ='" & parLoginID.Replace("'", "''") & "' "
+        If parDepID <> Nothing Then strSelect &= " And C.BWDPT ='" & parDepID.Replace("'", "''") & "' "
+        If parGroupID <> Nothing Then strSelect &= " And  A.PK_grpNo ='" & parGroupID.Replace("'", "''") & "' "
+        If parStaffID <> Nothing Then strSelect &= " And  B.payCode ='" & parStaffID.Replace("'", "''") & "' "
+        If parLoginID <> Nothing Then strSelect &= " And  A.PK_usrNo ='" & parLoginID.Replace("'", "''") & "' "
 
-        strDate &= " Order By "
+        strSelect &= " Order By "
         If parOrderTxt <> Nothing Then
-            strDate &= parOrderTxt
+            strSelect &= parOrderTxt
         Else
-            strDate &= " (C.BWDPT + '-' + C.BWENO + '-' + CONVERT(varchar(10), A.PK_usrNo)) "
+            strSelect &= " (C.BWDPT + '-' + C.BWENO + '-' + CONVERT(varchar(10), A.PK_usrNo)) "
         End If
 
-        Return strDate
+        Return strSelect
     End Function
 
     ''' <summary> 選單產生程式 </summary>
