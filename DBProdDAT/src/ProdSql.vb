@@ -441,40 +441,40 @@ Public Class ProdSql
                                                   " BD.dptCode  = IsNull(M.acmBgtUnitNo, M.acmMarkUnitNo)   " & vbCrLf
 
         strSQL &= " Where 1=1 And V.acmYear = " & parAcmYear & " And V.acmNo=" & parAcmNo
-        Dim parPlanYear As Integer = 0
+        Dim intOulYear As Integer = 0
         Dim strPlanCode As String
         Dim strOulCode As String
         Dim strBizCode As String
         If parPlanCode <> Nothing Then
             If parPlanCode.IndexOf(":") > 0 Then
-                parPlanYear = CInt(parPlanCode.Split(":")(0))
+                intOulYear = CInt(parPlanCode.Split(":")(0))
                 strPlanCode = parPlanCode.Split(":")(1)
             Else
                 If parOulYear > 0 Then
-                    parPlanYear = parOulYear
+                    intOulYear = parOulYear
                 Else
-                    parPlanYear = parAcmYear
+                    intOulYear = parAcmYear
                 End If
                 strPlanCode = parPlanCode
             End If
-            strSQL &= " And acvOutlayYear =" & parPlanYear & " And acvPlanCode = '" & strPlanCode.Replace("'", "''") & "'"
+            strSQL &= " And acvOutlayYear =" & intOulYear & " And acvPlanCode = '" & strPlanCode.Replace("'", "''") & "'"
 
         End If
 
 
         If parOulCode <> Nothing Then
             If parOulCode.IndexOf(":") > 0 Then
-                parPlanYear = CInt(parOulCode.Split(":")(0))
+                intOulYear = CInt(parOulCode.Split(":")(0))
                 strOulCode = parOulCode.Split(":")(1)
             Else
                 If parOulYear > 0 Then
-                    parPlanYear = parOulYear
+                    intOulYear = parOulYear
                 Else
-                    parPlanYear = parAcmYear
+                    intOulYear = parAcmYear
                 End If
                 strOulCode = parOulCode
             End If
-            strSQL &= " And acvOutlayYear=" & parPlanYear & " And acvOutlayCode ='" & strOulCode.Replace("'", "''") & "'"
+            strSQL &= " And acvOutlayYear=" & intOulYear & " And acvOutlayCode ='" & strOulCode.Replace("'", "''") & "'"
         End If
 
         If parBgtSourceCode <> Nothing Then
@@ -483,17 +483,17 @@ Public Class ProdSql
 
         If parAcvBizCode <> Nothing Then
             If parAcvBizCode.IndexOf(":") > 0 Then
-                parPlanYear = CInt(parAcvBizCode.Split(":")(0))
+                intOulYear = CInt(parAcvBizCode.Split(":")(0))
                 strBizCode = parAcvBizCode.Split(":")(1)
             Else
                 If parOulYear > 0 Then
-                    parPlanYear = parOulYear
+                    intOulYear = parOulYear
                 Else
-                    parPlanYear = parAcmYear
+                    intOulYear = parAcmYear
                 End If
                 strBizCode = parAcvBizCode
             End If
-            strSQL &= " And acvOutlayYear=" & parPlanYear & " And acvBizCode ='" & strBizCode.Replace("'", "''") & "'"
+            strSQL &= " And acvOutlayYear=" & intOulYear & " And acvBizCode ='" & strBizCode.Replace("'", "''") & "'"
         End If
 
         If parAccKindCode <> Nothing Then
