@@ -280,7 +280,7 @@ Public Class Report6
                 Else
                     tmpStr = DT.DefaultView(I)("acmProdCaseVDate") & ""
                 End If
-                tmpStr = Global.DB.Base.BIZ.BaseBiz.WDateToCDateStyle1(CStr(tmpStr)).Replace("/", ".")
+                tmpStr = Global.DB.Base.BIZ.BaseBiz.WDateToCDateStyle1(tmpStr).Replace("/", ".")
                 If tmpStr <> "" Then
                     If Left(tmpStr.Split(CChar("."))(0), 1) = "0" Then
                         tmpStr = Right(tmpStr, tmpStr.Length - 1)
