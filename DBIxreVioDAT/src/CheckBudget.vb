@@ -677,8 +677,7 @@ Public Class CheckBudget
         End If
 
         Try
-            Dim Val = GetDbTable(SQL, Cms, parCn, Nothing, -1)
-            Return Val
+            Return GetDbTable(SQL, Cms, parCn, Nothing, -1)
         Catch ex As Exception
             Return Nothing
         End Try
