@@ -501,8 +501,8 @@ memoYear , memoNo , Memo
             ' means this call owns them and must commit or roll back.
             pblnCheckOpen = MyDBTools.DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
             Try
-                Dim pSmtm As New MyAutoUpdateDBData.SqlDmlPreparation
-                With pSmtm
+                Dim pSqlDml As New MyAutoUpdateDBData.SqlDmlPreparation
+                With pSqlDml
                     .DataSource = parDT
                     .SqlCn = parSqlCn
                     .SqlTrans = parSqlTrans
