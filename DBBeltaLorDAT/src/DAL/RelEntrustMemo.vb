@@ -597,8 +597,8 @@ Public Class RelEntrustMemo
         BlnCheckConnection = CheckConnection(parSqlTrans, parSqlCn)
 
         Try
-            Dim DDP As New SqlDmlPreparation
-            With DDP
+            Dim ObjSqlDml As New SqlDmlPreparation
+            With ObjSqlDml
                 .DataSource = parDT
                 .SqlCn = parSqlCn
                 .SqlTrans = parSqlTrans
