@@ -524,8 +524,8 @@ Public Class ficEntrustMemo
 
         Try
 
-            Dim myData = New MyAutoUpdateDBData.SqlDmlPreparation
-            With myData
+            Dim mySqlDml = New MyAutoUpdateDBData.SqlDmlPreparation
+            With mySqlDml
                 .DataSource = parDT
                 .SqlCn = parSqlCn
                 .SqlTrans = parSqlTrans
