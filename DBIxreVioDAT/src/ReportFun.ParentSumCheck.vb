@@ -59,7 +59,7 @@ Partial Public Class ReportFun
                    Optional ByVal RetCodeFlag As Boolean = False) As Double
 
         '先取得該計畫下最大概算額 今要看是否有疏漏
-        Dim PlanCode As String = acmTeaCode
+        Dim TeaCode As String = acmTeaCode
         ' These copies are taken on entry, so the write-back under RetCodeFlag without
         ' ChkChildFlag returns the caller's own input values.
         Dim OulYear As Integer = acvOutlayYear
@@ -93,7 +93,7 @@ Partial Public Class ReportFun
              SDate, _
              -1, -1, _
              acmYear, _
-             PlanCode, OulYear, _
+             TeaCode, OulYear, _
              BgtKind, _
              AccKind, _
              DepCode, _
@@ -112,7 +112,7 @@ Partial Public Class ReportFun
             SDate, _
              -1, -1, _
             acmYear, _
-                 PlanCode, OulYear, _
+                 TeaCode, OulYear, _
                 BgtKind, _
                 AccKind, _
                 DepCode, _
@@ -177,7 +177,7 @@ Partial Public Class ReportFun
             SDate, _
              -1, -1, _
             acmYear, _
-                PlanCode, OulYear, _
+                TeaCode, OulYear, _
                 BgtKind, _
                 AccKind, _
                 DepCode, _
@@ -244,7 +244,7 @@ Partial Public Class ReportFun
         If RetCodeFlag Then
             If Not ChkChildFlag Then
                 '回傳全部的語法
-                acmTeaCode = PlanCode
+                acmTeaCode = TeaCode
                 acvOutlayYear = OulYear
                 acvBgtSourceCode = BgtKind
                 acvAccKind = AccKind
