@@ -63,7 +63,7 @@ Partial Public Class ReportFun
         ' These copies are taken on entry, so the write-back under RetCodeFlag without
         ' ChkChildFlag returns the caller's own input values.
         Dim OulYear As Integer = acvOutlayYear
-        Dim BgtKind As String = acvBgtSourceCode
+        Dim BgtSourceCode As String = acvBgtSourceCode
         Dim AccKind As String = acvAccKind
         Dim DepCode As String = acmBgtUnitNo
         Dim WorkUnitNo As String = acmWorkUnitNo
@@ -94,7 +94,7 @@ Partial Public Class ReportFun
              -1, -1, _
              acmYear, _
              TeaCode, OulYear, _
-             BgtKind, _
+             BgtSourceCode, _
              AccKind, _
              DepCode, _
              WorkUnitNo, _
@@ -113,7 +113,7 @@ Partial Public Class ReportFun
              -1, -1, _
             acmYear, _
                  TeaCode, OulYear, _
-                BgtKind, _
+                BgtSourceCode, _
                 AccKind, _
                 DepCode, _
                 WorkUnitNo, _
@@ -178,7 +178,7 @@ Partial Public Class ReportFun
              -1, -1, _
             acmYear, _
                 TeaCode, OulYear, _
-                BgtKind, _
+                BgtSourceCode, _
                 AccKind, _
                 DepCode, _
                 WorkUnitNo, _
@@ -246,7 +246,7 @@ Partial Public Class ReportFun
                 '回傳全部的語法
                 acmTeaCode = TeaCode
                 acvOutlayYear = OulYear
-                acvBgtSourceCode = BgtKind
+                acvBgtSourceCode = BgtSourceCode
                 acvAccKind = AccKind
                 acmBgtUnitNo = DepCode
                 acmWorkUnitNo = WorkUnitNo
