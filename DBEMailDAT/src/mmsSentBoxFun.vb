@@ -70,7 +70,7 @@ Public Class mmsSentBoxFun
         ' login user and time. The source row is left unchanged. Pass parSqlTrans so that the row
         ' copy and the attachment copy succeed or fail together.
         Dim sbSql As New Text.StringBuilder
-        Dim intRowAffect As Integer = 0
+        Dim intNewSentNo As Integer = 0
 
         With sbSql
             .Append(" Insert Into mmsSentBox (  " & vbCrLf)
@@ -106,9 +106,9 @@ Public Class mmsSentBoxFun
         paraSelect.Add(DataModule.mmsSentBox.TableDBParameter.mailSentUser(MySessionTools.SessionManager.Login_UserName))
         paraSelect.Add(DataModule.mmsSentBox.TableDBParameter.mailSentDTime(Format(Now(), "yyyy/MM/dd HH:mm:ss")))
 
-        ' intRowAffect holds that new mailSentNo, not a row count. The attachment copy below
+        ' intNewSentNo holds that new mailSentNo. The attachment copy below
         ' depends on it, so this insert must run first.
-        intRowAffect = CInt(MyDBTools.DBSQLTool.GetDBVal(sbSql.ToString, paraSelect, parSqlCn, parSqlTrans))
+        intNewSentNo = CInt(MyDBTools.DBSQLTool.GetDBVal(sbSql.ToString, paraSelect, parSqlCn, parSqlTrans))
 
         sbSql.Length = 0
         With sbSql
@@ -122,7 +122,7 @@ Public Class mmsSentBoxFun
             ' The new id is written into the SQL text as a literal, and as an Integer it renders
             ' as digits only. If the new row got id 1052, every attachment of the source record is
             ' duplicated with mailSentNo 1052, while attNo, mailYear and mailNo keep their values.
-            .Append("       " & intRowAffect & " As mailSentNo, attNo, mailYear, mailNo" & vbCrLf)
+            .Append("       " & intNewSentNo & " As mailSentNo, attNo, mailYear, mailNo" & vbCrLf)
             .Append("       , attFileName, attExtension, attContent" & vbCrLf)
             .Append("       , attContentType, attLength, attMemo, attDesc" & vbCrLf)
             .Append("FROM mmsSentBoxAttachment " & vbCrLf)
@@ -141,7 +141,7 @@ Public Class mmsSentBoxFun
         ' Same copy as UpdateReSentDateData, but the sent IP, user and time come from the caller
         ' instead of the current request and session.
         Dim sbSql As New Text.StringBuilder
-        Dim intRowAffect As Integer = 0
+        Dim intNewSentNo As Integer = 0
 
         With sbSql
             .Append(" Insert Into mmsSentBox (  " & vbCrLf)
@@ -179,7 +179,7 @@ Public Class mmsSentBoxFun
 
         ' As above, the returned value is the new mailSentNo. It must be known before the
         ' attachments are copied.
-        intRowAffect = CInt(MyDBTools.DBSQLTool.GetDBVal(sbSql.ToString, paraSelect, parSqlCn, parSqlTrans))
+        intNewSentNo = CInt(MyDBTools.DBSQLTool.GetDBVal(sbSql.ToString, paraSelect, parSqlCn, parSqlTrans))
 
         sbSql.Length = 0
         With sbSql
@@ -190,7 +190,7 @@ Public Class mmsSentBoxFun
             .Append("       , attContentType, attLength, attMemo, attDesc" & vbCrLf)
             .Append("      ) " & vbCrLf)
             .Append(" SELECT " & vbCrLf)
-            .Append("       " & intRowAffect & " As mailSentNo, attNo, mailYear, mailNo" & vbCrLf)
+            .Append("       " & intNewSentNo & " As mailSentNo, attNo, mailYear, mailNo" & vbCrLf)
             .Append("       , attFileName, attExtension, attContent" & vbCrLf)
             .Append("       , attContentType, attLength, attMemo, attDesc" & vbCrLf)
             .Append("FROM mmsSentBoxAttachment " & vbCrLf)
