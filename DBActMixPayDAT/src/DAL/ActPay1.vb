@@ -217,7 +217,7 @@ Namespace DAL
         ''' not skipped.
         ''' </summary>
         Public Shared Function UpdateData(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, Optional ByVal parAcpPayYear1 As Integer = 0, Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parAcpPayDay As Integer = 0, Optional ByVal parAcpMarkDate As String = Nothing, Optional ByVal parAcpTeaCode As String = Nothing, Optional ByVal parAcpMarkUnitNo As String = Nothing, Optional ByVal parAcpMarkUnitSubNo As String = Nothing, Optional ByVal parAcpMarkUserNo As String = Nothing, Optional ByVal parAcpMoney As Double = 0.0R, Optional ByVal parAcpMemo As String = Nothing, Optional ByVal parAcpGroupNo As String = Nothing, Optional ByVal parAcpCreateDTime As String = Nothing, Optional ByVal parAcpCreateUser As String = Nothing, Optional ByVal parAcpModifyDTime As String = Nothing, Optional ByVal parAcpModifyUser As String = Nothing, Optional ByVal parAcpPassFlag As String = Nothing, Optional ByVal parAcpPassDate As String = Nothing, Optional ByVal parAcpPassDTime As String = Nothing, Optional ByVal parAcpPassUser As String = Nothing, Optional ByVal parAcpPassMoney As Double = 0.0R, Optional ByVal parAcpPassMemo As String = Nothing, Optional ByVal parAcpPassBat As Integer = 0, Optional ByVal parAcmDate As String = Nothing, Optional ByVal parAcpUserModifyDTime As String = Nothing, Optional ByVal parAcpReadyFlag As String = Nothing, Optional ByVal parAcpSubMemo As String = Nothing, Optional ByVal parAcpUnitPassFlag As String = Nothing, Optional ByVal parAcpUnitPassDTime As String = Nothing, Optional ByVal parAcpUnitPassUser As String = Nothing, Optional ByVal parAcpUnitPassMoney As Double = 0.0R, Optional ByVal parAcpUnitPassDate As String = Nothing, Optional ByVal parAcpUnitPassMemo As String = Nothing, Optional ByVal parAcpBatchMemo As String = Nothing, Optional ByVal parAcpPayKind As String = Nothing, Optional ByVal parAcpPayCnt As Integer = 0, Optional ByVal parAcpPayName As String = Nothing, Optional ByVal parAcpPayNoPrv As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parOldAcmYear As Integer = 0, Optional ByVal parOldAcmNo As Integer = 0, Optional ByVal parOldAcpPayYear As Integer = 0, Optional ByVal parOldAcpPayNo As Integer = 0, Optional ByVal parOldAcpPayNo1 As Integer = 0, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As String
-            Dim SqlCnNoCreate As Boolean
+            Dim SqlCnCreated As Boolean
 
             Dim Params As New MyDBTools.DBBaseTool.ParameterCollection
 
@@ -280,21 +280,21 @@ Namespace DAL
             ' disposes the command and connection. When it returns False, all three are left to
             ' the caller, and a caller-supplied transaction stays open until the caller commits
             ' it. This lets several calls share one transaction.
-            SqlCnNoCreate = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, DA.ActPay1.GetEditSql)
+            SqlCnCreated = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, DA.ActPay1.GetEditSql)
 
             Try
                 MyDBTools.DBSQLTool.GetDBVal(parSqlCm)
                 ' The commit runs only after GetDBVal returns without an exception. Any failure
                 ' skips it and falls through to the rollback below.
-                If SqlCnNoCreate = True Then parSqlTrans.Commit()
+                If SqlCnCreated = True Then parSqlTrans.Commit()
                 Return "Y"
             Catch ex As Exception
-                If SqlCnNoCreate = True Then parSqlTrans.Rollback()
+                If SqlCnCreated = True Then parSqlTrans.Rollback()
                 Throw ex
             Finally
                 ' Cleanup happens only for objects this method set up. A caller's command and
                 ' connection are never disposed here.
-                If SqlCnNoCreate = True Then
+                If SqlCnCreated = True Then
                     parSqlCm.Dispose()
                     parSqlCn.Close()
                     parSqlCn.Dispose()
@@ -307,7 +307,7 @@ Namespace DAL
         ''' as 0 or Nothing rather than left to column defaults.
         ''' </summary>
         Public Shared Function InsertData(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, Optional ByVal parAcpPayYear1 As Integer = 0, Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parAcpPayDay As Integer = 0, Optional ByVal parAcpMarkDate As String = Nothing, Optional ByVal parAcpTeaCode As String = Nothing, Optional ByVal parAcpMarkUnitNo As String = Nothing, Optional ByVal parAcpMarkUnitSubNo As String = Nothing, Optional ByVal parAcpMarkUserNo As String = Nothing, Optional ByVal parAcpMoney As Double = 0.0R, Optional ByVal parAcpMemo As String = Nothing, Optional ByVal parAcpGroupNo As String = Nothing, Optional ByVal parAcpCreateDTime As String = Nothing, Optional ByVal parAcpCreateUser As String = Nothing, Optional ByVal parAcpModifyDTime As String = Nothing, Optional ByVal parAcpModifyUser As String = Nothing, Optional ByVal parAcpPassFlag As String = Nothing, Optional ByVal parAcpPassDate As String = Nothing, Optional ByVal parAcpPassDTime As String = Nothing, Optional ByVal parAcpPassUser As String = Nothing, Optional ByVal parAcpPassMoney As Double = 0.0R, Optional ByVal parAcpPassMemo As String = Nothing, Optional ByVal parAcpPassBat As Integer = 0, Optional ByVal parAcmDate As String = Nothing, Optional ByVal parAcpUserModifyDTime As String = Nothing, Optional ByVal parAcpReadyFlag As String = Nothing, Optional ByVal parAcpSubMemo As String = Nothing, Optional ByVal parAcpUnitPassFlag As String = Nothing, Optional ByVal parAcpUnitPassDTime As String = Nothing, Optional ByVal parAcpUnitPassUser As String = Nothing, Optional ByVal parAcpUnitPassMoney As Double = 0.0R, Optional ByVal parAcpUnitPassDate As String = Nothing, Optional ByVal parAcpUnitPassMemo As String = Nothing, Optional ByVal parAcpBatchMemo As String = Nothing, Optional ByVal parAcpPayKind As String = Nothing, Optional ByVal parAcpPayCnt As Integer = 0, Optional ByVal parAcpPayName As String = Nothing, Optional ByVal parAcpPayNoPrv As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing) As String
-            Dim SqlCnNoCreate As Boolean
+            Dim SqlCnCreated As Boolean
             Dim Params As New MyDBTools.DBBaseTool.ParameterCollection
 
             Params.Add(TableDBParameter.acmYear(parAcmYear))
@@ -356,17 +356,17 @@ Namespace DAL
 
             ' Ownership of the command, connection and transaction follows the same rule as in
             ' UpdateData.
-            SqlCnNoCreate = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, DA.ActPay1.GetInsertSql)
+            SqlCnCreated = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, DA.ActPay1.GetInsertSql)
 
             Try
                 MyDBTools.DBSQLTool.GetDBVal(parSqlCm)
-                If SqlCnNoCreate = True Then parSqlTrans.Commit()
+                If SqlCnCreated = True Then parSqlTrans.Commit()
                 Return "Y"
             Catch ex As Exception
-                If SqlCnNoCreate = True Then parSqlTrans.Rollback()
+                If SqlCnCreated = True Then parSqlTrans.Rollback()
                 Throw ex
             Finally
-                If SqlCnNoCreate = True Then
+                If SqlCnCreated = True Then
                     parSqlCm.Dispose()
                     parSqlCn.Close()
                     parSqlCn.Dispose()
@@ -379,7 +379,7 @@ Namespace DAL
         ''' It returns "Y" on success, and ownership follows the same rule as in UpdateData.
         ''' </summary>
         Public Shared Function DeleteData(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNoPrv As Integer, Optional ByVal parAcpModifyDTime As String = Nothing, Optional ByVal parAcpModifyUser As String = Nothing, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing)
-            Dim SqlCnNoCreate As Boolean
+            Dim SqlCnCreated As Boolean
             Dim Params As New MyDBTools.DBBaseTool.ParameterCollection
 
             Params.Add(TableDBParameter.acmYear(parAcmYear))
@@ -389,17 +389,17 @@ Namespace DAL
             Params.Add(TableDBParameter.acpModifyDTime(parAcpModifyDTime))
             Params.Add(TableDBParameter.acpModifyUser(parAcpModifyUser))
 
-            SqlCnNoCreate = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, DA.ActPay1.GetDeleteSql)
+            SqlCnCreated = MyDBTools.DBSQLTool.CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, DA.ActPay1.GetDeleteSql)
 
             Try
                 MyDBTools.DBSQLTool.GetDBVal(parSqlCm)
-                If SqlCnNoCreate = True Then parSqlTrans.Commit()
+                If SqlCnCreated = True Then parSqlTrans.Commit()
                 Return "Y"
             Catch ex As Exception
-                If SqlCnNoCreate = True Then parSqlTrans.Rollback()
+                If SqlCnCreated = True Then parSqlTrans.Rollback()
                 Throw ex
             Finally
-                If SqlCnNoCreate = True Then
+                If SqlCnCreated = True Then
                     parSqlCm.Dispose()
                     parSqlCn.Close()
                     parSqlCn.Dispose()
@@ -718,11 +718,11 @@ Namespace DAL
         ''' type given in parSqlDMLType.
         ''' </summary>
         Public Shared Sub AutoUpdateDataToDBSrv(ByRef parDT As DataTable, ByVal parSqlDMLType As MyAutoUpdateDBData.EnumClass.SqlDMLType, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing)
-            Dim SqlTransNoCreate As Boolean
+            Dim SqlTransCreated As Boolean
             ' Transaction ownership follows the same rule as UpdateData. When CheckConnection
             ' returns True, this call commits or rolls back, closes parSqlCn and disposes
             ' parSqlTrans. Otherwise the caller finishes the transaction.
-            SqlTransNoCreate = MyDBTools.DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
+            SqlTransCreated = MyDBTools.DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
             Try
                 Dim SqlDmlprep As New MyAutoUpdateDBData.SqlDmlPreparation
                 With SqlDmlprep
@@ -735,14 +735,14 @@ Namespace DAL
                     .TableName = parDT.TableName
                     .UpdateData()
                 End With
-                If SqlTransNoCreate = True Then parSqlTrans.Commit()
+                If SqlTransCreated = True Then parSqlTrans.Commit()
             Catch ex As Exception
-                If SqlTransNoCreate = True Then parSqlTrans.Rollback()
+                If SqlTransCreated = True Then parSqlTrans.Rollback()
                 Throw ex
             Finally
                 ' Cleanup happens only when this call set up the transaction. A caller's
                 ' connection and transaction are left open for the caller.
-                If SqlTransNoCreate = True Then
+                If SqlTransCreated = True Then
                     MyDBTools.DBSQLTool.CloseCn(parSqlCn)
                     parSqlTrans.Dispose()
                 End If
@@ -754,9 +754,9 @@ Namespace DAL
         ''' for each table.
         ''' </summary>
         Public Shared Sub AutoUpdateDataToDBSrv(ByRef parDS As DataSet, ByVal parSqlDMLType As MyAutoUpdateDBData.EnumClass.SqlDMLType, Optional ByRef parSqlCm As SqlCommand = Nothing, Optional ByRef parSqlCn As SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlTransaction = Nothing)
-            Dim SqlTransNoCreate As Boolean
+            Dim SqlTransCreated As Boolean
 
-            SqlTransNoCreate = MyDBTools.DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
+            SqlTransCreated = MyDBTools.DBSQLTool.CheckConnection(parSqlTrans, parSqlCn)
 
             Try
                 ' Tables are sent in the order they appear in parDS.Tables, each over the same
@@ -765,12 +765,12 @@ Namespace DAL
                 For Each DT As DataTable In parDS.Tables
                     AutoUpdateDataToDBSrv(DT, parSqlDMLType, Nothing, parSqlCn, parSqlTrans)
                 Next
-                If SqlTransNoCreate = True Then parSqlTrans.Commit()
+                If SqlTransCreated = True Then parSqlTrans.Commit()
             Catch ex As Exception
-                If SqlTransNoCreate = True Then parSqlTrans.Rollback()
+                If SqlTransCreated = True Then parSqlTrans.Rollback()
                 Throw ex
             Finally
-                If SqlTransNoCreate = True Then
+                If SqlTransCreated = True Then
                     MyDBTools.DBSQLTool.CloseCn(parSqlCn)
                     parSqlTrans.Dispose()
                 End If
