@@ -29,7 +29,7 @@ Public Class ActMixPayFun
         mySql.Append(" Where acmYear=@parAcmYear And acmNo=@parAcmNo And IsNull(acmNo1,0)=@parAcmNo1 " & vbCrLf)
         mySql.Append(" And IsNull(acpPayYear1, acpPayYear)=@parAcpPayYear And acpPayNoPrv=@parAcpPayNoPrv" & vbCrLf)
 
-        Dim mySameConnFlag As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
+        Dim myNewConnFlag As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
         Dim myParameters As New ParameterCollection()
         myParameters.Add(GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
         myParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
@@ -48,12 +48,12 @@ Public Class ActMixPayFun
         Dim myResult As String
         Try
             GetDBExec(mySql.ToString(), myParameters, parSqlCn, parSqlTrans)
-            If mySameConnFlag Then
+            If myNewConnFlag Then
                 parSqlTrans.Commit()
             End If
             myResult = "Y"
         Catch ex As Exception
-            If mySameConnFlag Then
+            If myNewConnFlag Then
                 parSqlTrans.Rollback()
                 WebMsgBox.Show(ex.Message)
             Else
@@ -61,7 +61,7 @@ Public Class ActMixPayFun
             End If
             myResult = "N"
         Finally
-            If mySameConnFlag Then
+            If myNewConnFlag Then
                 CloseCn(parSqlCn, parSqlCm, parSqlTrans)
             End If
         End Try
@@ -117,7 +117,7 @@ Public Class ActMixPayFun
         mySql.Append("       And P.acmYear=@parAcmYear And P.acmNo=@parAcmNo And IsNull(P.acmNo1,0)=@parAcmNo1 " & vbCrLf)
         mySql.Append("       And P.acpPayYear=@parAcpPayYear And P.acpPayNoPrv=@parAcpPayNoPrv " & vbCrLf)
 
-        Dim mySameConnFlag As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
+        Dim myNewConnFlag As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
         Dim myParameters As New ParameterCollection()
         myParameters.Add(GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
         myParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
@@ -127,18 +127,18 @@ Public Class ActMixPayFun
 
         Try
             GetDBExec(mySql.ToString(), myParameters, parSqlCn, parSqlTrans)
-            If mySameConnFlag Then
+            If myNewConnFlag Then
                 parSqlTrans.Commit()
             End If
         Catch ex As Exception
-            If mySameConnFlag Then
+            If myNewConnFlag Then
                 parSqlTrans.Rollback()
                 WebMsgBox.Show(ex.Message)
             Else
                 Throw ex
             End If
         Finally
-            If mySameConnFlag Then
+            If myNewConnFlag Then
                 CloseCn(parSqlCn, parSqlCm, parSqlTrans)
             End If
         End Try
