@@ -1044,19 +1044,19 @@ Namespace DAL
 			Try
 				' Like the select methods, this passes the caller's command, connection and
 				' transaction, so the maximum is read inside the caller's transaction.
-				Dim vSql As String = GetDBVal(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, Nothing, Nothing), vParams, parSqlCm, parSqlCn, parSqlTrans)) & ""
+				Dim vMaxValue As String = GetDBVal(CreateSqlCommand(GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcvNo, parAcmNo1, parAcvNo1, parAcmNo2, parAcvNo2, parAcvSubNo, vSelectTxt, Nothing, Nothing), vParams, parSqlCm, parSqlCn, parSqlTrans)) & ""
 				' The & "" above turns Nothing or DBNull into "". That is what Max yields when no
 				' row matches, so the first number in a new group is "1". Otherwise the maximum
 				' plus one is returned as text: a current maximum of 7 gives "8". A value CDbl
 				' cannot parse makes this throw.
-				If vSql = "" Then
-					vSql = "1"
-				ElseIf IsNumeric(vSql) Then
-					vSql = CStr(CDbl(vSql) + 1)
+				If vMaxValue = "" Then
+					vMaxValue = "1"
+				ElseIf IsNumeric(vMaxValue) Then
+					vMaxValue = CStr(CDbl(vMaxValue) + 1)
 				Else
-					vSql = CStr(CDbl(vSql) + 1)
+					vMaxValue = CStr(CDbl(vMaxValue) + 1)
 				End If
-				Return vSql
+				Return vMaxValue
 			Catch ex As Exception
 				Throw ex
 			End Try
