@@ -198,10 +198,10 @@ Public Class actPayMix
     ''' previous-payment number add no filters.
     ''' </summary>
     Public Shared Function GetEmptyDT() As DataTable
-        Dim sysAcmYear As Integer = 1, sysAcmNo As Integer = 1, sysActNo1 As Integer = 1, sysAcpPayYear As Integer = 0, sysAcpPayNoPrv As Integer = 0
+        Dim sysAcmYear As Integer = 1, sysAcmNo As Integer = 1, sysAcmNo1 As Integer = 1, sysAcpPayYear As Integer = 0, sysAcpPayNoPrv As Integer = 0
         Dim sysWhereTxt As String = " And 1=2 "
 
-        Return GetSelectDT(sysAcmYear, sysAcmNo, sysActNo1, sysAcpPayYear, sysAcpPayNoPrv, , sysWhereTxt)
+        Return GetSelectDT(sysAcmYear, sysAcmNo, sysAcmNo1, sysAcpPayYear, sysAcpPayNoPrv, , sysWhereTxt)
     End Function
 
 
