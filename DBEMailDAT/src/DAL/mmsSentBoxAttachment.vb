@@ -131,16 +131,16 @@ Public Class mmsSentBoxAttachment
         ' CheckConnection gets the command by reference, and GetDBVal then runs parSqlCm. Commit,
         ' rollback and disposal happen here only when it returned True. Otherwise the caller's
         ' command, connection and transaction are left untouched.
-        Dim UseExistTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, GetEditSql())
+        Dim UseNewTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, GetEditSql())
         Try
             GetDBVal(parSqlCm)
-            If UseExistTrans Then parSqlTrans.Commit()
+            If UseNewTrans Then parSqlTrans.Commit()
             Return "Y"
         Catch ex As Exception
-            If UseExistTrans Then parSqlTrans.Rollback()
+            If UseNewTrans Then parSqlTrans.Rollback()
             Throw ex
         Finally
-            If UseExistTrans Then
+            If UseNewTrans Then
                 parSqlCm.Dispose()
                 parSqlCn.Close()
                 parSqlCn.Dispose()
@@ -167,16 +167,16 @@ Public Class mmsSentBoxAttachment
 
         ' Same transaction handling as UpdateData. Only a True result from CheckConnection makes
         ' this method commit and close.
-        Dim UseExistTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, GetInsertSql())
+        Dim UseNewTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, GetInsertSql())
         Try
             GetDBVal(parSqlCm)
-            If UseExistTrans Then parSqlTrans.Commit()
+            If UseNewTrans Then parSqlTrans.Commit()
             Return "Y"
         Catch ex As Exception
-            If UseExistTrans Then parSqlTrans.Rollback()
+            If UseNewTrans Then parSqlTrans.Rollback()
             Throw ex
         Finally
-            If UseExistTrans Then
+            If UseNewTrans Then
                 parSqlCm.Dispose()
                 parSqlCn.Close()
                 parSqlCn.Dispose()
@@ -192,16 +192,16 @@ Public Class mmsSentBoxAttachment
         Params.Add(TableDBParameter.attNo(parAttNo))
 
         ' Same transaction handling as UpdateData.
-        Dim UseExistTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, GetDeleteSql())
+        Dim UseNewTrans As Boolean = CheckConnection(parSqlCm, parSqlTrans, parSqlCn, Params, GetDeleteSql())
         Try
             GetDBVal(parSqlCm)
-            If UseExistTrans Then parSqlTrans.Commit()
+            If UseNewTrans Then parSqlTrans.Commit()
             Return "Y"
         Catch ex As Exception
-            If UseExistTrans Then parSqlTrans.Rollback()
+            If UseNewTrans Then parSqlTrans.Rollback()
             Throw ex
         Finally
-            If UseExistTrans Then
+            If UseNewTrans Then
                 parSqlCm.Dispose()
                 parSqlCn.Close()
                 parSqlCn.Dispose()
@@ -331,19 +331,19 @@ Public Class mmsSentBoxAttachment
         SqlTxt = " Select " & SqlTxt
         Try
             Dim SqlCmd As SqlCommand = CreateSqlCommand(GetSelectSql(parMailSentNo, parAttNo, SqlTxt, Nothing, Nothing), Params, parSqlCm, parSqlCn, parSqlTrans)
-            Dim Fetcode As String = GetDBVal(SqlCmd) & ""
+            Dim MaxCode As String = GetDBVal(SqlCmd) & ""
             ' An empty result, as when no row matches, starts numbering at "1".
-            If Fetcode = "" Then
-                Fetcode = "1"
+            If MaxCode = "" Then
+                MaxCode = "1"
             Else
-                If IsNumeric(Fetcode) Then
+                If IsNumeric(MaxCode) Then
                     ' The Double sum is stored back as a String, so "3" becomes "4".
-                    Fetcode = CDbl(Fetcode) + 1
+                    MaxCode = CDbl(MaxCode) + 1
                 Else
-                    Fetcode = CDbl(Fetcode) + 1
+                    MaxCode = CDbl(MaxCode) + 1
                 End If
             End If
-            Return Fetcode
+            Return MaxCode
         Catch ex As Exception
             Throw ex
         End Try
@@ -372,19 +372,19 @@ Public Class mmsSentBoxAttachment
     Public Shared Sub AutoUpdateDataToDBSrv(ByRef parDT As DataTable, ByVal parSqlDMLType As EnumClass.SqlDMLType, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing)
         ' Commit, rollback and the closing of the connection and transaction happen here only when
         ' CheckConnection returned True.
-        Dim UseExistTrans As Boolean = CheckConnection(parSqlTrans, parSqlCn)
+        Dim UseNewTrans As Boolean = CheckConnection(parSqlTrans, parSqlCn)
         Try
             Dim UpdData As New SqlDmlPreparation
             With UpdData
                 .DataSource = parDT : .SqlCn = parSqlCn : .SqlTrans = parSqlTrans : .SetSqlDMLType = parSqlDMLType : .TableName = parDT.TableName
                 .UpdateData()
             End With
-            If UseExistTrans Then parSqlTrans.Commit()
+            If UseNewTrans Then parSqlTrans.Commit()
         Catch ex As Exception
-            If UseExistTrans Then parSqlTrans.Rollback()
+            If UseNewTrans Then parSqlTrans.Rollback()
             Throw ex
         Finally
-            If UseExistTrans Then
+            If UseNewTrans Then
                 CloseCn(parSqlCn)
                 parSqlTrans.Dispose()
             End If
@@ -395,19 +395,19 @@ Public Class mmsSentBoxAttachment
     ''' share them. Every table is written under its own TableName.
     ''' </summary>
     Public Shared Sub AutoUpdateDataToDBSrv(ByRef parDS As DataSet, ByVal parSqlDMLType As EnumClass.SqlDMLType, Optional ByRef parSqlCm As SqlClient.SqlCommand = Nothing, Optional ByRef parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim UseExistTrans As Boolean = CheckConnection(parSqlTrans, parSqlCn)
+        Dim UseNewTrans As Boolean = CheckConnection(parSqlTrans, parSqlCn)
         Try
             For Each OneDT As DataTable In parDS.Tables()
                 AutoUpdateDataToDBSrv(OneDT, parSqlDMLType, Nothing, parSqlCn, parSqlTrans)
             Next
             ' Commits once, after every table has been written. A failure in any table rolls back
             ' here when this call owns the transaction.
-            If UseExistTrans Then parSqlTrans.Commit()
+            If UseNewTrans Then parSqlTrans.Commit()
         Catch ex As Exception
-            If UseExistTrans Then parSqlTrans.Rollback()
+            If UseNewTrans Then parSqlTrans.Rollback()
             Throw ex
         Finally
-            If UseExistTrans Then
+            If UseNewTrans Then
                 CloseCn(parSqlCn)
                 parSqlTrans.Dispose()
             End If
