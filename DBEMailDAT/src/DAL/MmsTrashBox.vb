@@ -382,7 +382,7 @@ Public Class MmsTrashBox
                                    , Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                     ) As DataTable
         Dim I_DT As DataTable
-        Dim I_SqlDA As SqlClient.SqlCommand
+        Dim I_SqlCm As SqlClient.SqlCommand
         ' This is the caller's own collection, not a copy. Adding the trashNo parameter below also
         ' adds it to the collection passed in parParams.
         Dim I_Params As ParameterCollection = parParams
@@ -394,8 +394,8 @@ Public Class MmsTrashBox
             I_Params.Add(DataModule.mmsTrashBox.TableDBParameter.trashNo(parTrashNo))
         End If
         Try
-            I_SqlDA = CreateSqlCommand(GetSelectSql(parTrashNo, parSelectTxt, parWhereTxt, parOrderTxt), I_Params, parSqlCm, parSqlCn, parSqlTrans)
-            I_DT = GetDBTable(I_SqlDA)
+            I_SqlCm = CreateSqlCommand(GetSelectSql(parTrashNo, parSelectTxt, parWhereTxt, parOrderTxt), I_Params, parSqlCm, parSqlCn, parSqlTrans)
+            I_DT = GetDBTable(I_SqlCm)
             ' Naming the result after the database table lets it be passed straight to
             ' AutoUpdateDataToDBSrv.
             I_DT.TableName = TableName
@@ -468,7 +468,7 @@ Public Class MmsTrashBox
                                    , Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing _
                     ) As DataTable
         Dim I_DT As DataTable
-        Dim I_SqlDA As SqlClient.SqlCommand
+        Dim I_SqlCm As SqlClient.SqlCommand
         Dim I_Params As ParameterCollection
         Dim I_Sql As String
 
@@ -482,8 +482,8 @@ Public Class MmsTrashBox
 
         I_Sql = " Select trashNo"
         Try
-            I_SqlDA = CreateSqlCommand(GetSelectSql(parTrashNo, I_Sql, parWhereTxt, parOrderTxt), I_Params, parSqlCm, parSqlCn, parSqlTrans)
-            I_DT = GetDBTable(I_SqlDA)
+            I_SqlCm = CreateSqlCommand(GetSelectSql(parTrashNo, I_Sql, parWhereTxt, parOrderTxt), I_Params, parSqlCm, parSqlCn, parSqlTrans)
+            I_DT = GetDBTable(I_SqlCm)
             I_DT.TableName = TableName
             Return I_DT
         Catch ex As Exception
@@ -521,7 +521,7 @@ Public Class MmsTrashBox
         Dim I_Params As ParameterCollection
         Dim I_Sql As String
         Dim I_Val As String
-        Dim I_SqlDA As SqlClient.SqlCommand
+        Dim I_SqlCm As SqlClient.SqlCommand
 
         I_Params = New ParameterCollection
         If parTrashNo <> 0 Then
@@ -531,12 +531,12 @@ Public Class MmsTrashBox
         I_Sql = " Select Max(trashNo) As trashNo"
 
         Try
-            I_SqlDA = CreateSqlCommand(GetSelectSql(parTrashNo, I_Sql), I_Params, parSqlCm, parSqlCn, parSqlTrans)
+            I_SqlCm = CreateSqlCommand(GetSelectSql(parTrashNo, I_Sql), I_Params, parSqlCm, parSqlCn, parSqlTrans)
             ' Appending "" turns a missing or null maximum into an empty string, so an empty table
             ' gives key "1". For example, a maximum of 41 returns "42". When parTrashNo is given,
             ' the maximum only looks at that row: it returns parTrashNo + 1 if the row exists, and
             ' "1" if it does not.
-            I_Val = GetDBVal(I_SqlDA) & ""
+            I_Val = GetDBVal(I_SqlCm) & ""
             If I_Val = "" Then
                 I_Val = "1"
             Else
