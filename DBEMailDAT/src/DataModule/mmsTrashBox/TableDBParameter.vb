@@ -31,7 +31,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> 0 Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailYear, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailYear)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailYear, DirectCast(System.Data.SqlTypes.SqlInt16.Null, System.Data.SqlTypes.SqlInt16), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailYear)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailYear, System.Data.SqlTypes.SqlInt16.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailYear)
                 End If
             End Get
         End Property
@@ -41,7 +41,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> 0 Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailNo, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailNo)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailNo, DirectCast(System.Data.SqlTypes.SqlInt16.Null, System.Data.SqlTypes.SqlInt16), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailNo)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailNo, System.Data.SqlTypes.SqlInt16.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailNo)
                 End If
             End Get
         End Property
@@ -52,7 +52,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailFrom, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailFrom)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailFrom, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailFrom)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailFrom, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailFrom)
                 End If
             End Get
         End Property
@@ -62,7 +62,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailTo, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailTo)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailTo, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailTo)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailTo, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailTo)
                 End If
             End Get
         End Property
@@ -72,7 +72,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCC, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCC)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCC, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCC)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCC, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCC)
                 End If
             End Get
         End Property
@@ -82,7 +82,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailBCC, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailBCC)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailBCC, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailBCC)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailBCC, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailBCC)
                 End If
             End Get
         End Property
@@ -93,7 +93,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSubject, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSubject)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSubject, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSubject)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSubject, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSubject)
                 End If
             End Get
         End Property
@@ -104,7 +104,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContent, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContent)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContent, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContent)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContent, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContent)
                 End If
             End Get
         End Property
@@ -114,7 +114,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailAddrReply, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailAddrReply)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailAddrReply, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailAddrReply)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailAddrReply, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailAddrReply)
                 End If
             End Get
         End Property
@@ -124,7 +124,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContentFormat, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContentFormat)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContentFormat, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContentFormat)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContentFormat, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContentFormat)
                 End If
             End Get
         End Property
@@ -134,7 +134,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContentEncoding, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContentEncoding)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContentEncoding, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContentEncoding)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailContentEncoding, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailContentEncoding)
                 End If
             End Get
         End Property
@@ -144,7 +144,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSubjectEncoding, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSubjectEncoding)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSubjectEncoding, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSubjectEncoding)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSubjectEncoding, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSubjectEncoding)
                 End If
             End Get
         End Property
@@ -154,7 +154,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailReadNotification, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailReadNotification)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailReadNotification, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailReadNotification)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailReadNotification, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailReadNotification)
                 End If
             End Get
         End Property
@@ -164,7 +164,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailAttachmentCode, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailAttachmentCode)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailAttachmentCode, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailAttachmentCode)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailAttachmentCode, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailAttachmentCode)
                 End If
             End Get
         End Property
@@ -174,7 +174,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailPriority, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailPriority)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailPriority, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailPriority)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailPriority, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailPriority)
                 End If
             End Get
         End Property
@@ -184,7 +184,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailDeliveryNotification, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailDeliveryNotification)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailDeliveryNotification, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailDeliveryNotification)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailDeliveryNotification, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailDeliveryNotification)
                 End If
             End Get
         End Property
@@ -194,7 +194,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailGroupCode, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailGroupCode)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailGroupCode, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailGroupCode)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailGroupCode, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailGroupCode)
                 End If
             End Get
         End Property
@@ -204,7 +204,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailDataSourCode, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailDataSourCode)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailDataSourCode, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailDataSourCode)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailDataSourCode, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailDataSourCode)
                 End If
             End Get
         End Property
@@ -214,7 +214,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentIP, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentIP)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentIP, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentIP)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentIP, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentIP)
                 End If
             End Get
         End Property
@@ -224,7 +224,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentUser, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentUser)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentUser, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentUser)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentUser, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentUser)
                 End If
             End Get
         End Property
@@ -235,7 +235,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentDTime, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentDTime)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentDTime, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentDTime)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailSentDTime, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailSentDTime)
                 End If
             End Get
         End Property
@@ -245,7 +245,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCreateUser, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCreateUser)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCreateUser, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCreateUser)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCreateUser, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCreateUser)
                 End If
             End Get
         End Property
@@ -256,7 +256,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCreateDTime, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCreateDTime)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCreateDTime, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCreateDTime)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailCreateDTime, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailCreateDTime)
                 End If
             End Get
         End Property
@@ -266,7 +266,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailModifyUser, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailModifyUser)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailModifyUser, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailModifyUser)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailModifyUser, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailModifyUser)
                 End If
             End Get
         End Property
@@ -277,7 +277,7 @@ Namespace DataModule.mmsTrashBox
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailModifyDTime, parValue, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailModifyDTime)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailModifyDTime, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailModifyDTime)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsTrashBox.TableColName.mailModifyDTime, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsTrashBox.TableDataType.mailModifyDTime)
                 End If
             End Get
         End Property
