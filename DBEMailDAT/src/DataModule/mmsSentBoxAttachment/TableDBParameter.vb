@@ -48,7 +48,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> 0 Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.mailYear, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.mailYear)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.mailYear, DirectCast(System.Data.SqlTypes.SqlInt16.Null, System.Data.SqlTypes.SqlInt16), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.mailYear)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.mailYear, System.Data.SqlTypes.SqlInt16.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.mailYear)
                 End If
             End Get
         End Property
@@ -58,7 +58,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> 0 Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.mailNo, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.mailNo)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.mailNo, DirectCast(System.Data.SqlTypes.SqlInt16.Null, System.Data.SqlTypes.SqlInt16), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.mailNo)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.mailNo, System.Data.SqlTypes.SqlInt16.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.mailNo)
                 End If
             End Get
         End Property
@@ -69,7 +69,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attFileName, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attFileName)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attFileName, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attFileName)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attFileName, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attFileName)
                 End If
             End Get
         End Property
@@ -79,7 +79,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attExtension, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attExtension)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attExtension, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attExtension)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attExtension, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attExtension)
                 End If
             End Get
         End Property
@@ -89,7 +89,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContent, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContent)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContent, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContent)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContent, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContent)
                 End If
             End Get
         End Property
@@ -98,7 +98,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContentType, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContentType)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContentType, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContentType)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContentType, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContentType)
                 End If
             End Get
         End Property
@@ -109,7 +109,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> 0 Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attLength, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attLength)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attLength, DirectCast(System.Data.SqlTypes.SqlInt16.Null, System.Data.SqlTypes.SqlInt16), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attLength)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attLength, System.Data.SqlTypes.SqlInt16.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attLength)
                 End If
             End Get
         End Property
@@ -119,7 +119,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attMemo, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attMemo)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attMemo, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attMemo)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attMemo, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attMemo)
                 End If
             End Get
         End Property
@@ -129,7 +129,7 @@ Namespace DataModule.mmsSentBoxAttachment
                 If parValue <> Nothing Then
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attDesc, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attDesc)
                 Else
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attDesc, DirectCast(System.Data.SqlTypes.SqlString.Null, System.Data.SqlTypes.SqlString), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attDesc)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attDesc, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attDesc)
                 End If
             End Get
         End Property
