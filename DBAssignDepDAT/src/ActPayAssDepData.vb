@@ -66,9 +66,7 @@ Public Class ActPayAssDepData
             parSQL = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, paracpAssDepCode, paracpAssUserID, parSelectTxt, parWhereTxt, parOrderTxt)
 
                 Dim cm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(parSQL, paraCollection, parSqlCm, parSqlCn, parTrans)
-                Dim dt As DataTable = DBSQLTool.GetDBTable(cm)
-
-                Return dt
+                Return DBSQLTool.GetDBTable(cm)
 
         Catch ex As Exception
             Throw ex
