@@ -62,10 +62,10 @@ Public Class ActPayAssDepData
                 paraCollection.Add(parameter)
             End If
 
-            Dim parSQL As String
-            parSQL = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, paracpAssDepCode, paracpAssUserID, parSelectTxt, parWhereTxt, parOrderTxt)
+            Dim strSQL As String
+            strSQL = GetSelectSql(parAcmYear, parAcmNo, parAcpPayYear, parAcpPayNo, parAcpPayNo1, paracpAssDepCode, paracpAssUserID, parSelectTxt, parWhereTxt, parOrderTxt)
 
-                Dim cm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(parSQL, paraCollection, parSqlCm, parSqlCn, parTrans)
+                Dim cm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, paraCollection, parSqlCm, parSqlCn, parTrans)
                 Return DBSQLTool.GetDBTable(cm)
 
         Catch ex As Exception
