@@ -98,7 +98,7 @@ Partial Public Class ReportClass
                 End If
 
                 ' Keeps the first non-empty Tel.
-                If CStr(tel) = "" Then
+                If tel = "" Then
                     tel = .Rows(m).Item("Tel") & ""
                 End If
             Next
