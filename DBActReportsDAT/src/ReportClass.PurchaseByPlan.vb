@@ -484,8 +484,7 @@ Partial Public Class ReportClass
         ' Single quotes in parPlanCode are doubled so it stays one SQL string literal.
         Dim strSQL As String = " Select plnPlanName From codPlanCode Where codCodeVer=" & parOulYear & _
             " And '" & (parPlanCode & "").Replace("'", "''") & "' Like plnPlanCode +'%' Order By plnPlanCode "
-        Dim DT As DataTable = MsDbFun.GetDbTable(strSQL)
-        Return DT
+        Return MsDbFun.GetDbTable(strSQL)
     End Function
 
 End Class
