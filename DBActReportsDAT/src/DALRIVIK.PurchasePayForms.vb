@@ -360,10 +360,7 @@ Partial Public Class DALRIVIK
             sqlTxt += " And oulLevel  <= " & parOulLevel
         End If
 
-        Dim dt As DataTable
-        dt = GetDbTable(sqlTxt, Nothing, Nothing, Nothing, -1)
-
-        Return dt
+        Return GetDbTable(sqlTxt, Nothing, Nothing, Nothing, -1)
     End Function
 
     '傳回由指定層級間的名稱合併
