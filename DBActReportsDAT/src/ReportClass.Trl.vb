@@ -128,7 +128,7 @@ Partial Public Class ReportClass
                                 ' trlMoneyAmt
                                 rtnDT.Rows(rowIdx).Item("CMoney") = "新台幣" & ReportFun.WNumToChtNum(trlMoneyAmt) & "正"
                                 ' DX 欄位設定
-                                strMoneyAmt = Format(Val(trlMoneyAmt & ""), "#0").ToString
+                                strMoneyAmt = Format(Val(trlMoneyAmt & ""), "#0")
                                 ' D1 holds the ones digit and D10 the highest place. Places above
                                 ' the amount's length get "－". Example: 12345 fills D10–D6 with
                                 ' "－" and sets D5=1, D4=2, D3=3, D2=4, D1=5. Only amounts of up to
@@ -307,7 +307,7 @@ Partial Public Class ReportClass
                             ' trlMoneyAmt
                             rtnDT.Rows(rowIdx).Item("CMoney") = "新台幣" & ReportFun.WNumToChtNum(trlMoneyAmt) & "正"
                             ' DX 欄位設定
-                            strMoneyAmt = Format(Val(trlMoneyAmt & ""), "#0").ToString
+                            strMoneyAmt = Format(Val(trlMoneyAmt & ""), "#0")
                             For j As Integer = 10 To strMoneyAmt.Length + 1 Step -1
                                 rtnDT.Rows(rowIdx).Item("D" & j) = "－"
                             Next
