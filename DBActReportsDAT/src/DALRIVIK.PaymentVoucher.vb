@@ -178,7 +178,7 @@ Partial Public Class DALRIVIK
 
 
                         'S:輸入資料，第二段
-                        Dim NumStr As String = Format(sum1, "#0").ToString
+                        Dim NumStr As String = Format(sum1, "#0")
                         ' The "$" goes one column past the highest digit, and only when there are
                         ' at most nine characters. A ten-digit amount fills D1..D10 with no sign.
                         If NumStr.Length + 1 < 11 Then
