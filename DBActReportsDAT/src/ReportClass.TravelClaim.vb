@@ -139,7 +139,7 @@ Partial Public Class ReportClass
                             ' higher columns get higher digits. Columns past the amount's length
                             ' get a dash. Example: 1234 gives D1=4, D2=3, D3=2, D4=1, and D5 to
                             ' D10 get "－".
-                            Dim vCMoneyStr As String = Format(Val((vChgMoneny & "")), "#0").ToString()
+                            Dim vCMoneyStr As String = Format(Val((vChgMoneny & "")), "#0")
                             For J As Integer = 10 To vCMoneyStr.Length + 1 Step -1
                                 vNewDT.Rows(K).Item("D" & J) = "－"
                             Next
@@ -283,7 +283,7 @@ Partial Public Class ReportClass
                         vNewDT.Rows(K).Item("CTravelDate") = vCTravelDate
                         vNewDT.Rows(K).Item("CMoney") = "新台幣" & ReportFun.WNumToChtNum(vChgMoneny) & "正"
 
-                        Dim vCMoneyStr As String = Format(Val((vChgMoneny & "")), "#0").ToString()
+                        Dim vCMoneyStr As String = Format(Val((vChgMoneny & "")), "#0")
                         For J As Integer = 10 To vCMoneyStr.Length + 1 Step -1
                             vNewDT.Rows(K).Item("D" & J) = "－"
                         Next
