@@ -260,7 +260,7 @@ Partial Public Class ReportClass
             Dim mDLen As String
             ' The amount is rounded to an integer with no separators. An empty amount becomes
             ' "0".
-            mDLen = Format(Val(acmDT.Rows(i)("acvMoney") & ""), "#0").ToString
+            mDLen = Format(Val(acmDT.Rows(i)("acvMoney") & ""), "#0")
 
             ' "$" goes in the column just left of the highest digit. For 12345, D5..D1 get
             ' 1,2,3,4,5 and D6 gets "$". A ten-digit amount would target D11, which does not
