@@ -124,7 +124,7 @@ Partial Public Class DALRIVIK
                     ' gives "1,234" while 12.5 stays "12.50".
                     vAcdProd_PurchaseNo_old &= .Rows(vi).Item("acdProdName") & "　規格：" & .Rows(vi).Item("acdProdRule") &
                                 "　數量：" & .Rows(vi).Item("acdProdQry") & "" & " " & .Rows(vi).Item("acdProdUnit") & "" &
-                                "　單價：" & Format(Val(.Rows(vi).Item("acdProdPrice") & ""), "#,#.00").ToString.Replace(".00", "") &
+                                "　單價：" & Format(Val(.Rows(vi).Item("acdProdPrice") & ""), "#,#.00").Replace(".00", "") &
                                 "　小計：" & Format(Val(.Rows(vi).Item("acdMoney") & ""), "#,#")
                     ' Val on a null field concatenated with "" yields 0, so missing quantities and
                     ' amounts add nothing to the totals.
