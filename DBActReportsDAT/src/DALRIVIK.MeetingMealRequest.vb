@@ -97,7 +97,7 @@ Partial Public Class DALRIVIK
           If strTitle <> "" Then strTitle += vbLf '換行
           ' "#,#.00" plus Replace drops whole-number decimals, e.g. 1500 becomes "1,500" while
           ' 12.5 stays "12.50". "#,#" prints a zero subtotal as an empty string.
-          strTitle &= .Rows(i)("acdProdName") & ChrW(12288) & "規格：" & .Rows(i)("acdProdRule") & ChrW(12288) & "數量：" & .Rows(i)("acdProdQry") & "" & " " & .Rows(i)("acdProdUnit") & "" & ChrW(12288) & "單價：" & Format(Val(.Rows(i)("acdProdPrice") & ""), "#,#.00").ToString.Replace(".00", "") & ChrW(12288) & "小計：" & Format(Val(.Rows(i)("acdMoney") & ""), "#,#")
+          strTitle &= .Rows(i)("acdProdName") & ChrW(12288) & "規格：" & .Rows(i)("acdProdRule") & ChrW(12288) & "數量：" & .Rows(i)("acdProdQry") & "" & " " & .Rows(i)("acdProdUnit") & "" & ChrW(12288) & "單價：" & Format(Val(.Rows(i)("acdProdPrice") & ""), "#,#.00").Replace(".00", "") & ChrW(12288) & "小計：" & Format(Val(.Rows(i)("acdMoney") & ""), "#,#")
           '總數量
           m += Val(.Rows(i)("acdProdQry") & "")
           '總金額
@@ -205,7 +205,7 @@ Partial Public Class DALRIVIK
         ' intNo - 1 indexes the same row as drProd, so slot n holds the n-th item.
         dtw("單位" & intNo) = acd_dtProd.Rows(intNo - 1)("acdProdUnit") & ""
         dtw("數量" & intNo) = Val(acd_dtProd.Rows(intNo - 1)("acdProdQry") & "")
-        dtw("單價" & intNo) = Format(Val(acd_dtProd.Rows(intNo - 1)("acdProdPrice") & ""), "#,#.00").ToString.Replace(".00", "")
+        dtw("單價" & intNo) = Format(Val(acd_dtProd.Rows(intNo - 1)("acdProdPrice") & ""), "#,#.00").Replace(".00", "")
         dtw("總價" & intNo) = Format(Val(acd_dtProd.Rows(intNo - 1)("acdMoney") & ""), "#,#")
         intNo += 1
       Next
