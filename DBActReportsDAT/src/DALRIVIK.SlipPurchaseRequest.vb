@@ -200,7 +200,7 @@ Partial Public Class DALRIVIK
                     ' The unit price keeps two decimals only when they are not .00: 1234.5 gives
                     ' "1,234.50" and 1200 gives "1,200". A zero price or subtotal prints as empty,
                     ' because "#" patterns show nothing for zero.
-                    Prod += .Rows(I).Item("acdProdName") & "　規格：" & .Rows(I).Item("acdProdRule") & "　數量：" & .Rows(I).Item("acdProdQry") & "" & " " & .Rows(I).Item("acdProdUnit") & "" & "　單價：" & Format(Val(.Rows(I).Item("acdProdPrice") & ""), "#,#.00").ToString.Replace(".00", "") & "　小計：" & Format(Val(.Rows(I).Item("acdMoney") & ""), "#,#")
+                    Prod += .Rows(I).Item("acdProdName") & "　規格：" & .Rows(I).Item("acdProdRule") & "　數量：" & .Rows(I).Item("acdProdQry") & "" & " " & .Rows(I).Item("acdProdUnit") & "" & "　單價：" & Format(Val(.Rows(I).Item("acdProdPrice") & ""), "#,#.00").Replace(".00", "") & "　小計：" & Format(Val(.Rows(I).Item("acdMoney") & ""), "#,#")
                     ' ProdQry is Integer, so each running total is rounded back to a whole number.
                     ' A non-numeric quantity counts as 0.
                     ProdQry += Val(.Rows(I).Item("acdProdQry") & "")
