@@ -352,7 +352,7 @@ Partial Public Class ReportClass
                 resDT.Rows.Add(resDR) '將資料加入表格
                 ' After six items the first page closes with 小計 at DataNo 7. When DT has exactly
                 ' six rows, 總計 is written at DataNo 7 instead.
-                If oulCount = 6 AndAlso i <> DT.Rows.Count - 1 Then
+                If oulCount = maxCount AndAlso i <> DT.Rows.Count - 1 Then
                     resDR = resDT.NewRow()
                     resDR("GroupNo") = AccCount  '頁數編號
                     resDR("DataNo") = ItemSet + 1  '項目編號
