@@ -51,8 +51,8 @@ Public Class codPlanOutlay
             Str = Str & " LEFT OUTER JOIN codPlanCode C ON A.codCodeVer=C.codCodeVer AND A.plnPlanCode LIKE C.plnPlanCode + '_%' AND A.plnLevel = C.plnLevel + 1"
         End If
         If JoinCodeFlag <> "" AndAlso Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then
-            Dim TmpFlag As Integer = StrFun.atoi(Code)
-            If TmpFlag <> 0 Then oulYear = TmpFlag
+            Dim intYear As Integer = StrFun.atoi(Code)
+            If intYear <> 0 Then oulYear = intYear
         End If
 
         If oulYear = 0 Then
@@ -149,13 +149,13 @@ Public Class codPlanOutlay
         End If
 
         If JoinCodeFlag <> "" Then
-            Dim TmpFlag As Integer = 0
+            Dim intYear As Integer = 0
             If Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(Code)
+                intYear = StrFun.atoi(Code)
             ElseIf OutlayCode <> Nothing AndAlso OutlayCode.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(OutlayCode)
+                intYear = StrFun.atoi(OutlayCode)
             End If
-            If TmpFlag <> 0 Then oulYear = TmpFlag
+            If intYear <> 0 Then oulYear = intYear
         End If
 
         If oulYear = 0 Then
@@ -288,13 +288,13 @@ Public Class codPlanOutlay
             Str = Str & " LEFT OUTER JOIN 計畫科目 C ON A.科目年度別=C.科目年度別 AND A.計畫代碼 LIKE C.計畫代碼 + '_%' AND A.級別 = C.級別 + 1"
         End If
         If JoinCodeFlag <> "" Then
-            Dim TmpFlag As Integer = 0
+            Dim intYear As Integer = 0
             If Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(Code)
+                intYear = StrFun.atoi(Code)
             ElseIf OutlayCode <> Nothing AndAlso OutlayCode.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(OutlayCode)
+                intYear = StrFun.atoi(OutlayCode)
             End If
-            If TmpFlag <> 0 Then oulYear = TmpFlag
+            If intYear <> 0 Then oulYear = intYear
         End If
 
         If oulYear = 0 Then
@@ -409,13 +409,13 @@ Public Class codPlanOutlay
             Str = Str & " LEFT OUTER JOIN 計畫科目 C ON A.科目年度別=C.科目年度別 AND A.計畫代碼 LIKE C.計畫代碼 + '_%' AND A.級別 = C.級別 + 1"
         End If
         If JoinCodeFlag <> "" Then
-            Dim TmpFlag As Integer = 0
+            Dim intYear As Integer = 0
             If Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(Code)
+                intYear = StrFun.atoi(Code)
             ElseIf OutlayCode <> Nothing AndAlso OutlayCode.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(OutlayCode)
+                intYear = StrFun.atoi(OutlayCode)
             End If
-            If TmpFlag <> 0 Then oulYear = TmpFlag
+            If intYear <> 0 Then oulYear = intYear
         End If
         Str2 = " 1=1"
         If Code <> Nothing Or OutlayCode <> Nothing Then
@@ -539,9 +539,9 @@ Public Class codPlanOutlay
             Str = Str & " LEFT OUTER JOIN codOutlayCode C ON A.codCodeVer=C.codCodeVer AND A.oulOutlayCode LIKE C.oulOutlayCode + '_%' AND A.oulLevel = C.oulLevel + 1"
         End If
         If JoinCodeFlag <> "" Then
-            Dim TmpFlag As Integer = 0
-            If Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then TmpFlag = StrFun.atoi(Code)
-            If TmpFlag <> 0 Then oulYear = TmpFlag
+            Dim intYear As Integer = 0
+            If Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then intYear = StrFun.atoi(Code)
+            If intYear <> 0 Then oulYear = intYear
         End If
         '找出目前會計科目年度
         If oulYear = 0 Then
@@ -670,13 +670,13 @@ Public Class codPlanOutlay
             Str = Str & " LEFT OUTER JOIN codOutlayCode C ON A.codCodeVer=C.codCodeVer AND A.oulOutlayCode LIKE C.oulOutlayCode + '_%' AND A.oulLevel = C.oulLevel + 1"
         End If
         If JoinCodeFlag <> "" Then
-            Dim TmpFlag As Integer = 0
+            Dim intYear As Integer = 0
             If Code <> Nothing AndAlso Code.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(Code)
+                intYear = StrFun.atoi(Code)
             ElseIf PlanCode <> Nothing AndAlso PlanCode.IndexOf(JoinCodeFlag) >= 0 Then
-                TmpFlag = StrFun.atoi(PlanCode)
+                intYear = StrFun.atoi(PlanCode)
             End If
-            If TmpFlag <> 0 Then oulYear = TmpFlag
+            If intYear <> 0 Then oulYear = intYear
         End If
         '找出目前會計科目年度
         If oulYear = 0 Then
