@@ -19,13 +19,13 @@ Public Class ReportGen
                                      , Optional ByVal parOrderTxt As String = Nothing _
                                      , Optional parVisaStageFlag As String = "2") As String
         Dim mySelectSql As String = ""
-        Dim mySelectSql_guess As String = " SELECT Distinct Top 100 percent     " & vbCrLf & _
+        Dim myInnerSelectSql As String = " SELECT Distinct Top 100 percent     " & vbCrLf & _
         "           IsNull(M1.acmYear, M.acmYear) as acmYear , X.acmWordNum " & vbCrLf & _
         "         , IsNull(V1.acvOutlayYear, V.acvOutlayYear) as acvOutlayYear, IsNull(V1.acvOutlayCode, V.acvOutlayCode) as acvOutlayCode  " & vbCrLf & _
         "         , IsNull(V1.acvPlanCode, V.acvPlanCode) as acvPlanCode  " & vbCrLf & _
         "         , IsNull(V1.acvMemo, V.acvMemo) As acvMemo, IsNull(V1.acvMoney, V.acvMoney) As acvMoney  " & vbCrLf
 
-        mySelectSql_guess = mySelectSql_guess & _
+        myInnerSelectSql = myInnerSelectSql & _
         "          , IsNull(M1.acmMonth, M.acmMonth) As acmMonth "
 
         Dim mySqlMain As String = " Select Max(DS.acmWordNum) As acmWordNum, DS.acvOutlayYear, DS.acvOutlayCode, DS.acvPlanCode     " & vbCrLf & _
@@ -33,7 +33,7 @@ Public Class ReportGen
 "             , acmYear, Max(PN.plnPlanName) As PlanName, Max(O.oulOutlayName) As OulName   " & vbCrLf & _
          "             , Sum(acvMoney) As acvMoney, Max(acvMemo) As acvMemo, Max(acmMonth) As acmMonth  " & vbCrLf & _
          "     From ( " & vbCrLf
-        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, mySelectSql_guess, parWhereTxt, parOrderTxt, parVisaStageFlag)
+        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, myInnerSelectSql, parWhereTxt, parOrderTxt, parVisaStageFlag)
         mySqlMain &= " ) DS " & vbCrLf
 
         mySelectSql &= " Left Join codOutlayCode O On IsNull(DS.acvOutlayCode,'') = O.oulOutlayCode   And IsNull(DS.acvOutlayYear,0) = O.codCodeVer  "
@@ -304,14 +304,14 @@ Public Class ReportGen
                                      , Optional ByVal parOrderTxt As String = Nothing _
                                      , Optional parVisaStageFlag As String = "2") As String
         Dim mySelectSql As String = ""
-        Dim mySelectSql_guess As String = " SELECT Distinct Top 100 percent     " & vbCrLf & _
+        Dim myInnerSelectSql As String = " SELECT Distinct Top 100 percent     " & vbCrLf & _
         "           IsNull(M1.acmYear, M.acmYear) as acmYear , X.acmWordNum " & vbCrLf & _
           "        , IsNull(M1.acmNo1, 0) As acmNo1, IsNull(M1.acmNo, M.acmNo) As acmNo " & vbCrLf & _
          "         , IsNull(V1.acvOutlayYear, V.acvOutlayYear) as acvOutlayYear, IsNull(V1.acvOutlayCode, V.acvOutlayCode) as acvOutlayCode  " & vbCrLf & _
          "         , IsNull(V1.acvPlanCode, V.acvPlanCode) as acvPlanCode  " & vbCrLf & _
          "         , IsNull(V1.acvMemo, V.acvMemo) As acvMemo, IsNull(V1.acvMoney, V.acvMoney) As acvMoney  " & vbCrLf
 
-        mySelectSql_guess = mySelectSql_guess & _
+        myInnerSelectSql = myInnerSelectSql & _
         "          , IsNull(M1.acmMonth, M.acmMonth) As acmMonth "
 
         Dim mySqlMain As String = " Select Max(DS.acmWordNum) As acmWordNum " & vbCrLf & _
@@ -322,7 +322,7 @@ Public Class ReportGen
                 "             , Max(DS.acmYear) As acmYear,  Max( DS.acmMonth) As acmMonth   " & vbCrLf & _
                 "             , Sum(PV.acvMoney) As acvMoney, Max(PV.acvMemo) As acvMemo  " & vbCrLf & _
                 "     From ( " & vbCrLf
-        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, mySelectSql_guess, parWhereTxt, parOrderTxt, parVisaStageFlag)
+        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, myInnerSelectSql, parWhereTxt, parOrderTxt, parVisaStageFlag)
         mySqlMain &= " ) DS " & vbCrLf
 
         mySelectSql = " , ( Select Sum(acpMoney) From actPay PD " & vbCrLf & _
@@ -679,7 +679,7 @@ Public Class ReportGen
                                      , Optional parVisaStageFlag As String = "2" _
                                      , Optional parBaseAcmKidNum As String = Nothing) As String
         Dim mySelectSql As String = ""
-        Dim mySelectSql_guess As String = " SELECT Distinct Top 1 percent     " & vbCrLf & _
+        Dim myInnerSelectSql As String = " SELECT Distinct Top 1 percent     " & vbCrLf & _
         "           IsNull(M1.acmYear, M.acmYear) as acmYear , IsNull(M1.acmNo, M.acmNo) as acmNo, M.acmKidNum " & vbCrLf & _
         "         , IsNull(M1.acmMonth, M.acmMonth) as acmMonth, IsNull(M1.acmDay, M.acmDay) as acmDay    " & vbCrLf & _
         "         , IsNull(IsNull(M1.acmBgtUnitNo, M1.acmWorkUnitNo), IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)) as acmBgtUnitNo   " & vbCrLf & _
@@ -703,7 +703,7 @@ Public Class ReportGen
             "             , DP.acdProdPriceFac3, DP.acdProdMoneyFac3, DP.acdMemo  " & vbCrLf & _
             "             , O.oulOutlayName, PN.plnPlanName, acvPlanCode, acvOutlayCode " & vbCrLf & _
             "     From ( " & vbCrLf
-        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, mySelectSql_guess, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum)
+        mySqlMain &= BaseAct.GetAllActMainSql(parAcmYear, parAcmKidNum, Nothing, -1, parAcmWordNum, "-1", Nothing, Nothing, parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, -1, Nothing, Nothing, -1, myInnerSelectSql, parWhereTxt, parOrderTxt, parVisaStageFlag, parBaseAcmKidNum)
         mySqlMain &= " ) DS " & vbCrLf
 
         mySqlMain &= " Left Join actMainProd MP On MP.acmYear =DS.acmYear And MP.acmNo=DS.acmNo And MP.acmNo1=DS.acmNo1  " & vbCrLf
