@@ -23,8 +23,8 @@ Partial Public Class BudgetDT
                & vbCrLf & "               Left Join actVisa1 V1 On V1.acmYear=V.acmYear And V1.acmNo=V.acmNo And V1.acvNo=V.acvNo " _
                & vbCrLf & "               Left Join actVisa2 V2 On V2.acmYear=IsNull(V1.acmYear, V.acmYear) And V2.acmNo=IsNull(V1.acmNo, V.acmNo) And V2.acvNo=IsNull(V1.acvNo, V.acvNo) And V2.acmNo1=IsNull(V1.acmNo1,0) And V2.acvNo2=IsNull(V1.acvNo1,0)  " _
           & vbCrLf & "          Where V.acmYear=" & parNewAcmYear & " And V.acmNo=" & parNewAcmNo
-        ' This filter must match the one at 66. Otherwise the reserved block size differs from the
-        ' number of rows inserted, and numbers overlap or leave gaps.
+        ' This filter must match the one on the insert below. Otherwise the reserved block size
+        ' differs from the number of rows inserted, and numbers overlap or leave gaps.
         If parAddBgtForThisOulYear = "0" Then
             Sqr = Sqr & " And IsNull(IsNull(V2.acvOutlayYear, V1.acvOutlayYear), V.acvOutlayYear) < IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) "
         End If
@@ -74,7 +74,7 @@ Partial Public Class BudgetDT
             & vbCrLf & "                      On V1.acmYear=V.acmYear And V1.acmNo=V.acmNo And V1.acvNo=V.acvNo " _
             & vbCrLf & "               Left Join actVisa2 V2 On V2.acmYear=IsNull(V1.acmYear, V.acmYear) And V2.acmNo=IsNull(V1.acmNo, V.acmNo) And V2.acvNo=IsNull(V1.acvNo, V.acvNo) And V2.acmNo1=IsNull(V1.acmNo1,0) And V2.acvNo2=IsNull(V1.acvNo1,0)  " _
             & vbCrLf & "          Where V.acmYear=" & parNewAcmYear & " And V.acmNo=" & parNewAcmNo
-        ' This must stay identical to the filter at 24 so the row count equals rtAddCnt.
+        ' This must stay identical to the count filter above so the row count equals rtAddCnt.
         If parAddBgtForThisOulYear = "0" Then
             Sqr = Sqr & " And IsNull(IsNull(V2.acvOutlayYear, V1.acvOutlayYear), V.acvOutlayYear) < IsNull(IsNull(V2.acmYear, V1.acmYear), V.acmYear) "
         End If
