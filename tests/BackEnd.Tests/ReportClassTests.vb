@@ -49,7 +49,7 @@ Public Class ReportClassTests
         Return dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(col) & "")).ToArray()
     End Function
 
-    ' Job 1: Excel export.
+    ' Excel export.
     <Fact>
     Public Sub ExcelExportWritesTheReportRowsToTheResponse()
         PutCases()
@@ -68,7 +68,7 @@ Public Class ReportClassTests
         Assert.Equal("<script>alert(""找不到該筆資料列印。"");</script>", WebContext.Output.ToString())
     End Sub
 
-    ' Job 3: procurement forms built from the case's items.
+    ' Procurement forms built from the case's items.
     <Fact>
     Public Sub ProcurementFormsListTheItemsWithTheirTotals()
         PutCases()
@@ -100,7 +100,7 @@ Public Class ReportClassTests
         Assert.Equal(0, CType(ReportClass.GetProd01DT(113, parAcmWordNum:="11316001", parAcmPassFlag:=0)("DT"), DataTable).Rows.Count)
     End Sub
 
-    ' Job 3: a case on two plans lists both in the subject text; six items close the first page with the total.
+    ' A case on two plans lists both in the subject text; six items close the first page with the total.
     <Fact>
     Public Sub AFormOnTwoPlansNamesBothAndSixItemsCloseWithTheTotal()
         PutCases()
@@ -123,7 +123,7 @@ Public Class ReportClassTests
                      CType(ReportClass.GetProd01DTV6(113, parAcmWordNum:="11316008")("DT"), DataTable).Rows(0)("FullSubjectName"))
     End Sub
 
-    ' Job 3: purchase request forms with budget subjects and item columns.
+    ' Purchase request forms with budget subjects and item columns.
     <Fact>
     Public Sub PurchaseRequestFormsCarryTheBudgetSubjectsAndItemColumns()
         PutCases()
@@ -158,7 +158,7 @@ Public Class ReportClassTests
         Assert.Equal("O16業務費", DALRIVIK.GetCase01DT(113, 16001, parAcmWordNum:="11316001", parOulLevel:=1).Rows(0)("用途別"))
     End Sub
 
-    ' Job 3: with more items than the form holds, they go to the attached list.
+    ' With more items than the form holds, they go to the attached list.
     <Fact>
     Public Sub AFormWithMoreThanFiveItemsSendsThemToTheAttachedList()
         PutCases()
@@ -177,7 +177,7 @@ Public Class ReportClassTests
         Assert.Equal("11316005-0", list.Rows(0)("動支編號"))
     End Sub
 
-    ' Job 4: the payment voucher and the taxi-fare form printed on it.
+    ' The payment voucher and the taxi-fare form printed on it.
     <Fact>
     Public Sub PaymentVoucherPrintsSubjectsDigitsAndPayeeOptions()
         PutCases()
@@ -199,7 +199,7 @@ Public Class ReportClassTests
         Assert.Equal("11316001-0-1", taxi("動支編號"))
     End Sub
 
-    ' Job 4: collection notice and payment summary of the case.
+    ' Collection notice and payment summary of the case.
     <Fact>
     Public Sub CollectionNoticeGroupsThePlanLinesWithTheirPaymentNumbers()
         PutCases()
@@ -231,7 +231,7 @@ Public Class ReportClassTests
         Assert.Equal({1200D, 1200D, 1200D}, {CDec(slip("acmMoney")), CDec(slip("TotalPay")), CDec(slip("PayThisTime"))})
     End Sub
 
-    ' Job 4: the transfer voucher of a payment.
+    ' The transfer voucher of a payment.
     <Fact>
     Public Sub TransferVoucherSpellsThePaymentTotal()
         PutCases()
@@ -278,7 +278,7 @@ Public Class ReportClassTests
         Assert.Equal({"500"}, secondPaid.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("acpMoney")).ToString("0")).ToArray())
     End Sub
 
-    ' Job 4: the voucher form with the plan lines of a payment (GetGen03DTV1), filtered by word number and work unit.
+    ' The voucher form with the plan lines of a payment (GetGen03DTV1), filtered by word number and work unit.
     <Fact>
     Public Sub VoucherFormListsThePaymentLinesWithTheirPlanNamesAndTotal()
         PutCases()
@@ -296,7 +296,7 @@ Public Class ReportClassTests
                      {line("OulName"), line("acvMemo"), line("PlanName"), line("acpPayDate"), line("acmWordNum"), line("acmMonth"), line("GroupNo"), line("SubTotal"), line("CTotalMoney")})
     End Sub
 
-    ' Job 4: collections (prepaid lines) with the payment's notes.
+    ' Collections (prepaid lines) with the payment's notes.
     <Fact>
     Public Sub CollectionsReportTotalsEachPlanGroupWithItsNotes()
         PutCases()
@@ -323,7 +323,7 @@ Public Class ReportClassTests
         Assert.Equal({"113年05月06日", "代收押標金"}, {lines.Rows(0)("acpMarkDate"), lines.Rows(0)("PlanName")})
     End Sub
 
-    ' Job 4: the change request form takes one visa line of the case and lists its items.
+    ' The change request form takes one visa line of the case and lists its items.
     <Fact>
     Public Sub TheChangeRequestFormTakesOneVisaLineWithItsItems()
         PutCases()
@@ -338,7 +338,7 @@ Public Class ReportClassTests
                      {form.Rows(0)("SubjectTitle"), form.Rows(0)("acdProdName"), form.Rows(0)("acmProdFactory"), form.Rows(0)("AcmMarkCDate"), form.Rows(0)("acvPlanCode")})
     End Sub
 
-    ' Job 4: the repair request form, with dates written as the web program's culture writes them.
+    ' The repair request form, with dates written as the web program's culture writes them.
     <Fact>
     Public Sub RepairRequestFormWritesItsDatesInTheRocCalendar()
         PutCases()
@@ -352,7 +352,7 @@ Public Class ReportClassTests
         Assert.Equal({"基金-113", ""}, {fund("經費來源"), fund("核銷欄位2") & ""})
     End Sub
 
-    ' Job 5: travel-claim forms.
+    ' Travel-claim forms.
     <Fact>
     Public Sub TravelClaimFormsFillTheTripLines()
         PutCases()
@@ -370,7 +370,7 @@ Public Class ReportClassTests
         Assert.Equal({"台中-台北", "02"}, {claim2("trlLocation2"), claim2("trlDay2")})
     End Sub
 
-    ' Job 6: case status, with the accounting system's voucher for the payment.
+    ' Case status, with the accounting system's voucher for the payment.
     <Fact>
     Public Sub CaseStatusListsTheRemainderAndThePaymentWithItsVoucher()
         PutCases()
@@ -393,7 +393,7 @@ Public Class ReportClassTests
         Assert.Equal({"11316004-1-1"}, Rows(ReportAdminDT.GetActStatusDT(113, 16004, parFinalKindStatus:="1"), "動支編號"))
     End Sub
 
-    ' Job 7: attachment notes written as HTML print as numbered plain text.
+    ' Attachment notes written as HTML print as numbered plain text.
     <Fact>
     Public Sub HtmlNotesPrintAsNumberedPlainText()
         Dim items As New DataTable
@@ -411,7 +411,7 @@ Public Class ReportClassTests
         Assert.Equal("付款 王小明 元", DALRIVIK.setPrintText("付款<input type='text' value='王小明'>元"))
     End Sub
 
-    ' Job 8: plan and outlay names by code level.
+    ' Plan and outlay names by code level.
     <Fact>
     Public Sub PlanAndOutlayNamesFollowTheCodeLevels()
         PutCases()
@@ -431,7 +431,7 @@ Public Class ReportClassTests
         Assert.Equal("一般行政/資訊業務", ReportProd_DALRIVIK.GetPordRptPlanName(113, "P160101", New List(Of Integer)({1, 3}), "/"))
     End Sub
 
-    ' Job 9: amounts spelled in capital numerals.
+    ' Amounts spelled in capital numerals.
     <Fact>
     Public Sub AmountsAreSpelledInCapitalNumerals()
         Assert.Equal({"柒元", "壹仟貳佰元", "壹仟零伍元", "壹萬零伍佰元", "壹拾萬元", "參佰肆拾伍萬陸仟柒佰捌拾玖元", "壹億元", "壹億零壹仟貳佰元"},
