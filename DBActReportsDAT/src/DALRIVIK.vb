@@ -152,9 +152,7 @@ Partial Public Class DALRIVIK
         '依傳入參數取得 SQL 子查詢，可用於其它查詢用
         '代收款收付情形表(GEN06)「(分類帳)(GL_AC51)」 
 
-        Dim vSQL As String
-
-        vSQL = RptBaseSql.GetGen06BaseSql(parAcmYear _
+        Return RptBaseSql.GetGen06BaseSql(parAcmYear _
                                           , parAcmNo _
                                           , parAcmWordNum _
                                           , parAcpPayYear _
@@ -163,8 +161,6 @@ Partial Public Class DALRIVIK
                                           , parWhereTxt _
                                           , parOrderTxt _
                                    )
-
-        Return vSQL
 
     End Function
 
