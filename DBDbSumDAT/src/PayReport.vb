@@ -1755,8 +1755,6 @@ Public Class PayReport
         Return DTDataSet.Tables("PettyCashList")
     End Function
     Public Shared Function GetCash_RestSQL() As String
-        Dim BasicSql As String = ""
-
         ' 上期結存 is income of the year dated before the batch start, less csmMoney of the year's
         ' batches numbered below this one. 本期收入 is income dated from the batch's start to its end.
         ' 本期支出 is this batch's csmMoney. 本期結存 is income up to the end date, less csmMoney of
@@ -1765,8 +1763,7 @@ Public Class PayReport
         ' 'yyyy/m/d' strings, dropping any time part, before they are compared with cinDate.
         ' Income with a NULL csmYear counts by its cinYear. If the batch does not exist, the
         ' date subqueries return NULL, no date test passes, and 本期支出 is NULL.
-        BasicSql = "SELECT (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmYear=@年度 And csmNo<@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate < (Select CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 上期結存, (Select IsNull(Sum(cinMoney),0) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate >= (Select Top 1 CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號) And cinDate <= (Select Top 1 CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期收入, (Select IsNull(csmMoney,0) From cashMain1 where csmYear = @年度 And csmNo = @批號) as 本期支出, (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmYear=@年度 And csmNo<=@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate <= (Select CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期結存 "
-        Return BasicSql
+        Return "SELECT (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmYear=@年度 And csmNo<@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate < (Select CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 上期結存, (Select IsNull(Sum(cinMoney),0) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate >= (Select Top 1 CONVERT (varchar(4),Year(csmSDate))+'/'+CONVERT (varchar(2),Month(csmSDate))+'/'+CONVERT (varchar(2),Day(csmSDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號) And cinDate <= (Select Top 1 CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期收入, (Select IsNull(csmMoney,0) From cashMain1 where csmYear = @年度 And csmNo = @批號) as 本期支出, (Select IsNull(Sum(cinMoney),0)-(Select IsNull(Sum(csmMoney),0) From cashMain1 where csmYear=@年度 And csmNo<=@批號) From CashIn Where IsNull(csmYear, cinYear)=@年度 And cinDate <= (Select CONVERT (varchar(4),Year(csmEDate))+'/'+CONVERT (varchar(2),Month(csmEDate))+'/'+CONVERT (varchar(2),Day(csmEDate)) From cashMain1 where csmYear=@年度 And csmNo=@批號)) as 本期結存 "
     End Function
 
 End Class
