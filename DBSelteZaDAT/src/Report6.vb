@@ -149,7 +149,7 @@ Public Class Report6
                     '有些預算年度會帶不到工作計畫，所以這邊要多帶出當年度的工作計畫，機關要求的。
                     Dim PlanParams As New MyDBTools.DBBaseTool.ParameterCollection
                     PlanParams.Add(GetSqlParameter("@parAcvPlanCode", DT.DefaultView(i).Item("acvPlanCode") & "", SqlDbType.VarChar))
-                    ' This runs one lookup per detail row on the connection opened at 39. It
+                    ' This runs one lookup per detail row on the connection opened above. It
                     ' matches plan rows whose code is a prefix of the row's acvPlanCode and
                     ' whose level range covers 3; a null plnLevelEnd means the single level
                     ' plnLevel. For example, "A1203" matches a level-3 plan "A12". Only the
@@ -236,7 +236,7 @@ Public Class Report6
                             MyRow("AcmYear") = ""
                             MyRow("PayName") = ""
                             ' The label uses the previous row's budget year because BgtYearint
-                            ' only moves to the new year at 225. For example, closing year 111
+                            ' only moves to the new year below. For example, closing year 111
                             ' gives "111年度總計".
                             MyRow("AcmMemo") = Val(DT.DefaultView(i - 1)("acmBgtYear") & "") & "年度總計"
                             MyRow("Visa2Money") = Sum3
@@ -353,8 +353,8 @@ Public Class Report6
                     MyRow("PlanName") = myPlanName
 
                     ' Taking the running plan code and name from this detail row is what lets
-                    ' the next subtotal carry the closing group's plan. The assignment at 182
-                    ' is overwritten here in the same pass.
+                    ' the next subtotal carry the closing group's plan. The assignment in the
+                    ' subtotal block above is overwritten here in the same pass.
                     TmpPlanCodeStr = MyRow("acvPlanCode")
                     TmpPlanNameStr = MyRow("PlanName")
 
@@ -469,7 +469,7 @@ Public Class Report6
                         MyRow("TotalMoney") = SumTotalMoney
                         MyRow("DataDate") = "中華民國 " & acmYear & " 年度"
                         ' The grand-total budget sums only the plan budgets that passed the
-                        ' year test at 175 and 347; year totals add nothing to it. For
+                        ' year test of the plan subtotals; year totals add nothing to it. For
                         ' example, plans of 5,000,000 and 3,000,000 give "預算總數 8,000千元". The
                         ' text goes in MyField1, not PlanName.
                         MyRow("MyField1") = "預算總數 " & Format((AllSumBgtVal / 1000), "#,0") & "千元"
@@ -601,7 +601,7 @@ Public Class Report6
                 If oulOutlayCode <> Nothing Then
                     .Add(New SqlParameter("@parOulCode", SqlDbType.VarChar))
                     ' The trailing "%" makes this a prefix match, so "51" matches "5101". The
-                    ' plan code at 517 works the same way.
+                    ' plan code below works the same way.
                     MyCmd.Parameters("@parOulCode").Value = oulOutlayCode & "%"
                 End If
                 If plnPlanCode <> Nothing Then
@@ -768,7 +768,7 @@ Public Class Report6
         sbCmdStr.Append("               Select Distinct  " & vbCrLf)
         sbCmdStr.Append("                       M.acmBgtYear, EV.AcmYear " & vbCrLf)
         ' The vendor is taken from actPay first, then actMain2, actMain1 and actMain. The
-        ' summary at 659 prefers the line memo and falls back through the same tables.
+        ' summary below prefers the line memo and falls back through the same tables.
         sbCmdStr.Append("                       , IsNull(P.acpPayName, IsNull(M2.acmPayName, IsNull(M1.acmPayName, M.acmPayName ))) as 廠商 " & vbCrLf)
         sbCmdStr.Append("                       , IsNull(IsNull(IsNull( EV.acvMemo , M2.acmMemo) , M1.acmMemo), M.acmMemo) As 摘要 " & vbCrLf)
         sbCmdStr.Append("                       , EV.V2Money  " & vbCrLf)
@@ -792,7 +792,7 @@ Public Class Report6
         sbCmdStr.Append("                       , (CASE WHEN  acvMoney_Kind <10 THEN EV.acvMoney Else 0 END) AS 保留金額  " & vbCrLf)
         ' The word number is taken in this order: the grouped word number, then acmTopWordNum,
         ' then acmSourWordNum, then acmWordNum, with empty strings counting as missing. The
-        ' same expression is repeated in the filter at 687 and must stay in step with it.
+        ' same expression is repeated in the filter further down and must stay in step with it.
         sbCmdStr.Append("                       , IsNull(GW.grpWordNum, ISNULL(ISNULL(NULLIF(M.acmTopWordNum,''),NULLIF(acmSourWordNum,'')),M.acmWordNum))  As acmWordNum " & vbCrLf)
         sbCmdStr.Append("                       , EV.acvPlanCode, Ev.acvOutlayYear , acvOutlaycode  " & vbCrLf)
         sbCmdStr.Append("                       , M2.acmProdCaseVDate, M2.acmProdCaseEDate, EV.acmNo1   " & vbCrLf)
