@@ -32,7 +32,7 @@ Public Class Report6
         Dim MySDate, MyEDate As String
         Dim i, k As Integer
         Dim MyRow As DataRow
-        Dim TmpaNo As String
+        Dim TmpDateStr As String
 
         k = 0
 
@@ -287,41 +287,41 @@ Public Class Report6
                         MyRow("Visa2Money") = DT.DefaultView(i)("決標金額")
                     End If
 
-                    ' An empty date leaves TmpaNo empty and skips the trim. When the first
+                    ' An empty date leaves TmpDateStr empty and skips the trim. When the first
                     ' dot-separated part starts with "0", exactly one leading character is
                     ' dropped, so "099.05.01" becomes "99.05.01".
-                    TmpaNo = WDateToCDateStyle1(DT.DefaultView(i)("ContractDate") & "").Replace("/", ".")
-                    If TmpaNo <> "" Then
-                        If Left(TmpaNo.Split(".")(0), 1) = "0" Then TmpaNo = Right(TmpaNo, TmpaNo.Length - 1)
+                    TmpDateStr = WDateToCDateStyle1(DT.DefaultView(i)("ContractDate") & "").Replace("/", ".")
+                    If TmpDateStr <> "" Then
+                        If Left(TmpDateStr.Split(".")(0), 1) = "0" Then TmpDateStr = Right(TmpDateStr, TmpDateStr.Length - 1)
                     End If
-                    MyRow("ContractDate") = TmpaNo
+                    MyRow("ContractDate") = TmpDateStr
 
                     ' The start date falls back to acmProdCaseVDate when ContractBDate is null
                     ' or empty.
                     If DT.DefaultView(i)("ContractBDate") & "" <> "" Then
-                        TmpaNo = (DT.DefaultView(i)("ContractBDate") & "")
+                        TmpDateStr = (DT.DefaultView(i)("ContractBDate") & "")
                     Else
-                        TmpaNo = DT.DefaultView(i)("acmProdCaseVDate") & ""
+                        TmpDateStr = DT.DefaultView(i)("acmProdCaseVDate") & ""
                     End If
-                    TmpaNo = WDateToCDateStyle1(TmpaNo).Replace("/", ".")
-                    If TmpaNo <> "" Then
-                        If Left(TmpaNo.Split(".")(0), 1) = "0" Then TmpaNo = Right(TmpaNo, TmpaNo.Length - 1)
+                    TmpDateStr = WDateToCDateStyle1(TmpDateStr).Replace("/", ".")
+                    If TmpDateStr <> "" Then
+                        If Left(TmpDateStr.Split(".")(0), 1) = "0" Then TmpDateStr = Right(TmpDateStr, TmpDateStr.Length - 1)
                     End If
-                    MyRow("ContractBDate") = TmpaNo
+                    MyRow("ContractBDate") = TmpDateStr
 
 
                     ' The end date falls back to acpMarkDate, and only that fallback gets the
                     ' leading-zero trim. The ContractEDate path is trimmed of spaces but keeps
                     ' a leading zero.
                     If (DT.DefaultView(i)("ContractEDate") & "") = "" Then
-                        TmpaNo = WDateToCDateStyle1(DT.DefaultView(i)("acpMarkDate") & "").Replace("/", ".")
-                        If TmpaNo <> "" Then
-                            If Left(TmpaNo.Split(".")(0), 1) = "0" Then TmpaNo = Right(TmpaNo, TmpaNo.Length - 1)
+                        TmpDateStr = WDateToCDateStyle1(DT.DefaultView(i)("acpMarkDate") & "").Replace("/", ".")
+                        If TmpDateStr <> "" Then
+                            If Left(TmpDateStr.Split(".")(0), 1) = "0" Then TmpDateStr = Right(TmpDateStr, TmpDateStr.Length - 1)
                         End If
                     Else
-                        TmpaNo = WDateToCDateStyle1(Trim(DT.DefaultView(i)("ContractEDate") & "")).Replace("/", ".")
+                        TmpDateStr = WDateToCDateStyle1(Trim(DT.DefaultView(i)("ContractEDate") & "")).Replace("/", ".")
                     End If
-                    MyRow("ContractEDate") = TmpaNo
+                    MyRow("ContractEDate") = TmpDateStr
 
                     MyRow("WorkDepName") = DT.DefaultView(i)("WorkDepName") & ""
                     MyRow("FootMemo") = DT.DefaultView(i)("FootMemo") & ""
