@@ -89,7 +89,7 @@ Public Class Report7
         ' rows, nothing but the grand-total row is produced.
         Dim dtYear As DataTable = (New Base.BIZ.DataSetHelper).SelectDistinct(dsRead.TableName, dsRead, "acvOutlayYear")
         dtYear.DefaultView.Sort = " acvOutlayYear "
-        Dim intLevel As Integer
+        Dim intColorValue As Integer
         If dtYear.DefaultView.Count > 0 Then
             dblMyTotalYearPay = 0
             dblMyTotalRealYearPay = 0
@@ -109,11 +109,11 @@ Public Class Report7
                 ' the previous catalog row, or 0 on the first row.
                 Select Case dtOCatalog.Rows(intJ).Item("SubCatLevel")
                     Case 1
-                        intLevel = &HF '白色
+                        intColorValue = &HF '白色
                     Case 2
-                        intLevel = &H24
+                        intColorValue = &H24
                     Case 3
-                        intLevel = &H28
+                        intColorValue = &H28
                 End Select
                 ' A category with no EndLevelCode is a leaf and gets its rows from dsRead; any
                 ' other category only sums its children's header rows. In both cases the
@@ -125,7 +125,7 @@ Public Class Report7
                                     dtOCatalog.Rows(intJ).Item("SubCatCode"),
                                     dtOCatalog.Rows(intJ).Item("SubCatName"),
                                     IIf(dtOCatalog.Rows(intJ).Item("SubCatLevel") = 1, True, False),
-                                    intLevel, dtYear.DefaultView(dtYear.DefaultView.Count - 1).Item("acvOutlayYear"), parAcmYear,
+                                    intColorValue, dtYear.DefaultView(dtYear.DefaultView.Count - 1).Item("acvOutlayYear"), parAcmYear,
                                     Left(dtOCatalog.Rows(intJ).Item("SubCatCode") & "0000", 6), True)
                 Else
                     '存入排序五科目的小計
@@ -133,7 +133,7 @@ Public Class Report7
                                           dtOCatalog.Rows(intJ).Item("SubCatCode"),
                                           dtOCatalog.Rows(intJ).Item("SubCatName"),
                                           IIf(dtOCatalog.Rows(intJ).Item("SubCatLevel") = 1, True, False),
-                                          intLevel, dtYear.DefaultView(dtYear.DefaultView.Count - 1).Item("acvOutlayYear"), parAcmYear, True)
+                                          intColorValue, dtYear.DefaultView(dtYear.DefaultView.Count - 1).Item("acvOutlayYear"), parAcmYear, True)
                 End If
             Next
             '存入排序八年度的總計
@@ -174,30 +174,30 @@ Public Class Report7
                     dblMyTotalYearReturn = 0
 
                     intJ = 0
-                    intLevel = 0
+                    intColorValue = 0
 
                     For intJ = 0 To dtOCatalog.Rows.Count - 1
                         Select Case dtOCatalog.Rows(intJ).Item("SubCatLevel")
                             Case 1
-                                intLevel = &HF
+                                intColorValue = &HF
                             Case 2
-                                intLevel = &H24
+                                intColorValue = &H24
                             Case 3
-                                intLevel = &H28
+                                intColorValue = &H28
                         End Select
                         If (dtOCatalog.Rows(intJ).Item("EndLevelCode") & "") = "" Then
                             myDT = SaveData(dsRead, "", myDT,
                                             dtOCatalog.Rows(intJ).Item("SubCatCode"),
                                             dtOCatalog.Rows(intJ).Item("SubCatName"),
                                             IIf(dtOCatalog.Rows(intJ).Item("SubCatLevel") = 1, True, False),
-                                            intLevel, dtYear.DefaultView(intK).Item("acvOutlayYear"), parAcmYear,
+                                            intColorValue, dtYear.DefaultView(intK).Item("acvOutlayYear"), parAcmYear,
                                             Left(dtOCatalog.Rows(intJ).Item("SubCatCode") & "0000", 6), False)
                         Else
                             myDT = InsertSubTotal(Left(dtOCatalog.Rows(intJ).Item("SubCatCode") & "0000", 6), myDT,
                                                   dtOCatalog.Rows(intJ).Item("SubCatCode"),
                                                   dtOCatalog.Rows(intJ).Item("SubCatName"),
                                                   IIf(dtOCatalog.Rows(intJ).Item("SubCatLevel") = 1, True, False),
-                                                  intLevel, dtYear.DefaultView(intK).Item("acvOutlayYear"), parAcmYear, False)
+                                                  intColorValue, dtYear.DefaultView(intK).Item("acvOutlayYear"), parAcmYear, False)
                         End If
                     Next
                     myDRTotal = myDT.NewRow
