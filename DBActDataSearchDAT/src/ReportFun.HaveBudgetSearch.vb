@@ -244,14 +244,14 @@ Partial Public Class ReportFun
                 ' The year is sent only while at least one year-scoped dimension still holds a
                 ' non-empty code. Otherwise it is 0.
                 If Params.IndexOf("@acvOutlayYear") >= 0 Then
-                    Dim tcntIidx As Integer = 0
+                    Dim yearValue As Integer = 0
                     For k As Integer = 0 To SkipIdx - 1
                         If location(SkipNum(k))(Idx(SkipNum(k))) <> "" Then
-                            tcntIidx = acvOutlayYear
+                            yearValue = acvOutlayYear
                             Exit For
                         End If
                     Next
-                    Params("@acvOutlayYear").value = tcntIidx
+                    Params("@acvOutlayYear").value = yearValue
                 End If
                 Try
                     tmpvalue = GetDef(GetDbVal(RunCommand, Nothing, Nothing, -1), 0)
