@@ -144,7 +144,7 @@ ByVal parAcmYear as Integer _
         End Try
     End Function
     Public Shared Function GetInsertSql() As String
-        Dim sql As String = " Insert Into ActPayTrl ( " & vbCrLf & _
+        Return " Insert Into ActPayTrl ( " & vbCrLf & _
 "acmYear , acpTrlNo , acmTrlNo" & vbCrLf & _
 " , acpTrlMonth , acpTrlKind , acpTrlType" & vbCrLf & _
 " , acpTrlMemo , acpTrlMoney , acpTrlCreateUser" & vbCrLf & _
@@ -179,7 +179,6 @@ ByVal parAcmYear as Integer _
 " , @paracpTrlProxyName , @paracpTrlProxyExt                       " & vbCrLf & _
 " , @paracpTrlRankLevelName " & vbCrLf & _
 "                            )"
-        Return sql
     End Function
 #End Region
 
@@ -314,7 +313,7 @@ ByVal parAcmYear as Integer _
     End Function
 
     Public Shared Function GetEditSql() As String
-        Dim sql As String = " Update ActPayTrl Set " & vbCrLf & _
+        Return " Update ActPayTrl Set " & vbCrLf & _
 "               acmYear = @paracmYear, acpTrlNo = @paracpTrlNo " & vbCrLf & _
 ", acmTrlNo = @paracmTrlNo, acpTrlMonth = @paracpTrlMonth " & vbCrLf & _
 ", acpTrlKind = @paracpTrlKind, acpTrlType = @paracpTrlType " & vbCrLf & _
@@ -342,7 +341,6 @@ ByVal parAcmYear as Integer _
 "                And acmYear = @parOldacmYear" & vbCrLf & _
 "                And acpTrlNo = @parOldacpTrlNo" & vbCrLf & _
 "                And acmTrlNo = @parOldacmTrlNo" & vbCrLf 
-        Return sql
     End Function
 #End Region
 
@@ -393,7 +391,7 @@ ByVal parAcmYear as Integer _
         End Try
     End Function
     Public Shared Function GetDeleteSql() As String
-        Dim sql As String = " Update actPayTrl Set " & vbCrLf & _
+        Return " Update actPayTrl Set " & vbCrLf & _
 "acpTrlModifyDTime = @paracpTrlModifyDTime" & vbCrLf & _
 ", acpTrlModifyUser = @paracpTrlModifyUser" & vbCrLf & _
 " Where 1=1 " & vbCrLf & _
@@ -411,7 +409,6 @@ ByVal parAcmYear as Integer _
 " And acpPayYear=@parAcpPayYear " & vbCrLf & _
 " And acpPayNoPrv =@parAcpPayNoPrv " & vbCrLf & _
 "; "
-        Return sql
     End Function
 #End Region
 
