@@ -9,21 +9,18 @@ Namespace DAL
 Public Class RelActTrlData
 
     Public Shared Function GetDeleteSql() As String
-        Dim SqlTxt As String
-        SqlTxt = " Delete From  RelActTrlData
+        Return " Delete From  RelActTrlData
  Where 1=1 
  And Absence_No = @parAbsence_No
  And ActKeys = @parActKeys
  And acvOutlayCode = @paracvOutlayCode
  And acvPlanCode = @paracvPlanCode
 ; "
-        Return SqlTxt
     End Function
 
 
     Public Shared Function GetEditSql() As String
-        Dim SqlTxt As String
-        SqlTxt = " Update RelActTrlData Set 
+        Return " Update RelActTrlData Set 
                Absence_No = @parAbsence_No, ActKeys = @parActKeys 
 , acvOutlayCode = @paracvOutlayCode, acvPlanCode = @paracvPlanCode, acvOutlayYear = @paracvOutlayYear 
                     Where 1=1 
@@ -32,20 +29,17 @@ Public Class RelActTrlData
                 And acvOutlayCode = @parOldacvOutlayCode
                 And acvPlanCode = @parOldacvPlanCode
 "
-        Return SqlTxt
     End Function
 
 
     Public Shared Function GetInsertSql() As String
-        Dim SqlTxt As String
-        SqlTxt = " Insert Into RelActTrlData ( 
+        Return " Insert Into RelActTrlData ( 
 Absence_No , ActKeys , acvOutlayCode
  , acvPlanCode , acvOutlayYear                       
                                   ) Values (
 @parAbsence_No , @parActKeys , @paracvOutlayCode
  , @paracvPlanCode , @paracvOutlayYear                       
                             )"
-        Return SqlTxt
     End Function
 
     Public Shared Function GetSelectSql(Optional ByVal parAbsence_No As String = Nothing _
