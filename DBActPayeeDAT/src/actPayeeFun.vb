@@ -182,13 +182,13 @@ Public Class actPayeeFun
         If parTableName & "" = "" Then parTableName = "ZTempActPayeeDtl"
         Dim parTempActPayeeDtlName As String = parTableName & "Select"
         Dim parActPayeeDtlName As String = parTableName & "Select"
-        Dim MaxNoInDtl1, MaxNoInDtl2, MaxNoInDt3 As Integer
-        MaxNoInDtl1 = 0 : MaxNoInDt3 = 0
+        Dim MaxNo, MaxNoInTables, MaxNoInDT As Integer
+        MaxNo = 0 : MaxNoInDT = 0
         If parDT.Rows.Count > 0 Then
             ' This leaves the caller's DefaultView sorted by acdNo descending after the call.
             ' A null acdNo reads as 0 through Val.
             parDT.DefaultView.Sort = " acdNo Desc "
-            MaxNoInDt3 = Val(parDT.DefaultView(0).Item("acdNo") & "")
+            MaxNoInDT = Val(parDT.DefaultView(0).Item("acdNo") & "")
         End If
         Dim strSQL As String = ""
         strSQL = " Select Max(acdNo) From 
@@ -197,13 +197,13 @@ Public Class actPayeeFun
    Union All 
        Select acdNo From " & parActPayeeDtlName & "
    ) Ds "
-        MaxNoInDtl2 = 0
+        MaxNoInTables = 0
         ' MAX over no rows is NULL, which Val turns into 0, so empty tables add nothing.
-        MaxNoInDtl2 = Val(GetDBVal(strSQL) & "")
+        MaxNoInTables = Val(GetDBVal(strSQL) & "")
         ' Takes the larger of the unsaved in-memory rows and the stored rows, so a new line
         ' number clashes with neither.
-        MaxNoInDtl1 = Math.Max(MaxNoInDt3, MaxNoInDtl2)
-        Return MaxNoInDtl1
+        MaxNo = Math.Max(MaxNoInDT, MaxNoInTables)
+        Return MaxNo
     End Function
 
     ''' <summary>
