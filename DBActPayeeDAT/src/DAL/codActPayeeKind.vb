@@ -270,8 +270,8 @@ Public Class CodActPayeeKind
             Dim strSQL As String = GetSelectSql(parPekCode, parSelectTxt, parWhereTxt, parOrderTxt)
             ' The caller's command, connection and transaction are passed, so the query runs in its
             ' unit of work.
-            Dim dr As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, parSqlCm, parSqlCn, parSqlTrans)
-            Dim dt As DataTable = DBSQLTool.GetDBTable(dr)
+            Dim sqlCm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, parSqlCm, parSqlCn, parSqlTrans)
+            Dim dt As DataTable = DBSQLTool.GetDBTable(sqlCm)
             ' The table is named after the database table, and AutoUpdateDataToDBSrv takes its
             ' target table from this name.
             dt.TableName = TableName
@@ -323,8 +323,8 @@ Public Class CodActPayeeKind
 
         Try
             Dim strSQL As String = GetSelectSql(parPekCode, strSelectTxt, parWhereTxt, parOrderTxt)
-            Dim dr As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, parSqlCm, parSqlCn, parSqlTrans)
-            Dim dt As DataTable = DBSQLTool.GetDBTable(dr)
+            Dim sqlCm As SqlClient.SqlCommand = DBSQLTool.CreateSqlCommand(strSQL, params, parSqlCm, parSqlCn, parSqlTrans)
+            Dim dt As DataTable = DBSQLTool.GetDBTable(sqlCm)
             dt.TableName = TableName
             Return dt
         Catch ex As Exception
