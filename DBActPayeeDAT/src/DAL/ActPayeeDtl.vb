@@ -467,13 +467,13 @@ Public Class ActPayeeDtl
         End If
 
         Try
-            Dim ds As System.Data.DataTable = _
+            Dim dt As System.Data.DataTable = _
             DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand( _
             GetSelectSql(parAceYear, parAceNo, parAcdNo, parSelectTxt, parWhereTxt, parOrderTxt _
             ), parParamsTmp, parSqlCm, parSqlCn, parSqlTrans))
             ' The name lets the table be handed straight back to AutoUpdateDataToDBSrv.
-            ds.TableName = TableName
-            Return ds
+            dt.TableName = TableName
+            Return dt
         Catch ex As Exception
             Throw ex
         End Try
@@ -573,13 +573,13 @@ Public Class ActPayeeDtl
         ' The caller's parSelectTxt is replaced by the key columns.
         parSelectTxtTmp = " Select aceYear, aceNo, acdNo"
         Try
-            Dim ds As System.Data.DataTable = _
+            Dim dt As System.Data.DataTable = _
             DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand( _
              GetSelectSql(parAceYear, parAceNo, parAcdNo, parSelectTxtTmp, parWhereTxt, parOrderTxt), _
              parParamsTmp, _
              parSqlCm, parSqlCn, parSqlTrans))
-            ds.TableName = TableName
-            Return ds
+            dt.TableName = TableName
+            Return dt
         Catch ex As Exception
             Throw ex
         Finally
