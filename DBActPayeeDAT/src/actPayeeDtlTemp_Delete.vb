@@ -9,29 +9,29 @@ Partial Public Class actPayeeDtlTemp
     ''' There is no acnInputSourFlag test, so rows of every source are deleted.
     ''' </summary>
     Public Shared Sub DeleteSelectData(ByVal parTableName As String, ByVal parAceYear As Int32, ByVal parAceNo As Int32, ByVal parAcdNo As Int32, Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim sbSql As String = "  Delete From " & parTableName & "Select Where 1=1 And aceYear=@parAceYear And aceNo=@parAceNo And acdNo=@parAcdNo "
+        Dim strSql As String = "  Delete From " & parTableName & "Select Where 1=1 And aceYear=@parAceYear And aceNo=@parAceNo And acdNo=@parAcdNo "
         Dim myDBParams As New ParameterCollection
 
         ' Year and acdNo go as SmallInt and aceNo as Int, as in SelectData.
         myDBParams.Add(GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))
         myDBParams.Add(GetSqlParameter("@parAceNo", parAceNo, SqlDbType.Int))
         myDBParams.Add(GetSqlParameter("@parAcdNo", parAcdNo, SqlDbType.SmallInt))
-        GetDBExec(sbSql, myDBParams, parSqlCn, parSqlTrans)
+        GetDBExec(strSql, myDBParams, parSqlCn, parSqlTrans)
     End Sub
 
     ''' <summary>
     ''' Deletes every acdNo under the given aceYear and aceNo, of any source flag.
     ''' </summary>
     Public Shared Sub DeleteSelectData(ByVal parTableName As String, ByVal parAceYear As Int32, ByVal parAceNo As Int32, Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim sbSql As String = "  Delete From " & parTableName & "Select  Where 1=1  " & vbCrLf
-        sbSql &= " And aceYear =@parAceYear " & vbCrLf
-        sbSql &= " And aceNo =@parAceNo " & vbCrLf
+        Dim strSql As String = "  Delete From " & parTableName & "Select  Where 1=1  " & vbCrLf
+        strSql &= " And aceYear =@parAceYear " & vbCrLf
+        strSql &= " And aceNo =@parAceNo " & vbCrLf
         Dim myDBParams As New ParameterCollection
 
         myDBParams.Add(GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))
         myDBParams.Add(GetSqlParameter("@parAceNo", parAceNo, SqlDbType.Int))
 
-        GetDBExec(sbSql, myDBParams, parSqlCn, parSqlTrans)
+        GetDBExec(strSql, myDBParams, parSqlCn, parSqlTrans)
     End Sub
 
 
@@ -42,8 +42,8 @@ Partial Public Class actPayeeDtlTemp
                                          Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, _
                                          Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing) 
 
-        Dim sbSql As String = "  Delete From " & parTableName & "Select  Where 1=1  " & vbCrLf
-        GetDBExec(sbSql, , parSqlCn, parSqlTrans)
+        Dim strSql As String = "  Delete From " & parTableName & "Select  Where 1=1  " & vbCrLf
+        GetDBExec(strSql, , parSqlCn, parSqlTrans)
     End Sub
 
 
@@ -51,16 +51,16 @@ Partial Public Class actPayeeDtlTemp
     ''' Same rules as the three-key DeleteSelectData, applied to the UnSelect table.
     ''' </summary>
     Public Shared Sub DeleteUnSelectData(ByVal parTableName As String, ByVal parAceYear As Int32, ByVal parAceNo As Int32, ByVal parAcdNo As Int32, Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing)
-        Dim sbSql As String = "  Delete From " & parTableName & "UnSelect  Where 1=1  "
-        sbSql &= " And aceYear =@parAceYear " & vbCrLf
-        sbSql &= " And aceNo =@parAceNo " & vbCrLf
-        sbSql &= " And acdNo=@parAcdNo " & vbCrLf
+        Dim strSql As String = "  Delete From " & parTableName & "UnSelect  Where 1=1  "
+        strSql &= " And aceYear =@parAceYear " & vbCrLf
+        strSql &= " And aceNo =@parAceNo " & vbCrLf
+        strSql &= " And acdNo=@parAcdNo " & vbCrLf
         Dim myDBParams As New ParameterCollection
 
         myDBParams.Add(GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))
         myDBParams.Add(GetSqlParameter("@parAceNo", parAceNo, SqlDbType.Int))
         myDBParams.Add(GetSqlParameter("@parAcdNo", parAcdNo, SqlDbType.SmallInt))
-        GetDBExec(sbSql, myDBParams, parSqlCn, parSqlTrans)
+        GetDBExec(strSql, myDBParams, parSqlCn, parSqlTrans)
     End Sub
     ''' <summary>
     ''' Deletes every acdNo under the given aceYear and aceNo.
@@ -71,14 +71,14 @@ Partial Public Class actPayeeDtlTemp
                                          Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, _
                                          Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing)
 
-        Dim sbSql As String = "  Delete From " & parTableName & "UnSelect  Where 1=1  "
-        sbSql &= " And aceYear =@parAceYear " & vbCrLf
-        sbSql &= " And aceNo =@parAceNo " & vbCrLf
+        Dim strSql As String = "  Delete From " & parTableName & "UnSelect  Where 1=1  "
+        strSql &= " And aceYear =@parAceYear " & vbCrLf
+        strSql &= " And aceNo =@parAceNo " & vbCrLf
         Dim myDBParams As New ParameterCollection
 
         myDBParams.Add(GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))
         myDBParams.Add(GetSqlParameter("@parAceNo", parAceNo, SqlDbType.Int))
-        GetDBExec(sbSql, myDBParams, parSqlCn, parSqlTrans)
+        GetDBExec(strSql, myDBParams, parSqlCn, parSqlTrans)
     End Sub
 
     ''' <summary>
@@ -88,7 +88,7 @@ Partial Public Class actPayeeDtlTemp
                                          Optional ByVal parSqlCn As SqlClient.SqlConnection = Nothing, _
                                          Optional ByVal parSqlTrans As SqlClient.SqlTransaction = Nothing)
 
-        Dim sbSql As String = "  Delete From " & parTableName & "UnSelect  Where 1=1  "
-        GetDBExec(sbSql, , parSqlCn, parSqlTrans)
+        Dim strSql As String = "  Delete From " & parTableName & "UnSelect  Where 1=1  "
+        GetDBExec(strSql, , parSqlCn, parSqlTrans)
     End Sub
 End Class
