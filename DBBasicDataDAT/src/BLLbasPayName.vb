@@ -148,7 +148,7 @@ Public Class BLLbasPayName
             Optional ByRef parSqlTrans As SqlTransaction = Nothing) As String
 
         '取回參數值
-        Dim hasParameter As ParameterCollection = New ParameterCollection
+        Dim sqlParams As ParameterCollection = New ParameterCollection
 
         '設定參數
         Dim sqlPar As SqlParameter
@@ -161,7 +161,7 @@ Public Class BLLbasPayName
         ' string, not DBNull. In VB an empty string compares equal to Nothing, so "" also
         ' falls through to the next choice.
         sqlPar.Value = IIf(parOldPayCode <> Nothing, parOldPayCode, IIf(parPayCode <> Nothing, parPayCode, ""))
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
 
         '給付項目代碼
@@ -169,113 +169,113 @@ Public Class BLLbasPayName
         ' The "<> Nothing" tests below treat an empty string like Nothing, so "" is sent as
         ' DBNull, never as an empty value.
         sqlPar.Value = IIf(parPayCode <> Nothing, parPayCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目類型: 1.活期  2.定期
         sqlPar = New SqlParameter("@parPayKind", SqlDbType.SmallInt, 0)
         ' The default of -1 means "not given" and is sent as NULL; 0 and every larger value
         ' are sent as given.
         sqlPar.Value = IIf(parPayKind > -1, parPayKind, SqlInt16.Null)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '帳號/卡號
         sqlPar = New SqlParameter("@parPayID", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayID <> Nothing, parPayID, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目名稱
         sqlPar = New SqlParameter("@parPayName", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayName <> Nothing, parPayName, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目簡稱
         sqlPar = New SqlParameter("@parPayAliasNo", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayAliasNo <> Nothing, parPayAliasNo, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '主聯絡人
         sqlPar = New SqlParameter("@parPayTalk1", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayTalk1 <> Nothing, parPayTalk1, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '聯絡電話1
         sqlPar = New SqlParameter("@parPayTel1", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayTel1 <> Nothing, parPayTel1, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '聯絡人2
         sqlPar = New SqlParameter("@parPayTalk2", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayTalk2 <> Nothing, parPayTalk2, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '聯絡電話2
         sqlPar = New SqlParameter("@parPayTel2", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayTel2 <> Nothing, parPayTel2, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '電子郵件
         sqlPar = New SqlParameter("@parPayEMail", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayEMail <> Nothing, parPayEMail, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '郵遞區號
         sqlPar = New SqlParameter("@parPayZipCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayZipCode <> Nothing, parPayZipCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '地址
         sqlPar = New SqlParameter("@parPayAddress", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayAddress <> Nothing, parPayAddress, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '分享類型: 0.不分享 , 1.同中心分享 2.同院所分享
         sqlPar = New SqlParameter("@parPayShareKind", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayShareKind <> Nothing, parPayShareKind, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '可以編輯: 0.可以編輯 1.不可編輯 
         sqlPar = New SqlParameter("@parPayEditKind", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayEditKind <> Nothing, parPayEditKind, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '刪除類型: 0.未刪除 1.已刪除
         sqlPar = New SqlParameter("@parPayDelKind", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayDelKind <> Nothing, parPayDelKind, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '建立人員ID
         sqlPar = New SqlParameter("@parPayCreateUserNo", SqlDbType.SmallInt, 0)
         ' An Integer that defaults to Nothing is 0, so 0 and any negative number become NULL.
         ' Values above 32767 do not fit the SmallInt type.
         sqlPar.Value = IIf(parPayCreateUserNo > 0, parPayCreateUserNo, SqlInt16.Null)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '建立日期時間
         sqlPar = New SqlParameter("@parPayCreateDTime", SqlDbType.DateTime, 0)
         ' The date is passed as text into a DateTime parameter, so it must be a string that
         ' SqlClient can convert to a date and time when the command runs.
         sqlPar.Value = IIf(parPayCreateDTime <> Nothing, parPayCreateDTime, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '建立人員
         sqlPar = New SqlParameter("@parPayCreateUser", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayCreateUser <> Nothing, parPayCreateUser, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '異動日期時間
         sqlPar = New SqlParameter("@parPayModifyDTime", SqlDbType.DateTime, 0)
         sqlPar.Value = IIf(parPayModifyDTime <> Nothing, parPayModifyDTime, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '異動人員
         sqlPar = New SqlParameter("@parPayModifyUser", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayModifyUser <> Nothing, parPayModifyUser, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目地區群組代號
         sqlPar = New SqlParameter("@parPayGroup", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayGroup <> Nothing, parPayGroup, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '承辦人單位-大
         sqlPar = New SqlParameter("@parDptCode", SqlDbType.VarChar, 0)
@@ -283,22 +283,22 @@ Public Class BLLbasPayName
         ' Dep/DepWork/Rank argument names, and the statement text has to use these exact
         ' names.
         sqlPar.Value = IIf(parDepCode <> Nothing, parDepCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '承辦人單位-小
         sqlPar = New SqlParameter("@parDptWCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parDepWorkCode <> Nothing, parDepWorkCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '職務代號
         sqlPar = New SqlParameter("@parRanCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parRankCode <> Nothing, parRankCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '檢查連線係指
         Dim ok As Boolean = CheckConnection(parSqlCm, _
                                             parSqlTrans, parSqlCn, _
-                                            hasParameter, DALbasPayName.GetEditSql())
+                                            sqlParams, DALbasPayName.GetEditSql())
 
         ' When ok is True this method commits, rolls back and disposes the command and
         ' connection itself. When it is False, all three are left to the caller, who must
@@ -391,7 +391,7 @@ Public Class BLLbasPayName
             Optional ByRef parSqlTrans As SqlTransaction = Nothing) As String
 
         '取回參數值
-        Dim hasParameter As ParameterCollection = New ParameterCollection
+        Dim sqlParams As ParameterCollection = New ParameterCollection
 
         '設定參數
         Dim sqlPar As SqlParameter
@@ -400,130 +400,130 @@ Public Class BLLbasPayName
         sqlPar = New SqlParameter("@parPayCode", SqlDbType.VarChar, 0)
         ' Unlike UpdateData there is no old code; the new code is the only key sent.
         sqlPar.Value = IIf(parPayCode <> Nothing, parPayCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目類型: 1.活期  2.定期
         sqlPar = New SqlParameter("@parPayKind", SqlDbType.SmallInt, 0)
         ' The default of -1 is sent as NULL, while 0 is sent as a real value.
         sqlPar.Value = IIf(parPayKind > -1, parPayKind, SqlInt16.Null)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '帳號/卡號
         sqlPar = New SqlParameter("@parPayID", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayID <> Nothing, parPayID, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目名稱
         sqlPar = New SqlParameter("@parPayName", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayName <> Nothing, parPayName, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目簡稱
         sqlPar = New SqlParameter("@parPayAliasNo", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayAliasNo <> Nothing, parPayAliasNo, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '主聯絡人
         sqlPar = New SqlParameter("@parPayTalk1", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayTalk1 <> Nothing, parPayTalk1, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '聯絡電話1
         sqlPar = New SqlParameter("@parPayTel1", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayTel1 <> Nothing, parPayTel1, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '聯絡人2
         sqlPar = New SqlParameter("@parPayTalk2", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayTalk2 <> Nothing, parPayTalk2, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '聯絡電話2
         sqlPar = New SqlParameter("@parPayTel2", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayTel2 <> Nothing, parPayTel2, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '電子郵件
         sqlPar = New SqlParameter("@parPayEMail", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayEMail <> Nothing, parPayEMail, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '郵遞區號
         sqlPar = New SqlParameter("@parPayZipCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayZipCode <> Nothing, parPayZipCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '地址
         sqlPar = New SqlParameter("@parPayAddress", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayAddress <> Nothing, parPayAddress, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '分享類型: 0.不分享 , 1.同中心分享 2.同院所分享
         sqlPar = New SqlParameter("@parPayShareKind", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayShareKind <> Nothing, parPayShareKind, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '可以編輯: 0.可以編輯 1.不可編輯 
         sqlPar = New SqlParameter("@parPayEditKind", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayEditKind <> Nothing, parPayEditKind, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '刪除類型: 0.未刪除 1.已刪除
         sqlPar = New SqlParameter("@parPayDelKind", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayDelKind <> Nothing, parPayDelKind, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '建立人員ID
         sqlPar = New SqlParameter("@parPayCreateUserNo", SqlDbType.SmallInt, 0)
         ' 0 (the default) and negative numbers become NULL; the value must fit SmallInt.
         sqlPar.Value = IIf(parPayCreateUserNo > 0, parPayCreateUserNo, SqlInt16.Null)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '建立日期時間
         sqlPar = New SqlParameter("@parPayCreateDTime", SqlDbType.DateTime, 0)
         ' The text must convert to a DateTime when the command runs.
         sqlPar.Value = IIf(parPayCreateDTime <> Nothing, parPayCreateDTime, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '建立人員
         sqlPar = New SqlParameter("@parPayCreateUser", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayCreateUser <> Nothing, parPayCreateUser, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '異動日期時間
         sqlPar = New SqlParameter("@parPayModifyDTime", SqlDbType.DateTime, 0)
         sqlPar.Value = IIf(parPayModifyDTime <> Nothing, parPayModifyDTime, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '異動人員
         sqlPar = New SqlParameter("@parPayModifyUser", SqlDbType.NVarChar, 0)
         sqlPar.Value = IIf(parPayModifyUser <> Nothing, parPayModifyUser, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '給付項目地區群組代號
         sqlPar = New SqlParameter("@parPayGroup", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parPayGroup <> Nothing, parPayGroup, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '承辦人單位-大
         sqlPar = New SqlParameter("@parDptCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parDepCode <> Nothing, parDepCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '承辦人單位-小
         sqlPar = New SqlParameter("@parDptWCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parDepWorkCode <> Nothing, parDepWorkCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '職務代號
         sqlPar = New SqlParameter("@parRanCode", SqlDbType.VarChar, 0)
         sqlPar.Value = IIf(parRankCode <> Nothing, parRankCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         '檢查連線係指
         Dim ok As Boolean = CheckConnection(parSqlCm, _
                                             parSqlTrans, parSqlCn, _
-                                            hasParameter, DALbasPayName.GetInsertSql())
+                                            sqlParams, DALbasPayName.GetInsertSql())
 
         Try
 
@@ -567,7 +567,7 @@ Public Class BLLbasPayName
                                Optional ByRef parSqlTrans As SqlTransaction = Nothing) As String
 
         '取回參數值
-        Dim hasParameter As ParameterCollection = New ParameterCollection
+        Dim sqlParams As ParameterCollection = New ParameterCollection
 
         '設定參數
         Dim sqlPar As SqlParameter
@@ -576,13 +576,13 @@ Public Class BLLbasPayName
         sqlPar = New SqlParameter("@parPayCode", SqlDbType.VarChar, 0)
         ' An empty code is sent as DBNull, the same as Nothing.
         sqlPar.Value = IIf(parPayCode <> Nothing, parPayCode, DBNull.Value)
-        hasParameter.Add(sqlPar)
+        sqlParams.Add(sqlPar)
 
         ' The same ownership rule as in InsertData applies: with ok True this call commits or
         ' rolls back and releases everything, otherwise the caller does.
         Dim ok As Boolean = CheckConnection(parSqlCm, _
                                             parSqlTrans, parSqlCn, _
-                                            hasParameter, DALbasPayName.GetDeleteSql())
+                                            sqlParams, DALbasPayName.GetDeleteSql())
         Try
 
             GetDBVal(parSqlCm)
@@ -637,17 +637,17 @@ Public Class BLLbasPayName
         ' Runs outside any transaction and returns the rows read through DBSQLTool.
         Try
 
-            Dim hasParameters As ParameterCollection
+            Dim sqlParams As ParameterCollection
             Dim sqlPar As SqlParameter
 
-            hasParameters = New ParameterCollection
+            sqlParams = New ParameterCollection
 
             ' The code parameter is added only for a non-empty code; "" and Nothing both skip
             ' it.
             If parPayCode <> Nothing Then
                 sqlPar = New SqlParameter("@parPayCode", SqlDbType.VarChar, 0)
                 sqlPar.Value = parPayCode
-                hasParameters.Add(sqlPar)
+                sqlParams.Add(sqlPar)
             End If
 
             ' The column, filter and order texts go to the SQL builder as text, not as
@@ -659,7 +659,7 @@ Public Class BLLbasPayName
                                                               parWhereTxt, _
                                                               parOrderTxt)
 
-            Return DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(usrSql, hasParameters))
+            Return DBSQLTool.GetDBTable(DBSQLTool.CreateSqlCommand(usrSql, sqlParams))
 
         Catch ex As Exception
             Throw ex
