@@ -464,8 +464,8 @@ Public Class CodLocalAuditName
             Dim tmpBoolean As Boolean = MyDBTools.DBSQLTool.CheckConnection(parSqlCn, parSqlTrans)
 
             Try
-                Dim _ME As New MyAutoUpdateDBData.SqlDmlPreparation
-                With _ME
+                Dim mySqlDmlPreparation As New MyAutoUpdateDBData.SqlDmlPreparation
+                With mySqlDmlPreparation
                     .DataSource = parDT
                     .SqlCn = parSqlCn
                     .SqlTrans = parSqlTrans
