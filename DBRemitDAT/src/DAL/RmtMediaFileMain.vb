@@ -534,11 +534,11 @@ Public Class RmtMediaFileMain
         Dim dt As New DataTable
 
         '------ Add DataColumn
-        Dim dc_ase_key As New DataColumn()
-        dc_ase_key.ColumnName = DataModule.rmtMediaFileMain.TablePKColName.rmfNo
+        Dim dc As New DataColumn()
+        dc.ColumnName = DataModule.rmtMediaFileMain.TablePKColName.rmfNo
         ' Int32 matches the Integer type used for rmfNo everywhere in this class.
-        dc_ase_key.DataType = Type.GetType("System.Int32")
-        dt.Columns.Add(dc_ase_key)
+        dc.DataType = Type.GetType("System.Int32")
+        dt.Columns.Add(dc)
 
         Return dt
     End Function
