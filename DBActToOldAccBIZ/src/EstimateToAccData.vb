@@ -389,13 +389,13 @@ Public Class EstimateToAccData
                 ' written under intNewNo.
                 If visaMainDt.Rows.Count > 0 Then
                     Dim visaMainChksql As String = ""
-                    Dim visaMainchkDt As String = ""
+                    Dim visaMainChkDepanNo As String = ""
                     ' A VisaMain head is inserted only when no head has the same F_DepanNo yet, so
                     ' repeated sends for one apply word number share a single head.
                     visaMainChksql = " select F_DepanNo from " & aTMAcc & "_VisaMain where F_DepanNo= '" & SqlStr(visaMainDt.Rows(0)("F_DepanNo")) & "'"
                     parSqlCm.CommandText = strMyXact & vbCrLf & visaMainChksql
-                    visaMainchkDt = ToolsFun.MsDbFun.GetDbVal(parSqlCm, parSqlCn, parSqlTrans, -1)
-                    If visaMainchkDt & "" = "" Then
+                    visaMainChkDepanNo = ToolsFun.MsDbFun.GetDbVal(parSqlCm, parSqlCn, parSqlTrans, -1)
+                    If visaMainChkDepanNo & "" = "" Then
                         SqlVisaMain = " Insert into " & aTMAcc & "_VisaMain  " & vbCrLf _
                                              & "              (PK_VisaNo, F_MakeDate, F_ApplyUnit  " & vbCrLf _
                                              & "                 , F_MainMemo, F_CreateUser, F_CreateDate  " & vbCrLf _
