@@ -22,11 +22,7 @@ Public Class BaseFun
     ''' returns.
     ''' </summary>
     Public Shared Function CreatePayDetailTmpDT(Optional ByVal EDateStr As String = Nothing, Optional ByVal SDateStr As String = Nothing, Optional ByVal acmYear As Integer = 0, Optional ByVal parOulCode As String = Nothing, Optional ByVal parPlanCode As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parPassFlag As String = Nothing, Optional ByVal parAcmBgtDepCode As String = Nothing, Optional ByVal parAcmWorkDepCode As String = Nothing, Optional ByVal parReportTableNo As String = Nothing, Optional ByVal TmpTableName As String = Nothing, Optional ByRef Conn As SqlConnection = Nothing) As String
-        Dim TmpDTN As String = ""
-
-        TmpDTN = DB.IxreVio.DAT.ReportFun.CreatePayDetailTmpDT(EDateStr, Nothing, 5, ToolsFun.StrFun.atoi(acmYear), True, True, True, True, True, TmpTableName, Conn, False, Nothing)
-
-        Return TmpDTN
+        Return DB.IxreVio.DAT.ReportFun.CreatePayDetailTmpDT(EDateStr, Nothing, 5, ToolsFun.StrFun.atoi(acmYear), True, True, True, True, True, TmpTableName, Conn, False, Nothing)
     End Function
 
     ''' <summary>
