@@ -265,8 +265,7 @@ Public Class GBAFun
         ' The maximum is taken over strings. It depends on letter-led suffixes such as "A1"
         ' sorting after "99", as they do in the usual SQL Server collations.
         Dim SelectTxt As String = " Select Max(Right(AcvWTranBNo,2)) "
-        Dim SqlTxt As String = GetAcvWTranBNoSql(SelectTxt)
-        Return SqlTxt
+        Return GetAcvWTranBNoSql(SelectTxt)
     End Function
 
     ''' <summary>
