@@ -111,8 +111,7 @@ Public Class actPayeeSqlFun
         ' refer to any other parameter.
         parCollection.Add(GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))
         parCollection.Add(GetSqlParameter("@parAceNo", parAceNo, SqlDbType.Int))
-        Dim resultDT As DataTable = GetDBTable(strSQL, parCollection, parSqlCn, parSqlTrans)
-        Return resultDT
+        Return GetDBTable(strSQL, parCollection, parSqlCn, parSqlTrans)
     End Function
 
     ''' <summary>
