@@ -282,12 +282,10 @@ Public Class CodActPayeeKind
     End Function
 
     Public Shared Function GetEmptyDT() As DataTable
-        Dim dt As DataTable
         Dim strWhereTxt As String = " And 1=2 "
         ' " And 1=2 " matches no row, so this runs a query and returns the table's columns with
         ' zero rows.
-        dt = GetSelectDT(parWhereTxt:=strWhereTxt)
-        Return dt
+        Return GetSelectDT(parWhereTxt:=strWhereTxt)
     End Function
 
     ''' <summary>
