@@ -23,10 +23,7 @@ Public Class BasicDataDT
                                       parLevel, parDate, parJoinFlag, _
                                       parFullName, parWhereTxt, parOrderTxt, parPlanTableName)
 
-        Dim DT As DataTable
-        DT = ToolsFun.MsDbFun.GetDbTable(SqlTxt, , parCn)
-
-        Return DT
+        Return ToolsFun.MsDbFun.GetDbTable(SqlTxt, , parCn)
     End Function
 
     ''' <summary>
@@ -58,9 +55,7 @@ Public Class BasicDataDT
         Optional ByVal parOrderTxt As String = Nothing) As DataTable
         Dim SqlTxt As String
         SqlTxt = BasicData.GetAccKindSql(parField, parID, parName, Nothing, parWhereTxt, parOrderTxt)
-        Dim Dt As DataTable
-        Dt = ToolsFun.MsDbFun.GetDbTable(SqlTxt)
-        Return Dt
+        Return ToolsFun.MsDbFun.GetDbTable(SqlTxt)
     End Function
 
     ''' <summary>
