@@ -589,15 +589,13 @@ Public Class BasicData
         Dim StrField As String
         Dim StrWhere As String
         Dim StrOrder As String
-        Dim Dat As DataTable
 
         StrField = " Select payCode, payCode  +' ' + payName  As payName "
         StrWhere = ""
         If parPayKind > -1 Then StrWhere += " And payKind= " & parPayKind
         If parBgtDepCode <> Nothing Then StrWhere += " And dptCode='" & SqlText(parBgtDepCode) & "'"
         Try
-            Dat = BLLbasPayName.GetSelectData(Nothing, StrField, StrWhere, Nothing, Nothing, Nothing, Nothing)
-            Return Dat
+            Return BLLbasPayName.GetSelectData(Nothing, StrField, StrWhere, Nothing, Nothing, Nothing, Nothing)
         Catch ex As Exception
             Throw
         Finally
