@@ -618,14 +618,14 @@ Public Class GBAFun
         '20091209  科目細節只控制到第四級時改為True先增加變數 parGBAEndLevelFlag
         Dim DataSQL As String
         Dim SubSelSql As String
-        Dim bst2020 As String
+        Dim prvAccountNo As String
         Dim c As New System.Text.StringBuilder
 
         ' Lines with this account number take the Prv_ columns instead of the row's own for
         ' budget year, source, plan and deduction fields. For actPayVisa1 rows, the Prv_
         ' values come from the matching actPayVisa row. For actPayVisa rows, they repeat the
         ' row's own values.
-        bst2020 = "110901"
+        prvAccountNo = "110901"
 
         ' When no group number is set, a key is built from "_", the word number, the pay
         ' number and "-0". For example, word number "AB" and pay number 12 give "_AB12-0". The
@@ -824,47 +824,47 @@ Public Class GBAFun
         DataSQL += "                gb_accountno" & vbCrLf
         DataSQL += "    End ) AS accountno" & vbCrLf
         DataSQL += ",gb_dcid AS dcid" & vbCrLf
-        DataSQL += ",(CASE WHEN gb_accountno='" & bst2020 & "' THEN Prv_acvOutlayYear ELSE acvOutlayYear END) AS budgetyear" & vbCrLf
+        DataSQL += ",(CASE WHEN gb_accountno='" & prvAccountNo & "' THEN Prv_acvOutlayYear ELSE acvOutlayYear END) AS budgetyear" & vbCrLf
         ' When parLastYearVoucher is True, the source is written only on the rule's side and
         ' is NULL on the other lines.
         If parLastYearVoucher Then
             '去年度傳票不考慮預算別的設定【直接輸出傳票】
-            DataSQL += " ,(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 THEN (CASE WHEN gb_accountno='" & bst2020 & "' THEN Prv_acvBgtSourceCode ELSE acvBgtSourceCode END)  END) AS budgetsource" & vbCrLf
+            DataSQL += " ,(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 THEN (CASE WHEN gb_accountno='" & prvAccountNo & "' THEN Prv_acvBgtSourceCode ELSE acvBgtSourceCode END)  END) AS budgetsource" & vbCrLf
         Else
             ' When the rule's budget kind is "1", the budget source is fixed to "90" whatever
             ' the voucher holds.
-            DataSQL += " ,( Case When IsNull(trnBgtKind,'0')='1' Then '90' Else (CASE WHEN gb_accountno='" & bst2020 & "' THEN Prv_acvBgtSourceCode ELSE acvBgtSourceCode END) End ) AS budgetsource" & vbCrLf
+            DataSQL += " ,( Case When IsNull(trnBgtKind,'0')='1' Then '90' Else (CASE WHEN gb_accountno='" & prvAccountNo & "' THEN Prv_acvBgtSourceCode ELSE acvBgtSourceCode END) End ) AS budgetsource" & vbCrLf
         End If
         ' Budget number, ordinary id and subproject number are filled only on the rule's side,
         ' when trnDcId is 0, or for accounts starting with "8"; on all other lines they are
         ' NULL. The plan alias is used when one is found, otherwise the raw plan code.
-        DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & bst2020 & "' THEN ISNULL(Prv_plnAliasNo,Prv_acvPlanCode) ELSE ISNULL(plnAliasNo,acvPlanCode) END)   END) AS budgetno " & vbCrLf
-        DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & bst2020 & "' THEN Prv_acvAccKind ELSE acvAccKind END) END) AS ordinaryid" & vbCrLf
+        DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & prvAccountNo & "' THEN ISNULL(Prv_plnAliasNo,Prv_acvPlanCode) ELSE ISNULL(plnAliasNo,acvPlanCode) END)   END) AS budgetno " & vbCrLf
+        DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & prvAccountNo & "' THEN Prv_acvAccKind ELSE acvAccKind END) END) AS ordinaryid" & vbCrLf
         If parGBAEndLevelFlag Then
             '如果級別細到第四級，複預算控制編碼(第四級)的數字可能會長到 9位 (000000000 to 999999999)，造成交後續作業控制科目時只比對到第四級的問題。
             '所以從第四級再細下去，必須連第3級合併在一起，即子計畫編號=第四級編號+第三級編號 (第四級在前)，才可以完整對應到預算書的第四級。
             '建議合併后可以作為複預算控制編碼使用。
-            DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & bst2020 & "' THEN IsNull(Prv_plnAliasNo1,'')+IsNull(Prv_plnAliasNo2,'') ELSE IsNull(plnAliasNo1,'')+ IsNull(plnAliasNo2,'') END) END) AS subprojectno " & vbCrLf
+            DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & prvAccountNo & "' THEN IsNull(Prv_plnAliasNo1,'')+IsNull(Prv_plnAliasNo2,'') ELSE IsNull(plnAliasNo1,'')+ IsNull(plnAliasNo2,'') END) END) AS subprojectno " & vbCrLf
         Else
-            DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & bst2020 & "' THEN Prv_plnAliasNo1 ELSE plnAliasNo1 END) END) AS subprojectno " & vbCrLf
+            DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (CASE WHEN gb_accountno='" & prvAccountNo & "' THEN Prv_plnAliasNo1 ELSE plnAliasNo1 END) END) AS subprojectno " & vbCrLf
         End If
         ' For the listed accounts, the object number is the first two characters of the Prv_
         ' outlay code followed by "00"; for example, "030104" gives "0300". Account "410101"
         ' gets this form only under one condition. Among the other lines of the same entry and
         ' header row, on the opposite side and not "410101", the first one found must be
         ' "110901". The subquery reaches the header row through the outer alias T.
-        DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (Case When gb_accountno='" & bst2020 & "' Or gb_accountno='221400' or gb_accountno ='110901' or (gb_accountno = '410101' and ( select top 1 gb_accountno from GBA2_agtcglmasteracc as Acc inner JOIN #TmpGBA_Main as Main  ON Main.entryno=Acc.gb_entryno AND Main.accounttype=Acc.gb_accounttype where Main.fiscalyear = T.fiscalyear and Main.importrecno = T.importrecno and Main.entryno=gb_entryno and Acc.gb_dcid=(case when gb.gb_dcid = '1' then '2' else '1' end) and Acc.gb_accountno <>  '410101' )='110901') Then Left( Prv_acvOutlayCode,2) +'00' Else acvOutlayCode End ) END) AS objectno" & vbCrLf
+        DataSQL += ",(CASE WHEN gb.gb_dcid=trnDcId or trnDcId=0 OR LEFT(gb_accountno,1)=8 THEN (Case When gb_accountno='" & prvAccountNo & "' Or gb_accountno='221400' or gb_accountno ='110901' or (gb_accountno = '410101' and ( select top 1 gb_accountno from GBA2_agtcglmasteracc as Acc inner JOIN #TmpGBA_Main as Main  ON Main.entryno=Acc.gb_entryno AND Main.accounttype=Acc.gb_accounttype where Main.fiscalyear = T.fiscalyear and Main.importrecno = T.importrecno and Main.entryno=gb_entryno and Acc.gb_dcid=(case when gb.gb_dcid = '1' then '2' else '1' end) and Acc.gb_accountno <>  '410101' )='110901') Then Left( Prv_acvOutlayCode,2) +'00' Else acvOutlayCode End ) END) AS objectno" & vbCrLf
         DataSQL += ",'' AS customeruniversalno,acmPayName AS customername,expanlno,acvMemo AS summarization, IsNull(acvMoney,0) AS amount" & vbCrLf
         DataSQL += ",'" & Replace(UpdUserNo, "'", "''") & "' AS upduserno,upddatetime" & vbCrLf
         If parLastYearVoucher = True Then
-            DataSQL += ",(CASE WHEN gb_accountno='" & bst2020 & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN acpPayYear END) AS gh_deducyear,(CASE WHEN gb_accountno='" & bst2020 & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN Prv_acvWExchNo END) AS deducvoucherno,(CASE WHEN gb_accountno='" & bst2020 & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN acvMoney END ) AS deducamt" & vbCrLf
+            DataSQL += ",(CASE WHEN gb_accountno='" & prvAccountNo & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN acpPayYear END) AS gh_deducyear,(CASE WHEN gb_accountno='" & prvAccountNo & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN Prv_acvWExchNo END) AS deducvoucherno,(CASE WHEN gb_accountno='" & prvAccountNo & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN acvMoney END ) AS deducamt" & vbCrLf
         Else
-            ' The deduction year, voucher number and amount are set only on the bst2020
+            ' The deduction year, voucher number and amount are set only on the prvAccountNo
             ' account line on the rule's side. Last-year vouchers take the year from
             ' acpPayYear, all others from fiscalyear. When the rule's budget kind is "1" and
             ' the row comes from actPayVisa1 with acpPayNo1 set, the deduction voucher number
             ' is fixed to "300001" on every line of that row.
-            DataSQL += ", (CASE WHEN gb_accountno='" & bst2020 & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN fiscalyear END) AS gh_deducyear, ( Case When IsNull(trnBgtKind,'0')='1' And Not E.acpPayNo1 Is Null Then  '300001' Else  (CASE WHEN gb_accountno='" & bst2020 & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN Prv_acvWExchNo END) End ) AS deducvoucherno,(CASE WHEN gb_accountno='" & bst2020 & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN acvMoney END ) AS deducamt" & vbCrLf
+            DataSQL += ", (CASE WHEN gb_accountno='" & prvAccountNo & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN fiscalyear END) AS gh_deducyear, ( Case When IsNull(trnBgtKind,'0')='1' And Not E.acpPayNo1 Is Null Then  '300001' Else  (CASE WHEN gb_accountno='" & prvAccountNo & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN Prv_acvWExchNo END) End ) AS deducvoucherno,(CASE WHEN gb_accountno='" & prvAccountNo & "' and (gb.gb_dcid=E.trnDcId or trnDcId=0) THEN acvMoney END ) AS deducamt" & vbCrLf
         End If
         ' entrydate is @TranDate when TranDate is given and @Processdate otherwise. @TranDate
         ' is referenced only when it is given.
