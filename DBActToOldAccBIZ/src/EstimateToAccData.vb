@@ -33,7 +33,7 @@ Public Class EstimateToAccData
         End If
 
         Dim strSql As String
-        Dim strWHERE As String
+        Dim strDeleteSql As String
         Dim VisaMainDt As DataTable
 
         ''建表到會計Delete
@@ -124,7 +124,7 @@ Public Class EstimateToAccData
         End If
 
         strSql = ""
-        strWHERE = ""
+        strDeleteSql = ""
 
 
         strSql = " SELECT Est.* " & vbCrLf
@@ -147,72 +147,72 @@ Public Class EstimateToAccData
             ' XACT_ABORT on, one failing statement rolls back the whole batch.
             For intXX = 0 To DecideDt.Rows.Count - 1
 
-                strWHERE &= " Delete From " & aTMAcc & "_VisaDetail " & vbCrLf
-                strWHERE &= "       Where 1=1  and PFK_VisaNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
-                strWHERE &= "       and F_VouKind <=2 " & vbCrLf
+                strDeleteSql &= " Delete From " & aTMAcc & "_VisaDetail " & vbCrLf
+                strDeleteSql &= "       Where 1=1  and PFK_VisaNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
+                strDeleteSql &= "       and F_VouKind <=2 " & vbCrLf
 
                 If DecideDt.Rows(intXX)("FK_DetailNo") & "" <> "" Then
-                    strWHERE &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
+                    strDeleteSql &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
                 Else
-                    strWHERE &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
+                    strDeleteSql &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
                 End If
-                strWHERE &= ";" & vbCrLf
+                strDeleteSql &= ";" & vbCrLf
 
-                strWHERE &= " Delete From " & aTMAcc & "_AccExch " & vbCrLf
-                strWHERE &= "       Where 1=1  and PFK_MainNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
-                strWHERE &= "       and F_VouKind <=2 " & vbCrLf
+                strDeleteSql &= " Delete From " & aTMAcc & "_AccExch " & vbCrLf
+                strDeleteSql &= "       Where 1=1  and PFK_MainNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
+                strDeleteSql &= "       and F_VouKind <=2 " & vbCrLf
 
                 If DecideDt.Rows(intXX)("FK_DetailNo") & "" <> "" Then
-                    strWHERE &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
+                    strDeleteSql &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
                 Else
-                    strWHERE &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
+                    strDeleteSql &= "       and PK_DetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
                 End If
-                strWHERE &= ";" & vbCrLf
+                strDeleteSql &= ";" & vbCrLf
 
                 ' The relation row matches the one the send path inserts, whose group key equals
                 ' its own key, so both sides are filtered with the same numbers.
-                strWHERE &= " Delete From " & aTMAcc & "_AbateRelation " & vbCrLf
-                strWHERE &= "       Where 1=1  and PFK_MainNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
-                strWHERE &= "       and PFK_VouKind =1 " & vbCrLf
+                strDeleteSql &= " Delete From " & aTMAcc & "_AbateRelation " & vbCrLf
+                strDeleteSql &= "       Where 1=1  and PFK_MainNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
+                strDeleteSql &= "       and PFK_VouKind =1 " & vbCrLf
 
                 If DecideDt.Rows(intXX)("FK_DetailNo") & "" <> "" Then
-                    strWHERE &= "       and PFK_DetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
+                    strDeleteSql &= "       and PFK_DetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
                 Else
-                    strWHERE &= "       and PFK_DetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
+                    strDeleteSql &= "       and PFK_DetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
                 End If
-                strWHERE &= "       and PFK_GroupMainNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
-                strWHERE &= "       and PFK_GroupVouKind=1 " & vbCrLf
+                strDeleteSql &= "       and PFK_GroupMainNo=" & Val(DecideDt.Rows(intXX)("FK_VisaNo") & "") & vbCrLf
+                strDeleteSql &= "       and PFK_GroupVouKind=1 " & vbCrLf
                 If DecideDt.Rows(intXX)("FK_DetailNo") & "" <> "" Then
-                    strWHERE &= "       and PFK_GroupDetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
+                    strDeleteSql &= "       and PFK_GroupDetailNo=" & Val(DecideDt.Rows(intXX)("FK_DetailNo") & "")
                 Else
-                    strWHERE &= "       and PFK_GroupDetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
+                    strDeleteSql &= "       and PFK_GroupDetailNo=" & Val(DecideDt.Rows(intXX)("cysalinDecideSeq") & "") * 100 + Val(DecideDt.Rows(intXX)("cysalinEstimateNo") & "")
                 End If
-                strWHERE &= ";" & vbCrLf
+                strDeleteSql &= ";" & vbCrLf
                 ' The voucher head and the estimate's link are removed only in "Delete" mode, and
                 ' only when neither a prepayment nor a payment voucher exists for the apply
                 ' number.
                 If intPrePayVisaNo = 0 And intPayVisaNo = 0 And parCysalinMode = "Delete" Then
-                    strWHERE &= " Delete From " & aTMAcc & "_VisaMain " & vbCrLf
-                    strWHERE &= "       Where 1=1  and PK_VisaNo=" & intPK_VisaNo & vbCrLf
+                    strDeleteSql &= " Delete From " & aTMAcc & "_VisaMain " & vbCrLf
+                    strDeleteSql &= "       Where 1=1  and PK_VisaNo=" & intPK_VisaNo & vbCrLf
                     ' The head goes only if no _VisaDetail row still points at it. The detail
                     ' deletes come earlier in the same batch, so their order matters.
-                    strWHERE &= "       and PK_VisaNo NOT IN (SELECT PFK_VisaNo From " & aTMAcc & "_VisaDetail) "
-                    strWHERE &= ";" & vbCrLf
+                    strDeleteSql &= "       and PK_VisaNo NOT IN (SELECT PFK_VisaNo From " & aTMAcc & "_VisaDetail) "
+                    strDeleteSql &= ";" & vbCrLf
 
                     ' Clearing FK_VisaNo and FK_DetailNo lets a later send derive fresh numbers
                     ' through the IsNull/NullIF rule.
-                    strWHERE &= " Update cysalinEstimate  Set FK_VisaNo=Null, FK_DetailNo=Null    " & vbCrLf
-                    strWHERE &= "       From cysalinEstimate Est " & vbCrLf
-                    strWHERE &= "       Where 1=1 And Est.cysalinYear = " & parCysalinYear & vbCrLf
-                    strWHERE &= "       And  Est.cysalinApplyNo = " & parCysalinApplyNo & vbCrLf
-                    strWHERE &= "       And  Est.cysalinApplySeq = " & parCysalinApplySeq & vbCrLf
-                    strWHERE &= "       And  Est.cysalinDecideNo = " & parCysalinDecideNo & vbCrLf
-                    strWHERE &= "       And  Est.cysalinDecideSeq = " & parCysalinDecideSeq & vbCrLf
-                    strWHERE &= "       And Est.cysalinEstimateNo = " & parCysalinEstimateNo
+                    strDeleteSql &= " Update cysalinEstimate  Set FK_VisaNo=Null, FK_DetailNo=Null    " & vbCrLf
+                    strDeleteSql &= "       From cysalinEstimate Est " & vbCrLf
+                    strDeleteSql &= "       Where 1=1 And Est.cysalinYear = " & parCysalinYear & vbCrLf
+                    strDeleteSql &= "       And  Est.cysalinApplyNo = " & parCysalinApplyNo & vbCrLf
+                    strDeleteSql &= "       And  Est.cysalinApplySeq = " & parCysalinApplySeq & vbCrLf
+                    strDeleteSql &= "       And  Est.cysalinDecideNo = " & parCysalinDecideNo & vbCrLf
+                    strDeleteSql &= "       And  Est.cysalinDecideSeq = " & parCysalinDecideSeq & vbCrLf
+                    strDeleteSql &= "       And Est.cysalinEstimateNo = " & parCysalinEstimateNo
                 End If
             Next
             Try
-                parSqlCm.CommandText = strMyXact & vbCrLf & strWHERE
+                parSqlCm.CommandText = strMyXact & vbCrLf & strDeleteSql
                 ToolsFun.MsDbFun.GetDbExec(parSqlCm, parSqlCn, parSqlTrans, -1)
 
                 ' Commit, rollback and disposal happen here only when this method opened the
