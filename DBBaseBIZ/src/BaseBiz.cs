@@ -317,10 +317,8 @@ namespace DB.Base.BIZ
 		/// <returns>執行訊息</returns>
 		public static string OpenRptInWindows(string parPath, string parFrameName = null)
 		{
-			string tmpValue;
 			// parPath and parFrameName are inserted as-is into the script literal.
-			tmpValue = "<script>window.open('" + parPath + "', '" + parFrameName + "','resizable=yes, scrollbars=yes, menubar=yes, toolbar=no, status=no, location=no');</script>";
-			return tmpValue;
+			return "<script>window.open('" + parPath + "', '" + parFrameName + "','resizable=yes, scrollbars=yes, menubar=yes, toolbar=no, status=no, location=no');</script>";
 		}
 		#endregion
 
@@ -336,8 +334,7 @@ namespace DB.Base.BIZ
 			try
 			{
 				objReader = System.IO.File.OpenText(parFilePath);
-                var parTxt = objReader.ReadToEnd();
-				return parTxt;
+				return objReader.ReadToEnd();
 			}
 			catch (Exception ex)
 			{
