@@ -23,9 +23,7 @@ where usrAlias=@sEmpNo
             SqlParameter[] param = { new SqlParameter("@sEmpNo", sEmpNo) };
             System.Data.DataTable dt = MyLibrary.DataBaseExt.SelectQueryData(sqlStr, param);
 
-            Int32 iCount = dt.Rows.Count;
-
-            return iCount > 0 ? true : false;
+            return dt.Rows.Count > 0 ? true : false;
         }
 
 
