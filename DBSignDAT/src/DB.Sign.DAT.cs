@@ -54,9 +54,7 @@ namespace DB.Sign.DAT
                 ,new SqlParameter("@acmNo1", tmpacmno1),
 			};
 
-            DataTable tmpDataTable = DataBaseExt.SelectQueryData(tmpSQL, tmpPras);
-
-            return tmpDataTable;
+            return DataBaseExt.SelectQueryData(tmpSQL, tmpPras);
         }
 
         protected string GetSysMenuDataSQL(string pSELECT, string pWHERE, string pORDER)
@@ -125,9 +123,7 @@ Select PK_MnuNo, mnuUrl, mnuAlias From sysMenuBase
 
             SqlParameter[] tmpPras = tmpPraList.ToArray();
 
-            DataTable tmpDataTable = DataBaseExt.SelectQueryData(tmpSQL, tmpPras);
-
-            return tmpDataTable;
+            return DataBaseExt.SelectQueryData(tmpSQL, tmpPras);
         }
         #endregion
     }
