@@ -145,8 +145,7 @@ AND
 order by AbgsNo   desc 
 ";
 
-            DataTable dt = DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
-            return dt;
+            return DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
         }
 
 
@@ -295,8 +294,7 @@ WHERE S.bgsYear=@tmpYear  And bgsNo=@bgsNo
 
 ";
 
-            DataTable dt = DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
-            return dt;
+            return DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
         }
 
 
@@ -316,8 +314,7 @@ where  BT.bgtYear =@tmpYear
    and BT.bgsNo=@bgsNo
     and bt.bgtKind=4";
 
-            DataTable dt = DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
-            return dt;
+            return DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
         }
 
 
@@ -335,8 +332,7 @@ where  BT.bgtYear =@tmpYear
    and BT.bgsNo=@bgsNo
     and bt.bgtKind=4";
 
-            DataTable dt = DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
-            return dt;
+            return DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
         }
 
 
@@ -370,8 +366,7 @@ where  P.acmYear =@acmYear
 
 ";
 
-            DataTable dt = DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
-            return dt;
+            return DataBaseExt.SelectQueryData(mySql, listSqlPara.ToArray());
         }
 
 
