@@ -114,8 +114,7 @@ AND   CP.codCodeVer=@cysalinYear ";
                 };
 
 
-            DataTable dt = DataBaseExt.SelectQueryData(sqlcmd, para);
-            return dt;
+            return DataBaseExt.SelectQueryData(sqlcmd, para);
         }  //--getData_codTrlPlanCode
 
         //--powerbuilder q_object :  TrlPlanCode() 
@@ -202,8 +201,7 @@ AND   BT.bgtNo=@bgtNo";
                 };
 
 
-            DataTable dt = DataBaseExt.SelectQueryData(sqlcmd, para);
-            return dt;
+            return DataBaseExt.SelectQueryData(sqlcmd, para);
         }  //--getData_codTrlPlanCodeByKey
 
         //--powerbuilder q_object : BizCode() 
@@ -232,8 +230,7 @@ FROM   codDepartName DN
                 };
 
 
-            DataTable dt = DataBaseExt.SelectQueryData(sqlcmd, para);
-            return dt;
+            return DataBaseExt.SelectQueryData(sqlcmd, para);
         }  //--getData_bgtBizCode
 
         //--powerbuilder q_object :  MaxbgtNo() 
