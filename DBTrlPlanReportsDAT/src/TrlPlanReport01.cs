@@ -272,8 +272,7 @@ WHERE  apa.acmYear = @acmYear
             string vSQLcommand = SelectAnySQL("", vWhereFilterSQLcommand, "oulOutlayCode, plnTrlPlanCode, plnTrlAppCode, ctmDelegateFlag DESC ");
             // The year is passed as a parameter rather than placed in the SQL text.
             SqlParameter[] param = {new SqlParameter("@acmYear", tmpTrlYear)};
-            DataTable dt = DataBaseExt.SelectQueryData(vSQLcommand, param);
-            return dt;
+            return DataBaseExt.SelectQueryData(vSQLcommand, param);
         }
 
         #region 出國類別
@@ -284,8 +283,7 @@ WHERE  apa.acmYear = @acmYear
         {
             string vSQLcommand = SelectTrlKindSql();
             SqlParameter[] param = {};
-            DataTable dt = DataBaseExt.SelectQueryData(vSQLcommand, param);
-            return dt;
+            return DataBaseExt.SelectQueryData(vSQLcommand, param);
         }
 
         public string SelectTrlKindSql()
@@ -308,8 +306,7 @@ FROM codTrlKind
         {
             string vSQLcommand = SelectTrlBudgetSetSql();
             SqlParameter[] param = { new SqlParameter("@bgtTrlAppCode", tmpbgtTrlAppCode) };
-            DataTable dt = DataBaseExt.SelectQueryData(vSQLcommand, param);
-            return dt;
+            return DataBaseExt.SelectQueryData(vSQLcommand, param);
         }
 
         public string SelectTrlBudgetSetSql()
