@@ -232,10 +232,7 @@ VALUES
                 WriteSqlLog(tmpSQL, SqlCommand);
                 // The log entry is written before execution, so its parameter values are exactly
                 // the ones that get sent.
-                int tmpResult = SqlCommand.ExecuteNonQuery();
-
-
-                return tmpResult;
+                return SqlCommand.ExecuteNonQuery();
             }
             catch (Exception ex)
             {
