@@ -31,8 +31,7 @@ AND   M.acmNo =@acmNo ";
                   new SqlParameter("@acmYear", tmpacmYear),
                   new SqlParameter("@acmNo", tmpacmNo),
             };
-            DataTable MyCusterTable = MyLibrary.DataBaseExt.SelectQueryData(tmpsql, tmpsqlparam);
-            return MyCusterTable;
+            return MyLibrary.DataBaseExt.SelectQueryData(tmpsql, tmpsqlparam);
         }
         /// <summary>
         /// 更新主檔
@@ -677,9 +676,7 @@ AND acmNo1=@acmNo1 ";
                 // The log is written before execution, so a statement that then fails is still
                 // recorded.
                 WriteSqlLog(tmpSQL, SQLDBCmd);
-                int SQLDBCmdRetVal = SQLDBCmd.ExecuteNonQuery();
-
-                return SQLDBCmdRetVal;
+                return SQLDBCmd.ExecuteNonQuery();
             }
             catch (Exception sqlex)
             {
