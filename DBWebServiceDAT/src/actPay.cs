@@ -31,8 +31,7 @@ AND   p.acpPayNo=@acpPayNo";
             new SqlParameter("@acpPayNo", tmpacpPayNo)
             }; 
 
-            DataTable objDataTable = DataBaseExt.SelectQueryData(strSQL,pars);
-            return objDataTable;
+            return DataBaseExt.SelectQueryData(strSQL,pars);
         }
 
 
