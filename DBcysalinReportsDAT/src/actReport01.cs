@@ -360,8 +360,7 @@ WHERE
             SqlParameter[] _selectPara = { new SqlParameter("@acmYear", tmpacmYear), paramtsbSDate, paramtsbEDate, parm4, parm5, parm6 };
             // @acmYear is always passed as a value, so the ISNULL fallback in the query never
             // widens the year.
-            DataTable _tmpDT = DataBaseExt.SelectQueryData(tmpSELECT, _selectPara);
-            return _tmpDT;
+            return DataBaseExt.SelectQueryData(tmpSELECT, _selectPara);
         }
     }
 }
