@@ -405,9 +405,7 @@ WHERE 接受委託單位或個人名稱 IS NOT NULL
 
             // The fixed parameters come first and the optional filter parameters are appended.
             // Each filter name is added at most once, since every key is checked once.
-            DataTable dt = sqlCmd.SelectQueryData(cmdParms_Like.Concat(filterParms).ToArray());
-
-            return dt;
+            return sqlCmd.SelectQueryData(cmdParms_Like.Concat(filterParms).ToArray());
         }
 
         public string Get_Memo_Sql(Dictionary<string, string> memo_list) // 調出備註檔資料
@@ -476,9 +474,7 @@ SELECT cysalinYear
                 new SqlParameter("@cysalinYear",tmptsbYear)
             };
 
-            DataTable dt = sqlCmd.SelectQueryData(cmdParms_Like);
-
-            return dt;
+            return sqlCmd.SelectQueryData(cmdParms_Like);
         }
 
 
@@ -548,9 +544,7 @@ SELECT fimPK
 
             SqlParameter[] cmdParms_Like = new SqlParameter[] { };
 
-            DataTable dt = sqlCmd.SelectQueryData(cmdParms_Like);
-
-            return dt;
+            return sqlCmd.SelectQueryData(cmdParms_Like);
         }
 
 
@@ -623,9 +617,7 @@ FROM  tsbficEntrustPara E
                 new SqlParameter("@Url_k",tmpUrl_k)
             };
 
-            DataTable dt = sqlCmd.SelectQueryData(cmdParms_Like);
-
-            return dt;
+            return sqlCmd.SelectQueryData(cmdParms_Like);
         }
     }
 }
