@@ -868,9 +868,8 @@ order by 年度 desc, SubCatCode, 補捐獎助計畫名稱, 列支科目名稱
                                                                myParameter12
             };
 
-            DataTable myTable = DataBaseExt.SelectQueryData(ExecSql
+            return DataBaseExt.SelectQueryData(ExecSql
                                                 , myParameters);
-            return myTable;
         }
 
         /// <summary>
@@ -944,9 +943,8 @@ SELECT cysalinYear
             // exec_sql is expected to come from Get_Memo_Sql, which uses only @cysalinYear.
             String ExecSql = exec_sql;
             SqlParameter[] myParameters = new SqlParameter[] { new SqlParameter("@cysalinYear", tmptsbYear) };
-            DataTable myTable = DataBaseExt.SelectQueryData(ExecSql
+            return DataBaseExt.SelectQueryData(ExecSql
                                                 , myParameters);
-            return myTable;
         }
 
         /// <summary>
@@ -1011,9 +1009,8 @@ SELECT fimPK
             // parameter array is passed.
             String ExecSql = exec_sql;
             SqlParameter[] myParameters = new SqlParameter[] {};
-            DataTable myTable = DataBaseExt.SelectQueryData(ExecSql
+            return DataBaseExt.SelectQueryData(ExecSql
                                                 , myParameters);
-            return myTable;
         }
 
         /// <summary>
@@ -1084,9 +1081,8 @@ FROM  tsbficSubisdyPara E
             SqlParameter[] myParameters = new SqlParameter[] { new SqlParameter("@Url_v", tmpUrl_v),
                                                                new SqlParameter("@Url_k", tmpUrl_k)
             };
-            DataTable myTable = DataBaseExt.SelectQueryData(ExecSql
+            return DataBaseExt.SelectQueryData(ExecSql
                                                 , myParameters);
-            return myTable;
         }
     }
 }
