@@ -144,8 +144,7 @@ ORDER BY G.受補助單位類別代碼,G.核准日期,G.受補助單位
             // The voucher script is prepended because it declares and fills @tmpExch, which the
             // report query joins on; both run as one batch with one parameter set, so reversing
             // the order or sending them separately would fail on the undeclared table variable.
-            DataTable inDataTable = MyLibrary.DataBaseExt.SelectQueryData(getExchSqlStr() + SqlStr, ThisParameter);
-            return inDataTable;
+            return MyLibrary.DataBaseExt.SelectQueryData(getExchSqlStr() + SqlStr, ThisParameter);
         }
     }
 }
