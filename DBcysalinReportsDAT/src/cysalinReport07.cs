@@ -342,9 +342,7 @@ group by G.科目分支, G.分支計畫代碼, G.受補助單位, G.摘要, G.br
             // The names @briraViaRoleType, @cysalinCityName and @cysalinPlanCode never clash with
             // @cysalinYear, @cysalinSMonth or @cysalinEMonth, so adding them to the same list is safe.
             paras.AddRange(filterParas);
-            DataTable dtbSource = DataBaseExt.SelectQueryData(sql, paras.ToArray());
-
-            return dtbSource;
+            return DataBaseExt.SelectQueryData(sql, paras.ToArray());
         }
     }
 }
