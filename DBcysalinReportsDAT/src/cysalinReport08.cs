@@ -346,8 +346,7 @@ group by G.科目分支, G.分支計畫代碼, G.受委辦單位, G.摘要, G.br
 
             // The array passed here must hold every parameter the final text references, including
             // the ones added by the filter builder.
-            DataTable dt = DataBaseExt.SelectQueryData(sql, sqlArray);
-            return dt;
+            return DataBaseExt.SelectQueryData(sql, sqlArray);
         }
     }
 }
