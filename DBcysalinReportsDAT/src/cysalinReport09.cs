@@ -123,8 +123,7 @@ WHERE B.累計核撥金額 > 0 AND B.累計核撥金額 IS NOT NULL
                                       new SqlParameter("@cysalinYear", (object) tmptsbYear)
                                      ,new SqlParameter("@cysalinEDate", (object) tmptsbEDate)
                                      };
-            DataTable tmpReportT = DataBaseExt.SelectQueryData(tmpSQL, tmpParam);
-            return tmpReportT;
+            return DataBaseExt.SelectQueryData(tmpSQL, tmpParam);
         }
 
     }
