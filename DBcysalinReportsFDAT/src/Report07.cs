@@ -171,8 +171,7 @@ order by K.工作計畫名稱及編號,K.補助委辦計畫名稱,K.受補助或
                 new SqlParameter("@cysalinYear", tmptsbYear)
             };
 
-            DataTable MyTable = DataBaseExt.SelectQueryData(stSQL, pParms);
-            return MyTable;
+            return DataBaseExt.SelectQueryData(stSQL, pParms);
         }
     }
 }
