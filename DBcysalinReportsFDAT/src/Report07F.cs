@@ -380,8 +380,7 @@ WHERE H.業務計畫名稱 IS NOT NULL AND H.層 <> ''
                 new SqlParameter("@cysalinAuditFlag",AuditFlag)
             };
             // pSearchValue is never used, so the result depends only on the year and the type.
-            DataTable dt = DataBaseExt.SelectQueryData(SQL, Params);
-            return dt;
+            return DataBaseExt.SelectQueryData(SQL, Params);
         }
     }
 }
