@@ -160,9 +160,7 @@ group by X.plnPlanCode, X.業務計畫,X.分支計畫,X.用途別代碼,X.用途
                 new SqlParameter("@isExchNo", exchNo)
             };
 
-            DataTable MyTable = DataBaseExt.SelectQueryData(stSQL, pParms);
-
-            return MyTable;
+            return DataBaseExt.SelectQueryData(stSQL, pParms);
         }
 
         /// <summary>
@@ -179,9 +177,7 @@ group by X.plnPlanCode, X.業務計畫,X.分支計畫,X.用途別代碼,X.用途
                 
             };
 
-            DataTable MyTable = DataBaseExt.SelectQueryData(stSQL, pParms);
-
-            return MyTable;
+            return DataBaseExt.SelectQueryData(stSQL, pParms);
         }
     }
 }
