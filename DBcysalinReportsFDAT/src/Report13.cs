@@ -113,8 +113,7 @@ ORDER BY K.分支計畫代碼, K.用途別科目, K.cysalinYear, K.cysalinApplyN
                                         new SqlParameter("@isExchNo", tmpIsExchNo)
                                       };
 
-            System.Data.DataTable dt = MyLibrary.DataBaseExt.SelectQueryData(SQL, SqlParams);
-            return dt;
+            return MyLibrary.DataBaseExt.SelectQueryData(SQL, SqlParams);
         }
 
     }
