@@ -228,8 +228,7 @@ order by K.plnPlanCode, K.用途別科目
                                       
                                       };
 
-            System.Data.DataTable dt = MyLibrary.DataBaseExt.SelectQueryData(SQL, SqlParams);
-            return dt;
+            return MyLibrary.DataBaseExt.SelectQueryData(SQL, SqlParams);
         }
         
 
