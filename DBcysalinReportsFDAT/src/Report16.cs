@@ -241,9 +241,7 @@ ORDER BY 業務計畫代碼, 工作計畫代碼, 分支計畫代碼, 用途別, 
             // clash with them.
             parms.AddRange(tmpFilterParms);
 
-            DataTable dt = DataBaseExt.SelectQueryData(sSQL, parms.ToArray());
-
-            return dt;
+            return DataBaseExt.SelectQueryData(sSQL, parms.ToArray());
         }
     }
 }
