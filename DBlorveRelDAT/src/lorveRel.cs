@@ -25,8 +25,7 @@ WHERE PA.cysalinKeys=@cysalinKeys
             {
                 new SqlParameter("@cysalinKeys", tmptsbKeys),
                 new SqlParameter("@cysalinRptType", tmptsbRptType)};
-			DataTable dt = DataBaseExt.SelectQueryData(SQL, param);
-			return dt;
+			return DataBaseExt.SelectQueryData(SQL, param);
 		}
 
 		/// <summary>
