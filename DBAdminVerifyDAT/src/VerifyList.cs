@@ -34,7 +34,7 @@ namespace DB.AdminVerify.DAT
                 // three to Null.
                 if (StringType.StrCmp(parPassFlag, "1", false) == 0)
                 {
-                    WhereUpdate = Conversions.ToString(WhereUpdate + " \tebgChkFlag =" + (string)Interaction.IIf(StringType.StrCmp(parPassFlag, "1", false) == 0, "'1'", "Null"));
+                    WhereUpdate = WhereUpdate + " \tebgChkFlag =" + (string)Interaction.IIf(StringType.StrCmp(parPassFlag, "1", false) == 0, "'1'", "Null");
                     // The date is written as text in the current culture's format, so the server
                     // must be able to read that format.
                     WhereUpdate = WhereUpdate + " ,  ebgChkDate ='" + Conversions.ToString(DateAndTime.Today.Date) + "'";
@@ -53,7 +53,7 @@ namespace DB.AdminVerify.DAT
             {
                 if (StringType.StrCmp(parPassFlag, "1", false) == 0)
                 {
-                    WhereUpdate = Conversions.ToString(WhereUpdate + " \tebgPassFlag =" + (string)Interaction.IIf(StringType.StrCmp(parPassFlag, "1", false) == 0, "'1'", "Null"));
+                    WhereUpdate = WhereUpdate + " \tebgPassFlag =" + (string)Interaction.IIf(StringType.StrCmp(parPassFlag, "1", false) == 0, "'1'", "Null");
                     WhereUpdate = WhereUpdate + " ,  ebgPassDate ='" + Conversions.ToString(DateAndTime.Today.Date) + "'";
                     WhereUpdate = WhereUpdate + " ,  ebgPassUser ='" + SqlText(parLoginUserName) + "'";
                 }
