@@ -63,7 +63,7 @@ namespace DB.CymeRa.DAT
             tTempDTName = DBCreateTempDT.GetSqlTempDTName(tSql, "##MyTempDT", true, parOrderTxt, ref parParams, ref tSqlCn, ref tSqlTrans);
 
             //取得資料總數
-            parDataQty = ((object)DBSQLTool.GetDBVal(" Select Count(*) From " + tTempDTName, null, ref tSqlCn, ref tSqlTrans)).ToString().ToMyInteger();
+            parDataQty = DBSQLTool.GetDBVal(" Select Count(*) From " + tTempDTName, null, ref tSqlCn, ref tSqlTrans).ToString().ToMyInteger();
 
             //拼sql
             tSql = " Select * From " + tTempDTName + " Where DataNo >=@parBDataNo And DataNo <=@parEDataNo ";
