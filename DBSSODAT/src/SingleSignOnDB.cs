@@ -180,7 +180,7 @@ insert into sysBaseUser (PK_usrNo, usrAlias, usrPwd, usrName, usrUserID, payKind
                                      new SqlParameter("@usrPwd", ""),
                                      new SqlParameter("@usrName", sEmpName),
                                      new SqlParameter("@usrUserID", sSsoNo),
-                                     new SqlParameter("@payKind", Convert.ToInt32(1)),
+                                     new SqlParameter("@payKind", 1),
                                      new SqlParameter("@payCode", sEmpNo),
                                      new SqlParameter("@usrGroup", ""),
                                      new SqlParameter("@usrLevel", 9),
