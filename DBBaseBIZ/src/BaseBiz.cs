@@ -198,30 +198,30 @@ namespace DB.Base.BIZ
 			int intTenNum = parNum;
 			string strReturn = "";
 			int hun;
-			int ten;
 			int one;
-			// Digit split, e.g. 305: hun=3, one=0 (tens), ten=5 (units), giving 三百○五. For 15 this
+			int ten;
+			// Digit split, e.g. 305: hun=3, ten=0 (tens), one=5 (units), giving 三百○五. For 15 this
 			// gives 一十五.
 			hun = intTenNum / 100;
-			ten = intTenNum - 100 * hun;
-			one = ten / 10;
-			ten = ten - 10 * one;
+			one = intTenNum - 100 * hun;
+			ten = one / 10;
+			one = one - 10 * ten;
 			if (hun > 0)
 				strReturn = strCNum[hun] + "百";
 			// After a hundreds digit, a zero tens digit writes ○ before a nonzero unit. A zero units
 			// digit writes nothing, so 300 gives 三百, 5 gives 五 and 0 gives "".
-			if (one == 0)
+			if (ten == 0)
 			{
-				if (ten != 0)
-					strReturn = strReturn + (hun > 0 ? strCNum[one] : "") + strCNum[ten];
+				if (one != 0)
+					strReturn = strReturn + (hun > 0 ? strCNum[ten] : "") + strCNum[one];
 			}
 			else
 			{
-				if (ten != 0)
-					strReturn = strReturn + strCNum[one] + "十" + strCNum[ten];
+				if (one != 0)
+					strReturn = strReturn + strCNum[ten] + "十" + strCNum[one];
 				else
 				{
-					strReturn = strReturn + strCNum[one] + "十";
+					strReturn = strReturn + strCNum[ten] + "十";
 				}
 			}
 
