@@ -298,7 +298,7 @@ FROM codTrlKind
         }
         #endregion
        
-        #region 修正案號前置條件 CASE:ypsbr1p-821
+        #region 修正案號前置條件
         /// <summary>
         /// Finds the budget rows that give money in transfers linked to one approval code.
         /// </summary>
