@@ -331,9 +331,9 @@ group by G.科目分支, G.分支計畫代碼, G.受補助單位, G.摘要, G.br
             // Filter parameters are collected separately and appended to the fixed year and month
             // parameters below.
             List<SqlParameter> filterParas = new List<SqlParameter>();
-            string filter_briraViaRole = GetSearchFilterSQL(pSearchValue, filterParas);
+            string filterSQL = GetSearchFilterSQL(pSearchValue, filterParas);
             // Sorted by branch, then recipient.
-            string sql = SelectAnySQL("", filter_briraViaRole, "科目分支, 受補助單位");
+            string sql = SelectAnySQL("", filterSQL, "科目分支, 受補助單位");
             // The month values are compared with MONTH(cysalinContractDTime), so they must be 1 to 12.
             List<SqlParameter> paras = new List<SqlParameter> { new SqlParameter("@cysalinYear", tmptsbYear),
 									 new SqlParameter("@cysalinSMonth", tmpstartMonth),
