@@ -284,15 +284,15 @@ Partial Public Class ReportFun
         "                           ISNULL((SELECT SUM(ZPV.acvMoney)+ISNULL(SUM(ZPV.acvAdjustMoney),0) FROM ActPayVisa ZPV  " & vbCrLf & _
         "                                         Join actpay zp On zpv.acmYear= zp.acmyear And zpv.acmno=zp.acmno and zpv.acppayyear =zp.acppayyear and zpv.acppayno = zp.acppayno    " & vbCrLf & _
         "                                       WHERE ZPV.acvPrePayFlag<>'1' AND ZPV.acmYear=EV.acmYear AND ZPV.acmNo=EV.acmNo AND ZPV.acvNo=EV.acvNo AND ZPV.acmNo1=EV.acmNo1 AND ZPV.acvNo1=EV.acvNo1 " & vbCrLf & _
-        "                                           AND (LTRIM(zP.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(zP.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(zP.acpPayDay),2))<=@EDate ),0) " & vbCrLf & _
+        If(EDate <> Nothing, "                                           AND (LTRIM(zP.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(zP.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(zP.acpPayDay),2))<=@EDate ", "") & "),0) " & vbCrLf & _
         "                           +ISNULL((SELECT SUM(ZPV1.acvMoney)+ISNULL(SUM(ZPV1.acvAdjustMoney),0) FROM ActPayVisa1 ZPV1 " & vbCrLf & _
         "                               join actpay1 zp1 On zpv1.acmYear= zp1.acmyear And zpv1.acmno=zp1.acmno and zpv1.acppayyear =zp1.acppayyear and zpv1.acppayno = zp1.acppayno and zpv1.acppayno1=zp1.acppayno1 " & vbCrLf & _
         "                                               WHERE ZPV1.acvPrePayFlag<>'1' AND ZPV1.acmYear=EV.acmYear AND ZPV1.acmNo=EV.acmNo AND ZPV1.acvNo=EV.acvNo AND ZPV1.acmNo1=EV.acmNo1 AND ZPV1.acvNo1=EV.acvNo1  " & vbCrLf & _
-        "                                           AND (LTRIM(zP1.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(zP1.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(zP1.acpPayDay),2))<=@EDate ),0) " & vbCrLf & _
+        If(EDate <> Nothing, "                                           AND (LTRIM(zP1.acpPayYear+1911)+'/'+RIGHT('0'+LTRIM(zP1.acpPayMonth),2)+'/'+RIGHT('0'+LTRIM(zP1.acpPayDay),2))<=@EDate ", "") & "),0) " & vbCrLf & _
         "                           +ISNULL((SELECT ISNULL(SUM(ZV2.acvAdjustMoney),0) FROM ActVisa2 ZV2  " & vbCrLf & _
         "                                       join actmain2 ZM2 on zm2.acmyear=zv2.acmyear and zm2.acmno=zv2.acmno and zm2.acmno1=zv2.acmno1 and zm2.acmno2=zv2.acmno2 " & vbCrLf & _
         "                                           WHERE  ZV2.acmYear=EV.acmYear AND ZV2.acmNo=EV.acmNo AND ZV2.acvNo=EV.acvNo AND ZV2.acmNo1=EV.acmNo1 AND ZV2.acvNo1=EV.acvNo1 " & vbCrLf & _
-        "                                       AND (LTRIM(zm2.acmYear+1911)+'/'+RIGHT('0'+LTRIM(zm2.acmMonth),2)+'/'+RIGHT('0'+LTRIM(zm2.acmDay),2))<=@EDate ),0)" & vbCrLf & _
+        If(EDate <> Nothing, "                                       AND (LTRIM(zm2.acmYear+1911)+'/'+RIGHT('0'+LTRIM(zm2.acmMonth),2)+'/'+RIGHT('0'+LTRIM(zm2.acmDay),2))<=@EDate ", "") & "),0)" & vbCrLf & _
         "                                ELSE 0 END) >0) " & vbCrLf
         SQL &= " WHERE EV.acmYear = (Case when  EV.acmYear=ISNULL(IsNull(EV.acpPayYear1, EV.acpPayYear),EV.acmYear)  then ISNULL(IsNull(EV.acpPayYear1, EV.acpPayYear),EV.acmYear)  else EV.acmYear end ) " & vbCrLf
         If acmYear > 0 Then SQL &= " AND EV.acmYear=@acmYear " & vbCrLf

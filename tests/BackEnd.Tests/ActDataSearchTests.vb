@@ -137,6 +137,19 @@ Public Class ActDataSearchTests
         Assert.Equal({"W14042"}, withoutNo.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("動支編號"))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub NotFinalFlagWithoutEndDateKeepsOnlyCasesNotFullyPaid()
+        Visa(14161, "K14R", "Q14P161", "Q14O161", 1000, wordNum:="W14161")
+        Pay(14161, 1, "Q14P161", "Q14O161", 300)
+        Visa(14162, "K14R", "Q14P161", "Q14O161", 500, wordNum:="W14162")
+        Pay(14162, 1, "Q14P161", "Q14O161", 500)
+        Db.Exec("UPDATE actPayVisa SET acvPrePayFlag = '0' WHERE acmYear = 113 AND acmNo IN (14161, 14162)")
+
+        Dim dt As DataTable = ReportFun.GetPayBookDT("", Nothing, Nothing, 113, "K14R", ChkNoFinalFlag:=True)
+
+        Assert.Equal({"W14161"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("動支編號"))).ToArray())
+    End Sub
+
     ' ---------- 3. budget totals ----------
 
     <Fact>
