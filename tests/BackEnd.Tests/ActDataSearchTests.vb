@@ -259,6 +259,18 @@ Public Class ActDataSearchTests
     End Sub
 
     <Fact>
+    Public Sub PayDetailRowOfAnAwardCarriesTheAwardsOutlayYear()
+        ' A visa line of outlay year 113 and an award of it, unpaid, booked to outlay year 112.
+        Visa(14171, "K14S", "Q14P171", "Q14O171", 1000)
+        Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 14171, 0, 1, 3, 20)")
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvPlanCode, acvOutlayYear, acvMoney) VALUES (113, 14171, 1, 0, 0, 1, 1, 'Q14P171', 112, 800)")
+
+        Dim dt As DataTable = Query("SELECT acvOutlayYear FROM (" & ReportFun._GetPayDetailSQL(Nothing, Nothing, 0, 0) & ") EV WHERE EV.acmNo=@p0 AND EV.acvMoney_Kind=3", 14171)
+
+        Assert.Equal(112, CInt(dt.Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub KindFlagsDropTheLeftOverRowsOfTheirStage()
         Visa(14091, "K14F", "Q14P91", "Q14O91", 1000)
         Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmMonth, acmDay) VALUES (113, 14091, 0, 1, 3, 20)")
