@@ -238,10 +238,10 @@ Partial Public Class ReportClass
             SelFld = " Select IsNull(V1.acmYear, V.acmYear) As acmYear, Null As acmMonth, Null As acpMarkDate " & vbNewLine & _
  "      , PV.acvOutlayYear , O.oulOutlayCode, PV.acvPlanCode, Null As acvMemo, O.oulOutlayName As OulName, PV.acvMoney           "
 
-            SqlStr &= vbNewLine & " Union All " & vbNewLine & ReportGen.GetGen03Sql(parAcmYear, parAcmNoPrv, parAcmNo1, 0, 0, 0,
+            SqlStr &= vbNewLine & " Union All " & vbNewLine & ReportGen.GetGen03Sql(parAcmYear, parAcmNoPrv, parAcmNo1, 0, 0, 0, Nothing,
                                                                                     parAcmKidNum, parAcmPassFlag, parBgtUnitNo, parWorkUnitNo,
-                                                                                    SelFld, CInt(parWhereTxt),
-                                                                                    CInt(BlankStr), Nothing, Nothing, Nothing)
+                                                                                    0, 0, SelFld, parWhereTxt,
+                                                                                    BlankStr)
         End If
 
         ' The outer query merges both halves into one row per outlay year, plan code and outlay

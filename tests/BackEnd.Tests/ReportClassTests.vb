@@ -247,6 +247,9 @@ Public Class ReportClassTests
                      {line("OulName"), line("acvMoney"), line("acpPayDate"), line("PlanName"), line("DataYearMonth")})
         ' A pass flag the payment does not have selects nothing.
         Assert.Equal(0, ReportClass.GetGen03DT(113, 16001, 0, 113, 1, parAcmWordNum:="11316001", parAcmPassFlag:="0").Rows.Count)
+        ' The cashier's print adds the case's other lines; the line keeps the payment's month and date.
+        Dim printed As DataRow = ReportClass.GetGen03DT(113, 16001, 0, 113, 1, parAcmWordNum:="11316001", parAcmPassFlag:="1", parPrintFlag:=True).Select("acvOutlayCode = 'O160101'")(0)
+        Assert.Equal({"非消耗品", "113年04月05日", "所屬年度月份：113年度3月份"}, {printed("OulName"), printed("acpPayDate"), printed("DataYearMonth")})
 
         ' Five lines to a group, each line carrying its group's subtotal.
         Db.Exec("INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName, oulLevel) VALUES (113, 'R161', N'甲', 1), (113, 'R162', N'乙', 1), (113, 'R163', N'丙', 1), (113, 'R164', N'丁', 1), (113, 'R165', N'戊', 1), (113, 'R166', N'己', 1)")
