@@ -107,6 +107,7 @@ Public Class BeltaLorTests
         Assert.Equal("Y", DAL.RelActSubSidyDtl.UpdatePassFlag(act, "113:28022", parPassFlag:="1"))
         Assert.Equal("1", DAL.RelActSubSidyDtl.GetSelectDT(act, "113:28022").Rows(0)("PassFlag"))
         Assert.Equal(1, DAL.RelActSubSidyDtl.GetSelectDataForDDL(act).Rows.Count)
+        Assert.Equal("113:28023", DAL.RelActSubSidyDtl.GetMaxPKCode(act))
         Assert.Equal("Y", DAL.RelActSubSidyDtl.DeleteData(act, "113:28022"))
         Assert.Equal(0, DAL.RelActSubSidyDtl.GetSelectDT(act).Rows.Count)
     End Sub
