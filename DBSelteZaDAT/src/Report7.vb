@@ -51,6 +51,8 @@ Public Class Report7
         myDT.Columns.Add("oulYear")
         myDT.Columns.Add("acmSubsidyCode")
         dblMyTotalPay = 0
+        dblMyTotalRealPay = 0
+        dblMyTotalTempPay = 0
         dblMyTotalKeep = 0
         dblMyTotalAll = 0
         dblMyTotalReturn = 0

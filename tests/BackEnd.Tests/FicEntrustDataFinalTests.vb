@@ -278,4 +278,14 @@ Public Class FicEntrustDataFinalTests
         rows = Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-R7", parMoneyKind:="0"))
         Assert.Equal(100000.0, Val(rows("zzzzzzzzzzzz")("Pay")))
     End Sub
+
+    <Fact>
+    Public Sub Report07RunTwiceOnOneInstanceGivesTheSameGrandTotals()
+        AddReport07Cases()
+        Dim report As New Report7()
+        report.ShowRpt07(113, parAcmWordNum:="13-R7")
+        Dim rows = Report07Rows(report.ShowRpt07(113, parAcmWordNum:="13-R7"))
+        Assert.Equal(220000.0, Val(rows("zzzzzzzzzzzz")("Pay")))
+        Assert.Equal(90000.0, Val(rows("zzzzzzzzzzzz")("RealPay")))
+    End Sub
 End Class
