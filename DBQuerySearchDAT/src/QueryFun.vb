@@ -187,7 +187,7 @@ Public Class QueryFun
             If IsNumeric(parSeaLevel) Then
                 strSql += " And IsNull(B.seaLevel, 0) = " & parSeaLevel
             Else
-                strSql += " And IsNull(B.seaLevel, 0) " & parSeaLevel
+                strSql += " And CharIndex(',' + Cast(IsNull(B.seaLevel, 0) As varchar(6)) + ',', ',' + Replace('" & Replace(parSeaLevel, "'", "''") & "', ' ', '') + ',') > 0"
             End If
         End If
 

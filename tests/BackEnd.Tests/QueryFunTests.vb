@@ -80,6 +80,26 @@ Public Class QueryFunTests
         Assert.Equal("26021:D26A1:g1|26024::g4", String.Join("|", mine.Select(Function(r) r("seaFieldNo") & ":" & r("seaDepCode") & ":" & r("seaFieldName"))))
     End Sub
 
+    <Fact>
+    Public Sub UserFieldSqlTakesALevelOrAListOfLevels()
+        AddFields("(26061, 'Q26H', 'h1', 'A.h1', NULL, '1', '1', '0', '0', '0', 1), " &
+                  "(26062, 'Q26H', 'h2', 'A.h2', NULL, '1', '1', '0', '0', '0', 2), " &
+                  "(26063, 'Q26H', 'h3', 'A.h3', NULL, '1', '1', '0', '0', '0', 3)")
+        Db.Exec("INSERT INTO seaUseFieldData (seaFieldNo, seaDepCode, seaTeamCode, seaSubDepCode) VALUES " &
+                "(26061, 'D26H', '', ''), (26062, 'D26H', '', ''), (26063, 'D26H', '', '')")
+
+        Dim fieldsOfLevel = Function(level As String)
+                                Dim dt As New DataTable
+                                Using cn = Db.Connection(), da As New SqlDataAdapter(QueryFun.GetSeaUserFieldDataSql(parDepCode:="D26H", parSeaLevel:=level), cn)
+                                    da.Fill(dt)
+                                End Using
+                                Return String.Join("|", dt.Select("seaFieldNo >= 26061 And seaFieldNo <= 26069", "seaFieldNo").Select(Function(r) r("seaFieldNo") & ""))
+                            End Function
+        Assert.Equal("26062", fieldsOfLevel("2"))
+        ' A list of levels, as the catalogue query takes it.
+        Assert.Equal("26061|26063", fieldsOfLevel("1, 3"))
+    End Sub
+
     ' ---------- 3. saved search rules ----------
 
     <Fact>
