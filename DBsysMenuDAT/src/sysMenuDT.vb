@@ -114,7 +114,7 @@ Public Class sysMenuDT
 
         '----------------------------------------------------------------------------------
         'Password
-        If CheckPwdFlag <> ChkPwdType.NoCheck AndAlso (CheckPwdFlag <> ChkPwdType.NoEncCheck) Then
+        If CheckPwdFlag <> ChkPwdType.NoCheck Then
             SQL &= " AND usrPwd=@UserPwd"
             Par = New SqlClient.SqlParameter("@UserPwd", SqlDbType.VarChar)
             If CheckPwdFlag = ChkPwdType.EncCheck Then	'編碼

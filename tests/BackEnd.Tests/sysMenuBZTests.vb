@@ -68,6 +68,9 @@ Public Class sysMenuBZTests
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal({"5301", "王小明", "A5301"}, {dt.Rows(0)("PK_usrNo").ToString(), dt.Rows(0)("usrName"), dt.Rows(0)("usrUserID")})
         Assert.Equal(0, sysMenuDT.GetLoginDT("u5301", "wrong").Rows.Count)
+        ' The old flag value -1 (a True) checks the password as given too.
+        Assert.Equal(1, sysMenuDT.GetLoginDT("u5301", "pw5301", sysMenuDT.ChkPwdType.NoEncCheck).Rows.Count)
+        Assert.Equal(0, sysMenuDT.GetLoginDT("u5301", "wrong", sysMenuDT.ChkPwdType.NoEncCheck).Rows.Count)
     End Sub
 
     <Fact>
