@@ -193,9 +193,9 @@ Public Class sysMenuBZ
             sysMenuDT.WriteWorkLog("ChPwd", "登入失敗", 45)
             Return -1
         End If
-        ' The new password is encrypted only for EncCheck and NoEncCheck. Any other mode stores it
+        ' The new password is encrypted only for EncCheck. Any other mode stores it
         ' as given, with Nothing turned into an empty string.
-        If [CheckPwdFlag] = sysMenuDT.ChkPwdType.EncCheck OrElse [CheckPwdFlag] = sysMenuDT.ChkPwdType.NoEncCheck Then [NewPwd] = ToolsFun.StrFun.EncryptStr([NewPwd]) Else [NewPwd] &= ""
+        If [CheckPwdFlag] = sysMenuDT.ChkPwdType.EncCheck Then [NewPwd] = ToolsFun.StrFun.EncryptStr([NewPwd]) Else [NewPwd] &= ""
         ' The update targets the user found by the old-password lookup.
         If sysMenuDT.ChageUserField("usrPwd", [NewPwd], SqlDbType.VarChar, atoi(MyTable.Rows(0)("PK_usrNo"))) Then
             sysMenuDT.WriteWorkLog("ChPwd", "成功", 35)

@@ -271,17 +271,22 @@ Public Class sysMenuBZTests
     Public Sub PasswordIsChangedAfterTheOldOneIsChecked()
         Db.Exec("INSERT INTO sysBaseUser (PK_usrNo, usrAlias, usrPwd) VALUES (5355, 'u5355', 'old5355')")
         Db.Exec("INSERT INTO sysBaseUser (PK_usrNo, usrAlias, usrPwd) VALUES (5356, 'u5356', @p0)", ToolsFun.StrFun.EncryptStr("old5356"))
+        Db.Exec("INSERT INTO sysBaseUser (PK_usrNo, usrAlias, usrPwd) VALUES (5357, 'u5357', 'old5357')")
         Dim results As New List(Of Integer)
         OnPage(Sub()
                    results.Add(sysMenuBZ.ChangePwd("new5355", "u5355", "wrong"))
                    results.Add(sysMenuBZ.ChangePwd("new5355", "u5355", "old5355"))
                    results.Add(sysMenuBZ.ChangePwd("new5356", "u5356", "old5356", sysMenuDT.ChkPwdType.EncCheck))
+                   results.Add(sysMenuBZ.ChangePwd("new5357", "u5357", "old5357", sysMenuDT.ChkPwdType.NoEncCheck))
                End Sub)
-        Assert.Equal({-1, 1, 1}, results)
+        Assert.Equal({-1, 1, 1, 1}, results)
         Assert.Equal("new5355", Db.Value("SELECT usrPwd FROM sysBaseUser WHERE PK_usrNo = 5355"))
         ' EncCheck stores the new password encrypted.
         Assert.Equal(ToolsFun.StrFun.EncryptStr("new5356"), Db.Value("SELECT usrPwd FROM sysBaseUser WHERE PK_usrNo = 5356"))
         Assert.Equal(1, sysMenuDT.GetLoginDT("u5356", "new5356", sysMenuDT.ChkPwdType.EncCheck).Rows.Count)
+        ' The old flag value -1 stores it as given, as its sign-in checks it.
+        Assert.Equal("new5357", Db.Value("SELECT usrPwd FROM sysBaseUser WHERE PK_usrNo = 5357"))
+        Assert.Equal(1, sysMenuDT.GetLoginDT("u5357", "new5357", sysMenuDT.ChkPwdType.NoEncCheck).Rows.Count)
     End Sub
 
     ' ---- 7. page permission checks
