@@ -362,6 +362,16 @@ Public Class mmsOutBoxFunTests
     End Sub
 
     <Fact>
+    Public Sub SentAndTrashAttachmentsKeepTheirTextContent()
+        Assert.Equal("Y", DAL.mmsSentBoxAttachment.InsertData(36016, 1, Year, 36016, "note", ".txt", "hello"))
+        Assert.Equal("Y", DAL.mmsTrashBoxAttachment.InsertData(36016, 1, Year, 36016, "note", ".txt", "hello"))
+        Assert.Equal(Text.Encoding.UTF8.GetBytes("hello"), CType(DAL.mmsSentBoxAttachment.GetSelectDT(36016, 1).Rows(0)("attContent"), Byte()))
+        Assert.Equal(Text.Encoding.UTF8.GetBytes("hello"), CType(DAL.mmsTrashBoxAttachment.GetSelectDT(36016, 1).Rows(0)("attContent"), Byte()))
+        DAL.mmsSentBoxAttachment.DeleteData(36016, 1)
+        DAL.mmsTrashBoxAttachment.DeleteData(36016, 1)
+    End Sub
+
+    <Fact>
     Public Sub ResendingInsideTheCallersTransactionReportsAFailure()
         DAL.MmsSentBox.InsertData(0, Year, 36015, "office@example.org", "not an address", parMailSubject:="resend 36015")
         Dim sentNo As Integer = CInt(Sent(36015).Single()("mailSentNo"))

@@ -85,9 +85,9 @@ Namespace DataModule.mmsSentBoxAttachment
         End Property
         Public Shared ReadOnly Property attContent(ByVal parValue As String) As SqlParameter
             Get
-                ' Nothing or "" becomes a null; any other text is passed on.
+                ' Nothing or "" becomes a null; any other text is passed on as its UTF-8 bytes.
                 If parValue <> Nothing Then
-                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContent, parValue, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContent)
+                    Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContent, System.Text.Encoding.UTF8.GetBytes(parValue), DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContent)
                 Else
                     Return MyDBTools.DBSQLTool.GetSqlParameter(DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableColName.attContent, System.Data.SqlTypes.SqlString.Null, DB.EMail.DAT.DataModule.mmsSentBoxAttachment.TableDataType.attContent)
                 End If

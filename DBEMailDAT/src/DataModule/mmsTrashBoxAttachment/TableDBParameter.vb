@@ -77,7 +77,7 @@ Namespace mmsTrashBoxAttachment
         Public Shared ReadOnly Property attContent(ByVal parValue As String) As SqlClient.SqlParameter
             Get
                 If parValue <> Nothing Then
-                    Return GetSqlParameter(TableColName.attContent, parValue, TableDataType.attContent)
+                    Return GetSqlParameter(TableColName.attContent, System.Text.Encoding.UTF8.GetBytes(parValue), TableDataType.attContent)
                 Else
                     Return GetSqlParameter(TableColName.attContent, SqlTypes.SqlString.Null, TableDataType.attContent)
                 End If
