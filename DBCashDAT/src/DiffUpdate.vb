@@ -198,7 +198,7 @@ Public Class DiffUpdate
                   "                AND CDZ.acpPayNo1=P.acpPayNo1 AND CDZ.acvSubNo1=PV.acvSubNo1) as csmNo " & vbCrLf & _
                   "	,PV.acmYear,PV.acmNo,PV.acvNo,PV.acmNo1,PV.acvNo1,PV.acmNo2 " & vbCrLf & _
                   "	,PV.acvNo2,PV.acpPayYear,PV.acpPayNo,PV.acvSubNo " & vbCrLf & _
-                  "	,0 as acpPayNo1,0 AS acvSubNo1,PV.acmNoPrv " & vbCrLf & _
+                  "	,PV.acpPayNo1,PV.acvSubNo1,PV.acmNoPrv " & vbCrLf & _
                   "	,(SELECT TOP 1 csmOrderFlag FROM cashDtl" & cnPhase & " CDZ " & vbCrLf & _
                   "				 where CDZ.acmYear=P.acmYear AND CDZ.acmNo=P.acmNo " & vbCrLf & _
                   "				  AND CDZ.acpPayYear=P.acpPayYear AND CDZ.acpPayNo=P.acpPayNo " & vbCrLf & _

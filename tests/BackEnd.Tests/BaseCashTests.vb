@@ -302,6 +302,16 @@ Public Class BaseCashTests
         Assert.Equal({2D, 3000D}, {CDec(totals.Rows(0)("CNT")), CDec(totals.Rows(0)("totalMoney"))})
         head = Rows("SELECT csmCnt, csmMoney FROM cashMain WHERE csmYear=113 AND csmNo=4630").Rows(0)
         Assert.Equal({2D, 3000D}, {CDec(head(0)), CDec(head(1))})
+
+        ' A new line of a prepaid payment joins its phase-1 batch with its own prepaid keys, once.
+        Db.Exec("INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1) VALUES (113, 46023, 113, 1, 2)")
+        For Each acv In {1, 2}
+            Db.Exec("INSERT INTO actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acpPayNo1, acvSubNo1) VALUES (113, 46023, 113, 1, @p0, 0, 0, 0, 0, 1, 2, 1)", acv)
+        Next
+        Db.Exec("INSERT INTO cashDtl1 (csmYear, csmNo, acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo, acpPayNo1, acvSubNo1) VALUES (113, 4632, 113, 46023, 1, 0, 0, 0, 0, 113, 1, 1, 2, 1)")
+        Assert.Equal("Y", DiffUpdate.InsertCash1AddData(113, 4632))
+        Assert.Equal("Y", DiffUpdate.InsertCash1AddData(113, 4632))
+        Assert.Equal("1:2:1,2:2:1", Joined("SELECT acvNo, acpPayNo1, acvSubNo1 FROM cashDtl1 WHERE csmYear=113 AND csmNo=4632"))
     End Sub
 
     <Fact>
