@@ -156,7 +156,7 @@ Public Class DQL
     End Function
 
 
-    Public Shared Function GetActPayVisaSql(ByVal parAcmYear As Integer, Optional ByVal parAcmNoPrv As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcvPrePayFlag As String = "1", Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parWorkDepCode As String = Nothing, Optional ByVal parBgtDepCode As String = Nothing, Optional ByVal parAcmKindNum As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As String
+    Public Shared Function GetActPayVisaSql(ByVal parAcmYear As Integer, Optional ByVal parAcmNoPrv As Integer = -1, Optional ByVal parAcmNo1 As Integer = -1, Optional ByVal parAcpPayYear As Integer = -1, Optional ByVal parAcpPayNo As Integer = -1, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcvPrePayFlag As String = "1", Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parWorkDepCode As String = Nothing, Optional ByVal parBgtDepCode As String = Nothing, Optional ByVal parAcmKindNum As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As String
 
         Dim strSQL As String
 
@@ -241,7 +241,7 @@ Public Class DQL
 
     End Function
 
-    Public Shared Function GetActPayVisaDT(ByVal parAcmYear As Integer, Optional ByVal parAcmNoPrv As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcvPrePayFlag As String = "1", Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parWorkDepCode As String = Nothing, Optional ByVal parBgtDepCode As String = Nothing, Optional ByVal parAcmKindNum As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As DataTable
+    Public Shared Function GetActPayVisaDT(ByVal parAcmYear As Integer, Optional ByVal parAcmNoPrv As Integer = -1, Optional ByVal parAcmNo1 As Integer = -1, Optional ByVal parAcpPayYear As Integer = -1, Optional ByVal parAcpPayNo As Integer = -1, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcvPrePayFlag As String = "1", Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parWorkDepCode As String = Nothing, Optional ByVal parBgtDepCode As String = Nothing, Optional ByVal parAcmKindNum As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing) As DataTable
         Dim strSQL As String = GetActPayVisaSql(parAcmYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcvPrePayFlag, parAcpPayMonth, parWorkDepCode, parBgtDepCode, parAcmKindNum, parAcmWordNum, parWhereTxt, parOrderTxt)
         Return MsDbFun.GetDbTable(strSQL)
     End Function

@@ -158,6 +158,8 @@ Public Class DMLTests
         Assert.Equal(2500D, CDec(row("TotalPayThisTime")))
         Assert.Equal({113, 3}, {CInt(row("acvBgtYear")), CInt(row("acvBgtMonth"))})
         Assert.Equal({"D5108", "會計室", "會計室", "D5108"}, {row("acvBgtDepCode"), row("acvBgtDepName"), row("BgtDepName"), row("acmBgtUnitNo")})
+        ' With only the year given, the lines of every case of that year are listed.
+        Assert.Contains(DQL.GetActPayVisaDT(114).Rows.Cast(Of DataRow), Function(r) CInt(r("acmNo")) = 5108)
     End Sub
 
     <Fact>
