@@ -781,5 +781,7 @@ Public Class BaseActTests
         ' The line list of a later stage given a word number shows every case under it; a memo keeps only its lines.
         Assert.Equal("50202|50203", nos(BaseAct.GetActVisaDT(113, 50203, parAcmWordNum:="11350202", parVisaStageFlag:="1")))
         Assert.Equal("50204/", nos(BaseAct.GetActVisaDT(113, 50204, parAcvMemo:="影印紙")) & "/" & nos(BaseAct.GetActVisaDT(113, 50204, parAcvMemo:="文具")))
+        ' Stage 32 of the case list takes the caller's select, filter and order.
+        Assert.Equal("50204", nos(Query(BaseAct.GetAllActMainSqlV2(113, parSelectTxt:=" SELECT Distinct M.acmNo ", parWhereTxt:=" And M.acmNo = 50204", parOrderTxt:="M.acmNo", parVisaStageFlag:="32"))))
     End Sub
 End Class
