@@ -399,7 +399,7 @@ Partial Public Class BasePayMDL
         ' acmWordNum, so every case sharing that number in the year is summed.
         mySql &= "       From actVisa V Join ActMain M On V.acmYear=" & parAcmYear & " And M.acmYear =" & parAcmYear & " And M.acmYear=V.acmYear And V.acmNo=M.acmNo And IsNull(IsNull(acmTopWordNum, acmSourWordNum), acmWordNum)=@parAcmWordNum " & vbCrLf
         mySql &= "           Left Join actVisa1 V1 On V1.acmYear=V.acmYear And V1.acmNo=V.acmNo And V1.acvNo=V.acvNo " & vbCrLf
-        mySql &= "           Left Join actVisa2 V2 On V2.acmYear=IsNull(V1.acmYear, V.acmYear) And V2.acmNo=IsNull(V1.acmNo, V.acmNo) And V2.acvNo=IsNull(V2.acvNo, V.acvNo) " & vbCrLf
+        mySql &= "           Left Join actVisa2 V2 On V2.acmYear=IsNull(V1.acmYear, V.acmYear) And V2.acmNo=IsNull(V1.acmNo, V.acmNo) And V2.acvNo=IsNull(V1.acvNo, V.acvNo) " & vbCrLf
         mySql &= "                                   And V2.acmNo1=IsNull(V1.acmNo1,0) And V2.acvNo1=IsNull(V1.acvNo1,0) " & vbCrLf
         ' Example at stage "12": 1000 - 600 - 400 = 0 marks the case settled, while 1000 - 600 -
         ' 300 = 100 does not. With no matching vouchers, Sum is NULL, Val gives 0 and the case

@@ -257,6 +257,24 @@ Public Class BaseActTests
     End Sub
 
     <Fact>
+    Public Sub ASecondLevelLineCountsOnlyUnderItsOwnFirstLevelLine()
+        WebContext.Open()
+        AddRequest(50661)
+        ' Line 1 goes down to a second level and is paid there; line 2 stops at its first level.
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvMoney) VALUES (113, 50661, 2, 5000)")
+        Db.Exec("INSERT INTO actVisa1 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acvMoney) VALUES (113, 50661, 1, 1, 1, 3000), (113, 50661, 2, 1, 1, 5000)")
+        Db.Exec("INSERT INTO actVisa2 (acmYear, acmNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvMoney) VALUES (113, 50661, 1, 1, 1, 1, 1, 3000)")
+        Ok(BasePayMDL.InsertActPayData(113, 50661, 113, 1, 4, 2, "2024/04/02", parAcpMoney:=3000))
+        BasePayMDL.InsertActPayVisaData(113, 50661, 113, 1, 1, 1, 1, 1, 1, 1, 50661, parAcvMoney:=3000, parAcvPrePayFlag:="0")
+        ' Line 2 is still unpaid: not settled.
+        BasePayMDL.UpdateMyFinalFlag(113, "11350661", "1", "113/05/01")
+        Assert.Equal("0|-", Row("SELECT acmFinalKind, acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 50661"))
+        BasePayMDL.InsertActPayVisaData(113, 50661, 113, 1, 2, 1, 1, 0, 0, 2, 50661, parAcvMoney:=5000, parAcvPrePayFlag:="0")
+        BasePayMDL.UpdateMyFinalFlag(113, "11350661", "1", "113/05/01")
+        Assert.Equal("1|2024/05/01", Row("SELECT acmFinalKind, acmFinalDate FROM actMain WHERE acmYear = 113 AND acmNo = 50661"))
+    End Sub
+
+    <Fact>
     Public Sub TheReadyFlagsFollowTheStageTable()
         WebContext.Open()
         AddRequest(50008)
