@@ -158,6 +158,7 @@ Partial Public Class BasePayMDL
             .CommandType = CommandType.Text
             .Connection = parCn
             With .Parameters
+                .Clear()
                 .Add(New SqlParameter("@parAcmYear", parAcmYear))
                 .Add(New SqlParameter("@parAcmNo", parAcmNo))
                 .Add(New SqlParameter("@parAcvNo", parAcvNo))
