@@ -124,6 +124,8 @@ Public Class BaseActTests
         Ok(BasePayMDL.InsertActPayProdData(113, 50002, parAcpPayYear:=113, parAcpPayNo:=1, parAcmProdCaseName:="影印機租賃", parAcmProdMoney:=55000))
         Ok(BasePayMDL.EditActPayProdData(113, 50002, parAcpPayYear:=113, parAcpPayNo:=1, parAcmProdCaseName:="影印機租賃", parAcmProdFactory:="大同公司"))
         Assert.Equal("影印機租賃|55000|大同公司", Row("SELECT acmProdCaseName, acmProdMoney, acmProdFactory FROM actPayProd WHERE acmYear = 113 AND acmNo = 50002 AND acpPayYear = 113 AND acpPayNo = 1"))
+        Ok(BasePayMDL.EditActPayProdData(113, 50002, parAcpPayYear:=113, parAcpPayNo:=1, parAcmProdCaseName:="影印機租賃", parAcmProdFactory:="大同公司", parAcmProdMoney:=52000, parAcmProdMemo:="議價"))
+        Assert.Equal("52000|議價", Row("SELECT acmProdMoney, acmProdMemo FROM actPayProd WHERE acmYear = 113 AND acmNo = 50002 AND acpPayYear = 113 AND acpPayNo = 1"))
         Ok(BasePayMDL.InsertActPayDtlProdData(113, 50002, 113, 1, parAcdNo:=1, parAcdProdName:="影印機", parAcdProdQry:=2, parAcdMoney:=50000))
         Assert.Equal("影印機|50000", Row("SELECT acdProdName, acdMoney FROM actPayDtlProd WHERE acmYear = 113 AND acmNo = 50002 AND acdNo = 1"))
 
