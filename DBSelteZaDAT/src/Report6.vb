@@ -565,6 +565,9 @@ Public Class Report6
             If parAcmWorkUserNo <> Nothing Then
                 .Append("                        And EV.acmWorkUserNo =@parAcmWorkUserNo " & vbCrLf)
             End If
+            If parPassFlag <> Nothing Then
+                .Append("                        And IsNull(EV.PassFlag,'0')=@parPassFlag " & vbCrLf)
+            End If
             If parPayName <> Nothing Then
                 .Append("                        And  EV.PayName Like @parPayName " & vbCrLf)
             End If

@@ -217,6 +217,17 @@ Public Class FicEntrustDataFinalTests
         Assert.Equal(0.0, Val(dt.Rows(0)("TotalMoney")))
     End Sub
 
+    <Fact>
+    Public Sub Report06PassFlagKeepsOnlyTheCasesInThatReviewState()
+        DAL.FicEntrustDataFinal.InsertData(113, 13041, parPayName:="P顧問社", parAcmMemo:="已審案", parAcpPayMoney:=7000, parPassFlag:="1",
+                                           parAcmWordNum:="13-P6", parAcvOutlayYear:=113, parAcmBgtYear:=113)
+        DAL.FicEntrustDataFinal.InsertData(113, 13042, parPayName:="Q顧問社", parAcmMemo:="未審案", parAcpPayMoney:=3000,
+                                           parAcmWordNum:="13-P6", parAcvOutlayYear:=113, parAcmBgtYear:=113)
+        Dim dt As DataTable = Report6.ShowRpt06(acmYear:=113, acmWordNum:="13-P6", parPassFlag:="1")
+        Assert.Equal({"已審案", "小計", "113年度總計", "總計"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("AcmMemo"))).ToArray())
+        Assert.Equal(7000.0, Val(dt.Rows(3)("AcpPayMoney")))
+    End Sub
+
     Private Shared Sub InsertSubsidyCase(ByVal caseNo As Integer, ByVal payName As String, ByVal memo As String, ByVal catCode As String,
                                          ByVal pay As Double, Optional ByVal keep As Double = 0, Optional ByVal realPay As Double = 0,
                                          Optional ByVal returnMoney As Double = 0)
