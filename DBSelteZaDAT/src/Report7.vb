@@ -635,7 +635,7 @@ Public Class Report7
             .CommandType = CommandType.Text
             .Connection = myConn
             .CommandText = GetDataSql(parAcmYear, parSDate, parEDate, parOulCode, parOulYear, parAcmWordNum, parAcmBgtDepCode, parAcmWorkDepCode, _
-                                      parPlanCode, parMoneyKind, myConn, parPayName, parPassFlag, Nothing, parTmpTableName)
+                                      parPlanCode, parMoneyKind, myConn, parPayName, parPassFlag, parAcmWorkUserNo, parTmpTableName)
             With .Parameters
                 If parAcmYear > 0 Then
                     .Add(New SqlClient.SqlParameter("@acmYear", SqlDbType.SmallInt, 0))

@@ -299,4 +299,15 @@ Public Class FicEntrustDataFinalTests
         Assert.Equal(220000.0, Val(rows("zzzzzzzzzzzz")("Pay")))
         Assert.Equal(90000.0, Val(rows("zzzzzzzzzzzz")("RealPay")))
     End Sub
+
+    <Fact>
+    Public Sub Report07WorkUserAndPassFlagNarrowTheCases()
+        AddReport07Cases()
+        For Each c In {(13051, "u13a", "1", 11000), (13052, "u13b", "1", 22000), (13053, "u13a", "", 44000)}
+            DAL.FicSubsidyDataFinal.InsertData(113, c.Item1, parPayName:="丁學會", parAcmMemo:="研討" & c.Item1, parPayMoney:=c.Item4, parPassFlag:=c.Item3,
+                                               parAcmWorkUserNo:=c.Item2, parAcmWordNum:="13-U7", parAcvOutlayYear:=113, parAcvOutlayCode:="0401")
+            Db.Exec("UPDATE ficSubsidyDataFinal SET acmSubsidyCode = '1302' WHERE prjYear = 113 AND prjCaseNo = @p0", c.Item1)
+        Next
+        Assert.Equal(55000.0, Val(Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-U7", parAcmWorkUserNo:="u13a"))("zzzzzzzzzzzz")("Pay")))
+    End Sub
 End Class
