@@ -785,6 +785,9 @@ Public Class Report7
             If parAcmWorkUserNo <> vbNullString Then
                 .Append(" And  acmWorkUserNo  =@parAcmWorkUserNo " & vbCrLf)
             End If
+            If parPassFlag <> vbNullString Then
+                .Append(" And IsNull(EV.PassFlag,'0')=@parPassFlag " & vbCrLf)
+            End If
 
             '金額別
             If parMoneyKind <> vbNullString Then

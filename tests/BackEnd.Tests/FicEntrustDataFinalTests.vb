@@ -309,5 +309,6 @@ Public Class FicEntrustDataFinalTests
             Db.Exec("UPDATE ficSubsidyDataFinal SET acmSubsidyCode = '1302' WHERE prjYear = 113 AND prjCaseNo = @p0", c.Item1)
         Next
         Assert.Equal(55000.0, Val(Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-U7", parAcmWorkUserNo:="u13a"))("zzzzzzzzzzzz")("Pay")))
+        Assert.Equal(33000.0, Val(Report07Rows(New Report7().ShowRpt07(113, parAcmWordNum:="13-U7", parPassFlag:="1"))("zzzzzzzzzzzz")("Pay")))
     End Sub
 End Class
