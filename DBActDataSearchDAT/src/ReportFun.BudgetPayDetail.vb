@@ -239,12 +239,12 @@ Partial Public Class ReportFun
                 End If
             End If
         End If
-        ' A BMonth of 12 or more adds no month filter, so the sum covers every month of the year.
-        ' BMonth 12 therefore gives the full-year total, not December alone.
+        ' A BMonth above 12 adds no month filter, so the sum covers every month of the year.
+        ' BMonth 12 gives December alone.
         If BMonth > 0 Then
             tmpCmdText &= "  ,(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN 
          ISNULL((SELECT SUM(bgtmMoney) FROM bgtMonth BM WHERE B.bgtYear=BM.bgtYear AND B.bgtNo=BM.bgtNo"
-            If BMonth < 12 AndAlso BMonth > 0 Then
+            If BMonth <= 12 AndAlso BMonth > 0 Then
                 tmpCmdText &= " AND BM.bgtmMonth=" & BMonth
             End If
             tmpCmdText &= "        ),0) ELSE 0 END) as 月分配數

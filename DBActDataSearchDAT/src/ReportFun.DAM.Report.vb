@@ -89,7 +89,7 @@ Partial Public Class ReportFun
         If BMonth > 0 Then
             _SQL = _SQL & "  ,(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN " & vbCrLf & _
         "         ISNULL((SELECT SUM(bgtmMoney) FROM bgtMonth BM WHERE B.bgtYear=BM.bgtYear AND B.bgtNo=BM.bgtNo"
-            If BMonth < 12 AndAlso BMonth > 0 Then _SQL = _SQL & " AND BM.bgtmMonth=" & BMonth
+            If BMonth <= 12 AndAlso BMonth > 0 Then _SQL = _SQL & " AND BM.bgtmMonth=" & BMonth
             _SQL = _SQL & "        ),0) ELSE 0 END) as 月分配數" & vbCrLf
         End If
         ' Each code falls back to the other when it is null, so grouping treats a missing one

@@ -331,6 +331,7 @@ Public Class ActDataSearchTests
         Pay(14101, 1, "Q14P101", "Q14O101", 250)
         Budget(14101, "K147", "Q14P101", "Q14O101", 2000)
         Budget(14102, "K147", "Q14P101", "Q14O101", 300, source:="5")
+        Db.Exec("INSERT INTO bgtMonth (bgtYear, bgtNo, bgtmMonth, bgtmMoney) VALUES (113, 14101, 11, 100), (113, 14101, 12, 40)")
 
         Dim payTable As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
         Dim again As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
@@ -341,6 +342,8 @@ Public Class ActDataSearchTests
         ' The payment of 250 and the 350 left of the visa.
         Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & payTable & "] WHERE acmNo=14101")))
         Assert.Equal(2000D, CDec(Db.Value("SELECT SUM(預算金額) FROM [" & budgetTable & "] WHERE bgtTeaCode='K147'")))
+        ' An end date in December: the month column holds December alone.
+        Assert.Equal(40D, CDec(Db.Value("SELECT SUM(月分配數) FROM [" & budgetTable & "] WHERE bgtTeaCode='K147'")))
         Dim dt As DataTable = ReportFun.GetPayGroupDT("門", "113/12/31", Nothing, 113, "K147", PayDetail_TmpTableName:=payTable, Budget_TmpTableName:=budgetTable)
         Assert.Equal({2000D, 300D, 0D}, Amounts(dt.Rows(0)("預算金額")))
         Assert.Equal(250D, CDec(dt.Rows(0)("實支數")))
