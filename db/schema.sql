@@ -1898,6 +1898,25 @@ CREATE TABLE [BWKM] (
     [BWSDT] varchar(200) NULL
 )
 GO
+-- The pay-detail cache registry, which CreatePayDetailTmpDT (014, 044) makes when it is missing.
+CREATE TABLE [Cache_PayDetail] (
+    [tmpTableName] varchar(50) NOT NULL,
+    [EDate] varchar(50) NULL,
+    [SDate] varchar(50) NULL,
+    [OtherFieldKind] varchar(1) NULL,
+    [acmYear] smallint NULL,
+    [UserRes1Flag] varchar(1) NULL,
+    [Kind1Res2_3_11Flag] varchar(1) NULL,
+    [Kind2Res3_11Flag] varchar(1) NULL,
+    [Kind3Res11Flag] varchar(1) NULL,
+    [Kind11Res12Flag] varchar(1) NULL,
+    [PassMode] varchar(50) NULL,
+    [UseDTime] datetime NULL,
+    [CreateDTime] datetime NULL DEFAULT (getdate()),
+    [ReNewFlag] varchar(1) NULL,
+    PRIMARY KEY ([tmpTableName])
+)
+GO
 CREATE TABLE [cashAccNo] (
     [accNo] int NULL
 )

@@ -76,6 +76,8 @@ Partial Public Class ReportFun
             If Not TmpTableName.StartsWith("#") Then '缓存表
                 Try
                     Dim ReName As String
+                    Dim PassPC As IDataParameterCollection = New ToolsFun.DbClass.ParameterCollection
+                    If PassMode <> Nothing Then PassPC.Add(New SqlParameter("@PassMode", PassMode))
                     ' The match is on name prefix plus every build parameter, newest first. Rows
                     ' whose ReNewFlag is set to anything other than '0' are never reused.
                     ReName = GetDbVal("SELECT TOP 1 tmpTableName FROM Cache_PayDetail WHERE " & _
@@ -84,7 +86,7 @@ Partial Public Class ReportFun
                 " AND acmYear=" & acmYear & " AND UserRes1Flag='" & IIf(UserRes1Flag, "1", "0") & "' AND Kind1Res2_3_11Flag='" & IIf(Kind1Res2_3_11Flag, "1", "0") & _
                 "' AND Kind2Res3_11Flag='" & IIf(Kind2Res3_11Flag, "1", "0") & _
                 "' AND Kind3Res11Flag='" & IIf(Kind3Res11Flag, "1", "0") & _
-                "' AND Kind11Res12Flag='" & IIf(Kind11Res12Flag, "1", "0") & "' ORDER BY CreateDTime DESC ", Nothing, Conn, Nothing, -1)
+                "' AND Kind11Res12Flag='" & IIf(Kind11Res12Flag, "1", "0") & "' AND PassMode" & IIf(PassMode = Nothing, " IS NULL", "=@PassMode") & " ORDER BY CreateDTime DESC ", PassPC, Conn, Nothing, -1)
                     If ReName <> "" Then
                         Try
                             ' Refreshing UseDTime keeps a reused table clear of the one-hour purge
@@ -110,6 +112,7 @@ Partial Public Class ReportFun
                         "           , [Kind2Res3_11Flag] [varchar] (1) " & vbCrLf & _
                         "           , [Kind3Res11Flag] [varchar] (1) " & vbCrLf & _
                         "           , [Kind11Res12Flag] [varchar] (1) " & vbCrLf & _
+                        "           , [PassMode] [varchar] (50) NULL " & vbCrLf & _
                         "           , [UseDTime] [datetime] NULL " & vbCrLf & _
                         "           , [CreateDTime] [datetime] NULL  " & vbCrLf & _
                         "           , [ReNewFlag] [varchar] (1)  NULL  " & vbCrLf & _
@@ -146,8 +149,10 @@ Partial Public Class ReportFun
                     ' Registering the new table is best effort. If the insert fails, the table
                     ' still exists and its name is still returned, but it can never be reused or
                     ' purged.
+                    Dim PassPC As IDataParameterCollection = New ToolsFun.DbClass.ParameterCollection
+                    If PassMode <> Nothing Then PassPC.Add(New SqlParameter("@PassMode", PassMode))
                     sqlstr = "INSERT Cache_PayDetail (tmpTableName,EDate, SDate, OtherFieldKind, acmYear, " & _
-                   "UserRes1Flag, Kind1Res2_3_11Flag,Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag)  " & _
+                   "UserRes1Flag, Kind1Res2_3_11Flag,Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag, PassMode)  " & _
                     "VALUES ('" & Replace(ReVal, "'", "''") & "'," & _
                     IIf(EDate = Nothing, "NULL", "'" & EDate & "'") & "," & _
                     IIf(SDate = Nothing, "NULL", "'" & SDate & "'") & "," & _
@@ -157,8 +162,9 @@ Partial Public Class ReportFun
                     IIf(Kind1Res2_3_11Flag, "1", "0") & "','" & _
                     IIf(Kind2Res3_11Flag, "1", "0") & "','" & _
                     IIf(Kind3Res11Flag, "1", "0") & "','" & _
-                    IIf(Kind11Res12Flag, "1", "0") & "')"
-                    GetDbVal(sqlstr, Nothing, Conn, Nothing, -1)
+                    IIf(Kind11Res12Flag, "1", "0") & "'," & _
+                    IIf(PassMode = Nothing, "NULL", "@PassMode") & ")"
+                    GetDbVal(sqlstr, PassPC, Conn, Nothing, -1)
                 Catch ex As Exception
                 End Try
                 ' An entry counts as stale when no use was recorded after creation, or when its

@@ -335,10 +335,14 @@ Public Class ActDataSearchTests
 
         Dim payTable As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
         Dim again As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14")
+        Dim passed As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD14", PassMode:="6")
         Dim budgetTable As String = ReportFun.CreateBudgetTmpDT(113, "113/12/31", Nothing, -1, -1, 1, False, "BT14")
 
         Assert.StartsWith("PD14_", payTable)
         Assert.Equal(payTable, again)
+        ' PassMode 6 gets a table of its own, where the unpassed payment is no payment.
+        Assert.NotEqual(payTable, passed)
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM [" & passed & "] WHERE acmNo=14101 AND acvMoney_Kind=11")))
         ' The payment of 250 and the 350 left of the visa.
         Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & payTable & "] WHERE acmNo=14101")))
         Assert.Equal(2000D, CDec(Db.Value("SELECT SUM(預算金額) FROM [" & budgetTable & "] WHERE bgtTeaCode='K147'")))
@@ -352,6 +356,7 @@ Public Class ActDataSearchTests
         Assert.Null(payTable)
         Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM Cache_PayDetail WHERE tmpTableName=@p0", again)))
         Assert.True(ReportFun.DelPayDetailTmpDT(budgetTable))
+        Assert.True(ReportFun.DelPayDetailTmpDT(passed))
     End Sub
 
     <Fact>
