@@ -164,9 +164,15 @@ sealed class TdsSession
         {
             string sql = pars.Count > 0 ? pars[0].Value as string ?? "" : "";
             var values = new Dictionary<string, (SqlType, object)>(StringComparer.OrdinalIgnoreCase);
-            for (int i = 2; i < pars.Count; i++) values[pars[i].Name] = (pars[i].Type, pars[i].Value);
+            string twice = null;
+            for (int i = 2; i < pars.Count; i++)
+            {
+                if (values.ContainsKey(pars[i].Name)) twice ??= pars[i].Name;
+                values[pars[i].Name] = (pars[i].Type, pars[i].Value);
+            }
             var outputs = Enumerable.Range(2, Math.Max(0, pars.Count - 2)).Where(i => pars[i].Output).Select(i => (i, pars[i].Name, pars[i].Type)).ToList();
-            Respond(sql, values, true, outputs);
+            // As SQL Server does, a parameter name given twice is refused before the batch runs.
+            Respond(sql, values, true, outputs, twice == null ? null : new SqlError(134, $"The variable name '{twice}' has already been declared. Variable names must be unique within a query batch or stored procedure.", 15));
         }
         else
         {
@@ -184,11 +190,11 @@ sealed class TdsSession
     }
 
     /// <summary>Runs the batch and writes its results; an RPC's OUTPUT parameters come back with their final values (RETURNVALUE).</summary>
-    void Respond(string sql, Dictionary<string, (SqlType, object)> values, bool rpc, List<(int Ordinal, string Name, SqlType Type)> outputs = null)
+    void Respond(string sql, Dictionary<string, (SqlType, object)> values, bool rpc, List<(int Ordinal, string Name, SqlType Type)> outputs = null, SqlError error = null)
     {
         var results = new List<ExecResult>();
-        SqlError error = null;
         Dictionary<string, Variable> vars = null;
+        if (error == null)
         lock (_engine.Lock)
         {
             try { vars = _engine.Execute(_s, sql, values, results, scoped: rpc); }

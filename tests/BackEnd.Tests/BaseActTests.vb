@@ -176,6 +176,16 @@ Public Class BaseActTests
         Assert.Equal("3|4500|四月份支付二|林美華", Row("SELECT acpPayDay, acpMoney, acpMemo, acpModifyUser FROM actPay WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1"))
         Assert.Equal("4500|文具|1A", Row("SELECT acvMoney, acvMemo, acvBgtSourceCode FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50003 AND acpPayNo = 1 AND acvNo = 1"))
 
+        ' On one shared command and transaction each delete sends only its own parameters.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Dim cm As New SqlCommand("", cn, trans)
+            Ok(BasePayMDL.DeletePayVisaGBA(113, 50003, 113, 1, parAcvNo:=2, parSqlCm:=cm, parTrans:=trans, parCn:=cn))
+            Ok(BasePayMDL.DeletePayVisaGBA(113, 50003, 113, 1, parAcvNo:=1, parSqlCm:=cm, parTrans:=trans, parCn:=cn))
+            trans.Commit()
+        End Using
+        Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM actPayVisaGBA WHERE acmYear = 113 AND acmNo = 50003")))
         Ok(BasePayMDL.DeletePayVisaGBA(113, 50003, 113, 1))
         BasePayMDL.DeleteActPayVisaData(113, 50003, 113, 1)
         Ok(BasePayMDL.DeleteActPayData(113, 50003, 113, 1, "林美華"))
@@ -230,6 +240,16 @@ Public Class BaseActTests
         Assert.Equal("1|2024/04/03|U5001|5000|7|付款|1|2024/04/02|U5002|5000", Row("SELECT acpPassFlag, acpPassDate, acpPassUser, acpPassMoney, acpPassBat, acpPassMemo, " &
                                                                                    "acpUnitPassFlag, acpUnitPassDate, acpUnitPassUser, acpUnitPassMoney FROM actPay WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
         Assert.Equal("4800", Row("SELECT acvPassMoney FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
+        ' Two updates on one shared command and transaction: the second sends only its own parameters.
+        Using cn As SqlConnection = Db.Connection()
+            cn.Open()
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            Dim cm As New SqlCommand("", cn, trans)
+            Ok(BasePayMDL.UpdatePassMoney("actPayVisa", "1", 113, 50006, 1, 0, 0, 0, 0, 113, 1, 1, parAcvPassMoney:=4700, parCn:=cn, parSqlCm:=cm, parTrans:=trans))
+            Ok(BasePayMDL.UpdatePassMoney("actPayVisa", "1", 113, 50006, 1, 0, 0, 0, 0, 113, 1, 1, parAcvPassMoney:=4600, parCn:=cn, parSqlCm:=cm, parTrans:=trans))
+            trans.Commit()
+        End Using
+        Assert.Equal("4600", Row("SELECT acvPassMoney FROM actPayVisa WHERE acmYear = 113 AND acmNo = 50006 AND acpPayNo = 1"))
         ' A flag other than "1" takes the approval back.
         Ok(BasePayMDL.UpdateAcpUnitPassFlag("actPay", 113, 50006, "0", "", "U5002", parAcpPayYear:=113, parAcpPayNo:=1))
         Ok(BasePayMDL.UpdatePassMoney("actPayVisa", "0", 113, 50006, 1, 0, 0, 0, 0, 113, 1, 1, parAcvPassMoney:=4800))
