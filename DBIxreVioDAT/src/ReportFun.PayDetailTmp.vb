@@ -75,6 +75,11 @@ Partial Public Class ReportFun
                         pa.Value = EDate
                         cacheParam.Add(pa)
                     End If
+                    If PassMode <> Nothing Then
+                        pa = New SqlParameter("@PassMode", SqlDbType.VarChar)
+                        pa.Value = PassMode
+                        cacheParam.Add(pa)
+                    End If
                     ' Table names are stored with a time suffix, so a prefix LIKE match finds
                     ' earlier builds. The newest one by CreateDTime wins. The key columns and
                     ' '1'/'0' flag encoding must stay identical to the INSERT below, or cached
@@ -86,7 +91,8 @@ Partial Public Class ReportFun
                                 "Kind1Res2_3_11Flag='" & IIf(Kind1Res2_3_11Flag, "1", "0") & "' AND " & _
                                 "Kind2Res3_11Flag='" & IIf(Kind2Res3_11Flag, "1", "0") & "' AND " & _
                                 "Kind3Res11Flag='" & IIf(Kind3Res11Flag, "1", "0") & "' AND " & _
-                                "Kind11Res12Flag='" & IIf(Kind11Res12Flag, "1", "0") & "' " & _
+                                "Kind11Res12Flag='" & IIf(Kind11Res12Flag, "1", "0") & "' AND " & _
+                                "PassMode" & IIf(PassMode = Nothing, " IS NULL", "=@PassMode") & " " & _
                                 "ORDER BY CreateDTime DESC "
                     Dim oTmpTableName As String = CStr(GetDbVal(sql, cacheParam, Conn))
                     ' No match leaves this empty, and a new table is built.
@@ -121,6 +127,7 @@ Partial Public Class ReportFun
                         "           , [Kind2Res3_11Flag] [varchar] (1) " & vbCrLf & _
                         "           , [Kind3Res11Flag] [varchar] (1) " & vbCrLf & _
                         "           , [Kind11Res12Flag] [varchar] (1) " & vbCrLf & _
+                        "           , [PassMode] [varchar] (50) NULL " & vbCrLf & _
                         "           , [UseDTime] [datetime] NULL " & vbCrLf & _
                         "           , [CreateDTime] [datetime] NULL  " & vbCrLf & _
                         "           , [ReNewFlag] [varchar] (1)  NULL  " & vbCrLf & _
@@ -177,11 +184,16 @@ Partial Public Class ReportFun
                         pa.Value = SDate
                         insParam.Add(pa)
                     End If
+                    If PassMode <> Nothing Then
+                        pa = New SqlParameter("@PassMode", SqlDbType.VarChar)
+                        pa.Value = PassMode
+                        insParam.Add(pa)
+                    End If
                     ' OtherFieldKind and acmYear are integers, so they are inlined. The dates go
                     ' in as the same strings the lookup compares against.
                     SQL_Identify = "INSERT Cache_PayDetail " & _
                     "(tmpTableName,EDate, SDate, OtherFieldKind, acmYear, UserRes1Flag, Kind1Res2_3_11Flag," & _
-                                "Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag) " & _
+                                "Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag, PassMode) " & _
                     " VALUES (@tmpTableName," & _
                     IIf(EDate = Nothing, "NULL", "@EDateStr") & "," & _
                     IIf(SDate = Nothing, "NULL", "@SDateStr") & "," & _
@@ -189,7 +201,8 @@ Partial Public Class ReportFun
                     IIf(UserRes1Flag, "1", "0") & "','" & IIf(Kind1Res2_3_11Flag, "1", "0") & _
                     "','" & IIf(Kind2Res3_11Flag, "1", "0") & _
                     "','" & IIf(Kind3Res11Flag, "1", "0") & _
-                    "','" & IIf(Kind11Res12Flag, "1", "0") & "')"
+                    "','" & IIf(Kind11Res12Flag, "1", "0") & "'," & _
+                    IIf(PassMode = Nothing, "NULL", "@PassMode") & ")"
                     GetDbVal(SQL_Identify, insParam, Conn)
                 Catch ex3 As Exception
                 End Try

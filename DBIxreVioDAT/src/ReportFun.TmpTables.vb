@@ -59,6 +59,7 @@ Partial Public Class ReportFun
                     cacheParams.Add(New SqlParameter("@tmpTableName", TmpTableName & "%"))
                     If SDate <> Nothing Then cacheParams.Add(New SqlParameter("@cSDate", SDate))
                     If EDate <> Nothing Then cacheParams.Add(New SqlParameter("@cEDate", EDate))
+                    If PassMode <> Nothing Then cacheParams.Add(New SqlParameter("@PassMode", PassMode))
                     ' A cache hit needs every option to match. A missing date is matched with IS
                     ' NULL because = NULL never matches. When several tables match, the newest
                     ' CreateDTime wins.
@@ -71,7 +72,8 @@ Partial Public Class ReportFun
                            "' AND Kind1Res2_3_11Flag='" & IIf(Kind1Res2_3_11Flag, "1", "0") &
                              "' AND Kind2Res3_11Flag='" & IIf(Kind2Res3_11Flag, "1", "0") & "' AND Kind3Res11Flag='" & IIf(Kind3Res11Flag, "1", "0") &
                           "' AND Kind11Res12Flag='" & IIf(Kind11Res12Flag, "1", "0") &
-                          "' ORDER BY CreateDTime DESC "
+                          "' AND PassMode" & IIf(PassMode = Nothing, " IS NULL", "=@PassMode") &
+                          " ORDER BY CreateDTime DESC "
                     rTmpTableName = GetDbVal(SQL, cacheParams, Conn)
                     ' Touching UseDTime keeps the reused table out of the cleanup below. A failed
                     ' touch is ignored, and the name is still returned.
@@ -104,6 +106,7 @@ Partial Public Class ReportFun
            , [Kind2Res3_11Flag] [varchar] (1) 
            , [Kind3Res11Flag] [varchar] (1) 
            , [Kind11Res12Flag] [varchar] (1) 
+           , [PassMode] [varchar] (50) NULL 
            , [UseDTime] [datetime] NULL 
            , [CreateDTime] [datetime] NULL  
            , [ReNewFlag] [varchar] (1)  NULL  
@@ -146,15 +149,16 @@ ALTER TABLE [dbo].[Cache_PayDetail] ADD
                     insParams.Add(New SqlParameter("@tmpTableName", rTmpTableName))
                     If EDate <> Nothing Then insParams.Add(New SqlParameter("@cEDate", EDate))
                     If SDate <> Nothing Then insParams.Add(New SqlParameter("@cSDate", SDate))
+                    If PassMode <> Nothing Then insParams.Add(New SqlParameter("@PassMode", PassMode))
                     ' Registration errors are ignored. The table then exists but is never found
                     ' for reuse or picked up by the cleanup.
-                    SQL = "INSERT Cache_PayDetail (tmpTableName,EDate, SDate, OtherFieldKind, acmYear, UserRes1Flag, Kind1Res2_3_11Flag,Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag)  " &
+                    SQL = "INSERT Cache_PayDetail (tmpTableName,EDate, SDate, OtherFieldKind, acmYear, UserRes1Flag, Kind1Res2_3_11Flag,Kind2Res3_11Flag, Kind3Res11Flag, Kind11Res12Flag, PassMode)  " &
                              "VALUES (@tmpTableName," & IIf(EDate = Nothing, "NULL", "@cEDate") & "," &
                              IIf(SDate = Nothing, "NULL", "@cSDate") & "," &
                              OtherFieldKind & "," & acmYear & ",'" &
                              IIf(UserRes1Flag, "1", "0") & "','" & IIf(Kind1Res2_3_11Flag, "1", "0") & "','" &
                              IIf(Kind2Res3_11Flag, "1", "0") & "','" & IIf(Kind3Res11Flag, "1", "0") & "','" & IIf(Kind11Res12Flag, "1", "0") &
-                             "')"
+                             "'," & IIf(PassMode = Nothing, "NULL", "@PassMode") & ")"
                     GetDbVal(SQL, insParams, Conn)
                 Catch ex As Exception
 

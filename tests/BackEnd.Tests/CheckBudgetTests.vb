@@ -245,12 +245,22 @@ Public Class CheckBudgetTests
         Assert.Equal(cached, ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD44"))
         Dim cachedV1 As String = ReportFun.CreatePayDetailTmpDTV1("113/12/31", Nothing, 2, 113, TmpTableName:="PV44")
         Assert.Equal(cachedV1, ReportFun.CreatePayDetailTmpDTV1("113/12/31", Nothing, 2, 113, TmpTableName:="PV44"))
+        ' PassMode 6 gets tables of their own, where the unpassed payment is no payment.
+        Dim passed As String = ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD44", PassMode:="6")
+        Assert.Equal(passed, ReportFun.CreatePayDetailTmpDT("113/12/31", Nothing, 2, 113, TmpTableName:="PD44", PassMode:="6"))
+        Dim passedV1 As String = ReportFun.CreatePayDetailTmpDTV1("113/12/31", Nothing, 2, 113, TmpTableName:="PV44", PassMode:="6")
+        Assert.Equal(passedV1, ReportFun.CreatePayDetailTmpDTV1("113/12/31", Nothing, 2, 113, TmpTableName:="PV44", PassMode:="6"))
+        Assert.NotEqual(cached, passed)
+        Assert.NotEqual(cachedV1, passedV1)
         Dim budgetTable As String = ReportFun.CreateBudgetTmpDT(113, "113/12/31", Nothing, -1, -1, 1, False, "BT44")
         Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & cached & "] WHERE acmNo=44061")))
         Assert.Equal(600D, CDec(Db.Value("SELECT SUM(acvMoney) FROM [" & cachedV1 & "] WHERE acmNo=44061")))
+        For Each t As String In {passed, passedV1}
+            Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM [" & t & "] WHERE acmNo=44061 AND acvMoney_Kind=11")))
+        Next
         Assert.Equal(2000D, CDec(Db.Value("SELECT SUM(預算金額) FROM [" & budgetTable & "] WHERE bgtTeaCode='K447'")))
 
-        For Each t As String In {cached, cachedV1, budgetTable}
+        For Each t As String In {cached, cachedV1, passed, passedV1, budgetTable}
             Assert.True(ReportFun.DelPayDetailTmpDT(t))
             Assert.Null(t)
         Next
