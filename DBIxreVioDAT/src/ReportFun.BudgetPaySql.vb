@@ -204,10 +204,10 @@ Partial Public Class ReportFun
         If BMonth > 0 Then
             ST &= "  ,(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN " & vbCrLf & _
                 "         ISNULL((SELECT SUM(bgtmMoney) FROM bgtMonth BM WHERE B.bgtYear=BM.bgtYear AND B.bgtNo=BM.bgtNo"
-            ' With BMonth 12 or more there is no month filter, so the column holds every month's
-            ' allocation for the row.
-            If BMonth < 12 And BMonth > 0 Then ST &= " AND BM.bgtmMonth=" & BMonth
-            ST &= "        ),0) ELSE 0 END) as 月分配數" & vbCrLf '最後一個月等於年結'
+            ' With BMonth above 12 there is no month filter, so the column holds every month's
+            ' allocation for the row. BMonth 12 gives December alone.
+            If BMonth <= 12 And BMonth > 0 Then ST &= " AND BM.bgtmMonth=" & BMonth
+            ST &= "        ),0) ELSE 0 END) as 月分配數" & vbCrLf
         End If
         ' Department code and work unit number each fall back to the other and then to ''. Rows
         ' with only one of them filled therefore group under the same values in the outer GROUP

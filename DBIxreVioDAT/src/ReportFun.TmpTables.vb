@@ -347,7 +347,7 @@ ALTER TABLE [dbo].[Cache_PayDetail] ADD
             '月份分配數
             SQL = SQL & "  ,(CASE WHEN ISNULL(bgtKind,'0') NOT IN ('1','2') THEN " & vbCrLf &
              "         ISNULL((SELECT SUM(bgtmMoney) FROM bgtMonth BM WHERE B.bgtYear=BM.bgtYear AND B.bgtNo=BM.bgtNo"
-            If BMonth < 12 AndAlso BMonth > 0 Then
+            If BMonth <= 12 AndAlso BMonth > 0 Then
                 SQL = SQL & " AND BM.bgtmMonth=" & BMonth
             End If
             SQL = SQL & "        ),0) ELSE 0 END) as 月分配數" & vbCrLf

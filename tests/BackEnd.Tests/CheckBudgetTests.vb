@@ -227,6 +227,7 @@ Public Class CheckBudgetTests
         Visa(44061, "K447", "Q44PI", "Q44OI", 600)
         Pay(44061, 1, "Q44PI", "Q44OI", 250)
         Budget(44061, "K447", "Q44PI", "Q44OI", 2000)
+        Db.Exec("INSERT INTO bgtMonth (bgtYear, bgtNo, bgtmMonth, bgtmMoney) VALUES (113, 44061, 11, 100), (113, 44061, 12, 40)")
 
         Using cn As SqlConnection = Db.Connection()
             cn.Open()
@@ -259,6 +260,9 @@ Public Class CheckBudgetTests
             Assert.Equal(0, CInt(Db.Value("SELECT COUNT(*) FROM [" & t & "] WHERE acmNo=44061 AND acvMoney_Kind=11")))
         Next
         Assert.Equal(2000D, CDec(Db.Value("SELECT SUM(預算金額) FROM [" & budgetTable & "] WHERE bgtTeaCode='K447'")))
+        ' An end date in December: the month column holds December alone, in the old copy too.
+        Assert.Equal(40D, CDec(Db.Value("SELECT SUM(月分配數) FROM [" & budgetTable & "] WHERE bgtTeaCode='K447'")))
+        Assert.Equal(40D, CDec(Db.Value("SELECT SUM(月分配數) FROM (" & ReportFun._GetBudgetTmpSQL(113, "2024/12/31", "", -1, -1) & ") EV WHERE bgtTeaCode='K447'")))
 
         For Each t As String In {cached, cachedV1, passed, passedV1, budgetTable}
             Assert.True(ReportFun.DelPayDetailTmpDT(t))
