@@ -564,7 +564,7 @@ Public Class PayReport
         ' unit rows that carry a year but no plan or outlay. Unit totals, whose year is NULL,
         ' pass.
         PP &= " AND NOT (NULLIF(單位,'') IS NOT NULL AND NULLIF(科目年度別,'') IS NOT NULL AND NULLIF(計畫,'') IS NULL AND NULLIF(用途別代碼,'') IS NULL) "
-        If acmBgtKind >= 0 Then PP &= " And ISNULL(AM.acmBgtKind,'0')='" & acmBgtKind & "' "
+        If acmBgtKind >= 0 Then PP &= " And ISNULL(B_AM.acmBgtKind,'0')='" & acmBgtKind & "' "
         PP &= "GROUP BY ISNULL(單位,''),科目年度別,計畫,用途別代碼 "
         BasicSql &= PP
         BasicSql &= ") AllDataSet  " & vbCrLf
@@ -1033,7 +1033,7 @@ Public Class PayReport
         '1030216排除計畫及用途別為有隊之單位
         PP &= " WHERE NOT (NULLIF(單位,'') IS NULL AND NULLIF(計畫,'') IS  NULL AND NULLIF(用途別代碼,'') IS NULL)  "
         PP &= " AND NOT (NULLIF(單位,'') IS NOT NULL AND NULLIF(科目年度別,'') IS NOT NULL AND NULLIF(計畫,'') IS NULL AND NULLIF(用途別代碼,'') IS NULL) "
-        If acmBgtKind >= 0 Then PP &= " And ISNULL(AM.acmBgtKind,'0')='" & acmBgtKind & "' "
+        If acmBgtKind >= 0 Then PP &= " And ISNULL(B_AM.acmBgtKind,'0')='" & acmBgtKind & "' "
         PP &= "GROUP BY ISNULL(單位,''),科目年度別,計畫,用途別代碼 "
         BasicSql &= PP
         BasicSql &= ") AllDataSet  " & vbCrLf

@@ -220,6 +220,9 @@ Public Class BudgetDTTests
         Dim byTeam As DataTable = PayReport.GetPay_UnitDT(113, "D17H", "P17G", 1, 6, WorkUnitFlag:=True)
         Assert.Equal({"總務一組", "　行政業務", "　　　業務費", "　　　　通訊費"}, byTeam.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("隊別計畫用途別"))).ToArray())
         Assert.Equal({800D, 0D, 800D}, {CDec(byTeam.Rows(3)("預算數")), CDec(byTeam.Rows(3)("預算調整數")), CDec(byTeam.Rows(3)("報支金額"))})
+        ' A budget kind keeps the cases of that kind, by budget unit and by work unit; a case without one is kind 0.
+        Assert.Equal(800D, CDec(PayReport.GetPay_UnitDT(113, "D17G", "P17G", 1, 6, acmBgtKind:=0).Rows(3)("報支金額")))
+        Assert.Equal(800D, CDec(PayReport.GetPay_UnitDT(113, "D17H", "P17G", 1, 6, WorkUnitFlag:=True, acmBgtKind:=0).Rows(3)("報支金額")))
 
         ' Paid amounts per worker count under the budget unit, or under the work unit when asked.
         Dim byBudgetUnit As DataTable = PayReport.GetPay_ExpensesDT(113, "D17G", "P17G", 1, 6)
