@@ -46,7 +46,7 @@ Partial Public Class DALRIVIK
         Dim ProdDT As DataTable
         ProdDT = ReportProd_DALRIVIK.GetProdDataDT(parAcmYear, parAcmKidNum, parAcmWordNum, parAcmPassFlag, _
                                               parMarkUnitNo, parWorkUnitNo, parBgtUnitNo, parAcmNo1, _
-                                              parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn)
+                                              parSelectTxt, parWhereTxt, parOrderTxt, "2", Nothing, parCn, parAcmNo)
         ' With no rows, the returned table has its columns but no row.
         If ProdDT.Rows.Count > 0 Then
             Dim strPlanName As String

@@ -116,7 +116,8 @@ Public Class ReportProd_DALRIVIK
                               Optional parOrderTxt As String = Nothing, _
                               Optional parVisaStageFlag As String = "2", _
                               Optional parBaseAcmKidNum As String = Nothing, _
-                              Optional parCn As System.Data.SqlClient.SqlConnection = Nothing) As DataTable
+                              Optional parCn As System.Data.SqlClient.SqlConnection = Nothing, _
+                              Optional parAcmNo As Integer = 0) As DataTable
 
         Dim vSql As String = GetProdDataSql(parAcmYear, _
                                       parAcmKidNum, _
@@ -130,9 +131,12 @@ Public Class ReportProd_DALRIVIK
                                       parWhereTxt, _
                                       parOrderTxt, _
                                       "2", _
-                                      parBaseAcmKidNum)
+                                      parBaseAcmKidNum, _
+                                      parAcmNo)
 
-        Return MsDbFun.GetDbTable(vSql, , parCn)
+        Dim vWPs As New ToolsFun.DbClass.ParameterCollection
+        vWPs.Add(New SqlClient.SqlParameter("@parAcmNo", parAcmNo))
+        Return MsDbFun.GetDbTable(vSql, vWPs, parCn)
 
     End Function
 
@@ -152,7 +156,8 @@ Public Class ReportProd_DALRIVIK
                                       Optional parWhereTxt As String = Nothing, _
                                       Optional parOrderTxt As String = Nothing, _
                                       Optional parVisaStageFlag As String = "2", _
-                                      Optional parBaseAcmKidNum As String = Nothing)
+                                      Optional parBaseAcmKidNum As String = Nothing, _
+                                      Optional parAcmNo As Integer = 0)
 
         Dim Sql As String = ""
         Dim strWhereTxt As String = ""
@@ -190,6 +195,9 @@ Public Class ReportProd_DALRIVIK
         ' Each detail item of actDtlProd repeats the case columns. Rows come out ordered by acdNo.
         Sql += " Left Join actMainProd MP On MP.acmYear =DS.acmYear And MP.acmNo=DS.acmNo And ISNULL(MP.acmNo1,0)=ISNULL(DS.acmNo1,0)  " & vbCrLf
         Sql += " Left Join actDtlProd  DP On DP.acmYear =DS.acmYear And DP.acmNo=DS.acmNo And ISNULL(DP.acmNo1,0)=ISNULL(DS.acmNo1,0)  " & vbCrLf
+        If parAcmNo > 0 Then
+            Sql += " Where DS.acmNo=@parAcmNo " & vbCrLf
+        End If
         Sql += " Order By DP.acdNo "
         Sql += strWhereTxt
 

@@ -139,6 +139,12 @@ Public Class ReportClassTests
 
         Dim request As DataRow = DALRIVIK.GetPord01DTV1(113, 16001, parAcmWordNum:="11316001").Rows(0)
         Assert.Equal("一般行政-行政管理-資訊業務", request("業務計畫"))
+        ' Named by its number alone, the request lists its own items, not those of another request of the year.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWorkUnitNo) VALUES (113, 16010, '11316010', 'D16W')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES (113, 16010, 1, 'P160101', 113, 'O160101', 90)")
+        Db.Exec("INSERT INTO actDtlProd (acmYear, acmNo, acmNo1, acmNo2, acdNo, acdProdName, acdProdQry, acdMoney) VALUES (113, 16010, 0, 0, 1, N'紙', '3', 90)")
+        Dim byNumber As DataRow = DALRIVIK.GetPord01DTV1(113, 16001).Rows(0)
+        Assert.Equal({"6", "1200"}, {byNumber("請購數量"), byNumber("預估金額")})
 
         ' The payment's own procurement record (what was bought on payment 113/1).
         Db.Exec("INSERT INTO actPayProd (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acmProdFactory1, acmProdMoney1, acmProdMethod) VALUES (113, 16001, 0, 113, 1, 0, N'丁廠商', '1150', N'公開取得')")
