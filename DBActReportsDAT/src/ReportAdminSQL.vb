@@ -426,7 +426,7 @@ Public Class ReportAdminSQL
                      & "           THEN " & vbCrLf _
                      & "               (CASE WHEN " & vbCrLf _
                      & "                           ISNULL( ( Select  Sum((CASE WHEN F_DC = '1' AND ISNULL(F_ExchType, '0') = '1' THEN f_money * - 1 ELSE f_money END)) AS f_money   " & vbCrLf _
-                     & "                                               FROM Y098_AccExch " & vbCrLf _
+                     & "                                               FROM " & jobYearCode & "_AccExch " & vbCrLf _
                      & "                                               WHERE  (ISNULL(F_ExchKind, '0')  <> '4') AND (F_DetailSubject LIKE '0-' + PV.acvPlanCode + '%')    " & vbCrLf _
                      & "                                                         And ((F_DC = '0'  And ISNULL(F_ExchType, '0') = '0' ) OR  (F_DC = '1'  AND ISNULL(F_ExchType, '0') = '1'))    " & vbCrLf _
                      & "                               ),0) <  " & vbCrLf _

@@ -400,6 +400,11 @@ Public Class ReportClassTests
 
         ' Only the lines the accounting system has paid.
         Assert.Equal({"11316004-1-1"}, Rows(ReportAdminDT.GetActStatusDT(113, 16004, parFinalKindStatus:="1"), "動支編號"))
+
+        ' The newer status query weighs the payment against the same year's accounting entries.
+        Dim year As New ToolsFun.DbClass.ParameterCollection
+        year.Add(New System.Data.SqlClient.SqlParameter("@parAcmYear", 113))
+        Assert.Equal({"11316004-1-0", "11316004-1-1"}, Rows(ToolsFun.MsDbFun.GetDbTable(ReportAdminSQL.GetActStatusSQLV1(113, 16004), year), "動支編號"))
     End Sub
 
     ' Attachment notes written as HTML print as numbered plain text.
