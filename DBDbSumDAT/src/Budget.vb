@@ -716,10 +716,10 @@ Public Class Budget
         If EMonth <> 0 Or SMonth <> 0 Then
             strSQL &= " AND ((B.acmNo IS NOT NULL"
             If EMonth > 0 Then
-                strSQL &= " AND ISNULL(B.acvBgtYear,A.acmYear)<=" & WorkYear & " AND ISNULL(B.acvBgtMonth,A.acmMonth)<=" & EMonth
+                strSQL &= " AND (ISNULL(B.acvBgtYear,A.acmYear)<" & WorkYear & " OR (ISNULL(B.acvBgtYear,A.acmYear)=" & WorkYear & " AND ISNULL(B.acvBgtMonth,A.acmMonth)<=" & EMonth & "))"
             End If
             If SMonth > 0 Then
-                strSQL &= " AND ISNULL(B.acvBgtYear,A.acmYear)>=" & WorkYear & " AND ISNULL(B.acvBgtMonth,A.acmMonth)>=" & SMonth
+                strSQL &= " AND (ISNULL(B.acvBgtYear,A.acmYear)>" & WorkYear & " OR (ISNULL(B.acvBgtYear,A.acmYear)=" & WorkYear & " AND ISNULL(B.acvBgtMonth,A.acmMonth)>=" & SMonth & "))"
             End If
             strSQL &= ") OR B.acmNo IS NULL)"
         End If

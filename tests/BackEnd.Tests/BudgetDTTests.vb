@@ -138,6 +138,13 @@ Public Class BudgetDTTests
         Assert.Equal("D17B", cashier.Rows(0)("acmBgtUnitNo"))
         Dim accounting As DataTable = BudgetDT.GetKindAutoActMainDT(BudgetDT.WorkKindType.會計作業, "U17B", WorkYear:=113)
         Assert.Equal({17044, 17043, 17042, 17041}, accounting.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acmNo"))).ToArray())
+        ' Up to a month, a line of last year's budget counts whatever its month; from a month on, so does a line of next year's.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmWorkUserNo, acmMarkUserNo, acmPassFlag, acmFinalKind) VALUES " &
+                "(113, 17046, 'W17046', 0, 'CASE', 4, 'U17E', 'U17E', '0', '0'), (113, 17047, 'W17047', 0, 'CASE', 4, 'U17E', 'U17E', '0', '0'), (113, 17048, 'W17048', 0, 'CASE', 4, 'U17E', 'U17E', '0', '0')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtYear, acvBgtMonth, acvMoney) VALUES (113, 17046, 1, 112, 11, 100), (113, 17047, 1, 113, 7, 100), (113, 17048, 1, 114, 2, 100)")
+        Dim byMonth = Function(e As Integer, s As Integer) CType(BudgetDT.GetKindAutoActMainDT(BudgetDT.WorkKindType.會計作業, "U17E", WorkYear:=113, EMonth:=e, SMonth:=s), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("acmNo"))).ToArray()
+        Assert.Equal({17046}, byMonth(5, 0))
+        Assert.Equal({17048, 17047}, byMonth(0, 3))
 
         Dim visa As DataTable = BudgetDT.VisaGetKindAutoActMainDT(BudgetDT.WorkKindType.出納, "U17B", WorkYear:=113)
         Assert.Equal({"P17X,113,O17X", "會計室", "陳大文"}, {visa.Rows(0)("Code"), visa.Rows(0)("DepName"), visa.Rows(0)("StaffName")})
