@@ -546,8 +546,8 @@ Partial Public Class ReportClass
             drGen07!acdProdName = dt01.Rows(i)!acdProdName
             drGen07!acdMemo = dt01.Rows(i)!acdMemo
 
-            drGen07!acvPlanCode = dt01.Rows(0)!acvPlanCode
-            drGen07!acvOutlayCode = dt01.Rows(0)!acvOutlayCode
+            drGen07!acvPlanCode = dt01.Rows(i)!acvPlanCode
+            drGen07!acvOutlayCode = dt01.Rows(i)!acvOutlayCode
 
             Dt02.Rows.Add(drGen07)
         Next

@@ -345,6 +345,13 @@ Public Class ReportClassTests
         Assert.Equal(1, form.Rows.Count)
         Assert.Equal({"非消耗品─資訊業務", "螢幕", "丙廠商", "113/03/10", "P160101"},
                      {form.Rows(0)("SubjectTitle"), form.Rows(0)("acdProdName"), form.Rows(0)("acmProdFactory"), form.Rows(0)("AcmMarkCDate"), form.Rows(0)("acvPlanCode")})
+
+        ' Past a hundred lines, one line in a hundred comes back, each with its own plan.
+        Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum) VALUES (113, 16011, '11316011')")
+        Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES " &
+                String.Join(", ", Enumerable.Range(1, 101).Select(Function(n) "(113, 16011, " & n & ", 'P16" & n & "', 113, 'O160101', 1)")))
+        Db.Exec("INSERT INTO actDtlProd (acmYear, acmNo, acmNo1, acmNo2, acdNo, acdProdName) VALUES (113, 16011, 0, 0, 1, N'紙')")
+        Assert.Equal(2, Rows(ReportClass.GetGen07DT(113, parAcmWordNum:="11316011"), "acvPlanCode").Distinct().Count())
     End Sub
 
     ' The repair request form, with dates written as the web program's culture writes them.
