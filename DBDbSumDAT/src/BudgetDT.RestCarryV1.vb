@@ -761,7 +761,7 @@ Partial Public Class BudgetDT
                            & "       , V2.acvBgtSourceCode, V2.acvAccKind, V2.acvBizCode, V2.acvPrePayFlag " & vbCrLf _
                            & "       , V2.acvVisaMoney,  PV.acvMoney *-1 As acvMoney, V2.acvMemo " & vbCrLf _
                            & "       , V2.acvFinalKind, V2.acvFinalDate, V2.acvAdjustMoney, V2.inspect " & vbCrLf _
-                           & "       , V2.acvPassAdjustMoney, V2.acmNoPrv, V2.acvPassMoney, V2.acvBgtKindSet " & vbCrLf
+                           & "       , V2.acvPassAdjustMoney, V2.acmNoPrv, V2.acvPassMoney, '2' As acvBgtKindSet " & vbCrLf
             rVisaFrom = "           From actVisa2 V2 " & vbCrLf _
             & "           Join actMain M On M.acmYear=" & NBgtYear & " And M.acmNo=" & NewAcmNo & " And M.acmYear=V2.acmYear And M.acmNo=V2.acmNo " & vbCrLf _
             & "           Join ( actPay P Join actPayVisa PV On P.acpPayKind ='2' And IsNull(PV.acvMoney,0) <>0  And P.acmYear=PV.acmYear And P.acmNo=PV.acmNo And P.acpPayYear=PV.acpPayYear And P.acpPayNo=PV.acpPayNo)" & vbCrLf _

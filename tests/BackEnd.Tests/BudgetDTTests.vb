@@ -391,7 +391,7 @@ Public Class BudgetDTTests
         Assert.Equal({"V1:600", "V2:1:600", "M2:1:600"}, Rows(String.Format(sql, 139, BudgetDT.ActNoToNextYearRestV1("13817075", 138))))
         Assert.Equal({"V1:600", "V2:1:600", "M2:1:600"}, Rows(String.Format(sql, 141, BudgetDT.ActNoToNextYearRest("14017076", 140))))
 
-        ' Here the unpaid level-2 line is the second, 100 of it offset by an advance of kind 2: that part goes to a line of its own.
+        ' Here the unpaid level-2 line is the second, 100 of it offset by an advance of kind 2: that part goes to a line of its own, of kind set 2 as at the other levels.
         Db.Exec("INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmWordNumSubNo, acmKidNum, acmMonth, acmPassFlag, acmFinalKind, acmMoney) VALUES (142, 17077, '14217077', 0, 'CASE', 5, '1', '0', 1000)")
         Db.Exec("INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (142, 17077, 1, 'P17K', 142, 1000)")
         Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmPassFlag, acmMoney) VALUES (142, 17077, 1, '1', 1000)")
@@ -401,7 +401,7 @@ Public Class BudgetDTTests
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayKind, acpPassFlag, acpMoney) VALUES (142, 17077, 1, 142, 1, '0', '1', 400), (142, 17077, 1, 142, 2, '2', '1', -100)")
         Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acmNo1, acvNo1, acmNo2, acvNo2, acvSubNo, acvPlanCode, acvOutlayYear, acvMoney) VALUES (142, 17077, 142, 1, 1, 1, 1, 1, 1, 1, 'P17K', 142, 400), (142, 17077, 142, 2, 1, 1, 1, 2, 1, 1, 'P17K', 142, -100)")
         Dim v2 As String = "SELECT 'V2:' + CAST(acmNo2 AS varchar(5)) + ':' + CAST(acvNo2 AS varchar(5)) + ':' + CAST(CAST(acvMoney AS int) AS varchar(9)) + ':' + IsNull(acvBgtKindSet, '-') FROM actVisa2 WHERE acmYear = 143 AND acmNo = {0} ORDER BY acvNo2"
-        Assert.Equal({"V2:2:1:600:1", "V2:2:2:100:1"}, Rows(String.Format(v2, BudgetDT.ActNoToNextYearRestV1("14217077", 142))))
+        Assert.Equal({"V2:2:1:600:1", "V2:2:2:100:2"}, Rows(String.Format(v2, BudgetDT.ActNoToNextYearRestV1("14217077", 142))))
     End Sub
 
     Private Shared Function Rows(ByVal sql As String) As String()
